@@ -1,0 +1,83 @@
+Option Strict Off
+Option Explicit On
+Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
+
+Friend Class frmAboutStudentEdition
+   Inherits System.Windows.Forms.Form
+	
+   Public DaysLeft As Integer
+   Sub frmAboutStudentEdition_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
+      ChangeControlsFont(Me)
+      Dim sCaption As String = g_oTranslator.GetText("ABOUT")
+      If sCaption <> "" Then Me.Text = sCaption
+      lblCopyright.Text = GetCopyright()
+      Dim sVersion As String = g_oTranslator.GetText("VERSION")
+      If sVersion = "" Then sVersion = "Version"
+      lblVersion.Text = sVersion & " " & My.Application.Info.Version.Major & "." & My.Application.Info.Version.Minor & "." & My.Application.Info.Version.Build
+		
+      If g_SerialNumber <> "" Then
+         Lab_SerialNumber.Text = "Serial number:" & vbCrLf & g_SerialNumber
+      End If
+		
+      On Error Resume Next
+      ' Outer form size in twips, set after the designer's ClientSize of 495 by 347 pixels.
+      Me.Width = VB6.TwipsToPixelsX(6675)
+      Me.Height = VB6.TwipsToPixelsY(5145)
+      Lab_DaysLeft.Top = VB6.TwipsToPixelsY(360)
+      Lab_DaysLeft.Left = VB6.TwipsToPixelsX(120)
+      Lab_DaysLeft.Width = VB6.TwipsToPixelsX(4335)
+      Lab_DaysLeft.Height = VB6.TwipsToPixelsY(255)
+      Lab_SerialNumber.Left = VB6.TwipsToPixelsX(120)
+      Lab_SerialNumber.Width = VB6.TwipsToPixelsX(4335)
+      ' A serial number adds a second line of text, so the label then takes 510 twips instead of
+      ' 255.
+      If g_SerialNumber = "" Then
+         Lab_SerialNumber.Height = VB6.TwipsToPixelsY(255)
+      Else
+         Lab_SerialNumber.Height = VB6.TwipsToPixelsY(510)
+      End If
+      lblCopyright.Top = VB6.TwipsToPixelsY(120)
+      lblCopyright.Left = VB6.TwipsToPixelsX(3450)
+      lblCopyright.Width = VB6.TwipsToPixelsX(3840)
+      lblCopyright.Height = VB6.TwipsToPixelsY(600)
+      lblVersion.Top = VB6.TwipsToPixelsY(4080)
+      lblVersion.Left = VB6.TwipsToPixelsX(4080)
+		
+      cmdOK.Width = VB6.TwipsToPixelsX(495)
+      cmdOK.Height = VB6.TwipsToPixelsY(375)
+      cmdOK.Location = New System.Drawing.Point(VB6.TwipsToPixelsX(6720), VB6.TwipsToPixelsY(4680))
+   End Sub
+
+   Private Sub cmdOK_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles cmdOK.Click
+      Me.Close()
+   End Sub
+
+   ''' <summary>
+   ''' KeyPreview is on, so Escape (27) is caught before the focused control, cleared and marked
+   ''' handled.
+   ''' </summary>
+   Private Sub frmAboutStudentEdition_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
+      Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
+
+      If KeyAscii = 27 Then
+         KeyAscii = 0
+         Me.Close()
+      End If
+
+      eventArgs.KeyChar = Chr(KeyAscii)
+      If KeyAscii = 0 Then
+         eventArgs.Handled = True
+      End If
+   End Sub
+	
+   ''' <summary>
+   ''' Clipboard.SetText throws on an empty string, so the click does nothing without a serial
+   ''' number.
+   ''' </summary>
+   Private Sub Lab_SerialNumber_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Lab_SerialNumber.Click
+      If g_SerialNumber <> "" Then
+         My.Computer.Clipboard.Clear()
+         My.Computer.Clipboard.SetText(g_SerialNumber)
+      End If		
+   End Sub
+End Class

@@ -1,0 +1,13 @@
+Namespace avShpIO
+Friend Interface _IShape
+    ReadOnly Property IsNull() As Boolean
+    ''' <summary>
+    ''' Set-only; callers cannot read it back.
+    ''' </summary>
+    WriteOnly Property MakeNull() As Boolean
+    ''' <summary>
+    ''' ByRef lets the callee replace the caller's reference.
+    ''' </summary>
+    Function Distance(ByRef aShape As Object) As Double
+End Interface
+End Namespace
