@@ -3,7 +3,7 @@ Option Strict On
 
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
-<System.ComponentModel.ToolboxBitmapAttribute(GetType(Prompt), "Prompt.ico")> _
+<System.Drawing.ToolboxBitmapAttribute(GetType(Prompt), "Prompt.ico")> _
 Partial Public Class Prompt
 	Inherits System.Windows.Forms.UserControl
 #Region "Variables"
@@ -105,7 +105,7 @@ Partial Public Class Prompt
     ''' <remarks>This function filters out any \n or \r characters.</remarks>
     Public Sub PrintLine(ByVal sValue As String)
         ' Carriage returns and line feeds are removed so each history entry is one drawn row.
-        sValue = modParse2.Replace(modParse2.Replace(sValue, vbCr, vbNullString), vbLf, vbNullString)
+        sValue = Replace(Replace(sValue, vbCr, vbNullString), vbLf, vbNullString)
         pAddToHistory(sValue)
         Refresh()
     End Sub
