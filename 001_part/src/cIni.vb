@@ -831,4 +831,26 @@ Partial Public Class cIni
         ' ending in Chr(0), with an extra Chr(0) at the end.
         Return WritePrivateProfileSection(sCurSectionName, sEntries, sCurIniFileName)
     End Function
+
+    ''' <summary>
+    ''' Entries of the current section: sTable(0, i) holds the name, sTable(1, i) its value. Returns
+    ''' the count.
+    ''' </summary>
+    Public Function GetSectEntriesEx(ByRef sTable(,) As String) As Short
+        Dim sEntries As String
+        Dim Ctr As Short
+        Dim Gst As Integer
+        sEntries = GetSectEntries()
+        Do While Len(sEntries) > 0
+            If Asc(sEntries) = 0 Then Exit Do
+            Gst = InStr(sEntries, Chr(0))
+            If Gst = 0 Then Gst = Len(sEntries) + 1
+            ReDim Preserve sTable(1, Ctr)
+            sTable(0, Ctr) = Left(sEntries, Gst - 1)
+            sTable(1, Ctr) = GetString(sTable(0, Ctr), "")
+            sEntries = Mid(sEntries, Gst + 1)
+            Ctr += 1
+        Loop
+        GetSectEntriesEx = Ctr
+    End Function
 End Class

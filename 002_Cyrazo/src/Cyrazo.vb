@@ -540,7 +540,7 @@ End Class
 ''' <summary>
 ''' Design-time designer for the canvas. It adds an About verb to the designer's verb list.
 ''' </summary>
-Public Class cCyrazoDesigner
+Partial Public Class cCyrazoDesigner
     Inherits ControlDesigner
 
     Private m_verbs As DesignerVerbCollection

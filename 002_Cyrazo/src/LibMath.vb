@@ -62,7 +62,7 @@ Module LibMath
 
     Private reslt(,) As Single
 
-    Private Const LOGPIXELSX As Short = 88
+    Public Const LOGPIXELSX As Short = 88
     Private Const POINTS_PER_INCH As Integer = 72
 
     ''' <summary>
@@ -1506,6 +1506,14 @@ fail:
         Next I
     End Sub
 
+    ''' <summary>
+    ''' One cell of DebugPrintArr's listing: the value, then a tab when a separator is given.
+    ''' </summary>
+    Private Function TabLayout(ByVal sValue As Single, ByVal oSep As Object) As String
+        TabLayout = CStr(sValue)
+        If oSep IsNot Nothing Then TabLayout = TabLayout & vbTab
+    End Function
+
 
     ''' <summary>
     ''' Sorts columns l to r, inclusive, by the value in row 2, carrying row 1 along. Only rows 1
@@ -1631,7 +1639,7 @@ fail:
         Dim iMin As Short = 0
         Dim iMax As Integer = 32000
 
-        Randomize(System.Math.Round(Timer, 2))
+        Randomize(System.Math.Round(VB.Timer, 2))
         ' Random value from 0 to about 32000, seeded from the timer.
         iAns = CShort(Int(((iMax - iMin) + 1) * Rnd() + iMin))
         If fOk = True Then

@@ -27,6 +27,10 @@ Module PrgRest
     End Structure
 
 
+    ''' <summary>
+    ''' Marks text that UnicodeHexText wrote, after "&#x" ("&#x3" then the hex digits).
+    ''' </summary>
+    Private Const PREFIX_UNICODE_HEX As String = "3"
     Private Const DIB_PAL_COLORS As Short = 1
     Private Const DIB_PAL_INDICES As Short = 2
     Private Const DIB_PAL_LOGINDICES As Short = 4

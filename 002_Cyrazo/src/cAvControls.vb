@@ -2,6 +2,10 @@ Imports VB = Microsoft.VisualBasic
 Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6.Support
 Public Class cAvControls
 	''' <summary>
+	''' What MouseInControl and PointInControl return when no control is there, as cCyrazo does.
+	''' </summary>
+	Private Const NO_CURSOL_CONTROL As Integer = -1
+	''' <summary>
 	''' One control per slot: shape geometry, settings parsed from its fill pattern, and
 	''' drop-down state.
 	''' </summary>

@@ -208,7 +208,7 @@ Friend Class cAvMarkRegion
         ' Paint the region.  This code *WILL* render a region defined
         ' by a non-rectangular bounding box.
         Dim hRgn As Integer
-        Dim rc As RECT
+        Dim rc As Win.RECT
         Dim lRgnColor As Integer
         Dim hOldBrush As Integer
         Dim hBrush As Integer

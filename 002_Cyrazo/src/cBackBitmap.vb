@@ -148,7 +148,7 @@ Friend Class cBackBitmap
         Dim hdcOrig As Integer
         Dim hBmpOrig As Integer
         Dim hBmpOld As Integer
-        Dim tBM As BITMAP
+        Dim tBM As Win.BITMAP
         Dim lR As Integer
         Dim smsg As String
 

@@ -1007,9 +1007,4 @@ Finished_i:
             EraseDrag()
         End If
     End Sub
-
-    ''' <summary>
-    ''' 65536 is 2^16, used to shift the modifier key bits down by 16.
-    ''' </summary>
-    Private Const D_ScrollMax As Int32 = 65536
 End Class

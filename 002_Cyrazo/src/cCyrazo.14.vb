@@ -9,8 +9,6 @@ Imports System.Drawing.Drawing2D
 Partial Public Class cCyrazo
     Inherits System.Windows.Forms.UserControl
 
-    Private Const D_BackColor As Integer = &HFFFFFF
-
     Private Sub UserControl_WriteProperties(ByRef PropBag As Object)
         ' With errors resumed, a property that fails to write is skipped and the rest are still
         ' saved.
@@ -26,8 +24,8 @@ Partial Public Class cCyrazo
 
             'Other Properties
             .WriteProperty("AutoRedraw", Me.AutoRedraw, oPropC.Def_AutoRedraw)
-            .WriteProperty("UndoRecorderOn", Me.UndoRecorderOn, prgGlobals.D_UndoRecorderON)
-            .WriteProperty("PauseCyrazoEvents", Me.PauseCyrazoEvents, prgGlobals.D_PauseCyrazoEvents)
+            .WriteProperty("UndoRecorderOn", Me.UndoRecorderOn, D_UndoRecorderOn)
+            .WriteProperty("PauseCyrazoEvents", Me.PauseCyrazoEvents, D_PauseCyrazoEvents)
 
 
             'Pen Properties
@@ -75,8 +73,8 @@ Partial Public Class cCyrazo
         oPropC.InitProperties()
 
         Me.AutoRedraw = oPropC.Def_AutoRedraw
-        Me.UndoRecorderOn = prgGlobals.D_UndoRecorderON
-        Me.PauseCyrazoEvents = prgGlobals.D_PauseCyrazoEvents
+        Me.UndoRecorderOn = D_UndoRecorderOn
+        Me.PauseCyrazoEvents = D_PauseCyrazoEvents
 
         'Pen Properties
         Me.PenColor = oPropC.Def_ColorPenIndex

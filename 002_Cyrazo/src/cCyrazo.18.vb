@@ -9,11 +9,6 @@ Imports Cyrazo.avGraph
 Partial Public Class cCyrazo
     Inherits System.Windows.Forms.UserControl
 
-    ''' <summary>
-    ''' In this file the constant is used only to compare against a shape's fill pattern number.
-    ''' </summary>
-    Private Const WM_SETREDRAW As Int32 = &HB
-
     Public Function Add_Arc(ByRef x1 As Single, ByRef y1 As Single, ByRef z1 As Single, ByRef x2 As Single, ByRef y2 As Single, ByRef z2 As Single, ByRef xc As Single, ByRef yc As Single, ByRef zc As Single) As Integer
         Dim vItemProperties As Object = Nothing
         Dim iClr As Short = -1

@@ -17,7 +17,7 @@ Partial Public Class cCyrazo
     ByRef xMin As Single, ByRef yMin As Single, _
     ByRef xMax As Single, ByRef yMax As Single) As Boolean
 
-        Const Prop = prgGlobals.CyrazoProp.CheckBackColorOn_p
+        Const Prop = CyrazoProp.CheckBackColorOn_p
 
         SetIndex()
 

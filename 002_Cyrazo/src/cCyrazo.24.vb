@@ -8,7 +8,6 @@ Imports Cyrazo.avMath
 Partial Public Class cCyrazo
     Inherits System.Windows.Forms.UserControl
 
-    Private Const WM_SETREDRAW As Integer = &HB
     Private ax As Boolean
     Private ay As Boolean
 
@@ -234,7 +233,7 @@ ErrorHandler:
 
         ' The avg holds the clipboard properties
         oDimC.CopyCYRAZO = 1
-        Call CopyItems(avMyHandles)
+        Call CopyItems(avMyHandles, 0, 0)
 
 
         ' These arrays hold what CopyItems produced. Their upper bounds go into the header.

@@ -34,8 +34,6 @@ Partial Public Class cCyrazo
   Public Event CyrazoControlLostFocus As CyrazoControlLostFocusEventHandler
 #End Region
   Private WithEvents oModEventsC As cModEvents
-  Private Const WM_SETREDRAW As Integer = &HB
-  Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hWnd As Integer, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal lParam As Integer) As Integer
 
   '-Drawing flag----------------------------------------------------()
 #Region "Drawing property"

@@ -1,7 +1,7 @@
 Option Strict Off
 Option Explicit On
 
-Public Class cCyrazoDesigner
+Partial Public Class cCyrazoDesigner
     Inherits System.Windows.Forms.Design.ControlDesigner
 
     Public Overrides ReadOnly Property SelectionRules() As System.Windows.Forms.Design.SelectionRules
@@ -49,7 +49,7 @@ ErrorTrap:
 
     ''' <summary>
     ''' Drops the first i characters: ("ABCDEF", 2) gives "CDEF". When i exceeds the length, Right
-    ''' raises an error and D_DEMO_SHORT_MSG6 is returned.
+    ''' raises an error and the demo message D_DemoMSG is returned.
     ''' </summary>
     Function D_sRightSide(ByVal sString As String, ByVal i As Integer) As String
         On Error GoTo ErrorTrap
@@ -57,7 +57,7 @@ ErrorTrap:
         Exit Function
 
 ErrorTrap:
-        D_sRightSide = D_DEMO_SHORT_MSG6
+        D_sRightSide = prgGlobals.D_DemoMSG
         Exit Function
     End Function
 End Class

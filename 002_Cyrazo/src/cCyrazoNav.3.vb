@@ -534,7 +534,7 @@ ErrFailed:
             i = InStr(sLines, sString)
             If i <> 0 Then
                 If Len(sBlockSmallPattern) > 0 Then sBlockSmallPattern = sBlockSmallPattern & Chr(10)
-                sBlockSmallPattern = sBlockSmallPattern & Left$(sLines, i - 1)
+                sBlockSmallPattern = sBlockSmallPattern & VB.Left(sLines, i - 1)
                 sLines = Mid$(sLines, i + 1)
             Else
                 If Len(sBlockSmallPattern) > 0 Then sBlockSmallPattern = sBlockSmallPattern & Chr(10)

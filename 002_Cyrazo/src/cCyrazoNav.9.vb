@@ -294,7 +294,7 @@ Partial Friend Class cCyrazoNav
                                     ItemLayer, _
                                     arrDXFstr, _
                                     iLine, _
-                                    , _
+                                    0, _
                                     IdenMatrix _
                                     )
                     Call prgGlobals.oModSxd(avIndex).MainExplodeStr()

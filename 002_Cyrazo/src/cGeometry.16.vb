@@ -211,7 +211,7 @@ PROC_ERR:
         Dim MyMax As Short
         Dim mySelLine As CadLine
         iPoints = Nothing
-        SplinePoints(MySPline, SPlinePoints)
+        Me.SplinePoints(MySPline, SPlinePoints)
         mySelLine.P1 = SPlinePoints(0)
         For MyMax = 1 To UBound(SPlinePoints)
             'contruct the tmp line from 2 sequenciales points
@@ -286,7 +286,7 @@ PROC_ERR:
         'this is a test function
         Dim SPlinePoints() As CadPoint
         Dim Counter As Short
-        SplinePoints(MySPline, SPlinePoints)
+        Me.SplinePoints(MySPline, SPlinePoints)
         For Counter = 0 To UBound(SPlinePoints)
             If PtInBox(SelLine, SPlinePoints(Counter)) Then
                 SplineInBox = True
@@ -526,7 +526,7 @@ PROC_ERR:
 
         iPoints = Nothing
         Dim SPlinePoints() As CadPoint
-        SplinePoints(MySPline, SPlinePoints)
+        Me.SplinePoints(MySPline, SPlinePoints)
         SelLine.P1 = SPlinePoints(0)
         'once we have the spline in a series of points we do the intersections
         'squencially
@@ -617,7 +617,7 @@ PROC_ERR:
 
         iPoints = Nothing
         Dim SPlinePoints() As CadPoint
-        SplinePoints(MySPline, SPlinePoints)
+        Me.SplinePoints(MySPline, SPlinePoints)
         SelLine.P1 = SPlinePoints(0)
         'once we have the spline in a series of points we do the intersections
         'squencially

@@ -525,7 +525,7 @@ Partial Friend Class cModSxd
         GetExplodeStr = ExplodeStr
     End Function
 
-    Public Sub SetExplodeStr(ByRef myExplodeStr As String)
+    Public Sub SetExplodeStr(Optional ByRef myExplodeStr As String = Nothing)
         ExplodeStr = myExplodeStr
     End Sub
 

@@ -429,7 +429,7 @@ SelectRect:
                                 If bCircleRect = 1 Then
                                     prgGlobals.oModSxd2(avIndex).ShowRectWithCross(FirstX, FirstY, newx, newy, Stclr)
                                 Else
-                                    prgGlobals.oModSxd2(avIndex).MakeShowPolygon(bCircleRect, boldon, FirstX, FirstY, newx, newy, secndxL, numberVrt, Stclr, TransDrp)
+                                    prgGlobals.oModSxd2(avIndex).MakeShowPolygon(bCircleRect, boldon, FirstX, FirstY, newx, newy, secndxL, numberVrt, Stclr, TransDrp, Nothing)
                                 End If
 
                             End If
@@ -450,7 +450,7 @@ SelectRect:
 
                             ShowObjects(iObjs)
                             If StretchOn = 1 Then
-                                prgGlobals.oModSxd2(avIndex).MakeShowPolygon(1, 0, selx1L + x1dist, sely1L + y1dist, selx2L + x1dist, sely2L + y1dist, selxcL, selycL, Stclr, TransDrp)
+                                prgGlobals.oModSxd2(avIndex).MakeShowPolygon(1, 0, selx1L + x1dist, sely1L + y1dist, selx2L + x1dist, sely2L + y1dist, selxcL, selycL, Stclr, TransDrp, Nothing)
                             End If
                             prgGlobals.oModCyrazo(avIndex).NearStauros4(mselect, klikx0, selecton, OffX, onlyselect, klik0, x1dist, slx, y1dist, soldx)
 NoSelectOffset:

@@ -126,7 +126,7 @@ Partial Friend Class cModSxd
 
                 ' VectCnt2 was not raised for the appended corners, so the painted polygon
                 ' uses the earlier count while ShapeDataString got the full arrays.
-                oCyrazo(avIndex).mFillPolygon(xArr, yArr, VectCnt2, mShape, ShapeType, cr, ls, iStyle, False, False, , sProperties)
+                oCyrazo(avIndex).mFillPolygon(xArr, yArr, VectCnt2, mShape, ShapeType, cr, ls, iStyle, False, False, Nothing, sProperties)
                 If mShape.iType = 9 Then oDim(avIndex).ControlRecorderOn = False
                 oDim(avIndex).WriteTohDC = False
                 If oProp(avIndex).ShapeZorderOn Then oDim(avIndex).ShapeWasSelected = True

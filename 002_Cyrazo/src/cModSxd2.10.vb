@@ -5,14 +5,6 @@ Imports VB = Microsoft.VisualBasic
 Partial Friend Class cModSxd2
 
     ''' <summary>
-    ''' When True, the endpoint cache is ignored for one segment. It is cleared again once screen
-    ''' coordinates have been computed.
-    ''' </summary>
-    Public Property fNewZoom As Boolean
-
-    Public Property avIndex As Integer
-
-    ''' <summary>
     ''' Draws one segment or, when both ends coincide, a point symbol. Depending on where, it draws
     ''' to the screen (0), also pushes a plot line (1), writes memory lines (2) or pushes fast lines
     ''' (3). Nested sub-strokes call back in through NearSxdLineShowL with iStack raised above 1.

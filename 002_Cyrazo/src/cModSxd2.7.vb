@@ -93,7 +93,7 @@ Partial Friend Class cModSxd2
         Static CurMouseType As Single
 
         If prgGlobals.oDim(avIndex).PanOn = True Or prgGlobals.oDim(avIndex).ZoomDynamicOn = True Then Exit Function
-        cs = LibGen.vbNullString
+        cs = vbNullString
 
         Mmove = 0
         If prgGlobals.oDim(avIndex).MouseType = 5000 Then
@@ -149,7 +149,7 @@ LoopinputFS1:
 KL00:
             eventmouse = 0
             OkSelect = 0
-            sBuff = LibGen.vbNullString
+            sBuff = vbNullString
             prgGlobals.oModLb1(avIndex).keystroke(cs)
 
             If Len(cs) <> 0 Then eventmouse = 0 : GoTo Kleidi4
@@ -188,7 +188,7 @@ FsmaKleidi0:
                 oldselecton = selecton
                 prgGlobals.oModSxd(avIndex).CrossHair(oldxm, oldym, oldstauros, oldselecton)
                 sxdputmhn(sBuff)
-                sBuff = LibGen.vbNullString
+                sBuff = vbNullString
                 OkSelect = 1
                 Mmove = 1
             End If
@@ -373,7 +373,7 @@ Kleidi3222:
         r2 = 4.0# * 2400
         ss2 = LibMath.FnMks6(x1, y1, z1, x2, y2, z2)
         addinselstr(ss, ss2, r1, r2, okadd)
-        ss2 = LibGen.vbNullString
+        ss2 = vbNullString
 
     End Sub
 
@@ -384,7 +384,7 @@ Kleidi3222:
         r2 = 4.0# * 2400
         ss2 = LibMath.FnMks6(x1, y1, z1, x2, y2, z2)
         addInAddStr(sObjStr, ss2, r1, r2, okadd)
-        ss2 = LibGen.vbNullString
+        ss2 = vbNullString
 
     End Sub
 

@@ -1,5 +1,9 @@
 Partial Friend Class cModSxd2
     Dim m_Index As Integer
+    ''' <summary>
+    ''' When True, the endpoint cache is ignored for one segment. It is cleared again once screen
+    ''' coordinates have been computed.
+    ''' </summary>
     Public Property fNewZoom As Boolean
         Get
             fNewZoom = m_fNewZoom
@@ -436,7 +440,7 @@ Partial Friend Class cModSxd2
                     DrawOutlineClr = vClr
                 End If
             End If
-            prgGlobals.oCyrazo(avIndex).mFillPolygon(xx, yy, vnow, myShapeDesc, myShapeType, DrawOutlineClr, lStrLen, w_tY, vIsSelected, DrawFilled, , sProperties)
+            prgGlobals.oCyrazo(avIndex).mFillPolygon(xx, yy, vnow, myShapeDesc, myShapeType, DrawOutlineClr, lStrLen, w_tY, vIsSelected, DrawFilled, Nothing, sProperties)
 
         End If
 

@@ -587,6 +587,85 @@ NextChar:
     End Sub
 
     ''' <summary>
+    ''' Places one paragraph of text in the drawing, wrapped at word breaks to the width of the
+    ''' current table cell or page and aligned in it; each line is one text item, th high and
+    ''' ParSpace apart. lParLines returns the lines used. Outside a table the next NextPar moves
+    ''' below them; inside one, CurY moves here and LastY keeps the lowest line. When collecting
+    ''' document text, the paragraph is appended to DocumentText instead.
+    ''' </summary>
+    Private Sub WriteText(ByRef fbLeft As Boolean, ByRef fbRight As Boolean, ByRef sKeno As String, ByRef th As Single, ByRef myStyle As RtfStyle, ByRef lFontIndexes() As Integer, ByRef lCyrazoFont() As Short, ByRef lMaxFonts As Integer, ByRef iFont As Short, ByRef sFontNames() As String, ByRef sFontName As String, ByRef lFontSets() As Integer, ByRef lFontSet As Integer, ByRef lLang As Integer, ByRef lFontsSet() As Integer, ByRef sFonts() As String, ByRef lCharSet As Integer, ByRef sText As String, ByRef xD As Single, ByRef yD As Single, ByRef sLeftKena As String, ByRef sArr1() As String, ByRef lMax As Integer, ByRef lCnt As Integer, ByRef sText1 As String, ByRef lParLines As Single, ByRef sOldText1 As String, ByRef fInTable As Boolean, ByRef sX As Single, ByRef xInsPg As Single, ByRef lCurCol As Integer, ByRef lCol As Integer, ByRef alX1 As Single, ByRef alDx As Single, ByRef alX2 As Single, ByRef CurCellX() As Single, ByRef xPgMin As Single, ByRef xPgMax As Single, ByRef CurX As Single, ByRef CurY As Single, ByRef x1 As Single, ByRef y1 As Single, ByRef zIns As Single, ByRef vItemProperties As Object, ByRef iLayer As Short, ByRef fItalic As Boolean, ByRef fUnderline As Boolean, ByRef fStrikeOut As Boolean, ByRef CurTextH As Single, ByRef ParSpace As Single, ByRef LastY As Single)
+        Dim sInitHeight As Single
+        Dim sScale As Single
+        If bGetDocumentText Then
+            If Len(DocumentText) <> 0 Then DocumentText = DocumentText & vbCrLf
+            DocumentText = DocumentText & sText
+            Exit Sub
+        End If
+        iFont = GetCyrazoFont(myStyle.CurFontNumber, lFontIndexes, lCyrazoFont, lMaxFonts, sFontNames, sFontName, lFontSets, lFontSet)
+        lCharSet = lFontSet
+        th = myStyle.CurTextH
+        ' The line runs from the current x to the right margin, or across the current cell.
+        alX1 = CurX
+        alX2 = xPgMax
+        If fInTable And lCurCol < lCol And UBound(CurCellX, 1) > lCurCol Then
+            alX2 = xInsPg + CurCellX(lCurCol + 1)
+        End If
+        alDx = alX2 - alX1
+        ' Text items are sized as a scale of the initial text height, as in the SVG import.
+        sInitHeight = oCyrazo.GetCyrazoProperty(CyrazoProp.TextInitHeight_p)
+        If sInitHeight <= 0 Then sInitHeight = 0.3!
+        sScale = th / sInitHeight
+        sKeno = " "
+        ' Leading blanks stay on the first line as indentation.
+        sLeftKena = Left(sText, Len(sText) - Len(LTrim(sText)))
+        lMax = LibGen.GetToken(LTrim(sText), sArr1, sKeno)
+        lParLines = 0
+        sText1 = sLeftKena
+        For lCnt = 1 To lMax
+            sOldText1 = sText1
+            If Len(Trim(sText1)) = 0 Then
+                sText1 = sText1 & sArr1(lCnt)
+            Else
+                sText1 = sText1 & sKeno & sArr1(lCnt)
+            End If
+            ' A word that does not fit starts a new line, unless it is the first of its line.
+            If Len(Trim(sOldText1)) <> 0 AndAlso GetTextDxDy(sText1, sFontName, myStyle.CurPixH, xD, yD, 0, myStyle.fBold, fItalic, fUnderline, fStrikeOut, lCharSet) AndAlso xD > alDx Then
+                PlaceLine(sOldText1, myStyle, iFont, sFontName, lCharSet, xD, yD, sX, alX1, alDx, th, sScale, lParLines, ParSpace, CurY, x1, y1, zIns, vItemProperties, iLayer, fItalic, fUnderline, fStrikeOut)
+                sText1 = sArr1(lCnt)
+            End If
+        Next
+        If Len(Trim(sText1)) <> 0 Then
+            PlaceLine(sText1, myStyle, iFont, sFontName, lCharSet, xD, yD, sX, alX1, alDx, th, sScale, lParLines, ParSpace, CurY, x1, y1, zIns, vItemProperties, iLayer, fItalic, fUnderline, fStrikeOut)
+        End If
+        If lParLines = 0 Then lParLines = 1
+        If fInTable Then
+            CurY = CurY - lParLines * (th + ParSpace)
+            If LastY > CurY Then LastY = CurY
+            lParLines = 1
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Adds line lParLines + 1 of a paragraph below CurY, aligned as myStyle says in the width alDx
+    ''' from alX1, and counts it.
+    ''' </summary>
+    Private Sub PlaceLine(ByRef sLine As String, ByRef myStyle As RtfStyle, ByRef iFont As Short, ByRef sFontName As String, ByRef lCharSet As Integer, ByRef xD As Single, ByRef yD As Single, ByRef sX As Single, ByRef alX1 As Single, ByRef alDx As Single, ByRef th As Single, ByRef sScale As Single, ByRef lParLines As Single, ByRef ParSpace As Single, ByRef CurY As Single, ByRef x1 As Single, ByRef y1 As Single, ByRef zIns As Single, ByRef vItemProperties As Object, ByRef iLayer As Short, ByRef fItalic As Boolean, ByRef fUnderline As Boolean, ByRef fStrikeOut As Boolean)
+        Dim iColor As Short = -1
+        ' Unmeasured text (no font on this device) is placed as if it were as wide as the space.
+        sX = alDx
+        If GetTextDxDy(sLine, sFontName, myStyle.CurPixH, xD, yD, 0, myStyle.fBold, fItalic, fUnderline, fStrikeOut, lCharSet) Then sX = xD
+        x1 = alX1
+        If myStyle.CurAlign = CyrazoAlignConstants.Center_a Then
+            x1 = alX1 + (alDx - sX) / 2
+        ElseIf myStyle.CurAlign = CyrazoAlignConstants.Right_a Then
+            x1 = alX1 + alDx - sX
+        End If
+        y1 = CurY - th - lParLines * (th + ParSpace)
+        oCyrazo.Add_Text(sLine, x1, y1, zIns, vItemProperties, sScale, iFont, 0, iColor, iColor, iColor, iLayer, myStyle.fBold, fItalic, fUnderline, fStrikeOut, lCharSet)
+        lParLines = lParLines + 1
+    End Sub
+
+    ''' <summary>
     ''' The array is 1-based and index 0 is unused. It grows by one element per character.
     ''' </summary>
     Private Sub AddChr(ByRef lCountChr As Integer, ByRef MyRtfChr() As RtfChr, ByRef bChr As Byte, ByRef CurFontNumber As Short, ByRef fBold As Boolean, ByRef CurTextH As Single, ByRef CurPixH As Integer, ByRef CurAlign As CyrazoAlignConstants)

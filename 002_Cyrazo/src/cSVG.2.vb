@@ -29,7 +29,7 @@ Partial Friend Class cSVG
             End If
         Next i
 
-        PrintLine(m_Fr, m_Tab & "<polyline" & MyID(sId) & " points=" & frIn(RTrim(sBuffer)) & ShapeStyle(RGBStroke:=RGBStroke, iStrokeWidth:=iStrokeWidth) & LineStyle(iLineStyle, iStrokeWidth) & " />")
+        PrintLine(m_Fr, m_Tab & "<polyline" & MyID(sId) & " points=" & frIn(RTrim(sBuffer)) & ShapeStyle(RGBFill:=-1, RGBStroke:=RGBStroke, iStrokeWidth:=iStrokeWidth) & LineStyle(iLineStyle, iStrokeWidth) & " />")
 
         AddPolyLine = True
 
@@ -148,7 +148,7 @@ Partial Friend Class cSVG
                     sDefs = sDefs & sSVGPattern & vbCrLf
                 End If
 
-                PrintLine(m_Fr, m_Tab & "<polygon" & MyID(sId) & " points=" & frIn(RTrim(sBuffer)) & ShapeStyle(sFillColor:="url(#" & sPatId & ")", RGBStroke:=RGBStroke, iStrokeWidth:=iStrokeWidth) & LineStyle(iLineStyle, iStrokeWidth) & " " & sSVGOpacity & " />")
+                PrintLine(m_Fr, m_Tab & "<polygon" & MyID(sId) & " points=" & frIn(RTrim(sBuffer)) & ShapeStyle(RGBFill:="url(#" & sPatId & ")", RGBStroke:=RGBStroke, iStrokeWidth:=iStrokeWidth) & LineStyle(iLineStyle, iStrokeWidth) & " " & sSVGOpacity & " />")
 
             Else
                 PrintLine(m_Fr, m_Tab & "<polygon" & MyID(sId) & " points=" & frIn(RTrim(sBuffer)) & ShapeStyle(RGBFill:=RGBFill, RGBStroke:=RGBStroke, iStrokeWidth:=iStrokeWidth) & LineStyle(iLineStyle, iStrokeWidth) & " " & sSVGOpacity & " />")

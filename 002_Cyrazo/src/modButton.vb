@@ -972,4 +972,77 @@ Partial Public Module modbutton
 
 	End Sub
 
+	''' <summary>The four looks a control button is drawn in.</summary>
+	Public Enum isEstate
+		statenormal = 0
+		statePressed = 1
+		stateHot = 2
+		statedisabled = 3
+	End Enum
+
+	''' <summary>DrawText's single-line flag; the corner patches also use it as a column offset.</summary>
+	Public Const DT_SINGLELINE As Integer = &H20
+
+	' The button being drawn: its device context, size and place. The pixel and line helpers
+	' take positions from the button's top-left corner and add Button_Left and Button_Top.
+	Private Button_hDC As Integer
+	Private Button_Width As Integer
+	Private Button_Height As Integer
+	Private Button_Left As Integer
+	Private Button_Top As Integer
+
+	Private Sub SetPixel_1(ByVal hDC As Integer, ByVal X As Integer, ByVal Y As Integer, ByVal lColor As Integer)
+		LibApi.SetPixelV(hDC, Button_Left + X, Button_Top + Y, lColor)
+	End Sub
+
+	''' <summary>A one-pixel line on Button_hDC, both end points included.</summary>
+	Private Sub APILine_1(ByVal X1 As Integer, ByVal Y1 As Integer, ByVal X2 As Integer, ByVal Y2 As Integer, ByVal lColor As Integer)
+		Dim pt As modUpgradeFunctions.POINTAPI
+		Dim hPen As Integer
+		Dim hOldPen As Integer
+		hPen = LibApi.CreatePen(0, 1, lColor)
+		hOldPen = LibApi.SelectObject(Button_hDC, hPen)
+		LibApi.MoveToEx(Button_hDC, Button_Left + X1, Button_Top + Y1, pt)
+		LibApi.LineTo(Button_hDC, Button_Left + X2, Button_Top + Y2)
+		LibApi.SetPixelV(Button_hDC, Button_Left + X2, Button_Top + Y2, lColor)
+		LibApi.SelectObject(Button_hDC, hOldPen)
+		LibApi.DeleteObject(hPen)
+	End Sub
+
+	''' <summary>Fills lWidth by lHeight pixels from X, Y (device positions) in one colour.</summary>
+	Private Sub APIFillRectByCoords(ByVal hDC As Integer, ByVal X As Integer, ByVal Y As Integer, ByVal lWidth As Integer, ByVal lHeight As Integer, ByVal lColor As Integer)
+		Dim rc As Win.RECT
+		Dim hBrush As Integer
+		If lWidth <= 0 Or lHeight <= 0 Then Exit Sub
+		rc.Left = X
+		rc.Top = Y
+		rc.Right = X + lWidth
+		rc.Bottom = Y + lHeight
+		hBrush = LibApi.CreateSolidBrush(lColor)
+		LibApi.FillRect(hDC, rc, hBrush)
+		LibApi.DeleteObject(hBrush)
+	End Sub
+
+	''' <summary>
+	''' Paints the face of a control button at lLeft, lTop: the hot look while the mouse is over it
+	''' or it is pressed, the normal look otherwise. Layout style 0, a control that is no button, or
+	''' a face smaller than the corner patches (34 by 22) is left to the caller, which then gets
+	''' False. The caption is drawn by the caller.
+	''' </summary>
+	Public Function DrawCyrazoButton(ByVal hDC As Integer, ByVal hWnd As Integer, ByVal eBtnType As CyrazoButtonStyle, ByVal eBtnState As isEstate, ByVal sCaption As String, ByVal lLeft As Integer, ByVal lTop As Integer, ByVal lWidth As Integer, ByVal lHeight As Integer, ByVal lTextPathColor As Integer, ByVal lTextFillColor As Integer, ByVal lBackColor As Integer, ByVal lHighlightColor As Integer, ByVal bIsBtnType As Boolean, ByVal bEnable As Boolean) As Boolean
+		If hDC = 0 Or CInt(eBtnType) = 0 Or Not bIsBtnType Then Exit Function
+		If lWidth < 34 Or lHeight < 22 Then Exit Function
+		Button_hDC = hDC
+		Button_Width = lWidth
+		Button_Height = lHeight
+		Button_Left = lLeft
+		Button_Top = lTop
+		If bEnable And (eBtnState = isEstate.stateHot Or eBtnState = isEstate.statePressed) Then
+			DrawMacOSXButtonHot()
+		Else
+			DrawMacOSXButtonNormal()
+		End If
+		DrawCyrazoButton = True
+	End Function
+
 End Module

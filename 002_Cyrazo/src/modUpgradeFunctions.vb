@@ -5,12 +5,11 @@ Imports LibApi
 Imports LibMath
 Imports System.Drawing.Imaging
 Imports System.IO
-Imports System.Drawing
 Imports System.Drawing.Drawing2D
 Imports System.Text
 Imports System.Resources
 
-Module modUpgradeFunctions
+Public Module modUpgradeFunctions
 
     '-- Raster operation and pen mode constants
     Public Const vbSrcCopy = &HCC0020                   '-- DEVICE COPY (Normal Opaque)

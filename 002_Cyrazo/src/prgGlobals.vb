@@ -75,6 +75,8 @@ Module prgGlobals
 	Public Const c_DeleteExVectorHatchShape As Short = 253
 	Public Const c_BMPShape As Short = 254
 	Public Const c_WMFShape As Short = 255
+	Public Const iCyrazoControl As Short = c_ControlShape
+	Public Const Shape_TypeFilledMesh As CyrazoShapeType = c_BMPShape
 	Public Const c_TextMaxHeight As Long = 10000
 	Public Const c_NoMouse As Single = 5000
 	Public Const e_BigNumber As Single = 10000000
@@ -259,5 +261,14 @@ Module prgGlobals
     Public IsDXF2000 As Boolean
     Public lDXFHandle As Integer
     Public lDXFComplexStyleHandle As Integer
+
+    ''' <summary>
+    ''' Slot i of one of the instance arrays above, for callers that reach them as
+    ''' oModSxd2.Item(i).
+    ''' </summary>
+    <System.Runtime.CompilerServices.Extension()> _
+    Public Function Item(Of T)(ByVal aSlots() As T, ByVal i As Integer) As T
+        Return aSlots(i)
+    End Function
 
 End Module

@@ -361,7 +361,7 @@ ErrHandler:
             ASCIIMinute = VB6.Format(Minute(TimeOfDay))
             ASCIIYear = VB6.Format(Year(Today))
             ASCIIMonth = VB6.Format(Month(Today))
-            ASCIIDay = VB6.Format(Day(Today))
+            ASCIIDay = VB6.Format(DateAndTime.Day(Today))
             ' Creation and revision times are both stamped with the current local time.
             strRTFPost = "\yr" & ASCIIYear & "\mo" & ASCIIMonth & "\dy" & ASCIIDay & "\hr" & ASCIIHour & "\min" & ASCIIMinute
             TempString2 = "{\rtf1\ansi \deff0{\fonttbl{\f0\fmodern" & strRTFPre & TempString & ";}}"

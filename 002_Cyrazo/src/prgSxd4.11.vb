@@ -836,14 +836,14 @@ SameVertice:
 		g_CurrentLCID = GetSystemDefaultLCID()
 		
 		' Each byte from 0 to 255 is decoded with the ANSI code page and compared with Chr1. The
-		' first mismatch shows the message, falls back to LibMath.USALCID and sets g_LCIDProblem.
+		' first mismatch shows the message, falls back to LibMath.C_DefaultLCID and sets g_LCIDProblem.
 		For lI = 0 To 255
 			BytesINIT(0) = lI
 			sStr = Chr1(lI)
 			If sStr <> StrConv(BytesINIT, modUpgradeFunctions.Vb6StrConv.vbUnicode) Then
 				'If Language changes occured
 				MsgBox("The language of the non-Unicode programs doesn't match to the language of the" & vbCrLf & "Unicode programs. CYRAZO is using dlls written in C++ and passing strings to them the" & vbCrLf & "characters are in wrong positions. Please change the language of the non-Unicode " & vbCrLf & "programs at: Control Panel -> Regional and Language Options -> Advanced form.", MsgBoxStyle.Critical + MsgBoxStyle.OKOnly, "Cyrazo.DLL - Serious Regional Settings Error")
-				g_CurrentLCID = LibMath.USALCID
+				g_CurrentLCID = LibMath.C_DefaultLCID
 				g_LCIDProblem = True
 				Exit Sub
 			End If
@@ -854,7 +854,7 @@ SameVertice:
 			BytesINIT(0) = lI
 			BytesMIRR = StrConv(StrConv(BytesINIT, modUpgradeFunctions.Vb6StrConv.vbUnicode), modUpgradeFunctions.Vb6StrConv.vbFromUnicode)
 			If BytesINIT(0) <> BytesMIRR(0) Then
-				g_CurrentLCID = LibMath.USALCID
+				g_CurrentLCID = LibMath.C_DefaultLCID
 				g_LCIDProblem = True
 				Exit Sub
 			End If

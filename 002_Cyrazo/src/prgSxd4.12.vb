@@ -513,7 +513,7 @@ Partial Module prgSxd4
         If ShapeT.iType = FillTypeEnum.FillPattern Then
             sPattern = ShapeT.sPattern
 
-            prgGlobals.oModSxd2(myIndex).GetPatternStringTextData(sPattern, sPatternText, sFontName, iStartChar, iEndChar, fBold, fItalic, fUnderline, fStrikeOut, TextHeight, TextWidth)
+            prgGlobals.oModSxd2(myIndex).GetPatternStringTextData(sPattern, sPatternText, sFontName, iStartChar, iEndChar, fItalic, fUnderline, fStrikeOut, TextHeight, TextWidth)
             ' Pattern fills without text export nothing and return False.
             If Len(sPatternText) = 0 Then
                 Exit Function

@@ -422,7 +422,7 @@ Partial Module prgSxd4
                                     End If
 
                                     '** Correct if there is a mistake
-                                    If oProp(myIndex).Language = Lang.Greek And lCharSet = 0 Then lCharSet = 161
+                                    If oProp(myIndex).Language = CyrazoLanguage.Greek And lCharSet = 0 Then lCharSet = 161
 
                                     If GetNextToken(sParam, del, ind, ntoken, ctoken) Then
                                         '** FixedSize
@@ -542,7 +542,7 @@ Partial Module prgSxd4
             End If
         Else
             ' Greek conversion is applied only to text without a style block.
-            If oProp(myIndex).Language = Lang.Greek Then wingreek(sAux)
+            If oProp(myIndex).Language = CyrazoLanguage.Greek Then wingreek(sAux)
         End If
         sRealCyrazoText = sAux
     End Function
@@ -658,7 +658,7 @@ Partial Module prgSxd4
             ' from index 1, and index 0 is never used.
             indN = 1 : indO = 1 : TextLines = 0
             While indN
-                indN = InStr(CDbl(indO), auxText, pDel)
+                indN = InStr(indO, auxText, pDel)
                 If indN Then
                     TextLines = TextLines + 1
                     indO = indN + Len(pDel)
@@ -671,7 +671,7 @@ Partial Module prgSxd4
                 ReDim vText(TextLines)
                 indN = 1 : indO = 1 : TextLines = 0
                 While indN
-                    indN = InStr(CDbl(indO), auxText, pDel)
+                    indN = InStr(indO, auxText, pDel)
                     If indN Then
                         TextLines = TextLines + 1
                         If indN - indO > 0 Then

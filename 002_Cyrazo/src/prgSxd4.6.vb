@@ -517,7 +517,7 @@ Partial Module prgSxd4
                 If prgGlobals.oMath(myIndex).LineInBox(x1m, y1m, x2m, y2m, xMinPage(CurrentPage), yMinPage(CurrentPage), xMaxPage(CurrentPage), yMaxPage(CurrentPage), False) = False Then
                     If fSelectOn And (xMinPage(CurrentPage) <= x1m And xMaxPage(CurrentPage) >= x2m And yMinPage(CurrentPage) <= y1m And yMaxPage(CurrentPage) >= y2m) Then
                     Else
-                        LibMemory.ResetDrawPos(ssegkm, soff0, 2)
+                        LibMemory.ResetDrawPos(ssegkm, soff0, 2, 0)
                         ap1 = 0
                         ap1end = 0
                         Exit Sub

@@ -233,10 +233,10 @@ ExitSub:
     End Property
 
     ''' <summary>
-    ''' As the Default property this is reached as Me(x). A kind counts as supported when assigning
-    ''' its raw value to a throwaway document raises no error.
+    ''' A kind counts as supported when assigning its raw value to a throwaway document raises no
+    ''' error.
     ''' </summary>
-    Private Default ReadOnly Property IsPaperSize(ByVal x As PaperSizeConstants) As Boolean
+    Private ReadOnly Property IsPaperSize(ByVal x As PaperSizeConstants) As Boolean
 
         Get
 

@@ -489,7 +489,7 @@ Partial Public Class Preview
 
             ' A custom size applies only when both CustomPageWidthMM and CustomPageHeightMM are
             ' nonzero, and then it wins over whatever constant was passed in.
-            If CustomPageWidthMM() <> 0 And CustomPageHeightMM() <> 0 Then
+            If CustomPageWidthMM <> 0 And CustomPageHeightMM <> 0 Then
                 Value = PaperSizeConstants.psUser
             End If
 
@@ -587,7 +587,7 @@ Partial Public Class Preview
                 ' psUser with no custom width or height leaves m_pageSettings untouched, but
                 ' margins are still recomputed and PaperSizeChange is still raised.
                 Case PaperSizeConstants.psUser
-                    If CustomPageWidthMM() <> 0 And CustomPageHeightMM() <> 0 Then
+                    If CustomPageWidthMM <> 0 And CustomPageHeightMM <> 0 Then
                         Me.m_pageSettings.PaperSize.RawKind = PaperKind.Custom
                         ' Custom dimensions go from millimetres to inches to printer units, one
                         ' axis at a time.

@@ -104,7 +104,7 @@ Dim lngNewWidth As Int32
     ' orientation again. The custom millimetre size above is applied first, so it is given in
     ' portrait terms.
     If Me.PageLandscape Then
-        Swap(m_lng_PaperHeight, m_lng_PaperWidth)
+        LibMath.Swap(m_lng_PaperHeight, m_lng_PaperWidth)
     End If
 
 
@@ -161,7 +161,7 @@ Dim lngNewWidth As Int32
             System.Windows.Forms.BoundsSpecified.Y)
     End If
     If PageLandscape Then
-        Swap(m_lng_PaperHeight, m_lng_PaperWidth)
+        LibMath.Swap(m_lng_PaperHeight, m_lng_PaperWidth)
     End If
 
 End Sub
@@ -426,7 +426,7 @@ End Sub
         On Error GoTo SendTestPageError
         ' The result starts as True and becomes False only if printing raises an error.
         VB6_ = True
-        oCyrazo.PrintToPrinter("~@Test@Print", avPaperSize, , , , , , True, , , False)
+        oCyrazo.PrintToPrinter("~@Test@Print", avPaperSize, 0, 0, 0, 0, 0, True, False, False, False)
         Exit Function
 
 SendTestPageError:

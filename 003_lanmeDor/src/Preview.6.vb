@@ -33,7 +33,7 @@ Partial Public Class Preview
 
             Setup = Not oCyrazo Is Nothing
 
-            sAVXFile = GetTempFile
+            sAVXFile = GetTempFile("")
             ' Replaces the last three characters of the temp name, so "x.tmp" becomes "x.AVX".
             ' This relies on the temp name ending in a three-letter extension.
             sAVXFile = Mid(sAVXFile, 1, Len(sAVXFile) - 3) & "AVX"
@@ -413,7 +413,7 @@ err_:
         End If
 
 
-        sTmpImageFile = modGen.GetTempDir & "~gvTemp"
+        sTmpImageFile = LibGen.GetTempDir & "~gvTemp"
 
         ' m_pageSettings must already be set. Otherwise the error jumps to the cleanup and the
         ' result stays False.
@@ -465,7 +465,7 @@ err_:
                     ' cleanup with a False result.
                     If IsFile(sImages(i)) Then
                         Call Deletefile(sImageFile)
-                        If Not BMP2JPG(sImages(i), sImageFile) Then
+                        If Not New cImageX().BMP2JPG(sImages(i), sImageFile, o_index) Then
                             GoTo EndPreviewToImage
                         End If
                     End If
@@ -481,18 +481,18 @@ err_:
         sKeywords = "Print Preview as PDF"
         sCustomFont = m_Cyrazo.FontName
         lRes = m_Cyrazo.FontSize
-        ' PaperSize sizes are in hundredths of an inch, so an A4 width of 827 becomes 0.827 here.
-        lWidth = m_pageSettings.PaperSize.Width / 1000
-        lHeight = m_pageSettings.PaperSize.Height / 1000
+        ' PaperSize sizes are in hundredths of an inch, so an A4 width of 827 becomes 8.27 inches.
+        lWidth = m_pageSettings.PaperSize.Width / 100
+        lHeight = m_pageSettings.PaperSize.Height / 100
 
         ' If OpenPDF fails, nothing is written and the result stays False.
         If oPDF.OpenPDF(sPDFFile, _
                         Me.oPages.Count, _
-                        sTitle, _
                         sAuthor, _
                         sCreator, _
-                        sSubject, _
                         sKeywords, _
+                        sSubject, _
+                        sTitle, _
                         sCustomFont, _
                         lRes, 0, _
                         lWidth, lHeight, _
@@ -510,7 +510,7 @@ EndPreviewToImage:
         On Error Resume Next
 
         For i = 1 To Me.oPages.Count
-            Call modGen.Deletefile(sTmpImageFile & "-" & VB6.Format(i) & ".jpg")
+            Call LibFileIO.Deletefile(sTmpImageFile & "-" & VB6.Format(i) & ".jpg")
         Next
 
         If oPDF Is Nothing = False Then
@@ -618,6 +618,7 @@ EndPreviewToImage:
     Public Enum BorderStyleConstants As Integer
         bsNone = 0
         bsSingle = 1
+        vbBSFixedSingle = bsSingle
     End Enum
 
     Public Delegate Sub CollateChangeEventHandler()
@@ -666,6 +667,7 @@ EndPreviewToImage:
         fsDownwardDiagonal = 5
         fsCross = 6
         fsDiagonalCross = 7
+        vbFSSolid = fsSolid
     End Enum
 
     Public Delegate Sub FontBoldChangeEventHandler()
@@ -702,6 +704,7 @@ EndPreviewToImage:
         mpArrowQuestion = 14
         mpSizeAll = 15
         mpCustom = 99
+        vbArrow = mpArrow
     End Enum
 
     Public Delegate Sub MouseZoomChangeEventHandler()
@@ -717,6 +720,8 @@ EndPreviewToImage:
     Public Enum OrientationConstants As Integer
         orPortrait = 1
         orLandscape = 2
+        vbPortrait = orPortrait
+        vbLandscape = orLandscape
     End Enum
 
     Public Delegate Sub PageBorderChangeEventHandler()
@@ -727,6 +732,7 @@ EndPreviewToImage:
         pbTop = 2
         pbTopBottom = 3
         pbBox = 4
+        vbPBNone = pbNone
     End Enum
 
     Public Delegate Sub PageHeightChangeEventHandler()
@@ -746,6 +752,7 @@ EndPreviewToImage:
         pbLargeFmt = 10
         pbLargeCapacity = 11
         pbCassette = 14
+        vbPRBNAuto = pbAuto
     End Enum
 
     Public Delegate Sub PaperBorderColorChangeEventHandler()

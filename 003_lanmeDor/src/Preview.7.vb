@@ -65,12 +65,7 @@ Partial Public Class Preview
         ''' There is no 0 member, so an unset field of this type matches nothing here.
         ''' </summary>
         psUser = 256
-    End Enum
-
-    Public Enum PageBorderConstants
-        pbNone = 0
-        pbBox = 1
-        pbShadow = 2
+        vbPRPSA4 = psA4
     End Enum
 
     ''' <summary>
@@ -177,6 +172,7 @@ Partial Public Class Preview
     Public Enum PrintDialogConstants
         pdPrinterSetup
         pdPageSetup
+        vbPRDPrintSetup = pdPageSetup
     End Enum
 
     '--- Event Delegates

@@ -103,6 +103,7 @@ ProgId("Preview_NET.Preview")> Partial Public Class Preview
     Public PaperMarginMM As Single
 
     Public fSelected As Boolean
+    Private PrintJobLog As Boolean
 
     ''' <summary>
     ''' Until assigned, these String fields are Nothing rather than an empty string. Code that reads

@@ -44,7 +44,7 @@ Friend Class cPDF
         m_picHeight = picHeight
         ' WritePDF only ever appends, so any existing file must be removed first or the new
         ' document would be added after the old one.
-        modGen.Deletefile(filepdf)
+        LibFileIO.Deletefile(filepdf)
         WriteStart()
         If WriteHead() = False Then GoTo ErrorOut
         beginstream = StartPage()
@@ -70,7 +70,7 @@ ErrorOut:
         Dim G As Byte
         Dim B As Byte
         Dim Temp As Byte
-        modGen.LongToBytes(lRGBColor, R, G, B, Temp)
+        LibMath.LongToBytes(lRGBColor, R, G, B, Temp)
         Dim sOut As String
         ' Each channel is scaled into the 0..1 range, for example 255 becomes 1. Str always uses a
         ' period as the decimal separator.
@@ -87,7 +87,7 @@ ErrorOut:
         Dim G As Byte
         Dim B As Byte
         Dim Temp As Byte
-        modGen.LongToBytes(lRGBColor, R, G, B, Temp)
+        LibMath.LongToBytes(lRGBColor, R, G, B, Temp)
         Dim sOut As String
         sOut = Trim(Str(R / 255)) & " " & Trim(Str(G / 255)) & " " & Trim(Str(B / 255)) & " rg"
         WritePDF(sOut)
@@ -201,17 +201,14 @@ ErrorOut:
         ' buffer up lots of data and write it all in one go much faster
         If Not bOpen Then Exit Function
         ' Position counts characters, and the cross-reference table stores it as a byte offset, so
-        ' each character is assumed to be written as exactly one byte.
+        ' each character is written as exactly one byte (Latin-1).
         Position = Position + Len(stre) + Len(vbCrLf)
         cache = cache & stre & vbCrLf
         ' Output is buffered in cache and appended to the file once it passes 32000 characters.
         ' The final %%EOF write passes flush so that whatever is left in cache still reaches the
         ' file.
         If Len(cache) > 32000 Or flush Then
-            lR = FreeFile()
-            FileOpen(lR, filepdf, OpenMode.Append)
-            Print(lR, cache)
-            FileClose(lR)
+            System.IO.File.AppendAllText(filepdf, cache, System.Text.Encoding.GetEncoding(28591))
             cache = vbNullString
             WritePDF = True
         End If
@@ -319,10 +316,10 @@ ErrorOut:
         '
         If (m_picWidth <> 0) And (m_picHeight <> 0) Then
             For i = 1 To m_MaxPages
-                s_PicFilename = (modGen.GetTempDir() & "~gvTemp-" & VB6.Format(i) & ".jpg")
+                s_PicFilename = (LibGen.GetTempDir() & "~gvTemp-" & VB6.Format(i) & ".jpg")
                 ' If a temp image is missing, this returns False without writing the remaining
                 ' objects, and OpenPDF then returns False.
-                If modGen.IsFile(s_PicFilename) = False Then Exit Function
+                If LibFileIO.IsFile(s_PicFilename) = False Then Exit Function
                 obj = obj + 1
                 location(obj) = Position
                 WritePDF(obj & " 0 obj")
@@ -341,16 +338,11 @@ ErrorOut:
                 WritePDF(">>")
                 WritePDF("stream")
 
-                hFile = FreeFile()
-                FileOpen(hFile, s_PicFilename, OpenMode.Binary)
-                sBuffer = Space(LOF(hFile))
-                FileGet(hFile, sBuffer, -1, False)
-
-                FileClose(hFile)
+                sBuffer = System.Text.Encoding.GetEncoding(28591).GetString(System.IO.File.ReadAllBytes(s_PicFilename))
                 WritePDF(sBuffer)
                 WritePDF("endstream")
                 WritePDF("endobj")
-                modGen.Deletefile(s_PicFilename)
+                LibFileIO.Deletefile(s_PicFilename)
             Next
         End If
         WriteHead = True
@@ -447,11 +439,12 @@ ErrorOut:
         WritePDF(">>")
         WritePDF("endobj")
         xref = Position
+        WritePDF("xref")
         WritePDF("0 " & obj + 1)
         ' Entry for object 0. Each entry is 20 bytes including CRLF, as the table format requires.
-        WritePDF("0000000000 65535 f ")
+        WritePDF("0000000000 65535 f")
         For i = 1 To obj
-            WritePDF(VB6.Format(location(i), "0000000000") & " 00000 n ")
+            WritePDF(VB6.Format(location(i), "0000000000") & " 00000 n")
         Next
         WritePDF("trailer")
         WritePDF("<<")

@@ -371,7 +371,7 @@ Module modUpgradeFunctions
         ' When the current LCID equals the system default, the ANSI default code page is used and
         ' Conversion is ignored. Otherwise both Conversion values decode with code page 1252. Any
         ' other Conversion value returns Nothing.
-        If g_CurrentLCID = GetSystemDefaultLCID Then
+        If LibMath.g_CurrentLCID = LibMath.GetSystemDefaultLCID Then
             Return System.Text.Encoding.Default.GetString(Str)
         End If
 
@@ -395,7 +395,7 @@ Module modUpgradeFunctions
 
         ' This mirrors the byte-array overload. With the default code page it is Encoding.Default,
         ' otherwise code page 1252, and Nothing for an unlisted Conversion.
-        If g_CurrentLCID = GetSystemDefaultLCID Then
+        If LibMath.g_CurrentLCID = LibMath.GetSystemDefaultLCID Then
             Return System.Text.Encoding.Default.GetBytes(Str)
         End If
 
@@ -418,7 +418,7 @@ Module modUpgradeFunctions
 
         ' On this path vbUnicode widens ANSI bytes to UTF-16, so byte 65 becomes 65, 0.
         ' vbFromUnicode narrows UTF-16 back to ANSI.
-        If g_CurrentLCID = GetSystemDefaultLCID Then
+        If LibMath.g_CurrentLCID = LibMath.GetSystemDefaultLCID Then
             Select Case Conversion
                 Case Vb6StrConv.vbUnicode
                     s = System.Text.Encoding.Default.GetString(bytes)

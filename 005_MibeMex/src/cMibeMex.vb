@@ -51,11 +51,14 @@ Imports Microsoft.VisualBasic.Compatibility
 		Orientation_X_Down
 		Orientation_Y_Right
 		Orientation_None = -1
+		HORIZONTAL = Orientation_X_Up
+		VERTICAL = Orientation_Y_Left
 	End Enum
 	
 	Dim m_Orientation As MibeMexOrientation
 	
-	Dim oMath As MibeMex.avMath.cCyrazoMath
+	Dim oMath As Cyrazo.avMath.cCyrazoMath
+	Dim oZoom As New Cyrazo.cZoom
 	Dim fIsScale As Boolean
 	Dim mat2d(,) As Single
 	Dim m_ScaleFactor As Single
@@ -614,7 +617,7 @@ Imports Microsoft.VisualBasic.Compatibility
     Private Sub UserControl_Initialize()
 		If oGraphNet Is Nothing Then oGraphNet = CreateGraphics()
 		
-        oMath = New MibeMex.avMath.cCyrazoMath
+        oMath = New Cyrazo.avMath.cCyrazoMath
         fIsScale = False
         m_ScaleFactor = 1
         CreateBMPHandle()
@@ -711,7 +714,7 @@ Imports Microsoft.VisualBasic.Compatibility
         Dim lWidth, lHeight As Integer
         lWidth = Width
         lHeight = Height
-        SetZoomFactor(lWidth, lHeight, m_xMin, m_yMin, m_xMax, m_yMax)
+        oZoom.SetZoomFactor(lWidth, lHeight, m_xMin, m_yMin, m_xMax, m_yMax)
 
         lFname = FontName
         If FontBold Then
@@ -778,14 +781,14 @@ Imports Microsoft.VisualBasic.Compatibility
                     w = m_yMax
                     w1 = m_yMax - (m_yMax - m_yMin) / 2
                 End If
-                SxdLngPoint(z, w, x1, y1)
-                SxdLngPoint(z1, w1, x2, y2)
+                oZoom.PointToLong(z, w, x1, y1)
+                oZoom.PointToLong(z1, w1, x2, y2)
                 ret = mLine(hdc, x1, y1, x2, y2)
                 ' Labels are half the control height plus one. Height 25 gives CInt(13.5) = 14. On
                 ' X_Down the text starts at y = 13, and on X_Up at the top edge.
                 lTxtHeight = CInt(Height / 2 + 1)
                 If 0 >= lTxtHeight Then lTxtHeight = 1
-                lTxt = sUsingText(ftr, zLoop)
+                UsingText(ftr, zLoop, lTxt)
                 TstLinePos = x1
                 If Orientation = MibeMexOrientation.Orientation_X_Up Then
                     y1 = 0
@@ -824,13 +827,15 @@ Imports Microsoft.VisualBasic.Compatibility
                     z = m_xMin
                     z1 = m_xMin + (m_xMax - m_xMin) / 2
                 End If
-                ' Only the Y ruler passes OriginTopLeft to SxdLngPoint.
-                SxdLngPoint(z, w, x1, y1, OriginTopLeft)
-                SxdLngPoint(z1, w1, x2, y2, OriginTopLeft)
+                ' Only the Y ruler maps its points with OriginTopLeft.
+                oZoom.OriginDownLeft = OriginTopLeft
+                oZoom.PointToLong(z, w, x1, y1)
+                oZoom.PointToLong(z1, w1, x2, y2)
+                oZoom.OriginDownLeft = False
                 ret = mLine(hdc, x1, y1, x2, y2)
                 lTxtHeight = CInt(Width / 2 + 1)
                 If 0 >= lTxtHeight Then lTxtHeight = 1
-                lTxt = sUsingText(ftr, wLoop)
+                UsingText(ftr, wLoop, lTxt)
                 TstLinePos = y1
                 If Orientation = MibeMexOrientation.Orientation_Y_Left Then
                     x1 = 0
@@ -938,13 +943,13 @@ Imports Microsoft.VisualBasic.Compatibility
         lHeight = Height
         ' AutoStep set the zoom for the trial range, so the zoom is recomputed for the restored
         ' range. For Orientation_None the result is 0.
-        SetZoomFactor(lWidth, lHeight, m_xMin, m_yMin, m_xMax, m_yMax)
+        oZoom.SetZoomFactor(lWidth, lHeight, m_xMin, m_yMin, m_xMax, m_yMax)
         GetAutoStep = CSng(xyStep)
     End Function
 	
     Private Sub AutoStep()
         Dim lFname As String
-        Dim lTxt As String
+        Dim lTxt, lTxtMax As String
         Dim lTxtEscapement, lTxtWeight As Integer
         Dim lTxtHeight As Integer
         Dim fItalic As Boolean
@@ -979,7 +984,7 @@ Imports Microsoft.VisualBasic.Compatibility
         m_yStep = 0
         lWidth = Width
         lHeight = Height
-        SetZoomFactor(lWidth, lHeight, m_xMin, m_yMin, m_xMax, m_yMax)
+        oZoom.SetZoomFactor(lWidth, lHeight, m_xMin, m_yMin, m_xMax, m_yMax)
         Dim lw1 As Single, lw2 As Single
         ' The first increment comes from the y span. For example, 0 to 1000 gives Int(5) + 1 = 6,
         ' and the first pass tries a step of 6. Both values are computed the same way, so either
@@ -1025,8 +1030,9 @@ Imports Microsoft.VisualBasic.Compatibility
                     ' Only local copies of the range are handed to DoStrogXY. The m_ range fields
                     ' keep the caller's values.
                     DoStrogXY(lxMax, lyMax, m_xStep, m_yStep)
-                    lTxt = sUsingText(ftr, lxMin)
-                    If Len(sUsingText(ftr, lxMax)) > Len(lTxt) Then lTxt = sUsingText(ftr, lxMax)
+                    UsingText(ftr, lxMin, lTxt)
+                    UsingText(ftr, lxMax, lTxtMax)
+                    If Len(lTxtMax) > Len(lTxt) Then lTxt = lTxtMax
                     lTxtHeight = CInt(Height / 2 + 1)
                     If 0 >= lTxtHeight Then lTxtHeight = 1
                     TstLinePos = 0
@@ -1079,8 +1085,8 @@ Imports Microsoft.VisualBasic.Compatibility
                         w = m_yMax
                         w1 = m_yMax - (m_yMax - m_yMin) / 2
                     End If
-                    SxdLngPoint(z, w, x1, y1)
-                    SxdLngPoint(z1, w1, x2, y2)
+                    oZoom.PointToLong(z, w, x1, y1)
+                    oZoom.PointToLong(z1, w1, x2, y2)
                     lTxtHeight = CInt(Height / 2 + 1)
                     If 0 >= lTxtHeight Then lTxtHeight = 1
                     TstLinePos = 0
@@ -1092,7 +1098,7 @@ Imports Microsoft.VisualBasic.Compatibility
                     If zLoop <> lxMin And LastEndX > ixLeft Then
                         Continue Do
                     End If
-                    lTxt = sUsingText(ftr, zLoop)
+                    UsingText(ftr, zLoop, lTxt)
                     If Orientation = MibeMexOrientation.Orientation_X_Up Then
                         y1 = 0
                     Else
@@ -1122,8 +1128,9 @@ Imports Microsoft.VisualBasic.Compatibility
                     End If
                     DoStrogXY(lxMin, lyMin, m_xStep, m_yStep)
                     DoStrogXY(lxMax, lyMax, m_xStep, m_yStep)
-                    lTxt = sUsingText(ftr, lyMin)
-                    If Len(sUsingText(ftr, lyMax)) > Len(lTxt) Then lTxt = sUsingText(ftr, lyMax)
+                    UsingText(ftr, lyMin, lTxt)
+                    UsingText(ftr, lyMax, lTxtMax)
+                    If Len(lTxtMax) > Len(lTxt) Then lTxt = lTxtMax
                     lTxtHeight = CInt(Width / 2 + 1)
                     If 0 >= lTxtHeight Then lTxtHeight = 1
                     TstLinePos = 0
@@ -1170,8 +1177,8 @@ Imports Microsoft.VisualBasic.Compatibility
                         z = m_xMin
                         z1 = m_xMin + (m_xMax - m_xMin) / 2
                     End If
-                    SxdLngPoint(z, w, x1, y1)
-                    SxdLngPoint(z1, w1, x2, y2)
+                    oZoom.PointToLong(z, w, x1, y1)
+                    oZoom.PointToLong(z1, w1, x2, y2)
                     lTxtHeight = CInt(Width / 2 + 1)
                     If 0 >= lTxtHeight Then lTxtHeight = 1
                     TstLinePos = 0
@@ -1381,7 +1388,7 @@ Imports Microsoft.VisualBasic.Compatibility
             lgfont.lfCharSet = CByte(lCharSet)
         End If
         ' The face name is converted to ANSI bytes with a trailing zero.
-        sName = StrConv(sFontName & vbNullChar, modUpgradeFunctions.Vb6StrConv.vbFromUnicode)
+        sName = modUpgradeFunctions.StrConv(sFontName & vbNullChar, modUpgradeFunctions.Vb6StrConv.vbFromUnicode)
 
         ' Only the first 32 bytes are copied, matching the 32 face-name fields.
         cindex = UBound(sName)
@@ -1532,7 +1539,7 @@ EH:
             lgfont.lfCharSet = CByte(lCharSet)
         End If
 
-        sName = StrConv(sFontName & vbNullChar, modUpgradeFunctions.Vb6StrConv.vbFromUnicode)
+        sName = modUpgradeFunctions.StrConv(sFontName & vbNullChar, modUpgradeFunctions.Vb6StrConv.vbFromUnicode)
 
         cindex = UBound(sName)
         For i = 0 To cindex

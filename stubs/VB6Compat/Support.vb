@@ -87,7 +87,28 @@ End Enum
 
     Public Function Format(ByVal Expression As Object, Optional ByVal Style As String = "", Optional ByVal DayOfWeek As FirstDayOfWeek = FirstDayOfWeek.Sunday, Optional ByVal WeekOfYear As FirstWeekOfYear = FirstWeekOfYear.Jan1) As String
         If Expression Is Nothing OrElse IsDBNull(Expression) Then Return ""
+        If TypeOf Expression Is Date AndAlso Style <> "" Then Return CDate(Expression).ToString(DateStyle(Style))
         Return Strings.Format(Expression, Style)
+    End Function
+
+    ' VB6's date letters, in any case, as .NET's: n is the minute, and m the month except right after
+    ' an hour, where it is the minute too. "YYYYMMDDHHNNSS" gives "yyyyMMddHHmmss".
+    Private Function DateStyle(ByVal Style As String) As String
+        Dim sb As New System.Text.StringBuilder
+        Dim last As Char
+        For Each c As Char In Style
+            Dim lc As Char = Char.ToLowerInvariant(c)
+            Select Case lc
+                Case "y"c, "d"c, "s"c : sb.Append(lc)
+                Case "h"c : sb.Append("H"c)
+                Case "n"c : sb.Append("m"c)
+                Case "m"c : sb.Append(If(last = "h"c, "m"c, "M"c))
+                Case Else : sb.Append(c)
+            End Select
+            If Char.IsLetter(lc) AndAlso lc <> "m"c Then last = lc
+        Next
+        ' A lone letter would be read as a standard format.
+        Return If(sb.Length = 1, "%" & sb.ToString(), sb.ToString())
     End Function
 
     ' An OLE colour (system colours have the high bit set) as a Color.

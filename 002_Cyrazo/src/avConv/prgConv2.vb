@@ -3,8 +3,21 @@ Module prgConv2
 
 #Region "MHK"
 
+    ''' <summary>
+    ''' Runs the drawing of this region that Com names; -1 marks a name none of them has.
+    ''' </summary>
     Public Sub Barthalitis(ByRef Com As String, ByRef problem As Short)
-
+        If Com = "*GBOX" Then
+            GBox(problem)
+        ElseIf Com = "*AGWGOS1" Then
+            AGWGOS1(problem)
+        ElseIf Com = "*MHKODO" Then
+            MHKODO(problem)
+        ElseIf Com = "*MHKYDR" Then
+            MHKYDR(problem)
+        Else
+            problem = -1
+        End If
     End Sub
 
     Public Sub GBox(ByRef problem As Short)

@@ -14,6 +14,10 @@ Module prgConv
 ''' Written as group 8 on every entity; set by SetDxfLayer.
 ''' </summary>
 Dim LAYER As String
+''' <summary>
+''' Written as group 62 on every entity; read from the command file by StartConvert.
+''' </summary>
+Dim GrClr As Short
 	''' <summary>
 	''' Used only by Energeia3.
 	''' </summary>
@@ -1889,6 +1893,7 @@ Public Function StartConvert(ByRef a As String) As Boolean
 
         Dim smallDXF As String
         Dim wh As String
+        Dim strfile As String
         Dim Kalos As Short
         Dim radius, npts, ecc, polys, j, headernum, apofttoblock, reflength As Single
         Dim apoftto, lins, aplitirio, c3, adeia As Single
@@ -2325,7 +2330,7 @@ Init10:
         If tmall = 1 Then
 
             ' The first non-empty line must start with "*" and picks the figure. An unknown "*"
-            ' name is passed through LinEx3 to Norrizo and then ValsaRix.
+            ' name is passed through LinEx3 to DalretraBriviria and then Barthalitis.
             If Not (Mid(a0, 1, 1) = "*") Then GoTo linError
             wh1 = a0
 
@@ -2399,16 +2404,16 @@ LinEx3:
 
         LinExec = 0
 
-        ' Norrizo reports 1 for an error and -1 when ValsaRix should try; ValsaRix uses the same
-        ' codes, and any other value counts as done.
-        Call Norrizo(wh1, LinExec)
+        ' DalretraBriviria reports 1 for an error and -1 when Barthalitis should try; Barthalitis
+        ' uses the same codes, and any other value counts as done.
+        Call DalretraBriviria(wh1, LinExec)
         If LinExec = 1 Then
             Beep()
             GoTo linError
         ElseIf LinExec = -1 Then
 
             LinExec = 0
-            Call ValsaRix(wh1, LinExec)
+            Call Barthalitis(wh1, LinExec)
 
             If LinExec = 1 Then
                 Beep()

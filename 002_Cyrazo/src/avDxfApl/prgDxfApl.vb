@@ -179,7 +179,7 @@ Friend Module prgDxfApl
         Input(nm, brYmax)
         Input(nm, brZmin)
         Input(nm, brZmax)
-        SetTextW(pphi1)
+        avDxfIn.prgSxd.SetTextW(pphi1)
         FileClose(nm)
         DeleteFile(afile)
         If init = 0 Then

@@ -68,7 +68,7 @@ Friend Module prgSxd
     Public Sub WriteSxdText(ByRef TStyle As Short, ByRef h As String, ByRef X As Single, ByRef Y As Single, ByRef z As Single, ByRef scalX As Single, ByRef scalY As Single, ByRef iTrns As Short, ByRef tk2(,) As Single)
         Dim fStyle As Single, fDspl As Single
         If h <> CStr(Nothing) Then
-            InfoTextStyle(TStyle, fStyle, fDspl)
+            avDxfIn.prgSxd.InfoTextStyle(TStyle, fStyle, fDspl)
             MakeWriteText(objpoints, TStyle, h, X, Y, z, scalX, scalY, fStyle, fDspl, telch, iTrns, tk2)
             asisobj = 2
             WriteSxdObject()
@@ -76,6 +76,27 @@ Friend Module prgSxd
         End If
     End Sub
     Public Sub WriteSxdObject()
+    End Sub
+    ''' <summary>
+    ''' The plot file holds lines only, so the circle (centre xc1, yc1, radii xr1, yr1; x1 to z2
+    ''' are its bounding corners) goes out as 72 chords.
+    ''' </summary>
+    Public Sub NearWriteSxdArc(ByRef x1 As Single, ByRef y1 As Single, ByRef z1 As Single, ByRef x2 As Single, ByRef y2 As Single, ByRef z2 As Single, ByRef xc1 As Single, ByRef yc1 As Single, ByRef zc1 As Single, ByRef xr1 As Single, ByRef yr1 As Single, ByRef zr1 As Single, ByRef telch As Short, ByRef objpoints As String, ByRef BLKlen As Short)
+        Dim i As Short
+        Dim ax, ay, bx, by As Single
+        ax = xc1 + xr1 : ay = yc1
+        For i = 1 To 72
+            bx = CSng(xc1 + xr1 * System.Math.Cos(i * System.Math.PI / 36))
+            by = CSng(yc1 + yr1 * System.Math.Sin(i * System.Math.PI / 36))
+            AplLine(ax, ay, zc1, bx, by, zc1)
+            ax = bx : ay = by
+        Next i
+    End Sub
+    ''' <summary>
+    ''' The plot file holds lines only, so the text goes out as the strokes of its style's font.
+    ''' </summary>
+    Public Sub MakeWriteText(ByRef objpoints As String, ByRef TStyle As Short, ByRef sMyText As String, ByRef X As Single, ByRef Y As Single, ByRef z As Single, ByRef scalX As Single, ByRef scalY As Single, ByRef TextWX As Single, ByRef TextHY As Single, ByRef telch As Short, ByRef iTrns As Short, ByRef t2(,) As Single)
+        LineText(sMyText, X, Y, scalX, scalY, TextWX, TextHY, GrClr, TStyle, iTrns, t2)
     End Sub
     Public Sub WritePoints(ByRef X As Single, ByRef Y As Single, ByRef z As Single)
         objpoints = objpoints & Mks(X) & Mks(Y) & Mks(z)

@@ -204,7 +204,7 @@ StartSwap:
             BaZ = zb
             vb4 = 0
             ZArrow = 10000000
-            prgSxd1.setdrawmaxmin(exMinX, exMaxX, exMinY, exMaxY, exMinZ, exMaxZ, ZArrow)
+            avDxfIn.prgSxd1.setdrawmaxmin(exMinX, exMaxX, exMinY, exMaxY, exMinZ, exMaxZ, ZArrow)
             skipCode = -1
             strlp = vbNullString
             klisti = 0
@@ -394,9 +394,9 @@ SkipFace:
                 c4z = vb4
                 c1z = vb4
                 c2z = vb4
-                prgSxd1.MakeCircle3Points(x0, y0, radius, c1x, c1y, c2x, c2y, c3x, c3y, c4x, c4y)
+                avDxfIn.prgSxd1.MakeCircle3Points(x0, y0, radius, c1x, c1y, c2x, c2y, c3x, c3y, c4x, c4y)
                 ukind = 0
-                prgSxd1.NewDrawArc(ukind, c3x, c3y, c3z, c4x, c4y, c4z, c1x, c1y, c1z, c2x, c2y, c2z)
+                prgSxd.WriteSxdArc(c3x, c3y, c3z, c4x, c4y, c4z, c1x, c1y, c1z, c2x, c2y, c2z)
                 LineMinMaxXYZ(bMinX, bMaxX, bMinY, bMaxY, bMinZ, bMaxZ, c3x, c3y, c3z, c4x, c4y, c4z)
                 circleOn = 0
                 SetDefPallete_Ret = 13
@@ -504,7 +504,7 @@ CheckText:
             textStr = textStr & LibMath.Chr(13)
             textStyle = vbNullString
             styleNo = 1
-            prgSxd1.InfoTextStyle(styleNo, styleWidth, styleHeight)
+            avDxfIn.prgSxd.InfoTextStyle(styleNo, styleWidth, styleHeight)
             textHeight = radius / styleHeight
             textWidth = textHeight
             LibMath.MATidn(Amatrix9)
@@ -517,8 +517,8 @@ CheckText:
             GoTo PutMatrix1
 DrawText:
             ukind = 0
-            prgSxd1.NewDrawText(ukind, styleNo, textStr, x0, y0, z0, textWidth, textHeight, matOn, Amatrix9)
-            prgSxd1.GetTextBorder(textStr, x0, y0, z0, textWidth, textHeight, styleWidth, styleHeight, Amatrix9, tbx1, tby1, tbz1, tbx2, tby2, tbz2)
+            prgSxd.WriteSxdText(styleNo, textStr, x0, y0, z0, textWidth, textHeight, matOn, Amatrix9)
+            avDxfIn.prgSxd.GetTextBorder(textStr, x0, y0, z0, textWidth, textHeight, styleWidth, styleHeight, Amatrix9, tbx1, tby1, tbz1, tbx2, tby2, tbz2)
             LineMinMaxXYZ(bMinX, bMaxX, bMinY, bMaxY, bMinZ, bMaxZ, tbx1, tby1, tbz1, tbx2, tby2, tbz2)
             textStr = vbNullString
             textOn = 0
@@ -1159,8 +1159,8 @@ AddTojo:
                 End Select
                 MsgBox("AddTojo_Ret error at InsertDXFtoAPL")
             End If
-            prgSxd1.LineCenter(sx0, sy0, sx1, sy1, midX, midY)
-            prgSxd1.Distance(sx0, sy0, midX, midY, halfLen)
+            avDxfIn.prgSxd1.LineCenter(sx0, sy0, sx1, sy1, midX, midY)
+            avDxfIn.prgSxd1.Distance(sx0, sy0, midX, midY, halfLen)
             sagitta = prevBulge * halfLen
             If LibMath.Fnzero(midX - sx0) = 1 Then
                 lineAng = 0
@@ -1171,9 +1171,9 @@ AddTojo:
             pPlusY = midY + sagitta * LibMath.FnCos(lineAng + 90)
             pMinusX = midX + sagitta * LibMath.FnSin(lineAng - 90)
             pMinusY = midY + sagitta * LibMath.FnCos(lineAng - 90)
-            prgSxd1.FindRealAngle(sx1, sy1, sx0, sy0, angEnd)
-            prgSxd1.FindRealAngle(pPlusX, pPlusY, sx0, sy0, angPlus)
-            prgSxd1.FindRealAngle(pMinusX, pMinusY, sx0, sy0, angMinus)
+            avDxfIn.prgSxd1.FindRealAngle(sx1, sy1, sx0, sy0, angEnd)
+            avDxfIn.prgSxd1.FindRealAngle(pPlusX, pPlusY, sx0, sy0, angPlus)
+            avDxfIn.prgSxd1.FindRealAngle(pMinusX, pMinusY, sx0, sy0, angMinus)
             thirdX = pPlusX
             thirdY = pPlusY
             bulgeSign = Math.Sign(prevBulge)
@@ -1181,12 +1181,12 @@ AddTojo:
                 thirdX = pMinusX
                 thirdY = pMinusY
             End If
-            prgSxd1.CircleFromThreePoints(sx0, sy0, sx1, sy1, thirdX, thirdY, cenX, cenY, cenR, cirOk)
+            avDxfIn.prgSxd1.CircleFromThreePoints(sx0, sy0, sx1, sy1, thirdX, thirdY, cenX, cenY, cenR, cirOk)
             If cirOk = 1 Then
                 cenZ = z0
                 midZ = z0
                 okadd1 = -2
-                prgSxd1.MakeArc3Points(cenX, cenY, cenZ, cenR, sx0, sy0, sx1, sy1, thirdX, thirdY, arcSteps, polyStr, okadd1, atr)
+                avDxfIn.prgSxd1.MakeArc3Points(cenX, cenY, cenZ, cenR, sx0, sy0, sx1, sy1, thirdX, thirdY, arcSteps, polyStr, okadd1, atr)
                 If okadd1 = 1 Then
                     LineMinMaxXYZ(bMinX, bMaxX, bMinY, bMaxY, bMinZ, bMaxZ, sx0, sy0, sz0, thirdX, thirdY, midZ)
                     LineMinMaxXYZ(bMinX, bMaxX, bMinY, bMaxY, bMinZ, bMaxZ, thirdX, thirdY, midZ, sx1, sy1, sz1)
@@ -1237,7 +1237,7 @@ SetDefPallete:
             If gx0 = gx1 And gy0 = gy1 Then Exit Sub
             LineMinMaxXYZ(bminx, bmaxx, bminy, bmaxy, bminz, bmaxz, gx0, gy0, gz0, gx1, gy1, gz1)
 
-            prgSxd1.AddInPolyline(polyStr, gx0, gy0, gz0, gx1, gy1, gz1, okadd1)
+            avDxfIn.prgSxd1.AddInPolyline(polyStr, gx0, gy0, gz0, gx1, gy1, gz1, okadd1)
             If okadd1 = 0 Then
                 PutPolyline(polyStr, ukind)
                 AddpolyStr(polyStr, ukind, gx0, gy0, gz0, gx1, gy1, gz1, bminz, bminy, bminx, bmaxx, bmaxy, bmaxz, okadd1)
@@ -1247,7 +1247,7 @@ SetDefPallete:
         Private Sub PutPolyline(ByRef polyStr As String, ByRef ukind As Short)
             If polyStr <> vbNullString Then
                 ukind = 0
-                prgSxd1.NewDrawPolyLine(ukind, polyStr)
+                prgSxd.WriteSxdPolyLine(polyStr)
                 polyStr = vbNullString
             End If
         End Sub
@@ -1258,12 +1258,12 @@ SetDefPallete:
                                  ByRef x1 As Single, ByRef y1 As Single, ByRef z1 As Single, _
                                  ByRef x2 As Single, ByRef y2 As Single, ByRef z2 As Single)
 
-            prgSxd1.findmaxmin(x1, dmaxx, dminx)
-            prgSxd1.findmaxmin(y1, dmaxy, dminy)
-            prgSxd1.findmaxmin(z1, dmaxz, dminz)
-            prgSxd1.findmaxmin(x2, dmaxx, dminx)
-            prgSxd1.findmaxmin(y2, dmaxy, dminy)
-            prgSxd1.findmaxmin(z2, dmaxz, dminz)
+            avDxfIn.prgSxd1.findmaxmin(x1, dmaxx, dminx)
+            avDxfIn.prgSxd1.findmaxmin(y1, dmaxy, dminy)
+            avDxfIn.prgSxd1.findmaxmin(z1, dmaxz, dminz)
+            avDxfIn.prgSxd1.findmaxmin(x2, dmaxx, dminx)
+            avDxfIn.prgSxd1.findmaxmin(y2, dmaxy, dminy)
+            avDxfIn.prgSxd1.findmaxmin(z2, dmaxz, dminz)
         End Sub
 
         Public Sub PutAngle2Matrix(ByRef mat2(,) As Single, ByRef angleX As Single)

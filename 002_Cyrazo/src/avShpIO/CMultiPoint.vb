@@ -50,7 +50,7 @@ Friend Class CMultiPoint
         End Set
     End Property
 
-    Private ReadOnly Property DoBottom() As Double
+    Private ReadOnly Property DoBottom() As Double Implements _IShape.Bottom
         Get
             Return Extent.Bottom
         End Get
@@ -62,7 +62,7 @@ Friend Class CMultiPoint
         End Get
     End Property
 
-    Private ReadOnly Property DoLeft() As Double
+    Private ReadOnly Property DoLeft() As Double Implements _IShape.Left
         Get
             Return Extent.Left
         End Get
@@ -74,13 +74,13 @@ Friend Class CMultiPoint
         End Set
     End Property
 
-    Private ReadOnly Property DoRight() As Double
+    Private ReadOnly Property DoRight() As Double Implements _IShape.Right
         Get
             Return Extent.Right
         End Get
     End Property
 
-    Private ReadOnly Property DoTop() As Double
+    Private ReadOnly Property DoTop() As Double Implements _IShape.Top
         Get
             Return Extent.Top
         End Get

@@ -77,7 +77,7 @@ Namespace avShpIO
         '     Arguments:  none
         '    Revisions:
         '     3/5/2001 9:02:27 AM  intially set to NullShape
-        Private ReadOnly Property Bottom() As Double
+        Private ReadOnly Property Bottom() As Double Implements _IShape.Bottom
             Get
                 ' A point's extent collapses onto the point itself, so Bottom and Top both give Y,
                 ' and Left and Right both give X.
@@ -103,7 +103,7 @@ Namespace avShpIO
         '     Arguments:  none
         '    Revisions:
         '     3/5/2001 9:02:27 AM  initially set to NullShape
-        Private ReadOnly Property Left() As Double
+        Private ReadOnly Property Left() As Double Implements _IShape.Left
             Get
                 Left = Xcoord
             End Get
@@ -127,7 +127,7 @@ Namespace avShpIO
         '     Arguments:  none
         '    Revisions:
         '     3/5/2001 9:02:27 AM  initially set to NullShape
-        Private ReadOnly Property Right() As Double
+        Private ReadOnly Property Right() As Double Implements _IShape.Right
             Get
                 Right = Xcoord
             End Get
@@ -140,7 +140,7 @@ Namespace avShpIO
         '    Revisions:
         '     3/5/2001 9:02:27 AM  initially set to NullShape
 
-        Private ReadOnly Property Top() As Double
+        Private ReadOnly Property Top() As Double Implements _IShape.Top
             Get
                 Top = Ycoord
             End Get

@@ -123,7 +123,7 @@ HandleErr:
 
         ' Property name:  Bottom
         '  Description:  returns the bottom value of the extent
-        Private ReadOnly Property IShape_Bottom() As Double
+        Private ReadOnly Property IShape_Bottom() As Double Implements _IShape.Bottom
             Get
                 IShape_Bottom = Extent.Bottom
             End Get
@@ -139,7 +139,7 @@ HandleErr:
 
         ' Property name:  Left
         '  Description:  returns the left value of the extent
-        Private ReadOnly Property IShape_Left() As Double
+        Private ReadOnly Property IShape_Left() As Double Implements _IShape.Left
             Get
                 IShape_Left = Extent.Left
             End Get
@@ -155,7 +155,7 @@ HandleErr:
 
         ' Property name:  Right
         '  Description:  returns the right value of the extent
-        Private ReadOnly Property IShape_Right() As Double
+        Private ReadOnly Property IShape_Right() As Double Implements _IShape.Right
             Get
                 IShape_Right = Extent.Right
             End Get
@@ -163,7 +163,7 @@ HandleErr:
 
         ' Property name:  Top
         '  Description:  returns the top value of the extent
-        Private ReadOnly Property IShape_Top() As Double
+        Private ReadOnly Property IShape_Top() As Double Implements _IShape.Top
             Get
                 IShape_Top = Extent.Top
             End Get

@@ -113,7 +113,7 @@ Namespace avShpIO
         '    Revisions:
         '       3/5/2001 7 3:12:26 PM had problem with return values
         ' 3/29/2001 12:12:40 PM assignment worked; need to see return
-        Private ReadOnly Property _IShape_Bottom() As Double
+        Private ReadOnly Property _IShape_Bottom() As Double Implements _IShape.Bottom
             Get
                 _IShape_Bottom = Point2.Y
             End Get
@@ -142,7 +142,7 @@ Namespace avShpIO
         '    Revisions:
         '       3/5/2001 7 3:12:26 PM had problem with return values
         ' 3/29/2001 12:12:40 PM assignment worked; need to see return
-        Private ReadOnly Property _IShape_Left() As Double
+        Private ReadOnly Property _IShape_Left() As Double Implements _IShape.Left
             Get
                 _IShape_Left = POINT1.X
             End Get
@@ -171,7 +171,7 @@ Namespace avShpIO
         '    Revisions:
         '       3/5/2001 7 3:12:26 PM had problem with return values
         ' 3/29/2001 12:12:40 PM assignment worked; need to see return
-        Private ReadOnly Property _IShape_Right() As Double
+        Private ReadOnly Property _IShape_Right() As Double Implements _IShape.Right
             Get
                 _IShape_Right = Point2.X
             End Get
@@ -186,7 +186,7 @@ Namespace avShpIO
         '       3/5/2001 7 3:12:26 PM had problem with return values
         ' 3/29/2001 12:12:40 PM assignment worked; need to see return
 
-        Private ReadOnly Property _IShape_Top() As Double
+        Private ReadOnly Property _IShape_Top() As Double Implements _IShape.Top
             Get
                 _IShape_Top = POINT1.Y
             End Get

@@ -1,6 +1,10 @@
 Namespace avShpIO
 Friend Interface _IShape
     ReadOnly Property IsNull() As Boolean
+    ReadOnly Property Left() As Double
+    ReadOnly Property Top() As Double
+    ReadOnly Property Right() As Double
+    ReadOnly Property Bottom() As Double
     ''' <summary>
     ''' Set-only; callers cannot read it back.
     ''' </summary>

@@ -270,25 +270,25 @@ Friend Class IShape
     End Enum
 
 
-    ReadOnly Property Top() As Double
+    ReadOnly Property Top() As Double Implements _IShape.Top
         Get
 
         End Get
     End Property
 
-    ReadOnly Property Bottom() As Double
+    ReadOnly Property Bottom() As Double Implements _IShape.Bottom
         Get
 
         End Get
     End Property
 
-    ReadOnly Property Left() As Double
+    ReadOnly Property Left() As Double Implements _IShape.Left
         Get
 
         End Get
     End Property
 
-    ReadOnly Property Right() As Double
+    ReadOnly Property Right() As Double Implements _IShape.Right
         Get
 
         End Get

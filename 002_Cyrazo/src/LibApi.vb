@@ -1,4 +1,4 @@
-Module LibApi
+Public Module LibApi
     Private hBmp As Integer
     Private m_PicObjectScaleMode As Integer
     Private m_PicObjectParentScaleMode As Integer
@@ -598,7 +598,8 @@ Module LibApi
     ''' <summary>
     ''' Raster operation that copies the source pixels unchanged.
     ''' </summary>
-    Private Const SRCCOPY As Integer = &HCC0020
+    Public Const SRCCOPY As Integer = &HCC0020
+    Public Const MM_ANISOTROPIC As Integer = 8
     Public Structure BITMAPINFO_8   ' 8-bit Videoadapter WIN98 max 8 Bit (256 Colors)
         Dim bmiHeader As BITMAPINFOHEADER
         ''' <summary>
@@ -906,7 +907,7 @@ Module LibApi
     ''' Background modes for SetBkMode. TRANSPARENT leaves the area behind text and hatches
     ''' untouched.
     ''' </summary>
-    Private Const TRANSPARENT As Short = 1S
+    Public Const TRANSPARENT As Short = 1S
     Private Const OPAQUE As Short = 2S
     Private Const DEFAULT_QUALITY As Short = 0S
     Private Const DRAFT_QUALITY As Short = 1S
@@ -1362,14 +1363,14 @@ Module LibApi
         BitBlt(hdcDest, 0, 0, lWidth, lHeight, hDC, 0, 0, SRCCOPY)
         ' Deleting any old file first means the result below reflects this save, not a file left
         ' from before.
-        modGen.Deletefile(sPicFile)
+        LibFileIO.DeleteFile(sPicFile)
         ' The device context must be released before saving, so the copied pixels are in the image
         ' when it is written.
         g.ReleaseHdc(CType(hdcDest, IntPtr))
         g.Dispose()
         ' Save without a format argument does not pick the format from the file extension.
         frm.Picture1.Image.Save(sPicFile)
-        SavehDCPicture = modGen.IsFile(sPicFile)
+        SavehDCPicture = LibFileIO.IsFile(sPicFile)
         frm.Picture1.Image.Dispose()
         ' Disposing the form also releases its controls.
         frm.Dispose()
