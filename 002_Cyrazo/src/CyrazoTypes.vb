@@ -879,7 +879,8 @@ Public Enum CyrazoButtonStyle
 	MacOSX = 1
 End Enum
 
-''' <summary>Draw modes of the cGraphics DXF viewer: 13 is the copy-pen mode its routines default to.</summary>
+''' <summary>Settings of the cGeometry viewer: Display is the copy-pen draw mode (13) its routines
+''' default to, DrawPixel the plain style of its end-point marks.</summary>
 Public Enum PointStyle
 	DrawPixel = 0
 	Display = 13

@@ -26,9 +26,11 @@ const char *unix_path(const char *p)
 
 void put_str(char *dst, int size, const char *src)
 {
+    size_t n = src ? strlen(src) : 0;
     if (!dst || size <= 0) return;
-    strncpy(dst, src ? src : "", size - 1);
-    dst[size - 1] = 0;
+    if (n >= (size_t)size) n = size - 1;
+    memcpy(dst, src ? src : "", n);
+    dst[n] = 0;
 }
 
 API I4 GetTempPathA(I4 n, char *buf)
