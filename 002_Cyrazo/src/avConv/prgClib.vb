@@ -734,10 +734,12 @@ ExtLine:
 
     Public Sub NewDrawLine(ByRef ukind As Short, ByRef nx1 As Single, ByRef ny1 As Single, ByRef z1 As Single, ByRef X As Single, ByRef Y As Single, ByRef z2 As Single)
         'this sub just draws a line
+        If avVertex.VertexOut Then avVertex.PutVertexLine(nx1, ny1, z1, X, Y, z2) : Exit Sub
         dxfLINE(nx1, ny1, z1, X, Y, z2)
     End Sub
 
     Public Sub NewDrawText(ByRef ukind As Short, ByRef TStyle As Short, ByRef Text As String, ByRef nxt As Single, ByRef nyt As Single, ByRef z As Single, ByRef TxtScl1 As Single, ByRef TxtScl2 As Single, ByRef iTrns As Short, ByRef tk2(,) As Single)
+        If avVertex.VertexOut Then avVertex.PutVertexText(TStyle, Text, nxt, nyt, z, TxtScl1, TxtScl2, iTrns, tk2) : Exit Sub
 
         Dim odster As Single
         Dim Slant As Single
