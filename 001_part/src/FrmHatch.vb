@@ -176,7 +176,7 @@ Friend Class FrmHatch
 	End Sub
 	
 	Private Sub CMD_Cancel_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles CMD_Cancel.KeyPress
-		Dim KeyAscii As Short = modUpgradeFunctions.Asc(eventArgs.KeyChar)
+		Dim KeyAscii As Short = LibMath.Asc(eventArgs.KeyChar)
 		
 		
 		Select Case KeyAscii
@@ -188,14 +188,14 @@ Friend Class FrmHatch
 				KeyAscii = 0
 				Me.Close()
 		End Select
-		eventArgs.KeyChar = modUpgradeFunctions.Chr(KeyAscii)
+		eventArgs.KeyChar = LibMath.Chr(KeyAscii)
 		If KeyAscii = 0 Then
 			eventArgs.Handled = True
 		End If
 	End Sub
 	
 	Private Sub CMD_OK_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles CMD_OK.KeyPress
-		Dim KeyAscii As Short = modUpgradeFunctions.Asc(eventArgs.KeyChar)
+		Dim KeyAscii As Short = LibMath.Asc(eventArgs.KeyChar)
 		
 		
 		Select Case KeyAscii
@@ -205,7 +205,7 @@ Friend Class FrmHatch
 				KeyAscii = 0
 				Me.Close()
 		End Select
-		eventArgs.KeyChar = modUpgradeFunctions.Chr(KeyAscii)
+		eventArgs.KeyChar = LibMath.Chr(KeyAscii)
 		If KeyAscii = 0 Then
 			eventArgs.Handled = True
 		End If
@@ -380,7 +380,7 @@ Friend Class FrmHatch
 	End Sub
 	
 	Private Sub FrmHatch_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
-		Dim KeyAscii As Short = modUpgradeFunctions.Asc(eventArgs.KeyChar)
+		Dim KeyAscii As Short = LibMath.Asc(eventArgs.KeyChar)
 		
 		
 		Select Case KeyAscii
@@ -390,14 +390,14 @@ Friend Class FrmHatch
 				KeyAscii = 0
 				Me.Close()
 		End Select
-		eventArgs.KeyChar = modUpgradeFunctions.Chr(KeyAscii)
+		eventArgs.KeyChar = LibMath.Chr(KeyAscii)
 		If KeyAscii = 0 Then
 			eventArgs.Handled = True
 		End If
 	End Sub
 	
 	Private Sub Combo_Angle_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles Combo_Angle.KeyPress
-		Dim KeyAscii As Short = modUpgradeFunctions.Asc(eventArgs.KeyChar)
+		Dim KeyAscii As Short = LibMath.Asc(eventArgs.KeyChar)
 		
 		
 		Select Case KeyAscii
@@ -407,7 +407,7 @@ Friend Class FrmHatch
 				KeyAscii = 0
 				Me.Close()
 		End Select
-		eventArgs.KeyChar = modUpgradeFunctions.Chr(KeyAscii)
+		eventArgs.KeyChar = LibMath.Chr(KeyAscii)
 		If KeyAscii = 0 Then
 			eventArgs.Handled = True
 		End If
@@ -427,7 +427,7 @@ Friend Class FrmHatch
 	End Sub
 	
 	Private Sub TXT_Distance_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles TXT_Distance.KeyPress
-		Dim KeyAscii As Short = modUpgradeFunctions.Asc(eventArgs.KeyChar)
+		Dim KeyAscii As Short = LibMath.Asc(eventArgs.KeyChar)
 		
 		
 		Select Case KeyAscii
@@ -437,7 +437,7 @@ Friend Class FrmHatch
 				KeyAscii = 0
 				Me.Close()
 		End Select
-		eventArgs.KeyChar = modUpgradeFunctions.Chr(KeyAscii)
+		eventArgs.KeyChar = LibMath.Chr(KeyAscii)
 		If KeyAscii = 0 Then
 			eventArgs.Handled = True
 		End If
@@ -453,7 +453,7 @@ Friend Class FrmHatch
 	End Sub
 	
 	Private Sub TXT_Mask_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles TXT_Mask.KeyPress
-		Dim KeyAscii As Short = modUpgradeFunctions.Asc(eventArgs.KeyChar)
+		Dim KeyAscii As Short = LibMath.Asc(eventArgs.KeyChar)
 		
 		
 		Select Case KeyAscii
@@ -463,7 +463,7 @@ Friend Class FrmHatch
 				KeyAscii = 0
 				Me.Close()
 		End Select
-		eventArgs.KeyChar = modUpgradeFunctions.Chr(KeyAscii)
+		eventArgs.KeyChar = LibMath.Chr(KeyAscii)
 		If KeyAscii = 0 Then
 			eventArgs.Handled = True
 		End If

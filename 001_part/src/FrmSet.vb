@@ -57,13 +57,13 @@ Partial Friend Class FrmSet
 	Private Sub FrmSet_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
 		' KeyPreview sends keys to the form first. Escape closes the form, and setting KeyAscii to
 		' 0 marks the key handled so no control gets it.
-		Dim KeyAscii As Short = modUpgradeFunctions.Asc(eventArgs.KeyChar)
+		Dim KeyAscii As Short = LibMath.Asc(eventArgs.KeyChar)
 		Select Case KeyAscii
 			Case System.Windows.Forms.Keys.Escape
 				KeyAscii = 0
 				Me.Close()
 		End Select
-		eventArgs.KeyChar = modUpgradeFunctions.Chr(KeyAscii)
+		eventArgs.KeyChar = LibMath.Chr(KeyAscii)
 		If KeyAscii = 0 Then
 			eventArgs.Handled = True
 		End If

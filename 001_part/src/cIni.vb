@@ -358,7 +358,7 @@ Partial Public Class cIni
         If CBool(Not m_PrivInitFlag) Then
             IniNotReg()
         Else
-            WritePrivateProfileString(0, 0, 0, StrPtr(m_CurIniFileName))
+            WritePrivateProfileString(0, 0, 0, modUpgradeFunctions.StrPtr(m_CurIniFileName))
         End If
     End Sub
 

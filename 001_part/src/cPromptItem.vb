@@ -95,7 +95,7 @@ Friend Class cPromptItem
             Else
                 ' Every other key goes back into the prompt as a character code. No key reaches
                 ' the prompt while no child window is open.
-                Dim arg As Short = modUpgradeFunctions.Asc(e.KeyChar)
+                Dim arg As Short = LibMath.Asc(e.KeyChar)
                 'If not ESC then process the key
                 Dim ea As New Prompt.KeyPressEventArgs(arg)
                 m_oPrompt.KeyPressPrompt(ea)

@@ -145,9 +145,9 @@ Partial Friend Class frmCyrazo
 
         ' Timer counts seconds since midnight. The loop pumps messages for at most 10 seconds
         ' while fInTimer is set, and only then stops Timer1 and ends the control.
-        Dim LastTimerChk As Single = Timer
+        Dim LastTimerChk As Single = DateAndTime.Timer
         While (fInTimer)
-            If (Timer - LastTimerChk > 10) Then
+            If (DateAndTime.Timer - LastTimerChk > 10) Then
                 Exit While
             End If
             System.Windows.Forms.Application.DoEvents()

@@ -370,7 +370,7 @@ ErrorHandler:
         ' The current colour is saved before BackColor switches to the configured export colour,
         ' and it is put back after the print. When the function returns normally, the screen
         ' colour is unchanged.
-        g_OleBackColor = VB6.TranslateColor(cCyrazo1.BackColor)
+        g_OleBackColor = LibApi.TranslateColor(cCyrazo1.BackColor)
         cCyrazo1.BackColor = VB6.TranslateColor(Val(g_BMPBackColor))
         ' The bounds go in as MinX, MinY, MaxY, MaxX; keep that order when changing the call.
         ExportBMPFile = cCyrazo1.PrintToBMP(sBMPFile, PixWidth, PixHeight, cCyrazo1.isSelected, sngMinX, sngMinY, sngMaxY, sngMaxX)
@@ -388,7 +388,7 @@ ErrorHandler:
         If PixWidth <= 0 Then PixWidth = 300
         If PixHeight <= 0 Then PixHeight = 300
         Dim g_OleBackColor As Integer
-        g_OleBackColor = VB6.TranslateColor(cCyrazo1.BackColor)
+        g_OleBackColor = LibApi.TranslateColor(cCyrazo1.BackColor)
         cCyrazo1.BackColor = VB6.TranslateColor(Val(g_BMPBackColor))
         ' Quality stays at 100 after this call; nothing here puts back the previous value.
         cCyrazo1.SetCyrazoProperty(Cyrazo.CyrazoProp.intGraphicQuality, 100)
@@ -407,7 +407,7 @@ ErrorHandler:
         If PixWidth <= 0 Then PixWidth = 300
         If PixHeight <= 0 Then PixHeight = 300
         Dim g_OleBackColor As Integer
-        g_OleBackColor = VB6.TranslateColor(cCyrazo1.BackColor)
+        g_OleBackColor = LibApi.TranslateColor(cCyrazo1.BackColor)
         cCyrazo1.BackColor = VB6.TranslateColor(Val(g_BMPBackColor))
         ' Only the path and size are passed here, unlike the BMP, JPG and GIF exports. The
         ' selection flag and the bounds fetched above do not reach this call.
@@ -426,7 +426,7 @@ ErrorHandler:
         If PixWidth <= 0 Then PixWidth = 300
         If PixHeight <= 0 Then PixHeight = 300
         Dim g_OleBackColor As Integer
-        g_OleBackColor = VB6.TranslateColor(cCyrazo1.BackColor)
+        g_OleBackColor = LibApi.TranslateColor(cCyrazo1.BackColor)
         cCyrazo1.BackColor = VB6.TranslateColor(Val(g_BMPBackColor))
         ExportGIFFile = cCyrazo1.PrintToGIF(sGIFFile, PixWidth, PixHeight, cCyrazo1.isSelected, sngMinX, sngMinY, sngMaxY, sngMaxX)
         cCyrazo1.BackColor = VB6.TranslateColor(g_OleBackColor)

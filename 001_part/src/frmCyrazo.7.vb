@@ -10,7 +10,7 @@ Partial Friend Class frmCyrazo
     Public Delegate Sub ItemSelectedEventHandler()
     Public Delegate Sub SelectAddOnEventHandler()
     Public Delegate Sub SelectedPointsEventHandler(ByRef SelectId As String, ByRef lPointNumber As Integer, ByRef x1 As System.Array, ByRef y1 As System.Array, ByRef z1 As System.Array)
-    Private Delegate Sub _NativeWindowListener_WindowMaximizedEventHandler(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
+    Public Delegate Sub _NativeWindowListener_WindowMaximizedEventHandler(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs)
 #End Region
 
     Public Enum windowStateEnum As Integer
@@ -68,7 +68,7 @@ Partial Friend Class frmCyrazo
         If (NumObj > 1) Then
             ' Multi-line text holds bare carriage returns between lines; they become CR/LF before
             ' the text is added again.
-            Text = modFunctions.Replacement(Text, modUpgradeFunctions.Chr(13), vbCrLf)
+            Text = modFunctions.Replacement(Text, LibMath.Chr(13), vbCrLf)
         End If
         ' The height is divided by the current zoom factor before re-adding, e.g. height 10 read
         ' at zoom 2 is passed as 5.
@@ -330,7 +330,7 @@ ErrorHandler:
                     Dim kk As String = GetFData(g_sOptDir & "photo.wav")
                     Dim B() As Byte = modUpgradeFunctions.StrConv(kk, modUpgradeFunctions.Vb6StrConv.vbFromUnicode)
                     Dim pointer As Integer
-                    pointer = VarPtr(B(0))
+                    pointer = modUpgradeFunctions.VarPtr(B(0))
                     ' Flag 4 is SND_MEMORY, so the pointer addresses the WAV bytes held in B;
                     ' without SND_ASYNC the call returns only after playback, which keeps B alive
                     ' long enough.

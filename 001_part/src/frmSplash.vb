@@ -9,7 +9,7 @@ Friend Class frmSplash
         ChangeControlsFont(Me)
 		
 		'Comprueba que el separador decimal sea punto
-        RegionalSettingsTest()
+        Cyrazo.prgSxd4.RegionalSettingsTest()
 		
 		'Activa el evento keypress
 		Me.KeyPreview = True

@@ -110,7 +110,7 @@ Friend Module modKey
         ' must test them with IntegerToBoolean and never compare them with True, False or each
         ' other. For example, a draw of 17 becomes 17 Or 4 = 21 for True. For False, a draw of 20
         ' has that bit set and becomes Not 20 = -21, which has it clear.
-        Randomize(Math.Round(Timer, 2)) 'Use the system time to seed a random number
+        Randomize(Math.Round(DateAndTime.Timer, 2)) 'Use the system time to seed a random number
         iAns = Int((iUpperBound - iLowerBound + 1) * Rnd + iLowerBound)
         If fOk Then
             iAns = iAns Or 4

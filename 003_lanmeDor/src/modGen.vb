@@ -8,7 +8,8 @@ Module modGen
     ' FrmCyrazo raises the print progress through it, and the Preview listens.
     Public oGlEvents As cEvents
 
-    ' The page settings the Preview hands to Cyrazo, under Cyrazo's own names.
+    ' The page settings the Preview hands to Cyrazo, under Cyrazo's own names; the margin is the
+    ' one 001 sets as apPaperMargin.
     Public Const AVP_PAGE_WIDTH As Cyrazo.CyrazoProp = Cyrazo.CyrazoProp.PrintPaperX_MM_p
     Public Const AVP_PAGE_HEIGHT As Cyrazo.CyrazoProp = Cyrazo.CyrazoProp.PrintPaperY_MM_p
     Public Const AVP_PAGE_MARGIN As Cyrazo.CyrazoProp = Cyrazo.CyrazoProp.PrintPaperMarginXY_MM_p
