@@ -282,7 +282,7 @@ nextTransform:
                                 ' mat2d first. Matrix multiplication is not commutative, so
                                 ' swapping the operands changes the result.
                                 oMath(avIndex).MATmul(mat2dTemp4x4, mat2d, 3)
-                                oMath(avIndex).MATputRes(mat2d, 3)
+                                oMath(avIndex).MATputRes(mat2d, 1)
                                 AnalyzeTransform = True
                             End If
                             If Pos2 < VB.Len(sTransform) Then
@@ -322,7 +322,7 @@ nextTransform:
                             oMath(avIndex).MATidn(mat2dTemp4x4)
                             oMath(avIndex).Rot2dMat(-Degree, zx, zy, 3, mat2dTemp4x4)
                             oMath(avIndex).MATmul(mat2d, mat2dTemp4x4, 3)
-                            oMath(avIndex).MATputRes(mat2d, 3)
+                            oMath(avIndex).MATputRes(mat2d, 1)
                             AnalyzeTransform = True
                             If Pos2 < VB.Len(sTransform) Then
                                 sTransform = VB.Left(sTransform, Pos - 1) & Right(sTransform, VB.Len(sTransform) - Pos2)
@@ -380,7 +380,7 @@ nextTransform:
                                 oMath(avIndex).MATidn(mat2dTemp4x4)
                                 oMath(avIndex).Scale2dMat(ScaleX, ScaleY, zx, zy, 3, mat2dTemp4x4)
                                 oMath(avIndex).MATmul(mat2d, mat2dTemp4x4, 3)
-                                oMath(avIndex).MATputRes(mat2d, 3)
+                                oMath(avIndex).MATputRes(mat2d, 1)
                                 AnalyzeTransform = True
                             End If
 
@@ -416,7 +416,7 @@ nextTransform:
                             oMath(avIndex).MATidn(mat2dTemp4x4)
                             mat2dTemp4x4(2, 1) = oMath(avIndex).FnTan(TanSkewX)
                             oMath(avIndex).MATmul(mat2dTemp4x4, mat2d, 3)
-                            oMath(avIndex).MATputRes(mat2d, 3)
+                            oMath(avIndex).MATputRes(mat2d, 1)
                             AnalyzeTransform = True
                             If Pos2 < VB.Len(sTransform) Then
                                 sTransform = VB.Left(sTransform, Pos - 1) & Right(sTransform, VB.Len(sTransform) - Pos2)
@@ -448,7 +448,7 @@ nextTransform:
                             oMath(avIndex).MATidn(mat2dTemp4x4)
                             mat2dTemp4x4(1, 2) = oMath(avIndex).FnTan(TanSkewY)
                             oMath(avIndex).MATmul(mat2dTemp4x4, mat2d, 3)
-                            oMath(avIndex).MATputRes(mat2d, 3)
+                            oMath(avIndex).MATputRes(mat2d, 1)
                             AnalyzeTransform = True
                             If Pos2 < VB.Len(sTransform) Then
                                 sTransform = VB.Left(sTransform, Pos - 1) & Right(sTransform, VB.Len(sTransform) - Pos2)
@@ -492,7 +492,7 @@ nextTransform:
                                 mat2dTemp4x4(3, 1) = AVXx(CSng(Val(cc(5))))
                                 mat2dTemp4x4(3, 2) = AVXy(CSng(Val(cc(6))))
                                 oMath(avIndex).MATmul(mat2dTemp4x4, mat2d, 3)
-                                oMath(avIndex).MATputRes(mat2d, 3)
+                                oMath(avIndex).MATputRes(mat2d, 1)
                                 AnalyzeTransform = True
                             End If
                             If Pos2 < VB.Len(sTransform) Then
