@@ -1,7 +1,5 @@
-Imports ObraVia
-
 Public Class PromptTests
-    Private Shared Sub Type(ByVal p As Prompt, ByVal s As String)
+    Private Shared Sub Type(ByVal p As ObraVia.Prompt, ByVal s As String)
         For Each c As Char In s
             p.KeyPressPrompt(New KeyPressEventArgs(c))
         Next
@@ -9,7 +7,7 @@ Public Class PromptTests
 
     <Fact>
     Public Sub EnterRaisesReturnLineAndKeepsLastCommand()
-        Using p As New Prompt()
+        Using p As New ObraVia.Prompt()
             Dim got As String = Nothing
             AddHandler p.ReturnLine, Sub(s, e) got = e.sCmd
             Type(p, "LINEX")

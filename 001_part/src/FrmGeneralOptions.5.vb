@@ -167,7 +167,7 @@ Partial Friend Class FrmGeneralOptions
 		CMD_APPLY.Enabled = bApplyState
 	End Sub
 	Private Sub FrmGeneralOptions_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
-		Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
+		Dim KeyAscii As Short = LibMath.Asc(eventArgs.KeyChar)
 		Select Case KeyAscii
 			Case System.Windows.Forms.Keys.Escape
 				' Zeroing the key marks it handled, so Escape only closes the form and is not
@@ -175,7 +175,7 @@ Partial Friend Class FrmGeneralOptions
 				KeyAscii = 0
 				Me.Close()
 		End Select
-		eventArgs.KeyChar = Chr(KeyAscii)
+		eventArgs.KeyChar = LibMath.Chr(KeyAscii)
 		If KeyAscii = 0 Then
 			eventArgs.Handled = True
 		End If

@@ -455,7 +455,7 @@ Partial Friend Class MDIFormMain
 		oForm.m_TextHandle = 0
 		oForm.InitProps()
 		pShowDialog(oForm)
-		If g_propText <> "" Then oChild.cCyrazo1.SelectPoints("Add Text", 1)
+		If g_propText <> "" Then oChild.cCyrazo1.SelectPoints("Add Text", 1, Nothing, Nothing, Nothing)
 	End Sub
 
 	''' <summary>

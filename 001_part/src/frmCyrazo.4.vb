@@ -29,7 +29,7 @@ Partial Friend Class frmCyrazo
         cCyrazo1.AutoRedraw = False
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
         Dim values As String()
-        If cCyrazo1.Add_SHP(sSHPFile, sngMinX, sngMinY, sngMaxX, values, 0, lRecords) Then
+        If cCyrazo1.Add_SHP(sSHPFile, sngMinX, sngMinY, sngMaxX, values, 0, lRecords, 0, 0, Nothing, 0, 0, -1, -1, -1, -1, Nothing) Then
             ImportSHP = True
             ' Zoom runs only when the add succeeded; a failed import leaves the view as it was.
             Call CyrazoCommand(Cyrazo.CyrazoCommand.CyrazoZoomExtents)
@@ -45,7 +45,7 @@ Partial Friend Class frmCyrazo
         cCyrazo1.AutoRedraw = False
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
         Dim values As String()
-        If cCyrazo1.Add_RTF(sRTFFile, sngMinX, sngMinY, sngMaxX, values) Then
+        If cCyrazo1.Add_RTF(sRTFFile, sngMinX, sngMinY, sngMaxX, values, -1, Nothing) Then
             ImportRTF = True
             Call CyrazoCommand(Cyrazo.CyrazoCommand.CyrazoZoomExtents)
         End If
@@ -94,7 +94,7 @@ Partial Friend Class frmCyrazo
         cCyrazo1.SetCyrazoProperty(Cyrazo.CyrazoProp.doublePenWidth, True)
         cCyrazo1.SetCyrazoProperty(Cyrazo.CyrazoProp.SingleLineFont, True)
         Dim values As String()
-        If cCyrazo1.Add_DXF(sDXFFile, "", sngMinX, sngMinY, sngMaxX, values) Then
+        If cCyrazo1.Add_DXF(sDXFFile, "", sngMinX, sngMinY, sngMaxX, values, False, False, False, Nothing) Then
             ImportDXF = True
             Call CyrazoCommand(Cyrazo.CyrazoCommand.CyrazoZoomExtents)
         End If
@@ -143,7 +143,7 @@ Partial Friend Class frmCyrazo
         ' Same -1 success rule as Add_PCX. The file is added with the control's current
         ' PenFontScale and PenFontNumber, so the result follows whatever pen font settings are
         ' active when this runs.
-        If cCyrazo1.Add_TextFile(sTXTFile, sngMinX, sngMinY, sngMaxX, cCyrazo1.PenFontScale, cCyrazo1.PenFontNumber, 0, values, 0, 0, 1) = -1 Then
+        If cCyrazo1.Add_TextFile(sTXTFile, sngMinX, sngMinY, sngMaxX, cCyrazo1.PenFontScale, cCyrazo1.PenFontNumber, 0, values, 0, 0, 1, -1) = -1 Then
             ImportTXT = True
             Call CyrazoCommand(Cyrazo.CyrazoCommand.CyrazoZoomExtents)
         End If
@@ -373,7 +373,7 @@ ErrorHandler:
         g_OleBackColor = LibApi.TranslateColor(cCyrazo1.BackColor)
         cCyrazo1.BackColor = VB6.TranslateColor(Val(g_BMPBackColor))
         ' The bounds go in as MinX, MinY, MaxY, MaxX; keep that order when changing the call.
-        ExportBMPFile = cCyrazo1.PrintToBMP(sBMPFile, PixWidth, PixHeight, cCyrazo1.isSelected, sngMinX, sngMinY, sngMaxY, sngMaxX)
+        ExportBMPFile = cCyrazo1.PrintToBMP(sBMPFile, PixWidth, PixHeight, cCyrazo1.isSelected, sngMinX, sngMinY, sngMaxY, sngMaxX, 1)
         cCyrazo1.BackColor = VB6.TranslateColor(g_OleBackColor)
     End Function
     Public Function ExportJPGFile(ByRef sJPGFile As String) As Boolean
@@ -392,7 +392,7 @@ ErrorHandler:
         cCyrazo1.BackColor = VB6.TranslateColor(Val(g_BMPBackColor))
         ' Quality stays at 100 after this call; nothing here puts back the previous value.
         cCyrazo1.SetCyrazoProperty(Cyrazo.CyrazoProp.intGraphicQuality, 100)
-        ExportJPGFile = cCyrazo1.PrintToJPG(sJPGFile, PixWidth, PixHeight, cCyrazo1.isSelected, sngMinX, sngMinY, sngMaxY, sngMaxX)
+        ExportJPGFile = cCyrazo1.PrintToJPG(sJPGFile, PixWidth, PixHeight, cCyrazo1.isSelected, sngMinX, sngMinY, sngMaxY, sngMaxX, 1)
         cCyrazo1.BackColor = VB6.TranslateColor(g_OleBackColor)
     End Function
     Public Function ExportPNGFile(ByRef sPNGFile As String) As Boolean
@@ -428,7 +428,7 @@ ErrorHandler:
         Dim g_OleBackColor As Integer
         g_OleBackColor = LibApi.TranslateColor(cCyrazo1.BackColor)
         cCyrazo1.BackColor = VB6.TranslateColor(Val(g_BMPBackColor))
-        ExportGIFFile = cCyrazo1.PrintToGIF(sGIFFile, PixWidth, PixHeight, cCyrazo1.isSelected, sngMinX, sngMinY, sngMaxY, sngMaxX)
+        ExportGIFFile = cCyrazo1.PrintToGIF(sGIFFile, PixWidth, PixHeight, cCyrazo1.isSelected, sngMinX, sngMinY, sngMaxY, sngMaxX, 1)
         cCyrazo1.BackColor = VB6.TranslateColor(g_OleBackColor)
     End Function
 

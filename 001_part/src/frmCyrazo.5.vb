@@ -46,7 +46,7 @@ Partial Friend Class frmCyrazo
         ' The on-screen colour is saved as an OLE value and restored straight after.
         nOLEBackcolor = ColorTranslator.ToOle(cCyrazo1.BackColor)
         cCyrazo1.BackColor = ColorTranslator.FromOle(Val(g_BMPBackColor))
-        ExportTIFFile = cCyrazo1.PrintToTIF(sTIFFile, nW, nH, cCyrazo1.isSelected(), LLeft, tTop, PicWidth, PicHeight)
+        ExportTIFFile = cCyrazo1.PrintToTIF(sTIFFile, nW, nH, cCyrazo1.isSelected(), LLeft, tTop, PicWidth, PicHeight, 1)
         cCyrazo1.BackColor = ColorTranslator.FromOle(nOLEBackcolor)
     End Function
 
@@ -193,7 +193,7 @@ Partial Friend Class frmCyrazo
 
         nOLEBackcolor = ColorTranslator.ToOle(cCyrazo1.BackColor)
         cCyrazo1.BackColor = ColorTranslator.FromOle(Val(g_BMPBackColor))
-        ExportWMFFile = cCyrazo1.PrintToWMF(sWMFFile, nW, nH, cCyrazo1.isSelected(), LLeft, tTop, PicWidth, PicHeight)
+        ExportWMFFile = cCyrazo1.PrintToWMF(sWMFFile, nW, nH, cCyrazo1.isSelected(), LLeft, tTop, PicWidth, PicHeight, 1)
         cCyrazo1.BackColor = ColorTranslator.FromOle(nOLEBackcolor)
     End Function
     Function ExportRTFFile(ByRef sRTFFile As String) As Boolean
@@ -220,7 +220,7 @@ Partial Friend Class frmCyrazo
 
         nOLEBackcolor = ColorTranslator.ToOle(cCyrazo1.BackColor)
         cCyrazo1.BackColor = ColorTranslator.FromOle(Val(g_BMPBackColor))
-        ExportRTFFile = cCyrazo1.PrintToRTF(sRTFFile, nW, nH, cCyrazo1.isSelected(), LLeft, tTop, PicWidth, PicHeight)
+        ExportRTFFile = cCyrazo1.PrintToRTF(sRTFFile, nW, nH, cCyrazo1.isSelected(), LLeft, tTop, PicWidth, PicHeight, 1, True)
         cCyrazo1.BackColor = ColorTranslator.FromOle(nOLEBackcolor)
 
     End Function
@@ -457,11 +457,11 @@ errhandl:
                         m_bImportFromLib = True
                         Dim sPath As String
                         Dim sFile As String
-                        ParsePath(m_sFileToImport, sPath, sFile)
+                        ParsePath(m_sFileToImport, sPath, sFile, "")
                         ' Points the block directory at the file's folder so Add_Block can find it
                         ' by its bare name.
-                        cCyrazo1.DirsSet("", "", sPath)
-                        cCyrazo1.Add_Block(sFile, x, y)
+                        cCyrazo1.DirsSet("", "", sPath, "")
+                        cCyrazo1.Add_Block(sFile, x, y, 0)
                     Case "SVG"
                         m_bImportFromLib = True
                         ImportSVGAtPoint(m_sFileToImport, x, y)
@@ -675,7 +675,7 @@ errhandl:
         m_sFileToImport = sFileName
         ' The import itself happens later, in the SelectedPoints handler, once one point is picked
         ' under this id.
-        cCyrazo1.SelectPoints("Import Library", 1)
+        cCyrazo1.SelectPoints("Import Library", 1, Nothing, Nothing, Nothing)
     End Sub
 
     Function ImportPictureAtPoint(ByRef sPictureFile As String, ByRef X As Single, ByRef y As Single) As Boolean
@@ -713,7 +713,7 @@ errhandl:
             'changed 2013-05-23
             System.Windows.Forms.Cursor.Current = Cursors.WaitCursor
             ' Returns True only when Add_XML succeeds. Otherwise the result stays False.
-            If cCyrazo1.Add_XML(sXmlFile, X, y) Then
+            If cCyrazo1.Add_XML(sXmlFile, X, y, 0) Then
                 ImportXMLAtPoint = True
                 'changed 2013-05-23
                 CyrazoCommand(Cyrazo.CyrazoCommand.cObjectProperties)

@@ -52,7 +52,7 @@ Partial Friend Class frmCyrazo
         Dim oNames() As String
         Dim pAngle, pHeight As Single
         Dim Interletter, InterLine As Single
-        Dim pAlign As Cyrazo.CyrazoTextAlign
+        Dim pAlign As Boolean
         Dim bBold, bItalic, bFixed As Boolean
         Dim CodePage As Integer
 
@@ -68,7 +68,7 @@ Partial Friend Class frmCyrazo
         If (NumObj > 1) Then
             ' Multi-line text holds bare carriage returns between lines; they become CR/LF before
             ' the text is added again.
-            Text = modFunctions.Replacement(Text, LibMath.Chr(13), vbCrLf)
+            modFunctions.Replacement(Text, LibMath.Chr(13), vbCrLf)
         End If
         ' The height is divided by the current zoom factor before re-adding, e.g. height 10 read
         ' at zoom 2 is passed as 5.
@@ -121,7 +121,7 @@ Partial Friend Class frmCyrazo
             m_sBlockFile = oFrm.m_sBlockFile
             m_Angle = oFrm.m_Angle
             m_Scale = oFrm.m_Scale
-            cCyrazo1.SelectPoints("Insert block", 1)
+            cCyrazo1.SelectPoints("Insert block", 1, Nothing, Nothing, Nothing)
         End If
         oFrm.Dispose()
     End Sub
@@ -138,7 +138,7 @@ Partial Friend Class frmCyrazo
 
             Cursor.Current = Cursors.WaitCursor
 
-            modFunctions.ParsePath(sBLKFile, FilTitle, FilName)
+            modFunctions.ParsePath(sBLKFile, FilTitle, FilName, "")
             ' The block directory is set from the path so Add_Block can load the block by its file
             ' name.
             cCyrazo1.DirsSet("", "", FilTitle, "")
@@ -169,7 +169,7 @@ Partial Friend Class frmCyrazo
             pStyle = oFrm.m_pStyle
             ' Line type, layer and colour are passed at their defaults; only the style comes from
             ' the dialog.
-            cCyrazo1.Add_Point(PtX, PtY, PtZ, pLType, pLayer, pColor, pStyle)
+            cCyrazo1.Add_Point(PtX, PtY, PtZ, pLType, pLayer, pColor, pStyle, -1)
         End If
 
         oFrm.Dispose()
@@ -190,7 +190,7 @@ Partial Friend Class frmCyrazo
             If oFrm.m_Cx > 1 Or oFrm.m_Cy > 1 Then
                 m_ArrayDx = oFrm.m_Cx
                 m_ArrayDy = oFrm.m_Cy
-                cCyrazo1.SelectPoints("Array_Copy", 2)
+                cCyrazo1.SelectPoints("Array_Copy", 2, Nothing, Nothing, Nothing)
             End If
         End If
         oFrm.Dispose()
@@ -318,7 +318,7 @@ ErrorHandler:
                 oMath.VerticesBorder(eX, eY, xx1, yy1, xx2, yy2)
                 ' The photo becomes a rectangle filled with the saved picture, placed on the
                 ' control's bounding box, and the control itself is then deleted.
-                cCyrazo1.Add_ShapeRectangle(xx1, yy1, xx2 - xx1, yy2 - yy1, , 4, , , , sPICFile)
+                cCyrazo1.Add_ShapeRectangle(xx1, yy1, xx2 - xx1, yy2 - yy1, Nothing, 4, Nothing, Nothing, Nothing, sPICFile, Nothing, Nothing, -1, -1, -1, -1)
                 Dim HelpArray(1) As Integer
                 HelpArray(1) = m_ParentHandle
                 cCyrazo1.DeleteItems(HelpArray)
@@ -428,7 +428,7 @@ ErrorHandler:
 
 
     Public Sub TakePhoto()
-        cCyrazo1.SelectPoints("Take photo", 2, , , , True, False)
+        cCyrazo1.SelectPoints("Take photo", 2, Nothing, Nothing, Nothing, True, False)
     End Sub
 
     Private Sub cCyrazo1_CyrazoControlPictureFile(ByRef eType As Cyrazo.CyrazoControlType, ByRef ParentHandle As Integer, ByRef Index As Integer, ByRef sName As String, ByRef sTag As String, ByRef lStatus As Cyrazo.CyrazoControlStatus, ByRef sPictureFile As String) Handles cCyrazo1.CyrazoControlPictureFile
