@@ -421,6 +421,9 @@ Partial Public Class cIni
                ByVal sValue As String) As Short
         If CBool(Not m_PrivInitFlag) Then
             IniNotReg()
+        ElseIf sValue Is Nothing Then
+            ' A Nothing value passes a null pointer, which deletes the key.
+            PutString = WritePrivateProfileStringDelEntry(m_CurSectionName, sEntryName, 0, m_CurIniFileName)
         Else
             PutString = WritePrivateProfileString(m_CurSectionName, sEntryName, _
                                                   sValue, m_CurIniFileName)

@@ -725,7 +725,8 @@ ErrorTrap:
 
         Try
 
-            oGraphNet = Me.CreateGraphics
+            ' Resize may have run this already: the Graphics that handed out m_hDC stays.
+            If oGraphNet Is Nothing Then oGraphNet = Me.CreateGraphics
 
             PrgRest.SetupDLLs()
 
@@ -790,7 +791,7 @@ ErrorTrap:
             PicControl(0).Left = Me.Width + 1
             PicControl(0).Top = Me.Height + 1
             ' Captured before InitControl, which passes m_hDC on to oCyrazoC.
-            m_hDC = MyHdc()
+            If m_hDC = 0 Then m_hDC = MyHdc()
             m_hWnd = Me.Handle.ToInt32
             SetIndex()
             InitControl()
