@@ -68,8 +68,8 @@ Module modCode
     Private Const MAX_PATH As Short = 260
     Private Const SHGFP_TYPE_CURRENT As Integer = 0
 
-    ' ContextMenu images Path
-    Public g_ContextMenuImagePath As String = Application.StartupPath & "\Opt\Images\"
+    ' ContextMenu images Path, with the system's separator: Image.FromFile takes no "\" on Unix.
+    Public g_ContextMenuImagePath As String = IO.Path.Combine(Application.StartupPath, "Opt", "Images") & IO.Path.DirectorySeparatorChar
 
     '====================================================================
     'GetSystemDir()

@@ -55,7 +55,7 @@ Module modFunctions
     Public Declare Function GetFileAttributes Lib "kernel32.dll" Alias "GetFileAttributesA" (ByVal lpFileName As String) As Integer
     Public Declare Function ShellExecute Lib "shell32.dll" Alias "ShellExecuteA" (ByVal hwnd As Integer, ByVal lpOperation As String, ByVal lpFile As String, ByVal lpParameters As String, ByVal lpDirectory As String, ByVal nShowCmd As Integer) As Integer
     Public Declare Function WinHelp Lib "user32" Alias "WinHelpA" (ByVal hwnd As Integer, ByVal lpHelpFile As String, ByVal wCommand As Integer, ByVal dwData As Integer) As Integer
-    Private Declare Function HtmlHelp Lib "HHCtrl.ocx" Alias "HtmlHelpA" (ByVal hWndCaller As Integer, ByVal pszFile As String, ByVal uCommand As Integer, ByRef dwData As String) As Integer
+    Private Declare Function HtmlHelp Lib "HHCtrl.ocx" Alias "HtmlHelpA" (ByVal hWndCaller As Integer, ByVal pszFile As String, ByVal uCommand As Integer, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef dwData As String) As Integer
     '
     Public Const WM_SYSCOMMAND As Integer = &H112
     Public Const WM_PAINT As Short = &HF
@@ -403,7 +403,7 @@ L0:
                 ' styles.
                 g_TempCyrazo.DeleteItems(xVect)
             End If
-            g_picLineStyles.Images.Add(System.Drawing.Bitmap.FromFile(sFile))
+            g_picLineStyles.Images.Add(System.Drawing.Bitmap.FromFile(sFile.Replace("\"c, IO.Path.DirectorySeparatorChar)))
         Next iLine
         PrepareLineStyles = True
         Exit Function
@@ -446,7 +446,7 @@ L0:
                     .DeleteItems(xVect)
                 End If
             End With
-            g_picPointStyles.Images.Add(System.Drawing.Bitmap.FromFile(sFile))
+            g_picPointStyles.Images.Add(System.Drawing.Bitmap.FromFile(sFile.Replace("\"c, IO.Path.DirectorySeparatorChar)))
         Next iDef
 
 L0:

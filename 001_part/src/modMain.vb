@@ -176,7 +176,8 @@ _AddFile:
             End If
             frmSplash.Show()
             ' The wait loop below pumps no messages, so the splash is painted now or not until the
-            ' main window runs.
+            ' main window runs. Under X the window is mapped only once its events are handled.
+            System.Windows.Forms.Application.DoEvents()
             frmSplash.Refresh()
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
             ' Timer is seconds since midnight; the loop busy-waits about 3 seconds with the splash

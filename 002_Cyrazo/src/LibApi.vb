@@ -9,14 +9,14 @@ Public Module LibApi
     Public Declare Sub CdMBFtoIEEE Lib "avlib32.dll" (ByVal vptr As IntPtr, ByRef dest1 As Double)
     Public Declare Sub CdIEEEtoMBF Lib "avlib32.dll" (ByRef scr1 As Double, ByVal vptr As IntPtr)
     Public Declare Sub getDblBytesC Lib "avlib32.dll" (ByRef a As Double, ByVal s As String)
-    Public Declare Sub getSngBytesC Lib "avlib32.dll" (ByRef a As Single, ByVal s As String)
+    Public Declare Sub getSngBytesC Lib "avlib32.dll" (ByRef a As Single, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.BStr)> ByRef s As String)
     Public Declare Sub getIntBytesC Lib "avlib32.dll" (ByRef a As Short, ByVal s As String)
     Public Declare Sub setDblBytesC Lib "avlib32.dll" (ByVal s As String, ByRef a As Double)
-    Public Declare Sub setSngBytesC Lib "avlib32.dll" (ByVal s As String, ByRef a As Single)
+    Public Declare Sub setSngBytesC Lib "avlib32.dll" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.BStr)> ByVal s As String, ByRef a As Single)
     Public Declare Sub setIntBytesC Lib "avlib32.dll" (ByVal s As String, ByRef a As Short)
-    Public Declare Sub CWinGreek Lib "avlib32.dll" (ByVal h As String)
-    Public Declare Sub CDosGreek Lib "avlib32.dll" (ByVal h As String)
-    Public Declare Sub allagichaplus Lib "avlib32.dll" (ByVal h As String, ByVal apoSet As String, ByVal seSet As String)
+    Public Declare Sub CWinGreek Lib "avlib32.dll" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.BStr)> ByRef h As String)
+    Public Declare Sub CDosGreek Lib "avlib32.dll" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.BStr)> ByRef h As String)
+    Public Declare Sub allagichaplus Lib "avlib32.dll" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.BStr)> ByRef h As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.BStr)> ByVal apoSet As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.BStr)> ByVal seSet As String)
     Public Declare Function TrimChar Lib "avlib32.dll" (ByVal h As String, ByVal ch As String) As Short
     Public Declare Sub HasValueC Lib "avlib32.dll" (ByRef Pos As Short, ByRef iBytes As Short, ByRef vptr As Integer, ByRef iVal As Short)
     Public Declare Sub WordGetMidArrC Lib "avlib32.dll" (ByRef vptr As Integer, ByRef pos1 As Integer, ByRef iWord As Short)
@@ -88,7 +88,7 @@ Public Module LibApi
     ''' lpInitData takes a DEVMODE pointer, or IntPtr.Zero for the driver defaults.
     ''' </summary>
     Public Declare Function CreateDCBynum Lib "gdi32" Alias "CreateDCA" (ByVal lpDriverName As String, ByVal lpDeviceName As String, ByVal lpOutput As String, ByVal lpInitData As IntPtr) As Integer
-    Public Declare Function GetShortPathName Lib "kernel32" Alias "GetShortPathNameA" (ByVal lpszLongPath As IntPtr, ByRef lpszShortPath As String, ByVal cchBuffer As Integer) As Integer
+    Public Declare Function GetShortPathName Lib "kernel32" Alias "GetShortPathNameA" (ByVal lpszLongPath As IntPtr, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef lpszShortPath As String, ByVal cchBuffer As Integer) As Integer
     ''' <summary>
     ''' TempFile must be allocated to at least 260 characters before the call, because the system
     ''' writes the name into it.

@@ -162,14 +162,14 @@ Partial Public Class cCyrazo
 
                 DeleteFile(sBmpFile)
 
-                .ReleaseHdc(CType(Me.hdc, System.IntPtr))
+                .ReleaseHdc()
                 .Dispose()
 
-                Pic_Temp.Image.Save(sBmpFile)
+                Pic_Temp.Image.Save(sBmpFile.Replace("\"c, IO.Path.DirectorySeparatorChar))
 
                 PrintToBMP = IsFile(sBmpFile)
             Else
-                .ReleaseHdc(CType(Me.hdc, System.IntPtr))
+                .ReleaseHdc()
                 .Dispose()
             End If
 

@@ -28,8 +28,7 @@ Partial Friend Class cModSxd
     Private Sub CyrazoAction_Start()
         Dim sxdmnf, butfil, pullfil, gselect As String
         Dim viewcl As Short, charw As Short, charh As Integer, llnff As Short
-        Dim bufmin, bufmax As Single
-        oModCyrazo(avIndex).GetStartSxd(sxdmnf, butfil, pullfil, viewcl, horind, gselect, AllSp, ScrW, charh, charw, bufmin, bufmax, llnff, tx1, tx2, ty1, ty2, xminv, yminv, xmaxv, ymaxv, upycmnd, scrwx, scrwy, minscrx, minscry, nowin, cmndline, msgline)
+        oModCyrazo(avIndex).GetStartSxd(sxdmnf, butfil, pullfil, viewcl, horind, gselect, AllSp, ScrW, charh, charw, m_BufMin, m_BufMax, llnff, tx1, tx2, ty1, ty2, xminv, yminv, xmaxv, ymaxv, upycmnd, scrwx, scrwy, minscrx, minscry, nowin, cmndline, msgline)
         RefreshProprerties()
         RefreshPenProperties()
         RefreshStyle()
@@ -54,15 +53,17 @@ Partial Friend Class cModSxd
         End If
     End Sub
 
-    ' No command: keys, crosshair and clicks of the mode that is on.
+    ' No command: keys, crosshair and clicks of the mode that is on. A point typed at the command
+    ' line (cCyrazo.SetCoordinate) counts as a click at that point.
     Private Sub CyrazoAction_Idle(ByRef iProgram As Short)
         Dim cs As String
         Dim xms, yms As Short
-        Dim X, Y, vav As Single
+        Dim X, Y, Z, vav As Single
         Dim noshst As Short, LineCnt As Short
         Dim fSelPointsDone As Boolean
         Dim tVertexSel As String
         Dim sProperties() As String
+        Dim fTyped As Boolean
         oModCyrazo(avIndex).WinKeyStroke(cs)
         If Len(cs) Then
             If cs = LibMath.Chr(27) Then
@@ -83,23 +84,52 @@ Partial Friend Class cModSxd
             oDim(avIndex).AvMouseY = yms
             CrossHair(oldxm, oldym, oldstauros, oldselecton)
         End If
-        If iProgram <> 2 Then Exit Sub
-        SxdMouseXY(xms, yms, X, Y, vav)
-        If lineon <> 0 Then
+        With oDirect(avIndex)
+            If .SetCoordinate Then
+                .SetCoordinate = False
+                X = .Direct_X : Y = .Direct_Y : Z = .Direct_Z
+                fTyped = True
+            End If
+        End With
+        If iProgram <> 2 And Not fTyped Then Exit Sub
+        If Not fTyped Then
+            SxdMouseXY(xms, yms, X, Y, vav)
+            Z = GrSthZ1
+        End If
+        If zoomon <> 0 Then
+            ' Zoom window: the first point is one corner, the second the other.
             If firstsec = 0 Then
-                FirstX = X : FirstY = Y : FirstZ = GrSthZ1
+                FirstX = X : FirstY = Y : firstsec = 1
+            Else
+                zoomon = 0 : firstsec = 0
+                CyrazoAction_Zoom(System.Math.Min(FirstX, X), System.Math.Min(FirstY, Y), System.Math.Max(FirstX, X), System.Math.Max(FirstY, Y))
+                AddToZoomStack(zx1, zy1, zx2, zy2)
+            End If
+        ElseIf SelectV = 1 Then
+            Dim okaddv As Short
+            fSelPointsDone = oModCyrazo(avIndex).NearSlV2(VertexSel, VertRec, BakRnd, X, Y, m_BufMin, m_BufMax, okaddv, OrthoOn, SnapOn, GridMdx, GridMdy, sProperties)
+            CyrazoAction_EndLineOn(avIndex, noshst, fSelPointsDone, LineCnt, tVertexSel, sProperties)
+        ElseIf pointOn <> 0 Then
+            Direct_SxdPoint(X, Y, Z, GrClr, GrPax, GrPtype, LayerNo, sProperties)
+            oDim(avIndex).IsChanged = True
+        ElseIf lineon <> 0 Then
+            If firstsec = 0 Then
+                FirstX = X : FirstY = Y : FirstZ = Z
                 firstsec = 1
             Else
-                Direct_SxdLine(FirstX, FirstY, FirstZ, X, Y, GrSthZ1, GrClr, GrPax, GrStyle, LayerNo, sProperties)
-                FirstX = X : FirstY = Y
+                Direct_SxdLine(FirstX, FirstY, FirstZ, X, Y, Z, GrClr, GrPax, GrStyle, LayerNo, sProperties)
+                FirstX = X : FirstY = Y : FirstZ = Z
                 oDim(avIndex).IsChanged = True
             End If
             noshst = 1
             CyrazoAction_EndLineOn(avIndex, noshst, fSelPointsDone, LineCnt, tVertexSel, sProperties)
-        Else
+        ElseIf Not fTyped Then
             CyrazoAction_PickAt(xms, yms)
         End If
     End Sub
+
+    ' Buffer limits GetStartSxd gives for the select strings.
+    Private m_BufMin, m_BufMax As Single
 
     ' A click with no drawing mode on selects what lies under the select box at the cursor.
     Private Sub CyrazoAction_PickAt(ByVal xms As Short, ByVal yms As Short)
@@ -246,6 +276,63 @@ Partial Friend Class cModSxd
                 CyrazoAction_Cancel(True)
                 lineon = 1
                 FreehandLineOn = 1
+            Case CyrazoCommand.dLine
+                ' The default mode of the program: clicks and typed points draw lines.
+                CyrazoAction_Cancel(True)
+                lineon = 1
+            Case CyrazoCommand.Select
+                CyrazoAction_Cancel(True)
+            Case CyrazoCommand.cAddPoint
+                CyrazoAction_Cancel(True)
+                pointOn = 1
+            Case CyrazoCommand.SelectPoints_c, CyrazoCommand.Nearest_c
+                ' cCyrazo.SelectPoints sets the count and id after this; each click adds a point
+                ' (NearSlV2) and the last one raises SelectedPoints. Nearest_c continues the
+                ' picking Break_c started.
+                If energty = CyrazoCommand.SelectPoints_c Then
+                    CyrazoAction_Cancel(True)
+                    VertRec = 8
+                    VertexSel = vbNullString
+                End If
+                oDim(avIndex).SelectPoints = True
+                SelectV = 1
+            Case CyrazoCommand.ZOOM_AREA, CyrazoCommand.PanZoomWindowCommand, CyrazoCommand.SmartZoomCommand
+                CyrazoAction_Cancel(True)
+                zoomon = 1
+            Case CyrazoCommand.PgPan_c
+                ' The control's drag hands the step in PanX/PanY (drawing units).
+                With oDim(avIndex)
+                    CyrazoAction_Zoom(zx1 + .PanX, zy1 + .PanY, zx2 + .PanX, zy2 + .PanY)
+                End With
+            Case CyrazoCommand.PgDynamic_c
+                ' Dynamic zoom about the drag centre: a drag upwards zooms in.
+                With oDim(avIndex)
+                    Dim f As Single = 1 + .PanY / System.Math.Max(zy2 - zy1, 0.000001)
+                    If f > 0 Then CyrazoAction_Zoom(.DragCenterX - (.DragCenterX - zx1) * f, .DragCenterY - (.DragCenterY - zy1) * f, .DragCenterX + (zx2 - .DragCenterX) * f, .DragCenterY + (zy2 - .DragCenterY) * f)
+                End With
+            Case CyrazoCommand.ZoomMagnify_c, CyrazoCommand.Magnify_c
+                ' The lens (cCyrazo.StartMagnify) draws from the screen as it stands; the mode
+                ' in progress goes on.
+            Case CyrazoCommand.avito
+                ' After an import or paste: the new items are shown.
+                CyrazoAction_Redraw()
+            Case CyrazoCommand.aviat
+                CyrazoAction_ShowSel()
+            Case CyrazoCommand.dWBlock, CyrazoCommand.AVX_AUTO_SAVE
+                ' The named drawing is written under its own name.
+                If Len(oDim(avIndex).sCyrazoFile) = 0 Then oDim(avIndex).sCyrazoFile = oCyrazo(avIndex).filename
+                SAVEsxdFile(oDim(avIndex).sCyrazoFile, okSv)
+            Case CyrazoCommand.Block_Done
+                CyrazoAction_Cancel(False)
+                CyrazoAction_Redraw()
+            Case CyrazoCommand.Change_Color_c, CyrazoCommand.Change_Width_c, CyrazoCommand.Change_Ltype_c, CyrazoCommand.Change_Layer_c, CyrazoCommand.Change_Ptype_c
+                CyrazoAction_Change()
+            Case CyrazoCommand.Block_c
+                CyrazoAction_Block()
+            Case CyrazoCommand.Dxf_In_c, CyrazoCommand.Dwg_In_c
+                CyrazoAction_DxfIn()
+            Case CyrazoCommand.Dxf_Out_c, CyrazoCommand.Dwg_Out_c
+                CyrazoAction_DxfOut()
             Case CyrazoCommand.Snap_c
                 ' SetSnapDxy hands the new step in NewGridMdx/NewGridMdy with AutoAction set.
                 If oDim(avIndex).AutoAction Then GridMdx = NewGridMdx : GridMdy = NewGridMdy
@@ -270,6 +357,9 @@ Partial Friend Class cModSxd
         oModSxd1(avIndex).CancelLine(lineon, lineoff, firstsec, points3On, pointOn, ArcOn, LineCnt)
         oModSxd1(avIndex).CancelTransformation(moveon, scaleon, rotateon, TransformOn, mirroron, scaleequ, transdone, ExplodeOn, PeditOn, RangeSel, UndofsStr, StretchOn, TransFormArr)
         oModSxd1(avIndex).CancelAfterShow(drawchange, delcmnd, refreshz, zoomon, inwinsel, noselected, redoon, eraseon, ExplodeOn, PeditOn, RangeSel, DivideOn, DivideCount)
+        Dim sNoProps() As String
+        oModSxd1(avIndex).CancelVertexSel(VertexSel, VertRec, BakRnd, SelectV, sNoProps)
+        oDim(avIndex).CancelSelectPoints()
         If Not fKeepSelect Then CyrazoAction_Unselect()
     End Sub
 
@@ -343,8 +433,9 @@ Partial Friend Class cModSxd
     ' Undo records the last Undo_c took back, for Redo_c.
     Private m_Redo As Collection
 
-    ' Applies an undo record of kind 1 (erased items come back), 3 (new items go) or 16/17 (the
-    ' view before a zoom); fRedo works the other way. True when the record was of such a kind.
+    ' Applies an undo record of kind 1 (erased items come back), 3 (new items go), 14/15 and 18/19
+    ' (their block and range forms, SeeKindUndo), 16/17 (the view before a zoom) or 30 (two
+    ' swapped handles); fRedo works the other way. True when the record was of such a kind.
     Private Function CyrazoAction_Undo(ByRef undostr As String, ByVal fRedo As Boolean) As Boolean
         Dim kind As Short
         Dim blokl As Short
@@ -354,6 +445,20 @@ Partial Friend Class cModSxd
             Dim x1, y1, x2, y2 As Single
             oModSxd1(avIndex).Kind1617Undo(undostr, x1, y1, x2, y2)
             CyrazoAction_Zoom(x1, y1, x2, y2)
+            Return True
+        End If
+        If kind = 30 Then
+            ' Two handles swapped (SwapHandles): swapping them again takes it back either way.
+            ' The record that swap writes is taken off again.
+            Dim sDrop As String
+            With oDirect(avIndex)
+                .SwapHandle1 = LibMath.cvl(Mid(undostr, 3, 4))
+                .SwapHandle2 = LibMath.cvl(Mid(undostr, 7, 4))
+                .SwapHandleCnt = 0
+                If Analyze(4) Then oModSxd1(avIndex).UndoBuffer(2, sDrop)
+                .SwapHandleCnt = 0
+            End With
+            oDim(avIndex).IsChanged = True
             Return True
         End If
         oModSxd1(avIndex).SeeKindUndo(kind, RangeSel, blokl, noselected)
@@ -390,6 +495,176 @@ Partial Friend Class cModSxd
             RedrawLastObjects(LastRec)
         End If
     End Sub
+
+    ' Colour, width, line or point style, or layer of the selected items: the value SetAttributes
+    ' left in oDirect goes into the byte of each record that holds it.
+    Private m_ChangeCmd As Short
+    Private m_ChangeVal As Short
+
+    Private Sub CyrazoAction_Change()
+        Dim v As Object
+        If Not HasSelectStr() OrElse Not oDirect(avIndex).Get_DirectChange(v) Then Exit Sub
+        m_ChangeVal = CShort(v)
+        m_ChangeCmd = energty
+        ShowObjects(0)
+        m_ChangeCmd = 0
+        EraseAllZoomFiles()
+        oDim(avIndex).IsChanged = True
+        CyrazoAction_Redraw()
+    End Sub
+
+    ' Block_c: the selection becomes a block file (the name SetBlockName gave, else asked for)
+    ' about the base point SetCordXY gave, and is replaced by one insert of it at that point.
+    Private m_SaveSel As Boolean
+
+    Private Sub CyrazoAction_Block()
+        Dim sName, sTmp, sBlk, sLib As String
+        Dim viewcl, boxans, problem, newblk, iTrns As Short
+        Dim BlockLib As Short = 2
+        Dim t2(3, 3) As Single
+        Dim sProperties() As String
+        Dim b(11) As Single
+        Dim xBase, yBase As Single
+        If Not HasSelectStr() Then Exit Sub
+        oModCyrazo(avIndex).BlockDialogBox(viewcl, boxans, sName)
+        If m_Cord Then xBase = m_x1 : yBase = m_y1
+        m_Cord = False
+        If boxans = 0 Or Len(sName) = 0 Then Exit Sub
+        ' The file where InsertBlockMeth looks for the block (its name in capitals), and a copy
+        ' in the library folder under the name as given.
+        sLib = oDim(avIndex).sLibDir & sName & ".blk"
+        LibGen.mikra(sName)
+        oModSxd1(avIndex).GiveMeBlock(sName, sBlk)
+        sTmp = oDim(avIndex).sWorkDir & "~block.AVX"
+        ' The selected records alone, written as SAVEsxdFile writes a drawing, with the
+        ' selection's extents in the header and limits from the base point, which
+        ' GetBlocksRange gives an insert as the point it places.
+        b(0) = dminx : b(1) = dminy : b(2) = dminz : b(3) = dmaxx : b(4) = dmaxy : b(5) = dmaxz
+        b(6) = wdminx : b(7) = wdminy : b(8) = wdminz : b(9) = wdmaxx : b(10) = wdmaxy : b(11) = wdmaxz
+        GetSelectBounds(dminx, dminy, dminz, dmaxx, dmaxy, dmaxz)
+        wdminx = xBase : wdminy = yBase : wdminz = 0 : wdmaxx = dmaxx : wdmaxy = dmaxy : wdmaxz = dmaxz
+        GetAllHandles(lExistHandles, 1, False)
+        savefile = sTmp
+        m_SaveSel = True
+        onlyselect = 3
+        ShowObjects(0)
+        m_SaveSel = False
+        savefile = vbNullString
+        Erase lExistHandles
+        dminx = b(0) : dminy = b(1) : dminz = b(2) : dmaxx = b(3) : dmaxy = b(4) : dmaxz = b(5)
+        wdminx = b(6) : wdminy = b(7) : wdminz = b(8) : wdmaxx = b(9) : wdmaxy = b(10) : wdmaxz = b(11)
+        LibFileIO.DeleteFile(sBlk)
+        If Not oModCyrazo(avIndex).CopyAndConvertToBlockFile(sTmp, sBlk, True) Then Exit Sub
+        LibFileIO.DeleteFile(sTmp)
+        If sLib <> sBlk Then
+            LibFileIO.MakeDirectory(oDim(avIndex).sLibDir)
+            LibFileIO.BinCopyFiles(sBlk, sLib)
+        End If
+        oModCyrazo(avIndex).InsertBlockMeth(BFKill, sName, sBlk, problem, newblk, BlockLib)
+        If problem <> 0 Then Exit Sub
+        ShowObjects_putundostr(1, avIndex, 0, 0)
+        eraseon = 1
+        ShowObjects(0)
+        eraseon = 0
+        EraseSelStr()
+        InsertBlock(newblk, sName, xBase, yBase, 0, iTrns, t2, sProperties)
+        oDim(avIndex).IsChanged = True
+        CyrazoAction_Redraw()
+    End Sub
+
+    ' DXF (or DWG) file given by Add_DXF, read in at its base point through the engine's reader.
+    Private Sub CyrazoAction_DxfIn()
+        Dim sFile, sLayers As String
+        Dim X, Y, z As Single
+        Dim sProperties() As String
+        Dim fNoText, fNoBlock, fNoDimension As Boolean
+        Dim oAcad As New cAcad
+        oDirect(avIndex).Get_DxfInData(sFile, sLayers, X, Y, z, sProperties, fNoText, fNoBlock, fNoDimension)
+        If oAcad.ImportACADFile(sFile, X, Y, z, sLayers, sProperties, fNoText, fNoBlock, fNoDimension, avIndex) Then
+            oDim(avIndex).IsChanged = True
+            CyrazoAction_Redraw()
+        End If
+    End Sub
+
+    ' The selection written to the DXF file PrintToDXF names, with its base point; lines,
+    ' polylines, points, circles, texts and shape outlines go out as DXF entities.
+    Private Sub CyrazoAction_DxfOut()
+        Dim sFile As String
+        Dim X, Y, z As Single
+        Dim xMn, yMn, zMn, xMx, yMx, zMx As Single
+        oDirect(avIndex).Get_DxfOutData(sFile, X, Y, z)
+        If Len(sFile) = 0 Or Not HasSelectStr() Then Exit Sub
+        GetSelectBounds(xMn, yMn, zMn, xMx, yMx, zMx)
+        oModCyrazo(avIndex).OpenDxf(sFile, X, Y, z, xMn, yMn, zMn, xMx, yMx, zMx)
+        DxfOutOn = 1
+        ShowObjects(0)
+        DxfOutOn = 0
+        oModCyrazo(avIndex).CloseDxf(xMn, yMn, xMx, yMx)
+    End Sub
+
+    Private Function ShowObjects_XDxf(ByVal idx As Short, ByVal kindline As Short, ByRef xyz() As Single) As Boolean
+        Dim vX() As Object = ShowObjects_XPolyData(idx, kindline)
+        If vX Is Nothing Then Return False
+        xyz = ShowObjects_XSegments(vX, kindline)
+        Return True
+    End Function
+
+    ' DXF entities for a record: each segment of a line, polyline or X polyline, a point, a whole circle, a
+    ' text at its insertion point, or a shape's outline.
+    Private Sub ShowObjects_DxfRecord(ByVal p As Single, ByVal reclen As Single, ByVal idx As Short, ByVal kindline As Short, ByVal DrawLay As Short, ByVal DrawClr As Short, ByVal DrawStyle1 As Short)
+        Dim xyz() As Single, sProps() As String
+        Dim i As Integer
+        Dim cclr As Short
+        Dim isBlock As Short
+        Dim v() As Single, sText As String, TStyle, fTrans As Short, mat(,) As Single
+        Dim ShapeT As CyrazoFill_t, ShapeType As CyrazoShapeType
+        Dim xV(), yV(), zV() As Single
+        oModCyrazo(avIndex).SetDxfLayer(DrawLay)
+        oModCyrazo(avIndex).SetDxfColor(DrawClr)
+        oModCyrazo(avIndex).SetDxfStyle(DrawStyle1)
+        If ShowObjects_ArcData(p, kindline, v, sText, TStyle, mat, fTrans) Then
+            If kindline = CyrazoItemType.Text_i Then
+                oModCyrazo(avIndex).DxfTEXT(v(1), v(2), v(3), v(8), 0, vbNullString, oModSxd2(avIndex).GetCyrazoText(sText, TStyle).Text_t)
+            ElseIf v(4) = v(5) AndAlso LibMath.fSamePoint(v(7), v(8), v(1) - v(4), v(2) - v(5)) Then
+                oModCyrazo(avIndex).dxfCIRCLE(v(1), v(2), v(3), v(4))
+            End If
+        ElseIf ShowObjects_ShapeData(p, kindline, ShapeT, xV, yV, zV, ShapeType) > 0 Then
+            oModCyrazo(avIndex).DxfPolygon(xV, yV, zV)
+        ElseIf (ShowObjects_IsLineKind(kindline) AndAlso ShowObjects_RecData(p, reclen, kindline, xyz, sProps)) OrElse ShowObjects_XDxf(idx, kindline, xyz) Then
+            If kindline = CyrazoItemType.Point_i Then
+                oModCyrazo(avIndex).DxfPOINT(xyz(1), xyz(2), xyz(3))
+                Exit Sub
+            End If
+            For i = 1 To UBound(xyz) - 5 Step 6
+                cclr = DrawClr
+                oModCyrazo(avIndex).NearDXFline(DrawLay, isBlock, xyz(i), xyz(i + 1), xyz(i + 2), xyz(i + 3), xyz(i + 4), xyz(i + 5), cclr, DrawClr, DrawStyle1)
+            Next i
+        End If
+    End Sub
+
+    ' True when a line, polyline, X polyline or point record at p crosses the select box (the
+    ' engine's clipping test); other kinds answer with their bounds.
+    Private Function ShowObjects_HitBox(ByVal p As Single, ByVal reclen As Single, ByVal idx As Short, ByVal kindline As Short, ByVal xMn As Single, ByVal yMn As Single, ByVal xMx As Single, ByVal yMx As Single) As Boolean
+        Dim xyz() As Single, sProps() As String
+        Dim vX() As Object
+        Dim i As Integer
+        Dim b1, b2, b3, b4, bc1, bc2, sOn As Single
+        vX = ShowObjects_XPolyData(idx, kindline)
+        If vX Is Nothing AndAlso (Not ShowObjects_IsLineKind(kindline) OrElse Not ShowObjects_RecData(p, reclen, kindline, xyz, sProps)) Then
+            Return xMn <= selx2m AndAlso xMx >= selx1m AndAlso yMn <= sely2m AndAlso yMx >= sely1m
+        End If
+        If kindline = CyrazoItemType.Point_i Then
+            Return xyz(1) >= selx1m AndAlso xyz(1) <= selx2m AndAlso xyz(2) >= sely1m AndAlso xyz(2) <= sely2m
+        End If
+        If Not vX Is Nothing Then xyz = ShowObjects_XSegments(vX, kindline)
+        ' SxdSelectLine also moves the select centre; the box and centre are kept as they were.
+        b1 = selx1m : b2 = sely1m : b3 = selx2m : b4 = sely2m : bc1 = selxc : bc2 = selyc : sOn = selecton
+        selecton = 0
+        For i = 1 To UBound(xyz) - 5 Step 6
+            If SxdSelectLine(xyz(i), xyz(i + 1), xyz(i + 3), xyz(i + 4)) Then ShowObjects_HitBox = True : Exit For
+        Next i
+        selx1m = b1 : sely1m = b2 : selx2m = b3 : sely2m = b4 : selxc = bc1 : selyc = bc2 : selecton = sOn
+    End Function
 
 #Region "ShowObjects"
     ' Transform the TransformOn pass applies to the selection, and the items it collects; they
@@ -428,6 +703,11 @@ Partial Friend Class cModSxd
         Dim xyz() As Single
         Dim sProps() As String
         Dim e0 As Single
+        Dim xS(), yS(), zS(), xyS() As Single
+        Dim ShapeType As CyrazoShapeType
+        Dim sText As String
+        Dim TStyle, fTrans As Short
+        Dim aMat(,) As Single
 
         If aasxdar = 0 Or objpoi = 0 Then
             If oDim(avIndex).GetAvxHandles = 1 Then oDim(avIndex).GetAvxHandles = 0
@@ -445,7 +725,7 @@ Partial Friend Class cModSxd
             RangeI1 = LibMath.Asc(Mid(SelectStr, 4, 1)) : RangeR1 = LibMath.Fnr(LibMath.cvi(Mid(SelectStr, 5, 2)))
             RangeI2 = LibMath.Asc(Mid(SelectStr, 7, 1)) : RangeR2 = LibMath.Fnr(LibMath.cvi(Mid(SelectStr, 8, 2)))
         End If
-        fDraw = Not (oDim(avIndex).fHandlesJob Or noshow = 1 Or onlyselect = 3 Or eraseon = 1 Or m_EnableSel <> 0 Or TransformOn = 1)
+        fDraw = Not (oDim(avIndex).fHandlesJob Or noshow = 1 Or onlyselect = 3 Or eraseon = 1 Or m_EnableSel <> 0 Or TransformOn = 1 Or DxfOutOn = 1 Or m_ChangeCmd <> 0)
         If noshow = 1 Then
             e0 = e_BigNumber
             PrgRest.SetDrawMaxMin(dmaxx, dminx, dmaxy, dminy, dmaxz, dminz, e0)
@@ -532,10 +812,18 @@ Partial Friend Class cModSxd
                         oModCyrazo(avIndex).Zet3d(ssegkm, soff0, idx, 22, 12, 1, AvCoord, lsim)
                         vAttr(k).Elevation3D_a = AvCoord(1)
                         vAttr(k).Height3D_a = AvCoord(2)
+                        If ShowObjects_ArcData(p, kindline, xyS, sText, TStyle, aMat, fTrans) AndAlso kindline = CyrazoItemType.Text_i Then
+                            vAttr(k).Text_a = oModSxd2(avIndex).GetCyrazoText(sText, TStyle)
+                        End If
+                        If ShowObjects_ShapeData(p, kindline, ShapeT, xS, yS, zS, ShapeType) > 0 Then
+                            vAttr(k).Fill_a = ShapeT
+                            vAttr(k).ShapeType_a = ShapeType
+                        End If
                     End If
                     If k <> 0 AndAlso .GetProperty Then
                         iPropType(k) = kindline
                         If ShowObjects_RecData(p, reclen, kindline, xyz, sProps) Then
+                            If ShowObjects_ShapeData(p, kindline, ShapeT, xS, yS, zS, ShapeType) > 0 Then oMath(avIndex).SetCyrazoShapeVertices(xS, yS, zS, xyz)
                             vPropArr(k) = sProps
                             vPropData(k) = xyz
                         End If
@@ -548,9 +836,8 @@ Partial Friend Class cModSxd
                             If noshow = 1 Then
                                 PrgRest.LineMinMaxXYZ(dminx, dmaxx, dminy, dmaxy, dminz, dmaxz, xMn, yMn, zMn, xMx, yMx, zMx)
                             End If
-                            ' An item counts under the select box when their bounds overlap.
-                            If .GetClipHandles AndAlso xMn <= selx2m AndAlso xMx >= selx1m AndAlso yMn <= sely2m AndAlso yMx >= sely1m Then
-                                IsShape = 0
+                            If .GetClipHandles AndAlso ShowObjects_HitBox(p, reclen, idx, kindline, xMn, yMn, xMx, yMx) Then
+                                IsShape = If(ShowObjects_ShapeData(p, kindline, ShapeT, xS, yS, zS, ShapeType) > 0, 1, 0)
                                 ShowObjects_AddClipHandle(avIndex, 1, newClip, IsShape, ShapeT, DrawHandle)
                             End If
                         End If
@@ -561,7 +848,9 @@ Partial Friend Class cModSxd
                         End If
                     End If
                 End With
-                If onlyselect = 3 Then
+                If onlyselect = 3 AndAlso m_SaveSel AndAlso okap = 0 Then
+                    ' A block file takes the selected records only.
+                ElseIf onlyselect = 3 Then
                     ' Each live record is written as its length token followed by its bytes, the
                     ' layout LOADsxdFile reads back after \ENDHEADER.
                     Dim sRec As String
@@ -569,15 +858,44 @@ Partial Friend Class cModSxd
                     LibFileIO.PrintStreamX(thandle, tposit, LibMath.Mki(rlen))
                     LibFileIO.PrintStringInFileX(thandle, tposit, sRec)
                 ElseIf okap <> 0 Then
-                    If eraseon = 1 Or m_EnableSel = -1 Then
+                    If DxfOutOn = 1 Then
+                        ShowObjects_DxfRecord(p, reclen, idx, kindline, DrawLay, DrawClr, DrawStyle1)
+                    ElseIf m_ChangeCmd <> 0 Then
+                        Select Case m_ChangeCmd
+                            Case CyrazoCommand.Change_Color_c : k = ColorPos
+                            Case CyrazoCommand.Change_Width_c : k = PaxPos
+                            Case CyrazoCommand.Change_Layer_c : k = LayerPos
+                            Case Else : k = StylePos
+                        End Select
+                        ' A point style applies to points only, a line style to the rest.
+                        If (m_ChangeCmd = CyrazoCommand.Change_Ptype_c) = (kindline = CyrazoItemType.Point_i) Or (m_ChangeCmd <> CyrazoCommand.Change_Ptype_c And m_ChangeCmd <> CyrazoCommand.Change_Ltype_c) Then
+                            LibMemory.BytePutMidArr(ssegkm, soff0, k, m_ChangeVal)
+                            fChanged = True
+                        End If
+                    ElseIf eraseon = 1 Or m_EnableSel = -1 Then
                         ShowObjects_DisAble(ssegkm, soff0, flag1, enb)
                         fChanged = True
                     ElseIf TransformOn = 1 Then
                         ' SetProperty replaces only the listed items, with the data the caller gave.
                         If oDim(avIndex).SetProperty Then k = ShowObjects_HandleIndex(DrawHandle) Else k = -1
+                        Dim vItem As Object = Nothing
                         If k <> 0 AndAlso ShowObjects_RecData(p, reclen, kindline, xyz, sProps) Then
+                            If ShowObjects_ArcData(p, kindline, xyS, sText, TStyle, aMat, fTrans) Then
+                                ' An ellipse with a matrix of its own stays where it is.
+                                If kindline = CyrazoItemType.Text_i Or fTrans = 0 Then vItem = New Object() {xyS, sText, TStyle, aMat}
+                            ElseIf ShowObjects_ShapeData(p, kindline, ShapeT, xS, yS, zS, ShapeType) > 0 Then
+                                vItem = New Object() {xS, yS, zS, ShapeT, ShapeType}
+                            ElseIf kindline = XPolyline_i Or kindline = XBlockPolyline_i Then
+                                vItem = ShowObjects_XPolyData(idx, kindline)
+                            ElseIf ShowObjects_IsLineKind(kindline) Then
+                                vItem = xyz
+                            End If
+                        End If
+                        If Not vItem Is Nothing Then
                             If k > 0 Then ShowObjects_NewData(k, xyz, sProps)
-                            m_TransItems.Add(New Object() {kindline, xyz, sProps, DrawLay, DrawClr, DrawPax1, DrawStyle1})
+                            If k > 0 AndAlso ShowObjects_IsLineKind(kindline) Then vItem = xyz
+                            If k > 0 AndAlso kindline = CyrazoItemType.Shape_i AndAlso oMath(avIndex).GetCyrazoShapeVertices(xyz, xS, yS, zS, False) Then vItem = New Object() {xS, yS, zS, ShapeT, ShapeType}
+                            m_TransItems.Add(New Object() {kindline, vItem, sProps, DrawLay, DrawClr, DrawPax1, DrawStyle1})
                             If StayOld = 0 Then
                                 ShowObjects_DisAble(ssegkm, soff0, flag1, enb)
                                 fChanged = True
@@ -610,7 +928,12 @@ NextRecord:
             LibFileIO.Closef(thandle, erkod)
             onlyselect = 0
         End If
-        If TransformOn = 1 Then ShowObjects_WriteTransformed()
+        If TransformOn = 1 Then
+            ' The writers draw each new item through RedrawLastObjects, a plain pass.
+            TransformOn = 0
+            ShowObjects_WriteTransformed()
+            TransformOn = 1
+        End If
     End Sub
 
     ' Writes the items the transform pass collected, moved by m_TransMat, as new items; they
@@ -622,25 +945,54 @@ NextRecord:
         Dim i, n, nV As Integer
         Dim sNew As String
         For Each item In m_TransItems
-            kind = item(0) : xyz = item(1) : sProps = item(2)
+            kind = item(0) : sProps = item(2)
             iLayer = item(3) : iClr = item(4) : iWidth = item(5) : iStyle = item(6)
-            n = UBound(xyz)
-            For i = 1 To n Step 3
-                LibMath.Transform2xy(xyz(i), xyz(i + 1), m_TransMat)
-            Next i
-            If kind = CyrazoItemType.Polyline_i Then
-                ' Segments run start to end, so the vertices are each start and the last end.
-                nV = n \ 6 + 1
-                Dim xV(nV), yV(nV), zV(nV) As Single
-                For i = 1 To nV - 1
-                    xV(i) = xyz((i - 1) * 6 + 1) : yV(i) = xyz((i - 1) * 6 + 2) : zV(i) = xyz((i - 1) * 6 + 3)
+            If kind = CyrazoItemType.Text_i Or kind = CyrazoItemType.Ellipse_i Then
+                ShowObjects_WriteArc(kind, item(1), iClr, iWidth, iStyle, iLayer, sProps)
+            ElseIf kind = CyrazoItemType.Shape_i Then
+                Dim xS() As Single = item(1)(0), yS() As Single = item(1)(1), zS() As Single = item(1)(2)
+                Dim ShapeT As CyrazoFill_t = item(1)(3)
+                Dim ShapeType As CyrazoShapeType = item(1)(4)
+                For i = 1 To UBound(xS)
+                    LibMath.Transform2xy(xS(i), yS(i), m_TransMat)
                 Next i
-                xV(nV) = xyz(n - 2) : yV(nV) = xyz(n - 1) : zV(nV) = xyz(n)
-                Direct_SxdPolyLine(xV, yV, zV, iClr, iWidth, iStyle, iLayer, sProps)
-            ElseIf kind = CyrazoItemType.Point_i Then
-                Direct_SxdPoint(xyz(1), xyz(2), xyz(3), iClr, iWidth, iStyle, iLayer, sProps)
+                Direct_SxdShape(xS, yS, zS, iClr, iWidth, iStyle, iLayer, sProps, ShapeT, ShapeType)
+            ElseIf kind = XPolyline_i Or kind = XBlockPolyline_i Then
+                Dim vX() As Object = item(1)
+                Dim j As Integer
+                For j = 0 To UBound(vX) Step 3
+                    Dim xA() As Single = vX(j), yA() As Single = vX(j + 1)
+                    For i = 1 To UBound(xA)
+                        LibMath.Transform2xy(xA(i), yA(i), m_TransMat)
+                    Next i
+                Next j
+                Dim x1() As Single = vX(0), y1() As Single = vX(1), z1() As Single = vX(2)
+                If kind = XPolyline_i Then
+                    Direct_SxdXPolyLine(x1, y1, z1, iClr, iWidth, iStyle, iLayer, sProps)
+                Else
+                    Dim x2() As Single = vX(3), y2() As Single = vX(4), z2() As Single = vX(5)
+                    Direct_SxdXBlockPolyLine(x1, y1, z1, x2, y2, z2, iClr, iWidth, iStyle, iLayer, sProps)
+                End If
             Else
-                Direct_SxdLine(xyz(1), xyz(2), xyz(3), xyz(4), xyz(5), xyz(6), iClr, iWidth, iStyle, iLayer, sProps)
+                xyz = item(1)
+                n = UBound(xyz)
+                For i = 1 To n Step 3
+                    LibMath.Transform2xy(xyz(i), xyz(i + 1), m_TransMat)
+                Next i
+                If kind = CyrazoItemType.Polyline_i Then
+                    ' Segments run start to end, so the vertices are each start and the last end.
+                    nV = n \ 6 + 1
+                    Dim xV(nV), yV(nV), zV(nV) As Single
+                    For i = 1 To nV - 1
+                        xV(i) = xyz((i - 1) * 6 + 1) : yV(i) = xyz((i - 1) * 6 + 2) : zV(i) = xyz((i - 1) * 6 + 3)
+                    Next i
+                    xV(nV) = xyz(n - 2) : yV(nV) = xyz(n - 1) : zV(nV) = xyz(n)
+                    Direct_SxdPolyLine(xV, yV, zV, iClr, iWidth, iStyle, iLayer, sProps)
+                ElseIf kind = CyrazoItemType.Point_i Then
+                    Direct_SxdPoint(xyz(1), xyz(2), xyz(3), iClr, iWidth, iStyle, iLayer, sProps)
+                Else
+                    Direct_SxdLine(xyz(1), xyz(2), xyz(3), xyz(4), xyz(5), xyz(6), iClr, iWidth, iStyle, iLayer, sProps)
+                End If
             End If
             sNew = sNew & LastRec
         Next item
@@ -654,6 +1006,44 @@ NextRecord:
         ElseIf StayOld = 0 Then
             EraseSelStr()
         End If
+    End Sub
+
+    ' A text or ellipse written again under m_TransMat. A text's matrix works on the drawn text
+    ' itself, so the text keeps its insertion point and scale and its matrix takes the transform. An ellipse's centre and arc ends move, its
+    ' radii take the transform's scale, and a mirror swaps the arc's ends; corners of a whole
+    ' ellipse are made again about the new centre.
+    Private Sub ShowObjects_WriteArc(ByVal kind As Short, ByVal vItem() As Object, ByVal iClr As Short, ByVal iWidth As Short, ByVal iStyle As Short, ByVal iLayer As Short, ByRef sProps() As String)
+        Dim v() As Single = CType(vItem(0), Single()).Clone()
+        Dim tMat(,) As Single
+        Dim done, iTrns, TStyle As Short
+        Dim fDet, fScale As Single
+        Dim fCorners As Boolean
+        If kind = CyrazoItemType.Text_i Then
+            tMat = CType(vItem(3), Single(,)).Clone()
+            TStyle = vItem(2)
+            LibMath.MATmul(tMat, m_TransMat, done)
+            LibMath.MATputres(tMat, done)
+            If prgSxd4.ArrayHasTrans(tMat) Then iTrns = 1
+            Direct_SxdText(oModSxd2(avIndex).GetCyrazoText(CStr(vItem(1)), TStyle).Text_t, v(1), v(2), v(3), v(4), v(5), iTrns, tMat, TStyle, iClr, iWidth, iStyle, iLayer, sProps)
+            Exit Sub
+        End If
+        fDet = m_TransMat(1, 1) * m_TransMat(2, 2) - m_TransMat(1, 2) * m_TransMat(2, 1)
+        fScale = CSng(System.Math.Sqrt(System.Math.Abs(fDet)))
+        fCorners = LibMath.fSamePoint(v(7), v(8), v(1) - v(4), v(2) - v(5)) And LibMath.fSamePoint(v(10), v(11), v(1) + v(4), v(2) + v(5))
+        LibMath.Transform2xy(v(1), v(2), m_TransMat)
+        v(4) = v(4) * fScale : v(5) = v(5) * fScale
+        If fCorners Then
+            v(7) = v(1) - v(4) : v(8) = v(2) - v(5) : v(10) = v(1) + v(4) : v(11) = v(2) + v(5)
+        Else
+            LibMath.Transform2xy(v(7), v(8), m_TransMat)
+            LibMath.Transform2xy(v(10), v(11), m_TransMat)
+            If fDet < 0 Then
+                Dim t As Single
+                t = v(7) : v(7) = v(10) : v(10) = t
+                t = v(8) : v(8) = v(11) : v(11) = t
+            End If
+        End If
+        Direct_SxdEllipse(v(7), v(8), v(9), v(10), v(11), v(12), v(1), v(2), v(3), v(4), v(5), v(6), iClr, iWidth, iStyle, iLayer, sProps)
     End Sub
 
     ' Geometry and properties SetSxdProperties gave for item k: a Single array of xyz triples,
@@ -692,17 +1082,16 @@ NextRecord:
     End Function
 
     ''' <summary>
-    ''' Coordinates (six Singles per segment, from index 1) and properties of a line, point or
-    ''' polyline record at p, read as cAnalyze reads them: the data from 24 bytes past the record
-    ''' start up to the property chain, which is read backwards from the record end. False for
-    ''' other kinds.
+    ''' Coordinates (six Singles per segment, from index 1) and properties of a record at p, read
+    ''' as cAnalyze reads them: the data from 24 bytes past the record start up to the property
+    ''' chain, which is read backwards from the record end. A polyline gives all its segments,
+    ''' any other kind its first block (a line's ends, a text's or ellipse's box corners).
     ''' </summary>
     Private Function ShowObjects_RecData(ByVal p As Single, ByVal reclen As Single, ByVal kindline As Short, ByRef xyz() As Single, ByRef sProps() As String) As Boolean
         Dim ssegkm, soff0, iCount As Short
         Dim sym, propPos, propLen, nBytes As Single
         Dim n, i, nLinks As Integer
         Dim s As String
-        If kindline <> CyrazoItemType.Line_i And kindline <> CyrazoItemType.Point_i And kindline <> CyrazoItemType.Polyline_i Then Return False
         sym = p + reclen - 1
         ReDim sProps(0)
         If oDim(avIndex).Properties_On Then
@@ -728,6 +1117,98 @@ NextRecord:
             xyz(i) = LibMath.cvs(Mid(s, (i - 1) * 4 + 1, 4))
         Next i
         Return True
+    End Function
+
+    Private Function ShowObjects_IsLineKind(ByVal kindline As Short) As Boolean
+        Return kindline = CyrazoItemType.Line_i Or kindline = CyrazoItemType.Point_i Or kindline = CyrazoItemType.Polyline_i
+    End Function
+
+    ''' <summary>
+    ''' Text and ellipse records as cAnalyze reads them: v(1..3) the insertion point or centre,
+    ''' v(4..6) the text scale or the radii, v(7..12) an arc's two ends; the text and its font
+    ''' (TStyle), and the item's own matrix (fTrans 1 when it transforms).
+    ''' </summary>
+    Private Function ShowObjects_ArcData(ByVal p As Single, ByVal kindline As Short, ByRef v() As Single, ByRef sText As String, ByRef TStyle As Short, ByRef mat(,) As Single, ByRef fTrans As Short) As Boolean
+        Dim ssegkm, soff0, pos, iLen, iDim3 As Short
+        Dim iParamLen As Short = 68
+        Dim sPos, sLen As Single
+        Dim s, sDetect, sParam As String
+        Dim i As Integer
+        If kindline <> CyrazoItemType.Text_i And kindline <> CyrazoItemType.Ellipse_i Then Return False
+        LibMemory.ApoArrString(sxdarr, p + 48, 48, s)
+        ReDim v(12)
+        For i = 1 To 12
+            v(i) = LibMath.cvs(Mid(s, (i - 1) * 4 + 1, 4))
+        Next i
+        sText = vbNullString
+        If kindline = CyrazoItemType.Text_i Then
+            ' A 2-byte length and the text 130 bytes past the record data start; the parameter
+            ' block follows one byte after the text.
+            LibMemory.SegofDynar(VarPtr(sxdarr, 0), ssegkm, soff0)
+            pos = LibMath.Fni(p + 132)
+            LibMemory.WordGetMidArr(ssegkm, soff0, pos, iLen)
+            sLen = LibMath.Fnr(iLen)
+            sPos = LibMath.Fnr(pos) + 2
+            LibMemory.ApoArrString(sxdarr, sPos, sLen, sText)
+            sPos = sPos + sLen + 1
+        Else
+            sPos = p + 97
+        End If
+        ReDim mat(3, 3)
+        oModSxd2(avIndex).GetBlocksParam(sxdarr, sPos, sDetect, sParam, mat, iDim3, fTrans, iParamLen)
+        If fTrans = 0 Then LibMath.MATidn(mat)
+        TStyle = LibMath.cvi(Mid(sDetect, 1, 2))
+        Return True
+    End Function
+
+    ' Vertices of an X polyline (x, y and z Single arrays, from index 1) or of an X block
+    ' polyline (two such sets), kept in oMemCoordinate under the key the record holds, as
+    ' cAnalyze reads them; Nothing for other kinds.
+    Private Function ShowObjects_XPolyData(ByVal idx As Short, ByVal kindline As Short) As Object()
+        Dim nSets, n, i As Integer
+        Dim lLen As Integer
+        Dim buf As Object
+        Dim sId As String
+        If kindline = XPolyline_i Then
+            nSets = 3
+        ElseIf kindline = XBlockPolyline_i Then
+            nSets = 6
+        Else
+            Return Nothing
+        End If
+        sId = ShowObjects_DataId(idx)
+        If Not oMemCoordinate(avIndex).ExistData(sId, lLen) OrElse Not oMemCoordinate(avIndex).PopData(sId, buf) Then Return Nothing
+        n = lLen \ 4 \ nSets
+        If n < 2 Then Return Nothing
+        Dim v(nSets - 1) As Object
+        For i = 0 To nSets - 1
+            Dim a(n - 1) As Single
+            System.Buffer.BlockCopy(CType(buf, Byte()), i * n * 4, a, 0, n * 4)
+            v(i) = a
+        Next i
+        Return v
+    End Function
+
+    ' An X polyline's segments as x1 y1 z1 x2 y2 z2 from index 1: vertex to vertex, or for an X
+    ' block polyline each vertex of the first set to the same one of the second.
+    Private Function ShowObjects_XSegments(ByVal vX() As Object, ByVal kindline As Short) As Single()
+        Dim i, j, n, o As Integer
+        n = UBound(CType(vX(0), Single()))
+        o = If(kindline = XPolyline_i, 1, 0)
+        Dim xyz((n - o) * 6) As Single
+        For i = 1 To n - o
+            For j = 0 To 2
+                xyz(i * 6 - 5 + j) = CType(vX(j), Single())(i)
+                xyz(i * 6 - 2 + j) = If(o = 1, CType(vX(j), Single())(i + 1), CType(vX(j + 3), Single())(i))
+            Next j
+        Next i
+        Return xyz
+    End Function
+
+    ' Fill and vertices of a shape record (GetShapeData); the vertex count, 0 for other kinds.
+    Private Function ShowObjects_ShapeData(ByVal p As Single, ByVal kindline As Short, ByRef ShapeT As CyrazoFill_t, ByRef xV() As Single, ByRef yV() As Single, ByRef zV() As Single, ByRef ShapeType As CyrazoShapeType) As Integer
+        If kindline <> CyrazoItemType.Shape_i Then Return 0
+        Return prgSxd4.GetShapeData(sxdarr, LibMath.Fni(p + 23), ShapeT, xV, yV, zV, ShapeType)
     End Function
 
     ' Copies one record into a store of its own, closed by a zero length, for the cAnalyze

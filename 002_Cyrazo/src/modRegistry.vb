@@ -34,9 +34,9 @@ Module modRegistry
     Private Declare Function RegDeleteKey Lib "advapi32.dll"  Alias "RegDeleteKeyA" (ByVal hKey As Integer, ByVal lpSubKey As String) As Integer
     Private Declare Function RegOpenKeyEx Lib "advapi32.dll"  Alias "RegOpenKeyExA" (ByVal hKey As Integer, ByVal lpSubKey As String, ByVal ulOptions As Integer, ByVal samDesired As Integer, ByRef phkResult As Integer) As Integer
     Private Declare Function RegFlushKey Lib "advapi32.dll" (ByVal hKey As Integer) As Integer
-    Private Declare Function RegSetValueEx Lib "advapi32.dll"  Alias "RegSetValueExA" (ByVal hKey As Integer, ByVal lpValueName As String, ByVal Reserved As Integer, ByVal dwType As Integer, ByRef lpData As String, ByVal cbData As Integer) As Integer
+    Private Declare Function RegSetValueEx Lib "advapi32.dll"  Alias "RegSetValueExA" (ByVal hKey As Integer, ByVal lpValueName As String, ByVal Reserved As Integer, ByVal dwType As Integer, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef lpData As String, ByVal cbData As Integer) As Integer
 
-    Private Declare Function RegQueryValueEx Lib "advapi32.dll"  Alias "RegQueryValueExA" (ByVal hKey As Integer, ByVal lpValueName As String, ByVal lpReserved As Integer, ByRef lpType As Integer, ByRef lpData As String, ByRef lpcbData As Integer) As Integer
+    Private Declare Function RegQueryValueEx Lib "advapi32.dll"  Alias "RegQueryValueExA" (ByVal hKey As Integer, ByVal lpValueName As String, ByVal lpReserved As Integer, ByRef lpType As Integer, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef lpData As String, ByRef lpcbData As Integer) As Integer
     Private Declare Function RegDeleteValue Lib "advapi32.dll"  Alias "RegDeleteValueA" (ByVal hKey As Integer, ByVal lpValueName As String) As Integer
     Private Declare Function RegEnumValue Lib "advapi32.dll"  Alias "RegEnumValueA" (ByVal hKey As Integer, ByVal dwIndex As Integer, ByVal lpValueName As String, ByRef lpcbValueName As Integer, ByVal lpReserved As Integer, ByRef lpType As Integer, ByRef lpData As Byte, ByRef lpcbData As Integer) As Integer
     Private Declare Function RegEnumKey Lib "advapi32.dll"  Alias "RegEnumKeyA" (ByVal hKey As Integer, ByVal dwIndex As Integer, ByVal lpName As String, ByVal cbName As Integer) As Integer

@@ -64,6 +64,7 @@ Public Module modUpgradeFunctions
     Private Declare Function avVarPtr Lib "avaxgrph" (ByRef pVar As Win.TPAGESETUPDLG) As Integer
     Private Declare Function avVarPtr Lib "avaxgrph" (ByRef pVar As Win.BITMAP) As Integer
     Private Declare Function avVarPtr Lib "avaxgrph" (ByRef pVar As COLORREF) As Integer
+    Private Declare Function avVarPtr Lib "avaxgrph" (ByVal pVar As IntPtr) As Integer
 
     Public MBF_Format As Boolean       'Variable que indica si guarda el código en formato MBF o IEEE
     Public Latos As Single
@@ -481,13 +482,21 @@ Public Module modUpgradeFunctions
     End Sub
 
     ''' <summary>
+    ''' The system ANSI code page, that of the system locale, as Windows' Encoding.Default is.
+    ''' Mono's Encoding.Default is UTF-8, through which no byte above 127 round-trips alone.
+    ''' </summary>
+    Private Function AnsiEncoding() As Text.Encoding
+        Return Text.Encoding.GetEncoding(Globalization.CultureInfo.GetCultureInfo(GetSystemDefaultLCID()).TextInfo.ANSICodePage)
+    End Function
+
+    ''' <summary>
     ''' When g_CurrentLCID matches the system locale, the system ANSI code page is used. Otherwise
     ''' code page 1252 is used whichever direction is requested. Any other Conversion value on the
     ''' 1252 path returns Nothing.
     ''' </summary>
     Public Function StrConv(ByRef Str As Byte(), ByRef Conversion As Vb6StrConv) As String
         If g_CurrentLCID = GetSystemDefaultLCID() Then
-            Return Text.Encoding.Default.GetString(Str)
+            Return AnsiEncoding().GetString(Str)
         Else
             Select Case Conversion
                 'Only one option is possible here
@@ -501,7 +510,7 @@ Public Module modUpgradeFunctions
 
     Public Function StrConv(ByRef Str As String, ByRef Conversion As Vb6StrConv) As Byte()
         If g_CurrentLCID = GetSystemDefaultLCID() Then
-            Return Text.Encoding.Default.GetBytes(Str)
+            Return AnsiEncoding().GetBytes(Str)
         Else
             Select Case Conversion
                 'Only one option is possible here
@@ -524,11 +533,11 @@ Public Module modUpgradeFunctions
             Dim str As String
             Select Case Conversion
                 Case Vb6StrConv.vbUnicode
-                    str = Text.Encoding.Default.GetString(bytes)
+                    str = AnsiEncoding().GetString(bytes)
                     Return Text.Encoding.Unicode.GetBytes(str)
                 Case Vb6StrConv.vbFromUnicode
                     str = Text.Encoding.Unicode.GetString(bytes)
-                    Return Text.Encoding.Default.GetBytes(str)
+                    Return AnsiEncoding().GetBytes(str)
             End Select
         Else
             Select Case Conversion
@@ -688,8 +697,7 @@ Public Module modUpgradeFunctions
 
     ''' <summary>
     ''' The handle is freed before returning, so the string is no longer pinned once this returns
-    ''' and the address is only a snapshot. ToInt32 throws OverflowException for an address that
-    ''' does not fit in 32 bits.
+    ''' and the address is only a snapshot, given as avaxgrph's 32-bit token for it.
     ''' </summary>
     Public Function StrPtr(ByRef s As String) As Integer
         Dim p As System.Runtime.InteropServices.GCHandle
@@ -703,7 +711,7 @@ Public Module modUpgradeFunctions
 
         p.Free()
 
-        Return i.ToInt32
+        Return avVarPtr(i)
     End Function
 
     Public Sub DeleteFiles(ByVal sPath As String, ByVal sPattern As String)

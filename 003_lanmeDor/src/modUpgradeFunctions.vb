@@ -78,6 +78,7 @@ Module modUpgradeFunctions
         "avVarPtr" (ByRef pVar As Win.BITMAP) As Integer
     Private Declare Function avVarPtr Lib "avaxgrph" Alias _
         "avVarPtr" (ByRef pVar As COLORREF) As Integer
+    Private Declare Function avVarPtr Lib "avaxgrph" (ByVal pVar As IntPtr) As Integer
 
 #End Region
 #Region "OBSOLETE APIs & structs"
@@ -777,8 +778,7 @@ Module modUpgradeFunctions
     End Function
 
     ''' <summary>
-    ''' The returned value is an address converted with ToInt32. ToInt32 throws OverflowException
-    ''' when the address does not fit in 32 bits.
+    ''' The returned value is avaxgrph's 32-bit token for the address.
     ''' </summary>
     Public Function StrPtr(ByRef s As String) As Integer
         Dim gch As System.Runtime.InteropServices.GCHandle
@@ -790,7 +790,7 @@ Module modUpgradeFunctions
 
         gch.Free()
 
-        Return ptr.ToInt32()
+        Return avVarPtr(ptr)
     End Function
 
 #End Region

@@ -78,66 +78,49 @@ static void trans(I2 *n, I4 *t, int tombf)
 API void CTransIEEE(I2 *n, I4 *t) { trans(n, t, 0); }
 API void CTransMBF(I2 *n, I4 *t) { trans(n, t, 1); }
 
-/* Strings arrive as UTF-8 (Mono's Ansi) and go back in place; a record string holds one
-   character per byte, so bytes map to characters 0..255 (Latin-1). */
-static int utf8_bytes(const char *s, U1 *out, int max)
+/* Strings arrive as BSTRs (UTF-16, their byte length in the 4 bytes before them); one the
+   routine changes comes ByRef, as the BSTR's address, and goes back into the caller's variable.
+   A character stands for a byte as the engine's StrConv makes it, code page 1252. */
+static const uint16_t cp1252[32] = {
+    0x20AC,0x81,0x201A,0x192,0x201E,0x2026,0x2020,0x2021,0x2C6,0x2030,0x160,0x2039,0x152,0x8D,0x17D,0x8F,
+    0x90,0x2018,0x2019,0x201C,0x201D,0x2022,0x2013,0x2014,0x2DC,0x2122,0x161,0x203A,0x153,0x9D,0x17E,0x178};
+static uint16_t byte_ch(U1 b) { return b >= 0x80 && b < 0xA0 ? cp1252[b - 0x80] : b; }
+static int ch_byte(uint16_t c)
 {
-    int n = 0;
-    const U1 *p = (const U1 *)s;
-    while (*p && n < max) {
-        if (*p < 0x80) out[n++] = *p++;
-        else if ((*p & 0xE0) == 0xC0 && p[1]) { out[n++] = (U1)(((p[0] & 0x1F) << 6) | (p[1] & 0x3F)); p += 2; }
-        else { out[n++] = '?'; p++; while ((*p & 0xC0) == 0x80) p++; }
-    }
-    while (n < max) out[n++] = 0;
-    return n;
+    for (int i = 0; c > 0xFF && i < 32; i++) if (cp1252[i] == c) return 0x80 + i;
+    return c > 0xFF ? -1 : c;
 }
-static void bytes_utf8(char *s, const U1 *in, int n)
+static int wlen(const uint16_t *s) { I4 n = 0; if (s) memcpy(&n, (const U1 *)s - 4, 4); return n / 2; }
+API void getSngBytesC(float *a, uint16_t **s) { for (int i = 0; i < 4 && i < wlen(*s); i++) (*s)[i] = byte_ch(((U1 *)a)[i]); }
+API void setSngBytesC(const uint16_t *s, float *a)
 {
-    int len = (int)strlen(s), k = 0;
-    for (int i = 0; i < n && k < len; i++) {
-        if (in[i] < 0x80) s[k++] = in[i];
-        else if (k + 1 < len) { s[k++] = 0xC0 | (in[i] >> 6); s[k++] = 0x80 | (in[i] & 0x3F); }
-        else break;
-    }
+    for (int i = 0, c; i < 4; i++) ((U1 *)a)[i] = i < wlen(s) && (c = ch_byte(s[i])) >= 0 ? (U1)c : '?';
 }
-API void getSngBytesC(float *a, char *s) { bytes_utf8(s, (U1 *)a, 4); }
-API void setSngBytesC(const char *s, float *a) { utf8_bytes(s, (U1 *)a, 4); }
 
-/* Greek: DOS code page 737 letters <-> Windows Greek (Unicode). A DOS string holds each
-   cp737 byte as the character of that number. Only 2-byte UTF-8 characters are exchanged,
-   so the string keeps its byte length. */
+/* Greek: DOS code page 737 letters (a DOS string holds each byte as its code page 1252
+   character) <-> Windows Greek (Unicode). */
 static const uint16_t dos737[] = { /* 0x80..0xAF, 0xE0..0xF5 */
     913,914,915,916,917,918,919,920,921,922,923,924,925,926,927,928,929,931,932,933,934,935,
     936,937,945,946,947,948,949,950,951,952,953,954,955,956,957,958,959,960,961,963,962,964,
     965,966,967,968, 969,940,941,942,970,943,972,973,971,974,902,904,905,906,908,910,911,177,
     8805,8804,938,939};
 static int dos_index(int b) { return b >= 0x80 && b <= 0xAF ? b - 0x80 : b >= 0xE0 && b <= 0xF5 ? b - 0xE0 + 48 : -1; }
-static void greek(char *h, int todos)
+static void greek(uint16_t *h, int todos)
 {
-    U1 *p = (U1 *)h;
-    while (*p) {
-        if ((*p & 0xE0) == 0xC0 && p[1]) {
-            int c = ((p[0] & 0x1F) << 6) | (p[1] & 0x3F), r = -1, i;
-            if (!todos) { i = dos_index(c); if (i >= 0 && dos737[i] < 0x800) r = dos737[i]; }
-            else for (i = 0; i < 70; i++) if (dos737[i] == c) { r = i < 48 ? 0x80 + i : 0xE0 + i - 48; break; }
-            if (r >= 0x80 && r < 0x800) { p[0] = 0xC0 | (r >> 6); p[1] = 0x80 | (r & 0x3F); }
-            p += 2;
-        } else p++;
-    }
+    for (int k = 0, n = wlen(h), i; k < n; k++)
+        if (!todos) { if ((i = dos_index(ch_byte(h[k]))) >= 0) h[k] = dos737[i]; }
+        else for (i = 0; h[k] >= 0x80 && i < 70; i++)
+            if (dos737[i] == h[k]) { h[k] = byte_ch(i < 48 ? 0x80 + i : 0xE0 + i - 48); break; }
 }
-API void CWinGreek(char *h) { if (h) greek(h, 0); }
-API void CDosGreek(char *h) { if (h) greek(h, 1); }
+API void CWinGreek(uint16_t **h) { greek(*h, 0); }
+API void CDosGreek(uint16_t **h) { greek(*h, 1); }
 
 /* Each character of h found in apoSet becomes the one at the same place in seSet. */
-API void allagichaplus(char *h, const char *apo, const char *se)
+API void allagichaplus(uint16_t **h, const uint16_t *apo, const uint16_t *se)
 {
-    if (!h || !apo || !se) return;
-    for (; *h; h++) {
-        const char *f = strchr(apo, *h);
-        if (*h & 0x80 || !f || (size_t)(f - apo) >= strlen(se)) continue;
-        *h = se[f - apo];
-    }
+    for (int k = 0, n = wlen(*h), na = wlen(apo), ns = wlen(se); k < n; k++)
+        for (int i = 0; i < na && i < ns; i++)
+            if (apo[i] == (*h)[k]) { (*h)[k] = se[i]; break; }
 }
 
 API void WordGetMidArrC(I4 *t, I4 *pos, I2 *w) { memcpy(w, B(*t, *pos), 2); }
