@@ -52,7 +52,6 @@ Partial Friend Class MDIFormMain
 		ChangeControlsFont(Me)
 
 		ReadOptionsData()
-		CheckForTouchScreen()
 		GetRecentFiles(g_RecentFiles)
 		g_AddOnsDir = App_Path() & "Add-Ons\"
 

@@ -87,7 +87,7 @@ Public Module LibApi
     ''' <summary>
     ''' lpInitData takes a DEVMODE pointer, or IntPtr.Zero for the driver defaults.
     ''' </summary>
-    Public Declare Function CreateDCBynum Lib "gdi32" Alias "CreateDCA" (ByVal lpDriverName As String, ByVal lpDeviceName As String, ByVal lpOutput As String, ByVal lpInitData As IntPtr) As Integer
+    Public Declare Function CreateDCBynum Lib "gdi32" Alias "CreateDCA" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpDriverName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpDeviceName As String, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpOutput As String, ByVal lpInitData As IntPtr) As Integer
     Public Declare Function GetShortPathName Lib "kernel32" Alias "GetShortPathNameA" (ByVal lpszLongPath As IntPtr, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef lpszShortPath As String, ByVal cchBuffer As Integer) As Integer
     ''' <summary>
     ''' TempFile must be allocated to at least 260 characters before the call, because the system

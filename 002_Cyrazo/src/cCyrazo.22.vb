@@ -815,7 +815,9 @@ Partial Public Class cCyrazo
 		End If
 		
 		' Only a name containing a backslash is treated as a full path. An empty or bare file name
-		' starts against a new temporary directory with the name "TEMP".
+		' starts against a new temporary directory with the name "TEMP". A path this machine's
+		' dialogs give ("/" folders) is read as one with "\" folders.
+		sFileName = Replace(sFileName, "/", "\")
 		If Len(sFileName) <> 0 And InStr(sFileName, "\") <> 0 Then
 			'User provided a fully qualified filename for an cyrazo file
 			If WrongPath(sFileName) Then

@@ -503,7 +503,7 @@ Partial Friend Class cCyrazoNav
 								gDC = gBmp.GetHdc.ToInt32
 								bitPrinting = PrintTohDC(gDC, Wbmp, HBMP, fSelected, LngSW_Frame_X_mm, LngSW_Frame_Y_mm, PrintingX, PrintingY, PrintingXLast, PrintingYLast, UnitPrinterX_MM)
 								
-								ssFile = oDim(avIndex).sWorkDir & "~PRINTFILES\" & CStr(PageNo) & ".bmp"
+								ssFile = (oDim(avIndex).sWorkDir & "~PRINTFILES\" & CStr(PageNo) & ".bmp").Replace("\"c, IO.Path.DirectorySeparatorChar)
 								
 								' The DC must be released before the Graphics is disposed and the
 								' bitmap saved.

@@ -166,7 +166,7 @@ Friend Class cImageX
             myImage.Picture1.Height = 10
             LoadImageFromFile(sBmpFile, myImage.Picture1.Image)
             LibFileIO.DeleteFile(sImageFile)
-            myImage.Picture1.Image.Save(sImageFile, imgCodec, encoderParams)
+            myImage.Picture1.Image.Save(sImageFile.Replace("\"c, IO.Path.DirectorySeparatorChar), imgCodec, encoderParams)
         Catch ex As Exception
             Console.WriteLine(ex.Message)
         Finally

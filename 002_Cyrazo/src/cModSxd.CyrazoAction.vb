@@ -288,11 +288,13 @@ Partial Friend Class cModSxd
             Case CyrazoCommand.SelectPoints_c, CyrazoCommand.Nearest_c
                 ' cCyrazo.SelectPoints sets the count and id after this; each click adds a point
                 ' (NearSlV2) and the last one raises SelectedPoints. Nearest_c continues the
-                ' picking Break_c started.
+                ' picking Break_c started. Line mode stays on while the points are picked (the
+                ' last point's CancelLine ends it), so that typed points count too.
                 If energty = CyrazoCommand.SelectPoints_c Then
                     CyrazoAction_Cancel(True)
                     VertRec = 8
                     VertexSel = vbNullString
+                    lineon = 1
                 End If
                 oDim(avIndex).SelectPoints = True
                 SelectV = 1
@@ -824,6 +826,13 @@ Partial Friend Class cModSxd
                         iPropType(k) = kindline
                         If ShowObjects_RecData(p, reclen, kindline, xyz, sProps) Then
                             If ShowObjects_ShapeData(p, kindline, ShapeT, xS, yS, zS, ShapeType) > 0 Then oMath(avIndex).SetCyrazoShapeVertices(xS, yS, zS, xyz)
+                            ' A text or ellipse as GetTextGeometry/GetEllipseGeometry read it: its
+                            ' data at 7 to 18 (point or centre first), its matrix at 19 to 27.
+                            If ShowObjects_ArcData(p, kindline, xyS, sText, TStyle, aMat, fTrans) Then
+                                ReDim Preserve xyz(27)
+                                For j As Integer = 0 To 11 : xyz(7 + j) = xyS(1 + j) : Next
+                                For j As Integer = 0 To 8 : xyz(19 + j) = aMat(1 + j \ 3, 1 + j Mod 3) : Next
+                            End If
                             vPropArr(k) = sProps
                             vPropData(k) = xyz
                         End If

@@ -658,7 +658,8 @@ CreateTempDirectory_Error:
         Dim sDataPath As String
         Dim i As Short
 
-        sFile = RTrim(sFile)
+        ' A path this machine's dialogs give ("/" folders) is read as one with "\" folders.
+        sFile = Replace(RTrim(sFile), "/", "\")
         sResult = TrimCyrazoExt(sFile)
 
         ' The trimmed name is the default result. The branches below only clear it, or prefix the

@@ -1,10 +1,11 @@
 /* Stand-in for Windows' gdi32.dll (and msimg32's AlphaBlend): objects and device contexts are
    handles that keep what later calls read back (selected objects, colours, modes, bitmap
-   sizes, region outlines, font heights); device caps from this machine's display; drawing
-   calls paint nothing. */
+   sizes, region outlines, font heights); device caps from this machine's display, or for a
+   printer DC from its CUPS queue (winspool.c); drawing calls paint nothing. */
 #include "native.h"
 #include <stdlib.h>
 #include <string.h>
+#include <strings.h>
 
 #define NOBJ 4096
 #define HBASE 0x1000
@@ -16,6 +17,7 @@ typedef struct {
     I4 w, h, bpp;                     /* bitmap; font height in h */
     I4 r[4];                          /* region bounds */
     I4 *pts; int npts;                /* polygon region */
+    I4 prn[8];                        /* printer DC: prn_caps */
 } obj_t;
 static obj_t objs[NOBJ];
 static int onext;
@@ -54,7 +56,15 @@ I4 text_width(I4 hdc, int n, I4 *height)
 
 API I4 GetDeviceCaps(I4 hdc, I4 i)
 {
-    (void)hdc;
+    obj_t *d = O(hdc);
+    const I4 *p = d && d->prn[0] ? d->prn : 0;
+    if (p) switch (i) {
+    case 88: case 90: return p[i == 90];                       /* LOGPIXELSX/Y */
+    case 110: case 111: case 112: case 113: return p[i - 108]; /* PHYSICALWIDTH/HEIGHT/OFFSETX/Y */
+    case 8: case 10: return p[i == 10 ? 7 : 6];                /* HORZRES/VERTRES */
+    case 4: case 6: return (I4)(p[i == 6 ? 7 : 6] * 25.4 / p[i == 6] + 0.5);  /* HORZSIZE/VERTSIZE mm */
+    case 2: return 2;                                          /* TECHNOLOGY: raster printer */
+    }
     switch (i) {
     case 8: case 110: return screen_size(0);                   /* HORZRES, PHYSICALWIDTH */
     case 10: case 111: return screen_size(1);                  /* VERTRES, PHYSICALHEIGHT */
@@ -72,7 +82,15 @@ API I4 GetDeviceCaps(I4 hdc, I4 i)
 
 static I4 newdc(I4 like) { I4 h = gdi_new(OBJ_DC); (void)like; return h; }
 API I4 CreateCompatibleDC(I4 hdc) { return newdc(hdc); }
-API I4 CreateDCA(const char *drv, const char *dev, const char *out, void *init) { (void)drv; (void)dev; (void)out; (void)init; return newdc(0); }
+/* A printer DC when dev names a CUPS queue; WINSPOOL with no such queue gives none. */
+API I4 CreateDCA(const char *drv, const char *dev, const char *out, intptr_t init)
+{
+    I4 caps[8], h;
+    (void)out;
+    if ((drv && !strcasecmp(drv, "DISPLAY")) || !prn_caps(dev, init, caps)) return drv && !strcasecmp(drv, "WINSPOOL") ? 0 : newdc(0);
+    if ((h = newdc(0))) memcpy(O(h)->prn, caps, sizeof caps);
+    return h;
+}
 API I4 CreateMetaFileA(const char *f) { (void)f; return gdi_new(OBJ_METADC); }
 API I4 DeleteDC(I4 h) { obj_t *o = O(h); if (o) o->type = 0; return o != 0; }
 API I4 DeleteObject(intptr_t h)

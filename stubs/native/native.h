@@ -25,4 +25,7 @@ enum { OBJ_PEN = 1, OBJ_BRUSH, OBJ_DC, OBJ_METADC, OBJ_PAL, OBJ_FONT, OBJ_BITMAP
 I4 gdi_new(int type);
 I4 screen_size(int height);        /* from the X display, 1024x768 without one */
 I4 text_width(I4 hdc, int nchars, I4 *height);
+/* Printers (winspool.c): a CUPS queue's device caps for a DEVMODE (LOGPIXELSX/Y, PHYSICALWIDTH/
+   HEIGHT, PHYSICALOFFSETX/Y, HORZRES/VERTRES); 0 when there is no such queue. */
+int prn_caps(const char *name, intptr_t devmode, I4 caps[8]);
 #endif

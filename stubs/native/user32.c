@@ -1,6 +1,7 @@
 /* Stand-in for Windows' user32.dll: screen metrics and system colours of this machine, DCs
-   from gdi32.c, window properties kept per window; windows, cursor, keyboard and clipboard
-   calls are accepted without a Windows desktop behind them. */
+   from gdi32.c, window properties kept per window, the window under a point from the X display;
+   other window, cursor, keyboard and clipboard calls are accepted without a Windows desktop
+   behind them. */
 #include "native.h"
 #include <string.h>
 #include <stdlib.h>
@@ -75,11 +76,39 @@ API I4 GetCursorPos(I4 *p)
     if (d && root && q) q(d, root(d), &r, &c, &p[0], &p[1], &wx, &wy, &m);
     return 1;
 }
-API I4 ScreenToClient(I4 hwnd, I4 *p) { (void)hwnd; (void)p; return 1; }
 API I2 GetAsyncKeyState(I4 k) { (void)k; return 0; }
 API I4 GetKeyboardState(U1 *k) { memset(k, 0, 256); return 1; }
 API I4 GetCapture(void) { return 0; }
-API I4 WindowFromPoint(I4 x, I4 y) { (void)x; (void)y; return 0; }
+/* The window under a screen point, and screen to client points, from the X display: the
+   engine's window handles are this toolkit's X windows. A bad handle fails without an X error. */
+static int x_quiet(void *d, void *e) { (void)d; (void)e; return 0; }
+static int x_translate(unsigned long w, I4 x, I4 y, I4 *cx, I4 *cy, unsigned long *child)
+{
+    unsigned long (*root)(void *) = X("XDefaultRootWindow");
+    int (*tr)(void *, unsigned long, unsigned long, int, int, int *, int *, unsigned long *) = X("XTranslateCoordinates");
+    void *(*seh)(void *) = X("XSetErrorHandler");
+    int (*sync)(void *, int) = X("XSync");
+    void *d = xdpy(), *old;
+    int ok;
+    if (!d || !root || !tr || !seh || !sync) return 0;
+    old = seh((void *)x_quiet);
+    ok = tr(d, root(d), w ? w : root(d), x, y, cx, cy, child);
+    sync(d, 0);
+    seh(old);
+    return ok;
+}
+API I4 ScreenToClient(I4 hwnd, I4 *p)
+{
+    unsigned long c;
+    return x_translate((unsigned)hwnd, p[0], p[1], &p[0], &p[1], &c);
+}
+API I4 WindowFromPoint(I4 x, I4 y)
+{
+    unsigned long w = 0, c;
+    I4 cx, cy;
+    while (x_translate(w, x, y, &cx, &cy, &c) && c) w = c;
+    return (I4)w;
+}
 API I4 ChildWindowFromPoint(I4 h, I4 x, I4 y) { (void)x; (void)y; return h; }
 API I4 ShowCursor(I4 show) { static I4 n; return n += show ? 1 : -1; }
 API I4 SwapMouseButton(I4 s) { (void)s; return 0; }

@@ -1,5 +1,5 @@
 /* Stand-ins for the smaller Windows DLLs: advapi32 (registry: nothing stored, keys not found),
-   comdlg32 and winspool.drv (no printers here), shell32, ole32 (GUIDs), olepro32 (colours),
+   comdlg32 (no print dialog; winspool.drv is winspool.c), shell32, ole32 (GUIDs), olepro32 (colours),
    winmm (no sound), hhctrl.ocx (no help viewer), avicap32 (no capture device). */
 #include "native.h"
 #include <stdio.h>
@@ -22,9 +22,6 @@ API I4 RegFlushKey(I4 k) { (void)k; return 0; }
 API I4 RegCloseKey(I4 k) { (void)k; return 0; }
 
 API I4 PrintDlgA(void *p) { (void)p; return 0; }
-API I4 OpenPrinterA(const char *n, I4 *h, I4 d) { (void)n; (void)d; *h = 0; return 0; }
-API I4 ClosePrinter(I4 h) { (void)h; return 1; }
-API I4 DocumentPropertiesA(I4 w, I4 h, const char *n, intptr_t o, intptr_t i, I4 m) { (void)w; (void)h; (void)n; (void)o; (void)i; (void)m; return -1; }
 
 API I4 ShellExecuteA(I4 w, const char *op, const char *f, const char *p, const char *d, I4 s)
 { (void)w; (void)op; (void)f; (void)p; (void)d; (void)s; return 31; }   /* SE_ERR_NOASSOC */

@@ -1,0 +1,67 @@
+<Collection("Engine globals")>
+Public Class PreviewTests
+    ' A 1000 x 1000 drawing (two crossing lines) on a shown form, next to a Preview.
+    Private Shared Function NewPreview(ByVal f As Form, ByRef c As Cyrazo.cCyrazo) As lanmeDor.Preview
+        c = New Cyrazo.cCyrazo()
+        c.Size = New System.Drawing.Size(400, 300)
+        Dim p As New lanmeDor.Preview()
+        p.Size = New System.Drawing.Size(400, 333)
+        f.Controls.Add(c)
+        f.Controls.Add(p)
+        f.Show()
+        Assert.True(c.StartCyrazo())
+        c.Add_Line(0, 0, 0, 1000, 1000, 0)
+        c.Add_Line(0, 1000, 0, 1000, 0, 0)
+        ' At 1 mm per drawing unit the drawing spans several sheets.
+        p.UnitMM = 1
+        p.Setup(c)
+        Return p
+    End Function
+
+    <Fact>
+    Public Sub SetupBuildsPagesAndCountPagesCountsThem()
+        Using f As New Form()
+            Dim c As Cyrazo.cCyrazo = Nothing
+            Dim p As lanmeDor.Preview = NewPreview(f, c)
+            Assert.True(p.MaxPage > 1)
+            Assert.Equal(CInt(p.MaxPage), p.CountPages(p.UnitMM))
+            ' Each page has its picture, and PreviewPage walks them.
+            p.PreviewPage = p.MaxPage
+            Assert.Equal(p.MaxPage, p.CurrentPage)
+            p.Terminate()
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PrintToPDFWritesHeaderPagesAndPageSize()
+        Using f As New Form()
+            Dim c As Cyrazo.cCyrazo = Nothing
+            Dim p As lanmeDor.Preview = NewPreview(f, c)
+            Dim sPDF As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "prevrul-" & Guid.NewGuid().ToString("N") & ".pdf")
+            Try
+                Assert.True(p.PrintToPDF(sPDF))
+                Dim s As String = System.Text.Encoding.GetEncoding(28591).GetString(System.IO.File.ReadAllBytes(sPDF))
+                Assert.StartsWith("%PDF-1.2" & vbCrLf, s)
+
+                ' One page object per preview page, and the page tree counts them.
+                Dim nPages As Integer = (s.Length - s.Replace("/Type /Page" & vbCrLf, "").Length) \ ("/Type /Page" & vbCrLf).Length
+                Assert.Equal(CInt(p.MaxPage), nPages)
+                Assert.Contains("/Count " & p.MaxPage & vbCrLf, s)
+
+                ' The page is the paper, from hundredths of an inch to points: A4 gives 595 x 842.
+                Dim oPaper As System.Drawing.Printing.PaperSize = New System.Drawing.Printing.PrinterSettings().DefaultPageSettings.PaperSize
+                Dim m As System.Text.RegularExpressions.Match = System.Text.RegularExpressions.Regex.Match(s, "/MediaBox \[ 0 0 (\d+) (\d+) \]")
+                Assert.True(m.Success)
+                Assert.InRange(CDbl(m.Groups(1).Value), 0.72 * oPaper.Width - 1, 0.72 * oPaper.Width + 1)
+                Assert.InRange(CDbl(m.Groups(2).Value), 0.72 * oPaper.Height - 1, 0.72 * oPaper.Height + 1)
+
+                ' The cross-reference offsets are byte offsets: startxref points at "xref".
+                Dim lXref As Integer = CInt(System.Text.RegularExpressions.Regex.Match(s, "startxref\r\n(\d+)").Groups(1).Value)
+                Assert.Equal("xref", s.Substring(lXref, 4))
+            Finally
+                System.IO.File.Delete(sPDF)
+                p.Terminate()
+            End Try
+        End Using
+    End Sub
+End Class
