@@ -112,20 +112,6 @@ Public Class EngineJobTests
         End Sub
     End Class
 
-    ' The drawing's items: type, the data GetProperties gives and handle of each.
-    Private Shared Function Items(ByVal c As Cyrazo.cCyrazo) As List(Of Tuple(Of Cyrazo.CyrazoItemType, Object, Integer))
-        Dim h() As Integer = Nothing, t() As Cyrazo.CyrazoItemType = Nothing
-        Dim p() As Object = Nothing, d() As Object = Nothing
-        Dim r As New List(Of Tuple(Of Cyrazo.CyrazoItemType, Object, Integer))
-        Dim n As Integer = c.GetAllHandlesArr(h)
-        If n > 0 AndAlso c.GetProperties(h, t, p, d) Then
-            For i As Integer = 1 To n
-                r.Add(Tuple.Create(t(i), d(i), h(i)))
-            Next
-        End If
-        Return r
-    End Function
-
     ' A step that waits until cond holds, failing with msg after about ticks ticks.
     Private Shared Function Until(ByVal cond As Func(Of Boolean), ByVal msg As String, Optional ByVal ticks As Integer = 400) As Func(Of Boolean)
         Return Function()
