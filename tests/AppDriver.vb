@@ -88,6 +88,21 @@ Friend Module AppDriver
         Return Nothing
     End Function
 
+    ' Answers a file dialog with the file's path, as a user types it and presses Open or Save;
+    ' False for any other window.
+    Public Function GiveFile(ByVal f As Form, ByVal sFile As String) As Boolean
+        Dim ok As Button = If(FindButton(f, "Open"), FindButton(f, "Save"))
+        If ok Is Nothing Then Return False
+        Dim pending As New Queue(Of Control)(f.Controls.Cast(Of Control))
+        While pending.Count > 0
+            Dim c As Control = pending.Dequeue()
+            If TypeOf c Is ComboBox AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then c.Text = sFile : Exit While
+            For Each k As Control In c.Controls : pending.Enqueue(k) : Next
+        End While
+        ok.PerformClick()
+        Return True
+    End Function
+
     ' Types the line into the command line key by key, as the window hands the control keys
     ' (WM_CHAR), then Enter; then lets the program run until it is idle again.
     Public Sub TypeLine(ByVal main As MDIFormMain, ByVal sLine As String)

@@ -26,37 +26,23 @@ Public Class StartTests
 
     <Fact>
     Public Sub StartShowsMainWindowWithOneDrawingBothRulersCommandLineAndPropertiesInDemoMode()
-        Dim home As String = NewUserFolder()
         Dim drawings As Integer = -1, canvases As Integer, rulers As Integer
         Dim commandLine, properties As Boolean
-        OnUiThread(Sub()
-                       Dim tm As New Timer With {.Interval = 500}
-                       AddHandler tm.Tick, Sub()
-                                               Dim main As MDIFormMain = Nothing
-                                               For Each f As Form In Application.OpenForms
-                                                   If TypeOf f Is MDIFormMain AndAlso f.Visible Then main = f
-                                               Next
-                                               If main Is Nothing OrElse main.MdiChildren.Length = 0 Then Exit Sub
-                                               tm.Stop()
-                                               drawings = main.MdiChildren.Length
-                                               For Each c As Control In main.MdiChildren(0).Controls
-                                                   If TypeOf c Is Cyrazo.cCyrazo AndAlso c.Visible Then canvases += 1
-                                                   If TypeOf c Is MibeMex.cMibeMex AndAlso c.Visible Then rulers += 1
-                                               Next
-                                               commandLine = main.Prompt1.Visible
-                                               properties = main.pnlProperties.Visible AndAlso main.CyrazoProperties1.Visible
-                                               main.Close()
-                                           End Sub
-                       tm.Start()
-                       modMain.Main()
-                   End Sub)
+        RunApp(Sub(main, child)
+                   drawings = main.MdiChildren.Length
+                   For Each c As Control In child.Controls
+                       If TypeOf c Is Cyrazo.cCyrazo AndAlso c.Visible Then canvases += 1
+                       If TypeOf c Is MibeMex.cMibeMex AndAlso c.Visible Then rulers += 1
+                   Next
+                   commandLine = main.Prompt1.Visible
+                   properties = main.pnlProperties.Visible AndAlso main.CyrazoProperties1.Visible
+               End Sub)
         Assert.Equal(1, drawings)
         Assert.Equal(1, canvases)
         Assert.Equal(2, rulers)
         Assert.True(commandLine)
         Assert.True(properties)
         Assert.True(g_DemoMode)
-        IO.Directory.Delete(home, True) : Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Nothing)
     End Sub
 
     <Fact>
