@@ -27,6 +27,7 @@ Public Class cTranslator
 
         'Set the language file and read it if exist
 
+        If sLang = "" Then sLang = "ENG"
         sFile = g_sOptDir & "Messages\" & sLang & ".txt"
 
         ' Without the file m_oCol stays Nothing. GetText then fails inside its error handler and
