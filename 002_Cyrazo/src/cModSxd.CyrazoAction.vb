@@ -112,6 +112,8 @@ Partial Friend Class cModSxd
         ElseIf pointOn <> 0 Then
             Direct_SxdPoint(X, Y, Z, GrClr, GrPax, GrPtype, LayerNo, sProperties)
             oDim(avIndex).IsChanged = True
+        ElseIf m_EditCmd <> 0 Then
+            CyrazoAction_EditPoint(X, Y, Z)
         ElseIf lineon <> 0 Then
             If firstsec = 0 Then
                 FirstX = X : FirstY = Y : FirstZ = Z
@@ -271,7 +273,10 @@ Partial Friend Class cModSxd
                     m_Redo = Nothing
                 End If
             Case CyrazoCommand.Move_c, CyrazoCommand.Copy_c, CyrazoCommand.Rotate_c, CyrazoCommand.Mirror_c, CyrazoCommand.Scale_c, CyrazoCommand.Scale_3d
-                CyrazoAction_Transform()
+                ' The API gives the Set*Data values (AutoAction); a user's command asks for its points.
+                If oDim(avIndex).AutoAction Or energty = CyrazoCommand.Scale_3d Then CyrazoAction_Transform() Else CyrazoAction_AskPoints()
+            Case CyrazoCommand.Dim_c
+                CyrazoAction_AskPoints()
             Case CyrazoCommand.FreehandPolyline_c
                 CyrazoAction_Cancel(True)
                 lineon = 1
@@ -362,6 +367,7 @@ Partial Friend Class cModSxd
         Dim sNoProps() As String
         oModSxd1(avIndex).CancelVertexSel(VertexSel, VertRec, BakRnd, SelectV, sNoProps)
         oDim(avIndex).CancelSelectPoints()
+        m_EditCmd = 0 : DimOn = 0
         If Not fKeepSelect Then CyrazoAction_Unselect()
     End Sub
 
@@ -430,6 +436,64 @@ Partial Friend Class cModSxd
         StayOld = 0
         oDim(avIndex).IsChanged = True
         CyrazoAction_Redraw()
+    End Sub
+
+    ' The command (Move_c ... Dim_c) the next points typed or clicked are for; 0 when none.
+    Private m_EditCmd As Short
+
+    ' A user's Move, Copy, Rotate, Mirror, Scale or Dim: line mode takes the points, so that
+    ' typed, relative and polar points count and the rubber band runs from the first one; the
+    ' command's own flag tells GetCyrazoStatus (and the prompt's # angle) what they are for.
+    Private Sub CyrazoAction_AskPoints()
+        If energty <> CyrazoCommand.Dim_c And Not HasSelectStr() Then Exit Sub
+        CyrazoAction_Cancel(True)
+        m_EditCmd = energty
+        lineon = 1
+        Select Case energty
+            Case CyrazoCommand.Move_c, CyrazoCommand.Copy_c
+                moveon = 1
+            Case CyrazoCommand.Rotate_c
+                rotateon = 1
+            Case CyrazoCommand.Mirror_c
+                mirroron = 1
+            Case CyrazoCommand.Scale_c
+                scaleon = 1 : scaleequ = 1
+            Case CyrazoCommand.Dim_c
+                DimOn = 1
+        End Select
+    End Sub
+
+    ' A point for CyrazoAction_AskPoints' command. The first is the base point: the centre of a
+    ' rotation or scale, the first end of a mirror axis or dimension. The second is where the
+    ' base point goes (NearStauros3: the offsets from the base), whose direction about the centre
+    ' is the angle and whose distance the scale (NearOnlySelect), the axis' other end, or the
+    ' dimension's other end; a dimension's third point picks its side (PutDimension).
+    Private Sub CyrazoAction_EditPoint(ByVal X As Single, ByVal Y As Single, ByVal Z As Single)
+        Dim cmd As Short = m_EditCmd
+        Dim sProperties() As String
+        Dim RetHandles() As Integer
+        If firstsec = 0 Then
+            FirstX = X : FirstY = Y : FirstZ = Z
+            firstsec = 1
+            Exit Sub
+        ElseIf firstsec = 1 And cmd = CyrazoCommand.Dim_c Then
+            Secndx = X : Secndy = Y
+            firstsec = 2
+            Exit Sub
+        End If
+        oModSxd1(avIndex).NearStauros3(onlyselect, RotX, FirstX, RotY, FirstY, x1dist, X, y1dist, Y)
+        onlyselect = 0
+        mirX1 = FirstX : mirY1 = FirstY : mirX2 = X : mirY2 = Y
+        oModSxd1(avIndex).NearOnlySelect(OrthoOn, scaleon, scaleequ, rotateon, RotX, RotY, x1dist, y1dist, ScaleX, ScaleY, theta)
+        m_EditCmd = 0
+        CyrazoAction_Cancel(True)
+        DimOn = 0
+        energty = cmd
+        If cmd = CyrazoCommand.Dim_c Then
+            If Direct_SxdDim(mirX1, mirY1, Secndx, Secndy, oProp(avIndex).DimDist, mirX2, mirY2, GrClr, GrPax, GrStyle, LayerNo, sProperties, RetHandles) Then oDim(avIndex).IsChanged = True
+        Else
+            CyrazoAction_Transform()
+        End If
     End Sub
 
     ' Undo records the last Undo_c took back, for Redo_c.

@@ -1,0 +1,58 @@
+' The engine's editing commands typed at the main window's command line as a user gives them:
+' a command, then its points (typed as the line command takes them), on the selection.
+<Collection("Engine globals")>
+Public Class EditCommandTests
+    ' The line's ends, x1 y1 x2 y2, of the drawing's items that are lines.
+    Private Shared Function Lines(ByVal child As frmCyrazo) As List(Of Single())
+        Return Items(child.cCyrazo1).Where(Function(x) x.Item1 = Cyrazo.CyrazoItemType.Line_i).Select(Function(x)
+                                                                                                         Dim p() As Single = x.Item2
+                                                                                                         Return New Single() {p(1), p(2), p(4), p(5)}
+                                                                                                     End Function).ToList()
+    End Function
+
+    ' Draws the line from a to b and leaves line mode for select mode.
+    Private Shared Sub DrawLine(ByVal main As MDIFormMain, ByVal a As String, ByVal b As String)
+        TypeLine(main, "SELECTADD")
+        TypeLine(main, a)
+        TypeLine(main, b)
+        TypeLine(main, "SELECTSUB")
+    End Sub
+
+    ' Selects the item with handle h alone.
+    Private Shared Sub SelectOnly(ByVal child As frmCyrazo, ByVal h As Integer)
+        child.cCyrazo1.SelectItems(New Integer() {0, h})
+    End Sub
+
+    Private Shared Sub AssertLine(ByVal expected() As Single, ByVal actual() As Single)
+        For i As Integer = 0 To 3
+            Assert.Equal(expected(i), actual(i), 3)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub MoveCopyRotateScaleAndMirrorTakeTheirPointsFromTheCommandLine()
+        Dim seen As New List(Of List(Of Single()))
+        RunApp(Sub(main, child)
+                   DrawLine(main, "1,0", "3,0")
+                   For Each cmd As String() In {New String() {"COPY", "0,0", "0,10"}, New String() {"MOVE", "0,0", "5,5"},
+                                                New String() {"ROTATE", "0,0", "#90"}, New String() {"SCALE", "0,0", "2"},
+                                                New String() {"MIRROR", "0,0", "0,10"}}
+                       SelectOnly(child, Items(child.cCyrazo1).Last().Item3)
+                       For Each sLine As String In cmd
+                           TypeLine(main, sLine)
+                       Next
+                       seen.Add(Lines(child))
+                   Next
+               End Sub)
+        ' The copy keeps the original and adds one moved by the points' difference; the move
+        ' takes the copy by its difference, then a quarter turn about 0,0 (the second point at 90
+        ' degrees), twice the size from 0,0 (the second point 2 away), and over the Y axis.
+        Assert.All(seen, Sub(l) Assert.Equal(2, l.Count))
+        Assert.All(seen, Sub(l) AssertLine({1, 0, 3, 0}, l(0)))
+        AssertLine({1, 10, 3, 10}, seen(0)(1))
+        AssertLine({6, 15, 8, 15}, seen(1)(1))
+        AssertLine({-15, 6, -15, 8}, seen(2)(1))
+        AssertLine({-30, 12, -30, 16}, seen(3)(1))
+        AssertLine({30, 12, 30, 16}, seen(4)(1))
+    End Sub
+End Class
