@@ -55,4 +55,26 @@ Public Class EditCommandTests
         AssertLine({-30, 12, -30, 16}, seen(3)(1))
         AssertLine({30, 12, 30, 16}, seen(4)(1))
     End Sub
+    <Fact>
+    Public Sub DimAddsADimensionAndEraseTakesOnlyTheSelectedLine()
+        Dim before, dimmed, erased As List(Of Tuple(Of Cyrazo.CyrazoItemType, Object, Integer))
+        RunApp(Sub(main, child)
+                   DrawLine(main, "1,0", "3,0")
+                   DrawLine(main, "2,15", "25,15")
+                   before = Items(child.cCyrazo1)
+                   ' The two ends, then the side of the dimension line.
+                   For Each sLine As String In {"DIM", "0,0", "10,0", "5,5"}
+                       TypeLine(main, sLine)
+                   Next
+                   dimmed = Items(child.cCyrazo1)
+                   SelectOnly(child, before(0).Item3)
+                   TypeLine(main, "ERASE")
+                   erased = Items(child.cCyrazo1)
+               End Sub)
+        Assert.Equal(2, before.Count)
+        ' The dimension's lines and its text came after the two lines.
+        Assert.Contains(dimmed.Skip(2), Function(x) x.Item1 = Cyrazo.CyrazoItemType.Text_i)
+        Assert.Contains(dimmed.Skip(2), Function(x) x.Item1 = Cyrazo.CyrazoItemType.Line_i)
+        Assert.Equal(dimmed.Skip(1).Select(Function(x) x.Item3), erased.Select(Function(x) x.Item3))
+    End Sub
 End Class
