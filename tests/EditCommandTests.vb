@@ -77,4 +77,44 @@ Public Class EditCommandTests
         Assert.Contains(dimmed.Skip(2), Function(x) x.Item1 = Cyrazo.CyrazoItemType.Line_i)
         Assert.Equal(dimmed.Skip(1).Select(Function(x) x.Item3), erased.Select(Function(x) x.Item3))
     End Sub
+
+    ' Clicks the drawing at the drawing point x, y as a user does: the pointer there, the left
+    ' button down and up, the click. The pixel comes from the engine's own mapping of pixels to
+    ' units.
+    Private Shared Sub ClickAt(ByVal c As Cyrazo.cCyrazo, ByVal x As Single, ByVal y As Single)
+        Dim m As Cyrazo.cModSxd = GetType(Cyrazo.cCyrazo).GetField("oModSxdC", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(c)
+        Dim x0, y0, x1, y1, v As Single
+        m.SxdMouseXY(0S, 0S, x0, y0, v)
+        m.SxdMouseXY(100S, 100S, x1, y1, v)
+        Dim p As New Drawing.Point(CInt((x - x0) / (x1 - x0) * 100), CInt((y - y0) / (y1 - y0) * 100))
+        Cursor.Position = c.PointToScreen(p)
+        Pump(200)
+        Dim e As New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0)
+        For Each sName As String In {"OnMouseDown", "OnMouseUp", "OnClick"}
+            GetType(Control).GetMethod(sName, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, New Object() {e})
+            Pump(300)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub TwoLinesClickedWithSelectContinuousOnAndAlignedLeftMiddleShareTheirLeftX()
+        Dim l As List(Of Single()) = Nothing
+        Dim nSel As Integer
+        RunApp(Sub(main, child)
+                   DrawLine(main, "0,0", "20,10")
+                   DrawLine(main, "2,15", "25,15")
+                   child.cCyrazo1.SetCyrazoProperty(Cyrazo.CyrazoProp.SelectContinuousOn_p, True)
+                   ClickAt(child.cCyrazo1, 10, 5)
+                   ClickAt(child.cCyrazo1, 12, 15)
+                   Dim h() As Integer = Nothing
+                   nSel = child.cCyrazo1.GetSelectedHandlesArr(h)
+                   ClickMenu(main, "LEFT_MIDDLE")
+                   l = Lines(child)
+               End Sub)
+        ' The second click added its line; the first line moved to the last one's left X and
+        ' middle Y.
+        Assert.Equal(2, nSel)
+        AssertLine({2, 15, 25, 15}, l(0))
+        AssertLine({2, 10, 22, 20}, l(1))
+    End Sub
 End Class

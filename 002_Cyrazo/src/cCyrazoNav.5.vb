@@ -258,38 +258,36 @@ ErrDoCyrazoAction:
                     iCord = iCord + 3
                 Next
             End If
-            ' Only a single flag matches a case here, so a combination such as Top_a Or Left_a
-            ' leaves Move at zero and MoveItems still runs with a zero distance.
-            Select Case Align
-                Case CyrazoAlignConstants.Left_a
+            ' Each flag of the combination moves its own axis; a combination such as Top_a Or
+            ' Left_a moves both.
+                If hasleft Then
                     Move.xDist = xMin - xLL
-                    Move.yDist = 0
-                Case CyrazoAlignConstants.Right_a
+                End If
+                If hasright Then
                     Move.xDist = xMax - xL
-                    Move.yDist = 0
-                Case CyrazoAlignConstants.Bottom_a
-                    Move.xDist = 0
+                End If
+                If hasbottom Then
                     Move.yDist = yMin - yLL
-                Case CyrazoAlignConstants.Top_a
-                    Move.xDist = 0
+                End If
+                If hastop Then
                     Move.yDist = yMax - yL
+                End If
                 ' With xMin 0 and xMax 10 the target centre is 5; an item spanning 2 to 4 has
                 ' centre 3, so it moves by 2.
-                Case CyrazoAlignConstants.Center_a
+                If hasCx Then
                     xDimH = xMax - xMin
                     xC = xMin + (xDimH / 2)
                     xDimL = xL - xLL
                     xDim = xLL + (xDimL / 2)
                     Move.xDist = xC - xDim
-                    Move.yDist = 0
-                Case CyrazoAlignConstants.Middle_a
+                End If
+                If hasCy Then
                     yDimH = yMax - yMin
                     yC = yMin + (yDimH / 2)
                     yDimL = yL - yLL
                     yDim = yLL + (yDimL / 2)
-                    Move.xDist = 0
                     Move.yDist = yC - yDim
-            End Select
+                End If
             AlignItem = MoveItems(h, Move)
             Exit Function
 ErrAlignItem:

@@ -152,12 +152,14 @@ Partial Friend Class cModSxd
         SetSelectBoxBounds(cx1, cy1, cx2, cy2)
         oDim(avIndex).fExitAction = False
         n = UboundLngX(ClipHandles)
+        ' With seladd, SelectContinuousOn or a held Shift or Ctrl (lShift) the picked items are
+        ' added to the selection.
+        Dim fAdd As Boolean = seladd <> 0 Or oProp(avIndex).SelectContinuousOn Or oModCyrazo(avIndex).lShift() <> 0
         If n = 0 Then
-            If seladd = 0 Then CyrazoAction_Unselect()
+            If Not fAdd Then CyrazoAction_Unselect()
             Exit Sub
         End If
-        ' With seladd the picked items are added to the selection.
-        If seladd <> 0 AndAlso GetAllHandles(lOld, 1, False) > 0 Then
+        If fAdd AndAlso GetAllHandles(lOld, 1, False) > 0 Then
             i = UboundLngX(lOld)
             ReDim Preserve lOld(i + n)
             For n = 1 To UboundLngX(ClipHandles)
