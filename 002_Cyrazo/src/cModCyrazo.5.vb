@@ -339,8 +339,8 @@ Partial Friend Class cModCyrazo
             While tposit < sizefo
                 Call InputStreamX(handle1, tposit, bufferstr)
                 While (Len(bufferstr) <> 0)
-                    ' a2.8.87f
-                    Mid(bufferstr, 21, 3) = New String(Chr(0), 3)
+                    ' a2.8.87f: each pasted record takes a handle of its own.
+                    Mid(bufferstr, 21, 3) = oHandle(avIndex).sHandle(oHandle(avIndex).NewHandle)
                     '
                     Dim arx2 As Short
                     arx2 = cvi(Left(bufferstr, 2))

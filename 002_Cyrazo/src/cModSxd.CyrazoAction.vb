@@ -331,6 +331,10 @@ Partial Friend Class cModSxd
                 CyrazoAction_Change()
             Case CyrazoCommand.Block_c
                 CyrazoAction_Block()
+            Case CyrazoCommand.Change_z_c, CyrazoCommand.Change_h_c
+                CyrazoAction_Change()
+            Case CyrazoCommand.Change_Text_c
+                CyrazoAction_ChangeText()
             Case CyrazoCommand.Dxf_In_c, CyrazoCommand.Dwg_In_c
                 CyrazoAction_DxfIn()
             Case CyrazoCommand.Dxf_Out_c, CyrazoCommand.Dwg_Out_c
@@ -407,6 +411,7 @@ Partial Friend Class cModSxd
     Private Sub CyrazoAction_Transform()
         Dim mat(3, 3) As Single
         Dim dnr As Short
+        If energty = CyrazoCommand.Copy_c AndAlso oDim(avIndex).CopyCYRAZO <> 0 Then CyrazoAction_Clipboard() : Exit Sub
         If Not HasSelectStr() Then Exit Sub
         Select Case energty
             Case CyrazoCommand.Move_c, CyrazoCommand.Copy_c
@@ -502,11 +507,68 @@ Partial Friend Class cModSxd
     ' left in oDirect goes into the byte of each record that holds it.
     Private m_ChangeCmd As Short
     Private m_ChangeVal As Short
+    ' The 3D elevation or height of Change_z_c and Change_h_c.
+    Private m_ChangeSng As Single
+
+    ' Change_Text_c: the selected text is written again, where it stands, with the text
+    ' SetAttributes left in oDirect.
+    Private m_NewText As String
+
+    Private Sub CyrazoAction_ChangeText()
+        Dim v As Object
+        Dim mat(3, 3) As Single
+        If Not HasSelectStr() OrElse Not oDirect(avIndex).Get_DirectChange(v) OrElse Len(CStr(v)) = 0 Then Exit Sub
+        m_NewText = CStr(v)
+        If Right(m_NewText, 1) <> LibMath.Chr(13) Then m_NewText = m_NewText & LibMath.Chr(13)
+        LibMath.MATidn(mat)
+        m_TransMat = mat
+        TransformOn = 1
+        ShowObjects(0)
+        TransformOn = 0
+        m_TransMat = Nothing
+        m_NewText = Nothing
+        oDim(avIndex).IsChanged = True
+        CyrazoAction_Redraw()
+    End Sub
+
+    ' Copy Cyrazo (CopyCYRAZO 1): the selected records go into the clipboard bytes through
+    ' NearOnlySelectMth, each as a length and the record between its two marks. Paste (2): they
+    ' come back through PasteCYRAZOClip, and are moved so that their lower left corner lies at
+    ' the distance Copy_c was given.
+    Private m_ClipFile As Short
+    Private m_ClipPos As Integer
+
+    Private Sub CyrazoAction_Clipboard()
+        Dim xMn, yMn, zMn, xMx, yMx, zMx As Single
+        Dim tmpfl, sBuf As String
+        Dim erkod As Short
+        If oDim(avIndex).CopyCYRAZO = 1 Then
+            If Not HasSelectStr() Then Exit Sub
+            tmpfl = LibGen.GetTempFile("~gv", oDim(avIndex).sWorkDir)
+            LibFileIO.Openf(0, 2, tmpfl, m_ClipFile, erkod, 0, False)
+            If erkod <> 0 Then Exit Sub
+            m_ClipPos = 0
+            m_ChangeCmd = CyrazoCommand.Copy_c
+            ShowObjects(0)
+            m_ChangeCmd = 0
+            oModCyrazo(avIndex).NearOnlySelectMth(2, m_ClipFile, m_ClipPos, erkod, 0, StayOld, sBuf, oObjStr, SelectStr, AllSp, 3, tmpfl, MultiOn, LastRec, LastObjs, InHandles, lExistXpolylineIDs)
+            Exit Sub
+        End If
+        If Not oModCyrazo(avIndex).PasteCYRAZOClip(oObjStr, SelectStr, AllSp, 3, LastRec) Then Exit Sub
+        oDim(avIndex).IsChanged = True
+        If GetSelectBounds(xMn, yMn, zMn, xMx, yMx, zMx) AndAlso (x1dist <> xMn Or y1dist <> yMn) Then
+            x1dist = x1dist - xMn : y1dist = y1dist - yMn
+            energty = CyrazoCommand.Move_c
+            CyrazoAction_Transform()
+        Else
+            CyrazoAction_Redraw()
+        End If
+    End Sub
 
     Private Sub CyrazoAction_Change()
         Dim v As Object
         If Not HasSelectStr() OrElse Not oDirect(avIndex).Get_DirectChange(v) Then Exit Sub
-        m_ChangeVal = CShort(v)
+        If energty = CyrazoCommand.Change_z_c Or energty = CyrazoCommand.Change_h_c Then m_ChangeSng = CSng(v) Else m_ChangeVal = CShort(v)
         m_ChangeCmd = energty
         ShowObjects(0)
         m_ChangeCmd = 0
@@ -869,6 +931,14 @@ Partial Friend Class cModSxd
                 ElseIf okap <> 0 Then
                     If DxfOutOn = 1 Then
                         ShowObjects_DxfRecord(p, reclen, idx, kindline, DrawLay, DrawClr, DrawStyle1)
+                    ElseIf m_ChangeCmd = CyrazoCommand.Copy_c Then
+                        Dim sClip As String
+                        LibMemory.ApoArrString(sxdarr, p + 3, reclen - 4, sClip)
+                        LibFileIO.PrintStreamX(m_ClipFile, m_ClipPos, LibMath.Mki(LibMath.Fni(reclen - 4)) & sClip)
+                    ElseIf m_ChangeCmd = CyrazoCommand.Change_z_c Or m_ChangeCmd = CyrazoCommand.Change_h_c Then
+                        ' Settings 5 and 6 of ChangeObjectSet: the elevation and the height.
+                        oModCyrazo(avIndex).ChangeObjectSet(ssegkm, soff0, kindpos, DrawLay, DrawClr, DrawPax1, DrawStyle1, If(m_ChangeCmd = CyrazoCommand.Change_z_c, 5S, 6S), m_ChangeSng, drawtrans, 0, kindline, 0)
+                        fChanged = True
                     ElseIf m_ChangeCmd <> 0 Then
                         Select Case m_ChangeCmd
                             Case CyrazoCommand.Change_Color_c : k = ColorPos
@@ -1033,7 +1103,7 @@ NextRecord:
             LibMath.MATmul(tMat, m_TransMat, done)
             LibMath.MATputres(tMat, done)
             If prgSxd4.ArrayHasTrans(tMat) Then iTrns = 1
-            Direct_SxdText(oModSxd2(avIndex).GetCyrazoText(CStr(vItem(1)), TStyle).Text_t, v(1), v(2), v(3), v(4), v(5), iTrns, tMat, TStyle, iClr, iWidth, iStyle, iLayer, sProps)
+            Direct_SxdText(If(m_NewText, oModSxd2(avIndex).GetCyrazoText(CStr(vItem(1)), TStyle).Text_t), v(1), v(2), v(3), v(4), v(5), iTrns, tMat, TStyle, iClr, iWidth, iStyle, iLayer, sProps)
             Exit Sub
         End If
         fDet = m_TransMat(1, 1) * m_TransMat(2, 2) - m_TransMat(1, 2) * m_TransMat(2, 1)
