@@ -36,4 +36,124 @@ Public Class ChangeCommandTests
         Assert.Equal({1, 1, 0}, counts.ToArray())
         Assert.Equal({0.0F, 0.0F, 20.0F, 10.0F}, {pasted(1), pasted(2), pasted(4), pasted(5)})
     End Sub
+
+    ' The folders the build makes beside the program for the style previews, in the user's copy
+    ' of Opt, for the Set dialog that draws them; then waits until the sample drawing draws them.
+    Private Shared Sub PreviewFolders(ByVal c As Cyrazo.cCyrazo)
+        For Each sDir As String In {"LineStyles", "PointStyles"}
+            IO.Directory.CreateDirectory(g_sOptDir.Replace("\"c, "/"c) & "Images/" & sDir)
+        Next
+        Pump(10000, Function() PrepareLineStyles(c))
+    End Sub
+
+    ' Dialogs seen on an earlier tick: the Set dialog makes itself visible at the end of its Load,
+    ' and is answered once ShowDialog runs it.
+    Private Shared ReadOnly Seen As New HashSet(Of Form)
+
+    Private Shared Function Ready(ByVal f As Form) As Boolean
+        Return Not Seen.Add(f)
+    End Function
+
+    ' The Set dialog of a change command answered with sValue in its one visible field; the
+    ' value it showed first goes to shown.
+    Private Shared Function SetAnswer(ByVal sValue As String, ByVal shown As List(Of String)) As Func(Of Form, Boolean)
+        Return Function(f)
+                   Dim fs As FrmSet = TryCast(f, FrmSet)
+                   If fs Is Nothing Then Return False
+                   If Not Ready(f) Then Return True
+                   For Each t As TextBox In {fs.TXT_3dElevation, fs.TXT_3dHeight, fs.TXT_fontheight}
+                       If t.Visible Then shown.Add(t.Text) : t.Text = sValue
+                   Next
+                   fs.CMD_OK.PerformClick()
+                   Return True
+               End Function
+    End Function
+
+    <Fact>
+    Public Sub ElevationAndHeightOfTheSelectedLineChange()
+        Dim elev(), height() As Single
+        Dim shown As New List(Of String)
+        RunApp(Sub(main, child)
+                   Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                   Dim h() As Integer = {0, TypedLine(main, c)}
+                   PreviewFolders(c)
+                   c.SelectItems(h)
+                   Answer = SetAnswer("12.5", shown)
+                   ClickMenu(main, "CHANGE_3DELEVATION")
+                   Answer = SetAnswer("7", shown)
+                   ClickMenu(main, "CHANGE_3DHEIGHT")
+                   c.GetAttributes(h, Nothing, Nothing, Nothing, Nothing, Nothing, elev, height)
+               End Sub)
+        Assert.Equal(2, shown.Count)
+        Assert.Equal({12.5F, 7.0F}, {elev(1), height(1)})
+    End Sub
+
+    <Fact>
+    Public Sub TextContentAndHeightChangeAndItsAngleStays()
+        Dim sType As String = "HelloB2"
+        Dim shown As New List(Of String)
+        Dim texts As New List(Of String)
+        Dim geo As New List(Of Single())
+        RunApp(Sub(main, child)
+                   Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                   Dim last As Func(Of Integer) = Function() Items(c).Last().Item3
+                   Dim x, y, w, ht, a As Single, n As Integer
+                   Dim measure As Action = Sub()
+                                               c.GetTextGeometry(last(), x, y, w, ht, a, n)
+                                               geo.Add({x, y, ht, a})
+                                               texts.Add(c.GetText(last()))
+                                           End Sub
+                   Answer = Function(f)
+                                If TypeOf f Is FrmText Then
+                                    CType(f, FrmText).Text_Renamed.Text = sType
+                                    CType(f, FrmText).CMD_OK.PerformClick()
+                                    Return True
+                                End If
+                                Return SetAnswer("2", shown)(f)
+                            End Function
+                   PreviewFolders(c)
+                   ClickMenu(main, "TEXT")
+                   TypeLine(main, "10,20")
+                   measure()
+                   c.SelectItems({0, last()})
+                   sType = "ByeB2"
+                   ClickMenu(main, "CHANGE_TEXT")
+                   measure()
+                   c.SelectItems({0, last()})
+                   ClickMenu(main, "CHANGE_TEXTHEIGHT")
+                   measure()
+                   texts.Add(CStr(Items(c).Count))
+               End Sub)
+        Assert.Equal({"HelloB2", "ByeB2", "ByeB2", "1"}, texts.ToArray())
+        ' The Set dialog showed the height the text had, and the text took the new one.
+        Assert.Single(shown)
+        Assert.Equal(geo(0)(2) / 1.6666135F, CSng(Val(shown(0))), 2)
+        Assert.True(geo(0)(2) > 0)
+        Assert.Equal(geo(0), geo(1))
+        Assert.Equal(2 * geo(0)(2), geo(2)(2), 3)
+        Assert.Equal({10.0F, 20.0F, 0.0F}, {geo(2)(0), geo(2)(1), geo(2)(3)})
+    End Sub
+
+    <Fact>
+    Public Sub DashedLineStyleChosenInSetIsKeptByANewLine()
+        Dim rows As Integer
+        Dim style() As Short
+        RunApp(Sub(main, child)
+                   Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                   Answer = Function(f)
+                                Dim fs As FrmSet = TryCast(f, FrmSet)
+                                If fs Is Nothing Then Return False
+                                If Not Ready(f) Then Return True
+                                rows = fs.LineStylesCombo.Items.Count
+                                If rows > 2 Then fs.LineStylesCombo.SelectedIndex = 2
+                                fs.CMD_OK.PerformClick()
+                                Return True
+                            End Function
+                   PreviewFolders(c)
+                   ClickMenu(main, "SET")
+                   c.GetAttributes({0, TypedLine(main, c)}, Nothing, Nothing, Nothing, style, Nothing, Nothing, Nothing)
+               End Sub)
+        Assert.True(rows > 2, "line styles listed: " & rows)
+        Assert.Equal(2S, style(1))
+    End Sub
 End Class

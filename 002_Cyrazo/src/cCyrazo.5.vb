@@ -41,6 +41,9 @@ Partial Public Class cCyrazo
         ' Each case returns the stored value as it stands, with no conversion or range check. The
         ' exceptions are the font cases, FillType, OLEDropMode and CancelArray.
         Select Case iProp
+            Case CyrazoProp.avAutoCadFontHScale
+                ' A text's drawn height over the height the user gives it (as frmText divides).
+                GetCyrazoProperty = 1.6666135!
             Case CyrazoProp.SaveOnExit_p
                 GetCyrazoProperty = oPropC.SaveOnExit
             Case CyrazoProp.SelectContinuousOn_p

@@ -49,6 +49,7 @@ Partial Friend Class cModSxd
 	
 	Public Sub RefreshPenProperties()
         prgGlobals.oProp(avIndex).ReadPenProperties(GrClr, GrPax, GrStyle, GrSthZ1, GrSthZ2, GrTxtSt, GrtxtScl, LtypeScl, GrPtype)
+        prgGlobals.oModSxd2(avIndex).SetLtypeScale(LtypeScl, SlPointW)
 		' The drawing width and style follow the pen just read, and the layer gets the same colour
 		' and width.
 		DrawPax = GrPax

@@ -894,6 +894,9 @@ Partial Friend Class cModSxd
                                 ReDim Preserve xyz(27)
                                 For j As Integer = 0 To 11 : xyz(7 + j) = xyS(1 + j) : Next
                                 For j As Integer = 0 To 8 : xyz(19 + j) = aMat(1 + j \ 3, 1 + j Mod 3) : Next
+                                ' A text's height, angle and width at 9, 10 and 12, measured as
+                                ' cAnalyze measures them; its point at 7 and 8 as drawn.
+                                If kindline = CyrazoItemType.Text_i Then oModSxd2(avIndex).GetTextGeometry(sText, TStyle, 0, 0, 0, 0, xyS(1), xyS(2), xyS(4), xyS(5), 0, 0, fTrans, aMat, xyz(7), xyz(8), xyz(9), xyz(10), xyz(12))
                             End If
                             vPropArr(k) = sProps
                             vPropData(k) = xyz
