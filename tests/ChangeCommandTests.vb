@@ -156,4 +156,30 @@ Public Class ChangeCommandTests
         Assert.True(rows > 2, "line styles listed: " & rows)
         Assert.Equal(2S, style(1))
     End Sub
+
+    <Fact>
+    Public Sub ChangeFillLeavesOneShapeWithTheNewFill()
+        Dim kinds() As Cyrazo.CyrazoItemType = Nothing
+        Dim fill As Byte = 255
+        RunApp(Sub(main, child)
+                   Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                   Dim h() As Integer = {0, c.Add_ShapeRectangle(0, 0, 20, 10)}
+                   Pump(5000, Function() c.SelectItems(h) AndAlso c.GetSelectedHandlesArr(Nothing) = 1)
+                   Answer = Function(f)
+                                Dim fs As frmShapeFill = TryCast(f, frmShapeFill)
+                                If fs Is Nothing Then Return False
+                                If Not Ready(f) Then Return True
+                                fs.CMB_FillType.SelectedIndex = 5
+                                fs.cmdOK.PerformClick()
+                                Return True
+                            End Function
+                   ClickMenu(main, "CHANGE_FILL")
+                   Pump(300)
+                   Dim it = Items(c)
+                   kinds = it.Select(Function(x) x.Item1).ToArray()
+                   If it.Count = 1 Then c.GetShapeFill(it(0).Item3, fill, 0, 0, 0, Nothing, 0, 0)
+               End Sub)
+        Assert.Equal({Cyrazo.CyrazoItemType.Shape_i}, kinds)
+        Assert.Equal(2, fill)
+    End Sub
 End Class
