@@ -17,7 +17,7 @@ Friend Class FrmUpdates
 			System.Windows.Forms.Application.DoEvents()
 		End While
 		
-        If (WebBrowser1.Document.DomDocument Is Nothing) Then
+        If WebBrowser1.Document Is Nothing OrElse WebBrowser1.Document.DomDocument Is Nothing Then
             GetLastVersion = ""
         Else
             ' The whole body text is returned as the version.

@@ -249,6 +249,15 @@ Partial Friend Class MDIFormMain
 				If g_Cyrazo.GetLineStyles(sStyles) Then oStyles.SetLineStyles(sStyles)
 				pShowDialog(oStyles)
 				Exit Sub
+			Case "ADD-ONS_MANAGER"
+				' The add-ons the Add-Ons folder names (LoadAAddOns), one a line with its status.
+				Dim sNames() As String, sDescriptions() As String, sKeys() As String, sCommands() As String, sStatus() As String
+				Dim i As Integer
+				For i = 1 To LoadAAddOns(sNames, sDescriptions, sKeys, sCommands, sStatus)
+					sText = sText & sNames(i) & " - " & sDescriptions(i) & " (" & sStatus(i) & ")" & vbCrLf
+				Next i
+				MsgBox(sText, MsgBoxStyle.Information, pCaption(sCommand))
+				Exit Sub
 			Case "WEB_SITE"
 				OpenWeb(pWebSite(), Me.Handle.ToInt32)
 				Exit Sub

@@ -640,9 +640,9 @@ Public Enum CyrazoPaperSize
 	epsFanfoldUS
 	epsFanfoldStdGerman
 	epsFanfoldLglGerman
-	epsA0
-	epsA1
-	epsA2
+	epsA0 = 272
+	epsA1 = 271
+	epsA2 = 66
 	epsUser = 256
 	UserDefined = epsUser
 	avPaperUserDefined = epsUser

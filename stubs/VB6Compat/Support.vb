@@ -117,12 +117,12 @@ End Enum
     End Function
 
     Public Function GetItemString(ByVal Control As Object, ByVal Index As Integer) As String
-        Dim o As Object = Control.Items(Index)
+        Dim o As Object = Control.Items.Item(Index)
         Return If(o Is Nothing, "", o.ToString())
     End Function
 
     Public Sub SetItemString(ByVal Control As Object, ByVal Index As Integer, ByVal Value As String)
-        Control.Items(Index) = Value
+        Control.Items.Item(Index) = Value
     End Sub
 
     Public Function GetHInstance() As IntPtr
