@@ -366,6 +366,23 @@ Partial Friend Class FrmGeneralOptions
             cCyrazo1.SetCyrazoProperty(CyrazoProp.DimAngularUnitFormat, CMB_AngularUnitFormat.SelectedIndex)
         End If
 
+        ' The tab's values, which its handlers keep in the globals and show on cCyrazo2.
+        cCyrazo1.SetCyrazoProperty(CyrazoProp.DIMASZ, g_DimArrowSize)
+        cCyrazo1.SetCyrazoProperty(CyrazoProp.DIMBLK, g_DimArrowType)
+        cCyrazo1.SetCyrazoProperty(CyrazoProp.DIMDEC, g_DimDecimal)
+        cCyrazo1.SetCyrazoProperty(CyrazoProp.DIMDLI, g_DimDist)
+        cCyrazo1.SetCyrazoProperty(CyrazoProp.DIMLFAC, g_DimFactor)
+        cCyrazo1.SetCyrazoProperty(CyrazoProp.DIMEXE, g_DimInExtLines)
+        cCyrazo1.SetCyrazoProperty(CyrazoProp.DIMEXO, g_DimOutExtLines)
+        cCyrazo1.SetCyrazoProperty(CyrazoProp.DIMSCALE, g_DimScale)
+        cCyrazo1.SetCyrazoProperty(CyrazoProp.DIMTAD, g_DimTextAbove)
+        cCyrazo1.SetCyrazoProperty(CyrazoProp.DIMTXTSTY, g_DimTextFont)
+        cCyrazo1.SetCyrazoProperty(CyrazoProp.DIMTIH, g_DimTextHorizontal)
+        cCyrazo1.SetCyrazoProperty(CyrazoProp.DIMTXT, g_DimTextScale)
+        cCyrazo1.SetCyrazoProperty(CyrazoProp.DIMTIX, g_DimTextVerticalToLine)
+        cCyrazo1.SetCyrazoProperty(CyrazoProp.DIMTSZ, g_DimTickSize)
+        cCyrazo1.SetCyrazoProperty(CyrazoProp.DIMPOST, g_DimDefText)
+
 
 #End Region
 

@@ -434,6 +434,7 @@ Partial Friend Class MDIFormMain
 				If TypeOf oChild Is frmCyrazo Then
 					CType(oChild, frmCyrazo).ResizeControls()
 					CType(oChild, frmCyrazo).Timer1.Enabled = (Val(g_AutomaticSave) = 1)
+					CType(oChild, frmCyrazo).m_TimerMinutes = Val(g_SaveTime)
 				End If
 			Next oChild
 		End If
