@@ -560,6 +560,8 @@ errhandl:
                 End If
 
             ElseIf e.SelectId = "Take photo" Then
+                ' The two points span the picture box the camera fills.
+                If e.lPointNumber = 2 Then pTakePhoto(e.x1(1), e.y1(1), e.x1(2) - e.x1(1), e.y1(2) - e.y1(1))
                 Dim sFiles(1) As String
                 Dim lHandle As Long = 0
                 If IsFile(g_PhotoFile) = True Then

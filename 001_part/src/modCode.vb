@@ -938,7 +938,6 @@ ErrorHandler:
                 pHeightMM = 330.2
                 pDescription = "German Legal Fanfold"
 
-                '!!!!!! NOT IN CONTROL " CyrazoPaperSize "
             Case CType(272, CyrazoPaperSize) ' A0
                 pWidthMM = 841
                 pHeightMM = 1189
