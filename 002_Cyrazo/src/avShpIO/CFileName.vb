@@ -16,6 +16,8 @@ Namespace avShpIO
             Set(ByVal Value As String)
                 On Error GoTo oops
                 Dim Length As Integer, LastColon As Integer, LastSlash As Integer
+                ' A rooted path of a system without drive letters is held as one on drive C:.
+                If Mid(Value, 1, 1) = "/" Then Value = "C:" & Replace(Value, "/", "\")
                 Length = Len(Value)
                 ' An empty spec is rejected before Mid and Asc run on the first character.
                 If Length = 0 Then Err.Raise(C_FileName_ERRORS.invalidFileSpec, "C_FileName::SetFileSpec", "The FileSpec is invalid")
@@ -72,7 +74,7 @@ oops:           Err.Raise(Err.Number, Err.Source, Err.Description)
         End Property
         Public ReadOnly Property GetFileSpec() As String
             Get
-                GetFileSpec = FN
+                GetFileSpec = If(IO.Path.DirectorySeparatorChar = "/"c, Replace(Mid(FN, 3), "\", "/"), FN)
             End Get
         End Property
 
