@@ -299,12 +299,12 @@ Partial Public Class cCyrazo
 
             ' Each GetHdc is paired with one ReleaseHdc on both branches. Here the handle is
             ' released and the Graphics disposed before the image is saved.
-            newGraphics.ReleaseHdc(New System.IntPtr(hdc_Renamed))
+            newGraphics.ReleaseHdc()
             newGraphics.Dispose()
 
             ' The image goes to a temporary file in the work directory. cImageX converts it, and
             ' it is then deleted.
-            Pic_Temp.Image.Save(sBMPFile)
+            Pic_Temp.Image.Save(sBMPFile.Replace("\"c, IO.Path.DirectorySeparatorChar))
 
             oIX = New cImageX
             fRet = oIX.BMP2TIF(sBMPFile, sTIFFile)
@@ -313,7 +313,7 @@ Partial Public Class cCyrazo
             ' remove bmp
             LibFileIO.DeleteFile(sBMPFile)
         Else
-            newGraphics.ReleaseHdc(New System.IntPtr(hdc_Renamed))
+            newGraphics.ReleaseHdc()
             newGraphics.Dispose()
         End If
 
@@ -399,10 +399,10 @@ PrintToTIF_Error:
             ' Create bmp file
             sBMPFile = LibGen.GetTempFile("~gv", oDimC.sWorkDir)
 
-            newGraphics.ReleaseHdc(New System.IntPtr(hdc_Renamed))
+            newGraphics.ReleaseHdc()
             newGraphics.Dispose()
 
-            Pic_Temp.Image.Save(sBMPFile)
+            Pic_Temp.Image.Save(sBMPFile.Replace("\"c, IO.Path.DirectorySeparatorChar))
 
             oIX = New cImageX
             fRet = oIX.BMP2GIF(sBMPFile, sGIFFile)
@@ -411,7 +411,7 @@ PrintToTIF_Error:
             ' remove bmp
             LibFileIO.DeleteFile(sBMPFile)
         Else
-            newGraphics.ReleaseHdc(New System.IntPtr(hdc_Renamed))
+            newGraphics.ReleaseHdc()
             newGraphics.Dispose()
         End If
 
@@ -528,10 +528,10 @@ PrintToGIF_Error:
             ' Create bmp file
             sBMPFile = LibGen.GetTempFile("~gv", oDimC.sWorkDir)
 
-            newGraphics.ReleaseHdc(New System.IntPtr(hdc_Renamed))
+            newGraphics.ReleaseHdc()
             newGraphics.Dispose()
 
-            Pic_Temp.Image.Save(sBMPFile)
+            Pic_Temp.Image.Save(sBMPFile.Replace("\"c, IO.Path.DirectorySeparatorChar))
 
             oIX = New cImageX
             fRet = oIX.BMP2PNG(sBMPFile, sPNGFile)
@@ -540,7 +540,7 @@ PrintToGIF_Error:
             ' remove bmp
             LibFileIO.DeleteFile(sBMPFile)
         Else
-            newGraphics.ReleaseHdc(New System.IntPtr(hdc_Renamed))
+            newGraphics.ReleaseHdc()
             newGraphics.Dispose()
         End If
 
@@ -630,10 +630,10 @@ PrintToPNG_Error:
             ' Create bmp file
             sBMPFile = LibGen.GetTempFile("~gv", oDimC.sWorkDir)
 
-            newGraphics.ReleaseHdc(New System.IntPtr(hdc_Renamed))
+            newGraphics.ReleaseHdc()
             newGraphics.Dispose()
 
-            Pic_Temp.Image.Save(sBMPFile)
+            Pic_Temp.Image.Save(sBMPFile.Replace("\"c, IO.Path.DirectorySeparatorChar))
 
             oIX = New cImageX
             fRet = oIX.BMP2JPG(sBMPFile, sJPGFile, avIndex)
@@ -642,7 +642,7 @@ PrintToPNG_Error:
             ' remove bmp
             LibFileIO.DeleteFile(sBMPFile)
         Else
-            newGraphics.ReleaseHdc(New System.IntPtr(hdc_Renamed))
+            newGraphics.ReleaseHdc()
             newGraphics.Dispose()
         End If
 
