@@ -359,7 +359,7 @@ ErrorHandler:
         ' An empty path returns False before any bounds work or colour change.
         If sBMPFile = "" Then Exit Function
         cCyrazo1.CalcBoundsDrawing()
-        cCyrazo1.GetBoundsDrawing(sngMinX, sngMinY, sngMaxX, sngMaxPY, sngMaxY, sngMinPY)
+        cCyrazo1.GetBoundsDrawing(sngMinX, sngMinY, sngMinPY, sngMaxX, sngMaxY, sngMaxPY)
         ' Val turns a missing or non-numeric setting into 0, and the next two lines replace that
         ' with 300. For example, "" gives 300, "640" gives 640 and "-5" gives 300.
         PixWidth = Val(g_ExportPicturePixWidth)
@@ -372,8 +372,8 @@ ErrorHandler:
         ' colour is unchanged.
         g_OleBackColor = LibApi.TranslateColor(cCyrazo1.BackColor)
         cCyrazo1.BackColor = VB6.TranslateColor(Val(g_BMPBackColor))
-        ' The bounds go in as MinX, MinY, MaxY, MaxX; keep that order when changing the call.
-        ExportBMPFile = cCyrazo1.PrintToBMP(sBMPFile, PixWidth, PixHeight, cCyrazo1.isSelected, sngMinX, sngMinY, sngMaxY, sngMaxX, 1)
+        ' The bounds go in as MinX, MinY, MaxX, MaxY.
+        ExportBMPFile = cCyrazo1.PrintToBMP(sBMPFile, PixWidth, PixHeight, cCyrazo1.isSelected, sngMinX, sngMinY, sngMaxX, sngMaxY, 1)
         cCyrazo1.BackColor = VB6.TranslateColor(g_OleBackColor)
     End Function
     Public Function ExportJPGFile(ByRef sJPGFile As String) As Boolean
@@ -382,7 +382,7 @@ ErrorHandler:
         Dim PixWidth As Integer, PixHeight As Integer
         If sJPGFile = "" Then Exit Function
         cCyrazo1.CalcBoundsDrawing()
-        cCyrazo1.GetBoundsDrawing(sngMinX, sngMinY, sngMaxX, sngMaxPY, sngMaxY, sngMinPY)
+        cCyrazo1.GetBoundsDrawing(sngMinX, sngMinY, sngMinPY, sngMaxX, sngMaxY, sngMaxPY)
         PixWidth = Val(g_ExportPicturePixWidth)
         PixHeight = Val(g_ExportPicturePixHeight)
         If PixWidth <= 0 Then PixWidth = 300
@@ -392,7 +392,7 @@ ErrorHandler:
         cCyrazo1.BackColor = VB6.TranslateColor(Val(g_BMPBackColor))
         ' Quality stays at 100 after this call; nothing here puts back the previous value.
         cCyrazo1.SetCyrazoProperty(Cyrazo.CyrazoProp.intGraphicQuality, 100)
-        ExportJPGFile = cCyrazo1.PrintToJPG(sJPGFile, PixWidth, PixHeight, cCyrazo1.isSelected, sngMinX, sngMinY, sngMaxY, sngMaxX, 1)
+        ExportJPGFile = cCyrazo1.PrintToJPG(sJPGFile, PixWidth, PixHeight, cCyrazo1.isSelected, sngMinX, sngMinY, sngMaxX, sngMaxY, 1)
         cCyrazo1.BackColor = VB6.TranslateColor(g_OleBackColor)
     End Function
     Public Function ExportPNGFile(ByRef sPNGFile As String) As Boolean
@@ -420,7 +420,7 @@ ErrorHandler:
         Dim PixWidth As Integer, PixHeight As Integer
         If sGIFFile = "" Then Exit Function
         cCyrazo1.CalcBoundsDrawing()
-        cCyrazo1.GetBoundsDrawing(sngMinX, sngMinY, sngMaxX, sngMaxPY, sngMaxY, sngMinPY)
+        cCyrazo1.GetBoundsDrawing(sngMinX, sngMinY, sngMinPY, sngMaxX, sngMaxY, sngMaxPY)
         PixWidth = Val(g_ExportPicturePixWidth)
         PixHeight = Val(g_ExportPicturePixHeight)
         If PixWidth <= 0 Then PixWidth = 300
@@ -428,7 +428,7 @@ ErrorHandler:
         Dim g_OleBackColor As Integer
         g_OleBackColor = LibApi.TranslateColor(cCyrazo1.BackColor)
         cCyrazo1.BackColor = VB6.TranslateColor(Val(g_BMPBackColor))
-        ExportGIFFile = cCyrazo1.PrintToGIF(sGIFFile, PixWidth, PixHeight, cCyrazo1.isSelected, sngMinX, sngMinY, sngMaxY, sngMaxX, 1)
+        ExportGIFFile = cCyrazo1.PrintToGIF(sGIFFile, PixWidth, PixHeight, cCyrazo1.isSelected, sngMinX, sngMinY, sngMaxX, sngMaxY, 1)
         cCyrazo1.BackColor = VB6.TranslateColor(g_OleBackColor)
     End Function
 

@@ -165,7 +165,7 @@ Partial Public Class cCyrazo
                 .ReleaseHdc()
                 .Dispose()
 
-                Pic_Temp.Image.Save(sBmpFile.Replace("\"c, IO.Path.DirectorySeparatorChar))
+                Pic_Temp.Image.Save(sBmpFile.Replace("\"c, IO.Path.DirectorySeparatorChar), System.Drawing.Imaging.ImageFormat.Bmp)
 
                 PrintToBMP = IsFile(sBmpFile)
             Else
