@@ -290,6 +290,8 @@ Friend Class frmLibraries
             If Not IsFile(sAVX_File) Then
                 If cCyrazo1.MaxItems > 0 Then
                     cCyrazo1.SaveAs(Mid(sFilename, 1, Len(sFilename) - 4) & ".AVX")
+                    ' The drawing made takes the source's place as the file picked.
+                    m_sFile = sAVX_File
                 End If
                 DeleteFile(sFilename)
             End If

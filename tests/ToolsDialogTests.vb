@@ -1,0 +1,157 @@
+' The Tools, Draw and Help dialogs from the menus of the program's start: Program Options, Font
+' List, Add-Ons Manager, Select Library and Enter Key.
+<Collection("Engine globals")>
+Public Class ToolsDialogTests
+    Private Shared Function NewFolder() As String
+        Dim d As String = IO.Path.Combine(IO.Path.GetTempPath(), "ToolsDialogTests-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(d)
+        Return d
+    End Function
+
+    <Fact>
+    Public Sub ProgramOptionsKeepChangedValuesAfterOkAndANewStart()
+        Dim saveDir As String = NewFolder()
+        Dim reopened As Boolean
+        Dim timerMinutes As Integer, sIni As String = Nothing
+        Dim kept As New List(Of String)
+        RunApp(Sub(main, child)
+                   ClickMenu(main, "PROGRAM_OPTIONS")
+                   timerMinutes = child.m_TimerMinutes
+                   sIni = IO.File.ReadAllText(g_sCyrazoOptionsFile)
+                   ' What a new start reads: the user's settings (MDIFormMain_Load), then the
+                   ' options XML when the dialog loads.
+                   ReadOptionsData()
+                   reopened = True
+                   ClickMenu(main, "PROGRAM_OPTIONS")
+               End Sub,
+               Function(f)
+                   Dim o As FrmGeneralOptions = TryCast(f, FrmGeneralOptions)
+                   If o Is Nothing Then Return False
+                   If Not reopened Then
+                       o.UDMinutes.Value = 7
+                       o.TXT_XMLBackupDir.Text = saveDir
+                       o.txtArrowSize.Text = "0.5"
+                       o.chkMirrorStay.CheckState = CheckState.Unchecked
+                       o.ValidateChildren()
+                       o.CMD_APPLY.PerformClick()
+                   Else
+                       kept.AddRange({CStr(o.UDMinutes.Value), o.TXT_XMLBackupDir.Text, o.txtArrowSize.Text, CStr(o.chkMirrorStay.Checked)})
+                       o.Close()
+                   End If
+                   Return True
+               End Function)
+        Assert.Equal({"7", NormalizePath(saveDir), ".5", "False"}, kept.ToArray())
+        Assert.Contains("SaveTime=7", sIni)
+        ' The open drawing saves at the new interval.
+        Assert.Equal(7, timerMinutes)
+        IO.Directory.Delete(saveDir, True)
+    End Sub
+
+    <Fact>
+    Public Sub FontListChecksTheFontsOfTheDrawingsList()
+        ' An installed family that the list of families names once.
+        Dim family As String = Drawing.FontFamily.Families.GroupBy(Function(ff) ff.Name).First(Function(g) g.Count() = 1 AndAlso Not g.Key.StartsWith("@")).Key
+        Dim checkedFonts As New List(Of String)
+        Dim selected As String = Nothing
+        Dim fontFile As String = IO.Path.Combine(NewFolder(), "Fonts.fn")
+        ' A list holds at least 8 fonts: one installed here, seven that are not.
+        IO.File.WriteAllText(fontFile, "CYRAZO-FONTS" & vbCrLf & "0100" & vbCrLf & "8" & vbCrLf & family & vbCrLf & "0" & vbCrLf &
+                             String.Concat(Enumerable.Range(2, 7).Select(Function(i) "NoSuchFont" & i & vbCrLf & "0" & vbCrLf)))
+        RunApp(Sub(main, child)
+                   g_Cyrazo.LoadFonts(fontFile)
+                   ClickMenu(main, "FONT_LIST")
+               End Sub,
+               Function(f)
+                   Dim o As FrmCreateFontList = TryCast(f, FrmCreateFontList)
+                   If o Is Nothing Then Return False
+                   checkedFonts.Clear() : checkedFonts.AddRange(o.List1.CheckedItems.Cast(Of Object).Select(Function(i) CStr(i)))
+                   selected = o.TXT_Selected.Text
+                   o.Close()
+                   Return True
+               End Function)
+        Assert.Equal({family}, checkedFonts.ToArray())
+        Assert.Equal("1", selected)
+        IO.Directory.Delete(IO.Path.GetDirectoryName(fontFile), True)
+    End Sub
+
+    <Fact>
+    Public Sub AddOnsManagerShowsTheEmptyListOfAddOns()
+        Dim boxes As New List(Of String)
+        Dim caption As String = Nothing
+        RunApp(Sub(main, child)
+                   For Each top As ToolStripMenuItem In main.MenuStrip1.Items
+                       For Each item As ToolStripItem In top.DropDownItems
+                           If CStr(item.Tag) = "ADD-ONS_MANAGER" Then caption = item.Text
+                       Next
+                   Next
+                   ClickMenu(main, "ADD-ONS_MANAGER")
+               End Sub,
+               Function(f)
+                   boxes.Add(f.Text)
+                   Return False
+               End Function)
+        Assert.Equal({caption}, boxes.ToArray())
+        Assert.Equal({"MessageBoxForm"}, Closed.ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub SelectLibraryListsTheFolderAndHandsOnThePickedFileForItsPoint()
+        Dim listed As New List(Of String)
+        Dim picked As String = Nothing, pickedExists As Boolean
+        Dim asked As New List(Of String)
+        RunApp(Sub(main, child)
+                   ' A library folder of the user's with one drawing in the program's XML.
+                   Dim sLib As String = g_sOptDir.Replace("\", "/") & "Libraries/Parts"
+                   IO.Directory.CreateDirectory(sLib)
+                   TypeLine(main, "LINE")
+                   TypeLine(main, "0,0")
+                   TypeLine(main, "10,5")
+                   TypeLine(main, "")
+                   child.cCyrazo1.PrintToXML(sLib & "/part.xml")
+                   AddHandler child.cCyrazo1.SelectedPoints, Sub(sender, e) asked.Add(e.SelectId)
+                   ClickMenu(main, "SELECT_LIBRARY")
+                   TypeLine(main, "50,50")
+               End Sub,
+               Function(f)
+                   Dim o As frmLibraries = TryCast(f, frmLibraries)
+                   If o Is Nothing Then Return False
+                   Dim folder As TreeNode = o.tvwDirs.Nodes(0).Nodes.Cast(Of TreeNode).First(Function(n) n.Text = "Parts")
+                   folder.Expand()
+                   listed.Clear()
+                   For Each n As TreeNode In folder.Nodes
+                       listed.Add(n.Text)
+                   Next
+                   o.tvwDirs.SelectedNode = folder.Nodes(0)
+                   o.cmdOK.PerformClick()
+                   picked = o.File
+                   pickedExists = IO.File.Exists(picked)
+                   Return True
+               End Function)
+        Assert.Equal({"part.xml"}, listed.ToArray())
+        ' The preview keeps the library's XML as the drawing it made of it, the file handed on.
+        Assert.EndsWith("part.AVX", picked)
+        Assert.True(pickedExists)
+        Assert.Equal({"Import Library"}, asked.ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub EnterKeyRefusesAMadeUpKeyAndTheProgramStaysInDemoMode()
+        Dim afterOk As String = Nothing
+        Dim stayedOpen As Boolean
+        RunApp(Sub(main, child) ClickMenu(main, "ENTER_KEY"),
+               Function(f)
+                   Dim o As FrmEnterKey = TryCast(f, FrmEnterKey)
+                   If o Is Nothing Then Return False
+                   o.TXT_SN.Text = "ABCD-1234-EFGH-5678"
+                   o.CMD_OK.PerformClick()
+                   afterOk = o.TXT_SN.Text
+                   stayedOpen = o.Visible
+                   o.Close()
+                   Return True
+               End Function)
+        Assert.Equal("", afterOk)
+        Assert.True(stayedOpen)
+        Assert.True(g_DemoMode)
+        Assert.NotEqual("ABCD-1234-EFGH-5678", g_SerialNumber)
+    End Sub
+End Class
