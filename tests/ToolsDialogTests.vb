@@ -154,4 +154,30 @@ Public Class ToolsDialogTests
         Assert.True(g_DemoMode)
         Assert.NotEqual("ABCD-1234-EFGH-5678", g_SerialNumber)
     End Sub
+
+    <Fact>
+    Public Sub CheckForUpdatesEndsWithNoBoxWhenNoPageComes()
+        RunApp(Sub(main, child) ClickMenu(main, "CHECK_FOR_UPDATES"))
+        Assert.Empty(Closed)
+    End Sub
+
+    <Fact>
+    Public Sub TakePhotoPlacesThePictureBoxAndSaysNoCameraWasFound()
+        Dim boxes As New List(Of String)
+        Dim before, after As Integer
+        RunApp(Sub(main, child)
+                   before = Items(child.cCyrazo1).Count
+                   TypeLine(main, "TAKE_PHOTO")
+                   TypeLine(main, "0,0")
+                   TypeLine(main, "20,10")
+                   after = Items(child.cCyrazo1).Count
+               End Sub,
+               Function(f)
+                   Dim fi As Reflection.FieldInfo = f.GetType().GetField("msgbox_text", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance)
+                   If fi IsNot Nothing Then boxes.Add(CStr(fi.GetValue(f)))
+                   Return False
+               End Function)
+        Assert.Equal(before + 1, after)
+        Assert.Contains("Could not detect webcam device.", boxes)
+    End Sub
 End Class
