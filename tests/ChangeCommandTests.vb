@@ -182,4 +182,46 @@ Public Class ChangeCommandTests
         Assert.Equal({Cyrazo.CyrazoItemType.Shape_i}, kinds)
         Assert.Equal(2, fill)
     End Sub
+
+    <Fact>
+    Public Sub BlockMadeWithBlockIsListedAndInsertedAtThePickedPoint()
+        Dim listed As New List(Of String)
+        Dim it As List(Of Tuple(Of Cyrazo.CyrazoItemType, Object, Integer)) = Nothing
+        Dim x1, y1, z1, x2, y2, z2 As Single
+        Dim sBlock As String = Nothing
+        RunApp(Sub(main, child)
+                   Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                   sBlock = g_BlocksDir.Replace("\"c, "/"c) & "DOOR.BLK"
+                   IO.File.Delete(sBlock)
+                   c.SelectItems({0, TypedLine(main, c)})
+                   Answer = Function(f)
+                                If f.GetType().Name = "frmDialog" Then
+                                    ' The engine's name box: its one text field, then OK.
+                                    f.Controls.OfType(Of TextBox).First(Function(t) t.Visible).Text = "door"
+                                    f.Controls.OfType(Of Button).First(Function(b) Trim(b.Text) = "OK").PerformClick()
+                                    Return True
+                                End If
+                                Dim fb As FrmInsertBlock = TryCast(f, FrmInsertBlock)
+                                If fb Is Nothing Then Return False
+                                If Not Ready(f) Then Return True
+                                listed.AddRange(fb.CMB_Blocks.Items.Cast(Of String))
+                                fb.CMB_Blocks.SelectedItem = "DOOR"
+                                fb.cmdOK.PerformClick()
+                                Return True
+                            End Function
+                   ClickMenu(main, CStr(CInt(Cyrazo.CyrazoCommand.Block_c)))
+                   Pump(300)
+                   ' Esc ends the Block command, as a user leaves it.
+                   TypeLine(main, Chr(27))
+                   ClickMenu(main, "INSERT_BLOCK")
+                   TypeLine(main, "45,35")
+                   it = Items(c)
+                   c.GetBorder({0, it.Last().Item3}, x1, y1, z1, x2, y2, z2)
+               End Sub)
+        IO.File.Delete(sBlock)
+        Assert.Contains("DOOR", listed)
+        Assert.Equal(2, it.Count)
+        ' The line from 0,0 to 20,10 about the base point 0,0, placed at 45,35.
+        Assert.Equal({45.0F, 35.0F, 65.0F, 45.0F}, {x1, y1, x2, y2})
+    End Sub
 End Class

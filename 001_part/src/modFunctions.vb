@@ -756,9 +756,11 @@ My_NameNoExt:
     Public Sub ParsePath(ByRef sFullPath As String, ByRef sFolderPath As String, ByRef sFileName As String, ByRef sExtension As String)
         'ERRHND
         On Error Resume Next
-        sFileName = System.IO.Path.GetFileNameWithoutExtension(sFullPath)
-        sExtension = System.IO.Path.GetExtension(sFullPath)
-        sFolderPath = System.IO.Path.GetDirectoryName(sFullPath)
+        ' A folder written with backslashes is a folder here too.
+        Dim sPath As String = sFullPath.Replace("\"c, System.IO.Path.DirectorySeparatorChar)
+        sFileName = System.IO.Path.GetFileNameWithoutExtension(sPath)
+        sExtension = System.IO.Path.GetExtension(sPath)
+        sFolderPath = System.IO.Path.GetDirectoryName(sPath)
     End Sub
 
 

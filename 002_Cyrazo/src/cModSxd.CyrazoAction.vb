@@ -493,14 +493,19 @@ Partial Friend Class cModSxd
         If Len(sBlockName) = 0 Then sBlockName = LibFileIO.sTrimExt3(prgSxd4.sTrimFName(sAvxFile))
         sBlkFile = sAvxFile
         BlockLib = 2
+        ' A block named without a file is the one in the library folder (DirsSet), as
+        ' GiveMeBlock finds it with SetBlockLib 1.
+        If Len(sAvxFile) = 0 Then BlockLib = 1 : oModSxd1(avIndex).SetBlockLib(BlockLib)
         oModCyrazo(avIndex).InsertBlockMeth(BFKill, sBlockName, sBlkFile, problem, newblk, BlockLib)
-        If problem <> 0 Then Exit Sub
-        If sScale = 0 Then sScale = 1
-        If prgSxd4.CreateMat2d(sAngle, sScale, t2, avIndex) Then iTrns = 1
-        If InsertBlock(newblk, sBlockName, X, Y, z, iTrns, t2, sProperties) Then
-            oDim(avIndex).IsChanged = True
-            RedrawLastObjects(LastRec)
+        If problem = 0 Then
+            If sScale = 0 Then sScale = 1
+            If prgSxd4.CreateMat2d(sAngle, sScale, t2, avIndex) Then iTrns = 1
+            If InsertBlock(newblk, sBlockName, X, Y, z, iTrns, t2, sProperties) Then
+                oDim(avIndex).IsChanged = True
+                RedrawLastObjects(LastRec)
+            End If
         End If
+        oModSxd1(avIndex).SetBlockLib(0)
     End Sub
 
     ' Colour, width, line or point style, or layer of the selected items: the value SetAttributes
@@ -595,9 +600,9 @@ Partial Friend Class cModSxd
         m_Cord = False
         If boxans = 0 Or Len(sName) = 0 Then Exit Sub
         ' The file where InsertBlockMeth looks for the block (its name in capitals), and a copy
-        ' in the library folder under the name as given.
-        sLib = oDim(avIndex).sLibDir & sName & ".blk"
+        ' in the library folder under the same name, where Insert Block lists *.BLK.
         LibGen.mikra(sName)
+        sLib = oDim(avIndex).sLibDir & sName & ".BLK"
         oModSxd1(avIndex).GiveMeBlock(sName, sBlk)
         sTmp = oDim(avIndex).sWorkDir & "~block.AVX"
         ' The selected records alone, written as SAVEsxdFile writes a drawing, with the
