@@ -224,4 +224,34 @@ Public Class ChangeCommandTests
         ' The line from 0,0 to 20,10 about the base point 0,0, placed at 45,35.
         Assert.Equal({45.0F, 35.0F, 65.0F, 45.0F}, {x1, y1, x2, y2})
     End Sub
+
+    <Fact>
+    Public Sub PointStyleAndLayerOfTheSelectedItemsChange()
+        Dim layers As Integer
+        Dim style(), layer() As Short
+        Dim h() As Integer = Nothing
+        RunApp(Sub(main, child)
+                   Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                   PreviewFolders(c)
+                   h = {0, TypedLine(main, c), c.Add_Point(5, 5, 0)}
+                   Answer = Function(f)
+                                Dim fs As FrmSet = TryCast(f, FrmSet)
+                                If fs Is Nothing Then Return False
+                                If Not Ready(f) Then Return True
+                                If fs.PointStylesCombo.Visible Then fs.PointStylesCombo.SelectedIndex = 3
+                                layers = fs.CMB_Layers.Items.Count
+                                If fs.CMB_Layers.Visible Then fs.CMB_Layers.SelectedIndex = layers - 1
+                                fs.CMD_OK.PerformClick()
+                                Return True
+                            End Function
+                   c.SelectItems({0, h(2)})
+                   ClickMenu(main, "CHANGE_PTYPE")
+                   c.SelectItems({0, h(1)})
+                   ClickMenu(main, "CHANGE_LAYER")
+                   c.GetAttributes(h, Nothing, Nothing, Nothing, style, layer, Nothing, Nothing)
+               End Sub)
+        Assert.True(layers > 1, "layers listed: " & layers)
+        Assert.Equal(3S, style(2))
+        Assert.Equal({CShort(layers - 1), 0S}, {layer(1), layer(2)})
+    End Sub
 End Class
