@@ -497,13 +497,12 @@ Partial Friend Class cModSxd
         ' GiveMeBlock finds it with SetBlockLib 1.
         If Len(sAvxFile) = 0 Then BlockLib = 1 : oModSxd1(avIndex).SetBlockLib(BlockLib)
         oModCyrazo(avIndex).InsertBlockMeth(BFKill, sBlockName, sBlkFile, problem, newblk, BlockLib)
-        If problem = 0 Then
-            If sScale = 0 Then sScale = 1
-            If prgSxd4.CreateMat2d(sAngle, sScale, t2, avIndex) Then iTrns = 1
-            If InsertBlock(newblk, sBlockName, X, Y, z, iTrns, t2, sProperties) Then
-                oDim(avIndex).IsChanged = True
-                RedrawLastObjects(LastRec)
-            End If
+        If problem <> 0 Then oModSxd1(avIndex).SetBlockLib(0) : Exit Sub
+        If sScale = 0 Then sScale = 1
+        If prgSxd4.CreateMat2d(sAngle, sScale, t2, avIndex) Then iTrns = 1
+        If InsertBlock(newblk, sBlockName, X, Y, z, iTrns, t2, sProperties) Then
+            oDim(avIndex).IsChanged = True
+            RedrawLastObjects(LastRec)
         End If
         oModSxd1(avIndex).SetBlockLib(0)
     End Sub
