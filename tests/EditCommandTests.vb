@@ -78,6 +78,22 @@ Public Class EditCommandTests
         Assert.Equal(dimmed.Skip(1).Select(Function(x) x.Item3), erased.Select(Function(x) x.Item3))
     End Sub
 
+    <Fact>
+    Public Sub UndoTakesBackTheLastLineAndRedoBringsItAgain()
+        Dim seen As New List(Of List(Of Single()))
+        RunApp(Sub(main, child)
+                   DrawLine(main, "1,0", "3,0")
+                   DrawLine(main, "2,15", "25,15")
+                   For Each sLine As String In {"UNDO", "REDO"}
+                       TypeLine(main, sLine)
+                       seen.Add(Lines(child))
+                   Next
+               End Sub)
+        AssertLine({1, 0, 3, 0}, seen(0).Single())
+        Assert.Equal(2, seen(1).Count)
+        AssertLine({2, 15, 25, 15}, seen(1)(1))
+    End Sub
+
     ' Clicks the drawing at the drawing point x, y as a user does: the pointer there, the left
     ' button down and up, the click. The pixel comes from the engine's own mapping of pixels to
     ' units.

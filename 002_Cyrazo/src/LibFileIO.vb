@@ -245,7 +245,9 @@ movf1:
         pp = VarPtr(s, 0)
         SegofDynar(pp, segA, regA)
         If isStr = 1 Then msg = 2 Else msg = 0
-        MoveBytes(NBytes, segBB, regBB, segA, regA, msg)
+        ' A plain copy is made between the arrays themselves: under Mono a small array can move
+        ' between VarPtr and the copy, and its address no longer holds it.
+        If msg = 0 Then System.Buffer.BlockCopy(BYTE_Renamed, 0, s, 0, Fnr(NBytes)) Else MoveBytes(NBytes, segBB, regBB, segA, regA, msg)
         ReDim BYTE_Renamed(-1)
 
         Exit Sub
@@ -294,7 +296,7 @@ readf1:
             SegOffByte(BYTE_Renamed, segBB, regBB)
             MoveBytes(NBytes, sseg, sreg, segBB, regBB, 1)
         Else
-            MoveBytes(NBytes, sseg, sreg, segBB, regBB, 0)
+            System.Buffer.BlockCopy(s, Fnr(addOff), BYTE_Renamed, 0, Fnr(NBytes))
         End If
 
         FilePut(Handle, BYTE_Renamed)
