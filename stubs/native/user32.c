@@ -1,7 +1,7 @@
 /* Stand-in for Windows' user32.dll: screen metrics and system colours of this machine, DCs
-   from gdi32.c, window properties kept per window, the window under a point from the X display;
-   other window, cursor, keyboard and clipboard calls are accepted without a Windows desktop
-   behind them. */
+   from gdi32.c, window properties kept per window, the window under a point and the held Shift,
+   Ctrl and Alt keys from the X display; other window, cursor, keyboard and clipboard calls are
+   accepted without a Windows desktop behind them. */
 #include "native.h"
 #include <string.h>
 #include <stdlib.h>
@@ -76,7 +76,24 @@ API I4 GetCursorPos(I4 *p)
     if (d && root && q) q(d, root(d), &r, &c, &p[0], &p[1], &wx, &wy, &m);
     return 1;
 }
-API I2 GetAsyncKeyState(I4 k) { (void)k; return 0; }
+/* Shift, Ctrl and Alt (VK_SHIFT, VK_CONTROL, VK_MENU, either side) held now on the X display
+   (XQueryKeymap) answer 0x8000; any other key or button 0. */
+API I2 GetAsyncKeyState(I4 k)
+{
+    static const unsigned long sym[3][2] = {{0xffe1, 0xffe2}, {0xffe3, 0xffe4}, {0xffe9, 0xffea}};
+    int (*qk)(void *, char *) = X("XQueryKeymap");
+    unsigned char (*kc)(void *, unsigned long) = X("XKeysymToKeycode");
+    void *d = xdpy();
+    char keys[32];
+    int i;
+    if (k < 0x10 || k > 0x12 || !d || !qk || !kc) return 0;
+    qk(d, keys);
+    for (i = 0; i < 2; i++) {
+        unsigned c = kc(d, sym[k - 0x10][i]);
+        if (c && (keys[c >> 3] & (1 << (c & 7)))) return (I2)0x8000;
+    }
+    return 0;
+}
 API I4 GetKeyboardState(U1 *k) { memset(k, 0, 256); return 1; }
 API I4 GetCapture(void) { return 0; }
 /* The window under a screen point, and screen to client points, from the X display: the
