@@ -95,27 +95,31 @@ Public Class EditCommandTests
     End Sub
 
     ' Clicks the drawing at the drawing point x, y as a user does: the pointer there, the left
-    ' button down and up, the click. The pixel comes from the engine's own mapping of pixels to
-    ' units.
-    Private Shared Sub ClickAt(ByVal c As Cyrazo.cCyrazo, ByVal x As Single, ByVal y As Single)
+    ' button down and up, the click; with a press point (px, py) the pointer goes there first and
+    ' drags to x, y. The pixels come from the engine's own mapping of pixels to units.
+    Private Shared Sub ClickAt(ByVal c As Cyrazo.cCyrazo, ByVal x As Single, ByVal y As Single, Optional ByVal px As Single = Single.NaN, Optional ByVal py As Single = Single.NaN)
         Dim m As Cyrazo.cModSxd = GetType(Cyrazo.cCyrazo).GetField("oModSxdC", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(c)
         Dim x0, y0, x1, y1, v As Single
         m.SxdMouseXY(0S, 0S, x0, y0, v)
         m.SxdMouseXY(100S, 100S, x1, y1, v)
-        Dim p As New Drawing.Point(CInt((x - x0) / (x1 - x0) * 100), CInt((y - y0) / (y1 - y0) * 100))
-        Cursor.Position = c.PointToScreen(p)
+        Dim pixel As Func(Of Single, Single, Drawing.Point) = Function(ux, uy) New Drawing.Point(CInt((ux - x0) / (x1 - x0) * 100), CInt((uy - y0) / (y1 - y0) * 100))
+        Dim p As Drawing.Point = pixel(x, y)
+        Dim press As Drawing.Point = If(Single.IsNaN(px), p, pixel(px, py))
+        Cursor.Position = c.PointToScreen(press)
         Pump(200)
-        Dim e As New MouseEventArgs(MouseButtons.Left, 1, p.X, p.Y, 0)
         For Each sName As String In {"OnMouseDown", "OnMouseUp", "OnClick"}
-            GetType(Control).GetMethod(sName, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, New Object() {e})
+            Dim at As Drawing.Point = If(sName = "OnMouseDown", press, p)
+            Cursor.Position = c.PointToScreen(at)
+            Pump(100)
+            GetType(Control).GetMethod(sName, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(c, New Object() {New MouseEventArgs(MouseButtons.Left, 1, at.X, at.Y, 0)})
             Pump(300)
         Next
     End Sub
 
     <Fact>
-    Public Sub TwoLinesClickedWithSelectContinuousOnAndAlignedLeftMiddleShareTheirLeftX()
+    Public Sub TwoLinesClickedWithSelectContinuousOnAlignLeftMiddleAndADragWindowPicksBoth()
         Dim l As List(Of Single()) = Nothing
-        Dim nSel As Integer
+        Dim nSel, nWin As Integer
         RunApp(Sub(main, child)
                    DrawLine(main, "0,0", "20,10")
                    DrawLine(main, "2,15", "25,15")
@@ -126,11 +130,17 @@ Public Class EditCommandTests
                    nSel = child.cCyrazo1.GetSelectedHandlesArr(h)
                    ClickMenu(main, "LEFT_MIDDLE")
                    l = Lines(child)
+                   ' A drag window over both lines picks both.
+                   child.cCyrazo1.SetCyrazoProperty(Cyrazo.CyrazoProp.SelectContinuousOn_p, False)
+                   ClickAt(child.cCyrazo1, 1, 1)
+                   ClickAt(child.cCyrazo1, 15, 16, 1, 9)
+                   nWin = child.cCyrazo1.GetSelectedHandlesArr(h)
                End Sub)
         ' The second click added its line; the first line moved to the last one's left X and
         ' middle Y.
         Assert.Equal(2, nSel)
         AssertLine({2, 15, 25, 15}, l(0))
         AssertLine({2, 10, 22, 20}, l(1))
+        Assert.Equal(2, nWin)
     End Sub
 End Class

@@ -74,6 +74,8 @@ Partial Friend Class cModSxd
             sxdkleidi(cs)
         End If
         oModCyrazo(avIndex).MousePosition(xms, yms)
+        ' Where the left button went down (cCyrazo_MouseDown), for a drag window.
+        If oModCyrazo(avIndex).EventMouseDown And m_PressX < 0 Then m_PressX = xms : m_PressY = yms
         If xms <> oldxm Or yms <> oldym Then
             ' The crosshair is drawn in XOR: once over the old place to take it off, once at the
             ' new one.
@@ -128,20 +130,28 @@ Partial Friend Class cModSxd
         ElseIf Not fTyped Then
             CyrazoAction_PickAt(xms, yms)
         End If
+        If Not fTyped Then m_PressX = -1
     End Sub
 
     ' Buffer limits GetStartSxd gives for the select strings.
     Private m_BufMin, m_BufMax As Single
 
-    ' A click with no drawing mode on selects what lies under the select box at the cursor.
+    ' A click with no drawing mode on selects what lies under the select box at the cursor, or
+    ' what a drag window from the press to the release crosses.
+    Private m_PressX As Short = -1, m_PressY As Short
     Private Sub CyrazoAction_PickAt(ByVal xms As Short, ByVal yms As Short)
         Dim bx1, by1, bx2, by2 As Single
         Dim cx1, cy1, cx2, cy2 As Single
         Dim vav As Single
         Dim lHandles() As Integer, lOld() As Integer
         Dim i, n As Integer
-        SxdMouseXY(xms - selectw, yms + selectw, bx1, by1, vav)
-        SxdMouseXY(xms + selectw, yms - selectw, bx2, by2, vav)
+        If m_PressX >= 0 And (System.Math.Abs(m_PressX - xms) > selectw Or System.Math.Abs(m_PressY - yms) > selectw) Then
+            SxdMouseXY(System.Math.Min(m_PressX, xms), System.Math.Max(m_PressY, yms), bx1, by1, vav)
+            SxdMouseXY(System.Math.Max(m_PressX, xms), System.Math.Min(m_PressY, yms), bx2, by2, vav)
+        Else
+            SxdMouseXY(xms - selectw, yms + selectw, bx1, by1, vav)
+            SxdMouseXY(xms + selectw, yms - selectw, bx2, by2, vav)
+        End If
         GetSelectBoxBounds(cx1, cy1, cx2, cy2)
         EraseClipHandlesArr()
         oDim(avIndex).fExitAction = True
