@@ -75,7 +75,8 @@ Partial Friend Class cModSxd
         End If
         oModCyrazo(avIndex).MousePosition(xms, yms)
         ' Where the left button went down (cCyrazo_MouseDown), for a drag window.
-        If oModCyrazo(avIndex).EventMouseDown And m_PressX < 0 Then m_PressX = xms : m_PressY = yms
+        If oModCyrazo(avIndex).EventMouseDown And Not m_Down Then m_PressX = xms : m_PressY = yms
+        m_Down = oModCyrazo(avIndex).EventMouseDown
         If xms <> oldxm Or yms <> oldym Then
             ' The crosshair is drawn in XOR: once over the old place to take it off, once at the
             ' new one.
@@ -138,7 +139,7 @@ Partial Friend Class cModSxd
 
     ' A click with no drawing mode on selects what lies under the select box at the cursor, or
     ' what a drag window from the press to the release crosses.
-    Private m_PressX As Short = -1, m_PressY As Short
+    Private m_PressX As Short = -1, m_PressY As Short, m_Down As Boolean
     Private Sub CyrazoAction_PickAt(ByVal xms As Short, ByVal yms As Short)
         Dim bx1, by1, bx2, by2 As Single
         Dim cx1, cy1, cx2, cy2 As Single
