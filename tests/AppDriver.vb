@@ -12,6 +12,10 @@ Friend Module AppDriver
     ' A test's own answer to a modal window: True when it answered it. Reset by each RunApp.
     Public Answer As Func(Of Form, Boolean)
 
+    ' Mono's own list of the process's arguments, which Environment.GetCommandLineArgs and so
+    ' Microsoft.VisualBasic.Command (modFunctions.GetCommandLine) read.
+    Private Declare Function mono_runtime_set_main_args Lib "__Internal" (ByVal argc As Integer, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPArray, ArraySubType:=Runtime.InteropServices.UnmanagedType.LPStr)> ByVal argv() As String) As Integer
+
     ' Starts the program for a new user with the command line's arguments and runs body once the
     ' main window shows its drawing. Every modal window that opens meanwhile (the demo nag screen,
     ' a command's dialog) goes to Answer first, else a question is answered No and any other
@@ -22,6 +26,8 @@ Friend Module AppDriver
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", home)
         Answer = answerWith
         Closed.Clear()
+        Dim argv() As String = Environment.GetCommandLineArgs()
+        If args <> "" Then mono_runtime_set_main_args(2, {argv(0), args})
         Dim err As Exception = Nothing
         Dim t As New Threading.Thread(
             Sub()
@@ -72,6 +78,7 @@ Friend Module AppDriver
         t.SetApartmentState(Threading.ApartmentState.STA)
         t.Start()
         Assert.True(t.Join(180000), "the program did not end")
+        If args <> "" Then mono_runtime_set_main_args(argv.Length, argv)
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Nothing)
         IO.Directory.Delete(home, True)
         Answer = Nothing

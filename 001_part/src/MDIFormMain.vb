@@ -107,11 +107,10 @@ Partial Friend Class MDIFormMain
 		Dim sFile As String
 		Dim oChild As frmCyrazo
 
+		sFile = g_FileToOpen : g_FileToOpen = ""
 		oChild = pNewDrawing()
 		' While g_FileToOpen is set the new drawing loads nothing, so it is cleared first.
-		If g_FileToOpen <> "" Then
-			sFile = g_FileToOpen
-			g_FileToOpen = ""
+		If sFile <> "" Then
 			oChild.ChangeFile(sFile)
 		End If
 		Prompt1.Focus()
@@ -286,7 +285,7 @@ Partial Friend Class MDIFormMain
 				oChild.Close()
 			Case "SAVE_AS"
 				sText = oChild.SaveFileAs()
-				If sText <> "" Then AddToFilesHistory(sText, g_RecentFiles)
+				If sText <> "" Then oChild.LoadFile(sText, False) : AddToFilesHistory(sText, g_RecentFiles)
 			Case "PRINT_PREVIEW"
 				oChild.PrintPreview()
 			Case "IMPORT"

@@ -82,6 +82,17 @@ Partial Public Class cIni
              <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpFileName As String) _
         As Boolean
     ''' <summary>
+    ''' Null section, key and value (0, 0, 0) with the file's address make the API flush its cache.
+    ''' </summary>
+    Private Declare Function WritePrivateProfileString _
+        Lib "kernel32" _
+            Alias "WritePrivateProfileStringA" _
+            (ByVal lpAppName As Integer, _
+             ByVal lpKeyName As Integer, _
+             ByVal lpString As Integer, _
+             ByVal lpFileName As Integer) _
+        As Integer
+    ''' <summary>
     ''' A null value pointer (0) makes the API delete the key.
     ''' </summary>
     Private Declare Function WritePrivateProfileStringDelEntry _

@@ -32,7 +32,7 @@ Partial Friend Class frmCyrazo
         If Not (cCyrazo1.isSelected()) And OSnapSelected Then RefreshSelected()
         RefreshOsnapStatus(OSnapType)
 
-        If Cmnd = Cyrazo.CyrazoCommand.CyrazoCmndSave Then
+        If Cmnd = Cyrazo.CyrazoCommand.CyrazoCmndSave Or Cmnd = Cyrazo.CyrazoCommand.dWBlock Then
             ' The file label is taken after Save has run, so it shows the control's current file
             ' name.
             modFunctions.SetFileLabel(cCyrazo1.Filename, g_FileLabel)

@@ -243,7 +243,7 @@ OpenFileCancel:
 		
 	End Sub
 	
-	Private Function LoadFile(ByVal sFile As String, Optional ByVal bLoadProperties As Boolean = True) As Boolean
+	Friend Function LoadFile(ByVal sFile As String, Optional ByVal bLoadProperties As Boolean = True) As Boolean
 		Dim iIndex As Integer
 
 		Dim iPaletteCount As Integer
@@ -544,6 +544,8 @@ OpenFileCancel:
 
 
             sDefaultPath = .FileName
+            ' The drawing is written with the extension in capitals (cCyrazo.SaveAs), and kept so.
+            If UCase(FParseExt(sDefaultPath)) = "AVX" Then sDefaultPath = Mid(sDefaultPath, 1, Len(sDefaultPath) - 3) & "AVX"
 
         End With
 

@@ -823,7 +823,7 @@ My_NameNoExt:
     End Function
     ''' <summary>
     ''' Splits the command line on double quotes, or on single quotes if there are none. Without any
-    ''' quotes no arguments are returned. Blank pieces between quoted parts are dropped. The result
+    ''' quotes it splits on spaces. Blank pieces between quoted parts are dropped. The result
     ''' is 1-based with index 0 unused, and sTmp holds at most MaxArgs arguments.
     ''' </summary>
     Public Function GetCommandLine(Optional ByRef MaxArgs As Object = Nothing) As Object
@@ -837,7 +837,7 @@ My_NameNoExt:
         Dim nArgs As Short
         'Get the command line
         sCommandLine = Microsoft.VisualBasic.Command()
-        If (InStr(sCommandLine, Chr(34)) > 0) Then sDelim = Chr(34) Else If (InStr(sCommandLine, Chr(39)) > 0) Then sDelim = Chr(39)
+        If (InStr(sCommandLine, Chr(34)) > 0) Then sDelim = Chr(34) Else If (InStr(sCommandLine, Chr(39)) > 0) Then sDelim = Chr(39) Else sDelim = " "
 
         If Len(sDelim) > 0 Then
             n = GetToken(sCommandLine, sArgs, sDelim)

@@ -571,7 +571,7 @@ Public Module LibApi
     ''' </summary>
     Private Structure BITMAPINFO
         Dim Header As BITMAPINFOHEADER
-        Dim Bits() As Byte
+        <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=4)> Dim Bits() As Byte
     End Structure
 
     Public Structure BITMAPINFOHEADER

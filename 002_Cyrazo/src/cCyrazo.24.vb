@@ -752,7 +752,7 @@ ErrorHandler:
 
             End If
 
-            If x1 < xCyrazo1 Or y1 < yCyrazo1 Or x2 > xCyrazo2 Or y2 > yCyrazo2 Then
+            If x1 < xCyrazo1 And y1 < yCyrazo1 And x2 > xCyrazo2 And y2 > yCyrazo2 Then
                 Command = CyrazoCommand.Previous_c
             Else
                 Call SetBoundsZoom(x1, y1, x2, y2)

@@ -399,6 +399,7 @@ Partial Friend Class cModSxd
         If x1 = x2 Or y1 = y2 Then Exit Sub
         SetZoomBounds(x1, x2, y1, y2, False)
         oDim(avIndex).fScrollchange = True
+        oDim(avIndex).ZoomChange = True
         CyrazoAction_Redraw()
     End Sub
 

@@ -15,6 +15,7 @@ typedef struct {
     I4 sel[10];                       /* DC: selected object per type */
     I4 bk, fg, bkmode, align, rop2, mapmode, stretch, fill, saved;
     I4 w, h, bpp;                     /* bitmap; font height in h */
+    I4 bits;                          /* DIB section: the token of its pixels, freed with it */
     I4 r[4];                          /* region bounds */
     I4 *pts; int npts;                /* polygon region */
     I4 prn[8];                        /* printer DC: prn_caps */
@@ -98,6 +99,7 @@ API I4 DeleteObject(intptr_t h)
     obj_t *o = O((I4)h);
     if (!o) return (I4)h > STOCK && (I4)h < STOCK + 10;
     free(o->pts); o->pts = 0;
+    if (o->bits) tok_free(o->bits);
     o->type = 0;
     return 1;
 }
@@ -115,8 +117,10 @@ API I4 CreateDIBSection(I4 hdc, const I4 *bi, I4 usage, I4 ppv, I4 sect, I4 off)
     I4 w = bi ? bi[1] : 0, h = bi ? abs(bi[2]) : 0, bpp = bi ? ((const I2 *)bi)[7] : 32;
     I4 bits = tok_alloc((size_t)((w * bpp + 31) / 32 * 4) * h);
     (void)hdc; (void)usage; (void)sect; (void)off;
+    I4 hb = newbmp(w, h, bpp);
     if (ppv) *(I4 *)tok_addr(ppv) = bits;
-    return newbmp(w, h, bpp);
+    if (O(hb)) O(hb)->bits = bits;
+    return hb;
 }
 API I4 GetDIBits(I4 hdc, I4 hbm, I4 start, I4 n, void *bits, I4 *bi, I4 usage)
 {
@@ -159,8 +163,23 @@ API I4 GetCurrentObject(I4 hdc, I4 type)
 #define DCSET(name, field) API I4 name(I4 hdc, I4 v) { obj_t *d = O(hdc); I4 o; if (!d) return 0; o = d->field; d->field = v; return o; }
 #define DCGET(name, field) API I4 name(I4 hdc) { obj_t *d = O(hdc); return d ? d->field : 0; }
 DCSET(SetBkColor, bk) DCSET(SetTextColor, fg) DCSET(SetBkMode, bkmode) DCSET(SetTextAlign, align)
-DCSET(SetROP2, rop2) DCSET(SetPolyFillMode, fill) DCSET(SetMapMode, mapmode) DCSET(SetStretchBltMode, stretch)
-DCGET(GetBkColor, bk) DCGET(GetTextColor, fg) DCGET(GetBkMode, bkmode) DCGET(GetTextAlign, align) DCGET(GetROP2, rop2)
+DCSET(SetPolyFillMode, fill) DCSET(SetMapMode, mapmode) DCSET(SetStretchBltMode, stretch)
+DCGET(GetBkColor, bk) DCGET(GetTextColor, fg) DCGET(GetBkMode, bkmode) DCGET(GetTextAlign, align)
+/* The mix mode, also of a DC that is none of these handles (a Graphics' GetHdc): kept per
+   handle, R2_COPYPEN (13) until SetROP2 gives another, as Windows does. */
+static I4 *rop2_of(I4 hdc)
+{
+    static I4 h[64], v[64];
+    obj_t *d = O(hdc);
+    int i;
+    if (d || !hdc) return d ? &d->rop2 : 0;
+    for (i = 0; i < 64 && h[i] && h[i] != hdc; i++) ;
+    if (i == 64) i = (unsigned)hdc % 64;
+    if (h[i] != hdc) { h[i] = hdc; v[i] = 13; }
+    return &v[i];
+}
+API I4 SetROP2(I4 hdc, I4 v) { I4 *p = rop2_of(hdc), o; if (!p) return 0; o = *p; *p = v; return o; }
+API I4 GetROP2(I4 hdc) { I4 *p = rop2_of(hdc); return p ? *p : 0; }
 API I4 SaveDC(I4 hdc) { obj_t *d = O(hdc); return d ? ++d->saved : 0; }
 API I4 RestoreDC(I4 hdc, I4 n) { obj_t *d = O(hdc); if (!d) return 0; d->saved = n < 0 ? d->saved + n : n - 1; return 1; }
 API I4 GetPixel(I4 hdc, I4 x, I4 y) { obj_t *d = O(hdc); (void)x; (void)y; return d ? d->bk : -1; }

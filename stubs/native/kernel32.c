@@ -198,7 +198,7 @@ static I4 ini_write(const char *app, const char *key, const char *val, int delse
     return 1;
 }
 API I4 WritePrivateProfileStringA(const char *app, const char *key, const char *val, const char *file)
-{ return ini_write(app, key, val, key == NULL, 0, file); }
+{ return app ? ini_write(app, key, val, key == NULL, 0, file) : 0; }   /* no section: the cache flush, FALSE */
 API I4 WritePrivateProfileSectionA(const char *app, const char *body, const char *file)
 { return ini_write(app, 0, 0, 0, body ? body : "", file); }
 

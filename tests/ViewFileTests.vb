@@ -1,0 +1,91 @@
+' The view and file jobs from the program's start: the rulers follow Zoom In after EXTENDS; Save As
+' binds the drawing to the new file, so that File > Save writes there with its description; a file
+' given on the command line is opened; a run leaves no file in the current folder.
+<Collection("Engine globals")>
+Public Class ViewFileTests
+    ' The top ruler's range and the drawing's view (GetBoundsZoom: x min, y min, x max, y max).
+    Private Shared Function Ruler(ByVal child As frmCyrazo) As Single()
+        Dim r(4) As Single
+        child.CMibeMex1.GetRulerDimensions(r(0), r(1), r(2), r(3), r(4))
+        Return r
+    End Function
+    Private Shared Function View(ByVal child As frmCyrazo) As Single()
+        Dim v(3) As Single
+        child.cCyrazo1.GetBoundsZoom(v(0), v(1), v(2), v(3))
+        Return v
+    End Function
+
+    ' The file dialog (Mono's own form) gets sFile typed as its name and its Open or Save button.
+    Private Shared Function GiveFile(ByVal f As Form, ByVal sFile As String) As Boolean
+        Dim b As Button = If(FindButton(f, "Save"), FindButton(f, "Open"))
+        If b Is Nothing Then Return False
+        Dim all As New Queue(Of Control)(f.Controls.Cast(Of Control))
+        While all.Count > 0
+            Dim c As Control = all.Dequeue()
+            If TypeOf c Is ComboBox AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then c.Text = sFile
+            For Each k As Control In c.Controls : all.Enqueue(k) : Next
+        End While
+        b.PerformClick()
+        Return True
+    End Function
+
+    <Fact>
+    Public Sub ZoomInRulersSaveAsSaveDescriptionAndAFileGivenAtTheStart()
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "ViewFile-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(dir)
+        Dim sTyped As String = IO.Path.Combine(dir, "t5.avx"), sFile As String = IO.Path.Combine(dir, "t5.AVX")
+        Dim here As String = Environment.CurrentDirectory
+        Dim before() As String = IO.Directory.GetFileSystemEntries(here)
+        Dim extRuler(), inRuler(), extView(), inView() As Single
+        Dim recent() As String = Nothing, saveDialogs As Integer
+        Try
+            RunApp(Sub(main, child)
+                       Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                       c.Add_Line(0, 0, 0, 10, 10, 0)
+                       c.Add_Line(20, 0, 0, 40, 20, 0)
+                       TypeLine(main, "EXTENDS")
+                       extRuler = Ruler(child) : extView = View(child)
+                       ClickMenu(main, "ZOOM_IN")
+                       Pump(3000, Function() Not Ruler(child).SequenceEqual(extRuler))
+                       inRuler = Ruler(child) : inView = View(child)
+                       ClickMenu(main, "SAVE_AS")
+                       Pump(5000, Function() IO.File.Exists(sFile))
+                       ClickMenu(main, "FILE_PROPERTIES")
+                       c.Add_Line(0, 20, 0, 40, 0, 0)
+                       ClickMenu(main, "SAVE")
+                       saveDialogs = Closed.Count
+                       recent = CType(g_RecentFiles.Clone(), String())
+                   End Sub,
+                   Function(f)
+                       If TypeOf f Is FRMProperties Then
+                           CType(f, FRMProperties).TXT_Description.Text = "Plan of the yard"
+                           CType(f, FRMProperties).CMD_OK.PerformClick()
+                           Return True
+                       End If
+                       If Not GiveFile(f, sTyped) Then Return False
+                       Closed.Add("file dialog")
+                       Return True
+                   End Function)
+            ' The rulers took the view of EXTENDS, then the narrower one of Zoom In.
+            Assert.NotEqual(0.0F, extRuler(2) - extRuler(0))
+            Assert.Equal(New Single() {extView(0), extView(1), extView(2), extView(3)}, extRuler.Take(4).ToArray())
+            Assert.Equal(New Single() {inView(0), inView(1), inView(2), inView(3)}, inRuler.Take(4).ToArray())
+            Assert.True(inView(2) - inView(0) < extView(2) - extView(0) AndAlso inView(3) - inView(1) < extView(3) - extView(1), "Zoom In did not narrow the view")
+            ' Save As asked once; Save wrote the drawing there under the name the engine gives it.
+            Assert.Equal(1, saveDialogs)
+            Assert.Contains(sFile, recent)
+            Assert.DoesNotContain(sTyped, recent)
+
+            Dim labels As New List(Of String), count As Integer
+            RunApp(Sub(main, child)
+                       count = Items(child.cCyrazo1).Count
+                       labels.Add(g_FileLabel)
+                   End Sub, args:=sFile)
+            Assert.Equal(3, count)
+            Assert.Equal("Plan of the yard", Trim(labels(0)))
+            Assert.Equal(before.OrderBy(Function(s) s), IO.Directory.GetFileSystemEntries(here).OrderBy(Function(s) s))
+        Finally
+            IO.Directory.Delete(dir, True)
+        End Try
+    End Sub
+End Class
