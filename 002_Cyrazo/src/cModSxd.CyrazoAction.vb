@@ -117,7 +117,12 @@ Partial Friend Class cModSxd
                 FirstX = X : FirstY = Y : FirstZ = Z
                 firstsec = 1
             Else
+                ' The segment drawn while the line goes on is no repaint of the drawing (which would
+                ' end the line, cCyrazo.SetEvents), as the engine's own rubber band keeps it.
+                Dim fPauseRep As Boolean = oDim(avIndex).PauseRepainted
+                oDim(avIndex).PauseRepainted = True
                 Direct_SxdLine(FirstX, FirstY, FirstZ, X, Y, Z, GrClr, GrPax, GrStyle, LayerNo, sProperties)
+                oDim(avIndex).PauseRepainted = fPauseRep
                 FirstX = X : FirstY = Y : FirstZ = Z
                 oDim(avIndex).IsChanged = True
             End If
