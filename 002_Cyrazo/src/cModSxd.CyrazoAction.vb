@@ -122,7 +122,12 @@ Partial Friend Class cModSxd
                 FirstX = X : FirstY = Y : FirstZ = Z
                 firstsec = 1
             Else
+                ' The segment drawn while the line goes on is no repaint of the drawing (which would
+                ' end the line, cCyrazo.SetEvents), as the engine's own rubber band keeps it.
+                Dim fPauseRep As Boolean = oDim(avIndex).PauseRepainted
+                oDim(avIndex).PauseRepainted = True
                 Direct_SxdLine(FirstX, FirstY, FirstZ, X, Y, Z, GrClr, GrPax, GrStyle, LayerNo, sProperties)
+                oDim(avIndex).PauseRepainted = fPauseRep
                 FirstX = X : FirstY = Y : FirstZ = Z
                 oDim(avIndex).IsChanged = True
             End If
@@ -425,6 +430,7 @@ Partial Friend Class cModSxd
         If x1 = x2 Or y1 = y2 Then Exit Sub
         SetZoomBounds(x1, x2, y1, y2, False)
         oDim(avIndex).fScrollchange = True
+        oDim(avIndex).ZoomChange = True
         CyrazoAction_Redraw()
     End Sub
 
