@@ -197,6 +197,9 @@ _AddFile:
             End If
             ' Call main window and open drawing if necessary.
             MDIFormMain.ShowDialog()
+            ' A window shown modally is only hidden when it closes: disposing it disposes its
+            ' drawings, which give back the device contexts they keep.
+            MDIFormMain.Dispose()
         Catch ex As Exception
             ' Any exception during startup ends in this message and Main returns without a main
             ' window.

@@ -1366,7 +1366,7 @@ Public Module LibApi
         LibFileIO.DeleteFile(sPicFile)
         ' The device context must be released before saving, so the copied pixels are in the image
         ' when it is written.
-        g.ReleaseHdc(CType(hdcDest, IntPtr))
+        g.ReleaseHdc()
         g.Dispose()
         ' Save without a format argument does not pick the format from the file extension.
         frm.Picture1.Image.Save(sPicFile)

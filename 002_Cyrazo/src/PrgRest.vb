@@ -464,6 +464,7 @@ Module PrgRest
 
             oProp(mIndex).BackColor = TempMetaIndex
 
+            g.ReleaseHdc()
             g.Dispose()
 
             currImgHandle = VB6.ImageToIPictureDisp(Temp.Picture1.Image).Handle
@@ -620,7 +621,7 @@ Module PrgRest
                 Dim bm As Bitmap = New Bitmap(lw, lH)
                 strG = Graphics.FromImage(bm)
                 mydc = strG.GetHdc.ToInt32
-                strG.ReleaseHdc(CType(mydc, IntPtr))
+                strG.ReleaseHdc()
 
                 ' Stretch mode 4 is HALFTONE. The brush origin is reset next because halftone
                 ' stretching works relative to it.
@@ -675,7 +676,6 @@ Module PrgRest
 
                 im.Dispose()
 
-                strG.ReleaseHdc(CType(mydc, IntPtr))
                 strG.Dispose()
 
                 msIN.Dispose()
@@ -784,7 +784,7 @@ Module PrgRest
                         End If
 
                         ' The DC is released before the Graphics and its image are disposed.
-                        g.ReleaseHdc(CType(mydc, IntPtr))
+                        g.ReleaseHdc()
                         g.Dispose()
                         CurrImag.Picture2.Image.Dispose()
 

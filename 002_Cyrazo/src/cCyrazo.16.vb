@@ -908,6 +908,7 @@ Partial Public Class cCyrazo
 
         'Διαγραφή
         'Χρησιμοποιούμενες διαθέσιμες πηγές.
+        Grafic.ReleaseHdc(hDC)
         Grafic.Dispose()
 
 ' Errors land here, and the normal path also falls through. An error before the save returns

@@ -805,6 +805,10 @@ ErrHandler:
         ' PicControl is unloaded only for an index above 0. Index 0 is never unloaded here.
         If PicControl(oDimC.PicControlIndex) IsNot Nothing Then If oDimC.PicControlIndex > 0 Then Call PicControl.Unload(oDimC.PicControlIndex)
 
+        ' The device context the control kept (MyHdc) goes back before its Graphics.
+        If m_hDCNet <> IntPtr.Zero Then oGraphNet.ReleaseHdc(m_hDCNet)
+        oGraphNet.Dispose()
+
     End Sub
     Private Sub HScroll_HScroll(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ScrollEventArgs) Handles HScroll.Scroll
         Dim widthRet As Single

@@ -787,6 +787,7 @@ Partial Public Class cCyrazo
                 DeleteFile(sJpgFile)
                 
             End If
+            bitMap.ReleaseHdc()
         Next
         
         If (Not (bitMap Is Nothing)) Then bitMap.Dispose()

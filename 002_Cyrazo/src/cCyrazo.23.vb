@@ -299,7 +299,7 @@ Partial Public Class cCyrazo
 
             ' Each GetHdc is paired with one ReleaseHdc on both branches. Here the handle is
             ' released and the Graphics disposed before the image is saved.
-            newGraphics.ReleaseHdc(New System.IntPtr(hdc_Renamed))
+            newGraphics.ReleaseHdc()
             newGraphics.Dispose()
 
             ' The image goes to a temporary file in the work directory. cImageX converts it, and
@@ -313,7 +313,7 @@ Partial Public Class cCyrazo
             ' remove bmp
             LibFileIO.DeleteFile(sBMPFile)
         Else
-            newGraphics.ReleaseHdc(New System.IntPtr(hdc_Renamed))
+            newGraphics.ReleaseHdc()
             newGraphics.Dispose()
         End If
 
@@ -399,7 +399,7 @@ PrintToTIF_Error:
             ' Create bmp file
             sBMPFile = LibGen.GetTempFile("~gv", oDimC.sWorkDir)
 
-            newGraphics.ReleaseHdc(New System.IntPtr(hdc_Renamed))
+            newGraphics.ReleaseHdc()
             newGraphics.Dispose()
 
             Pic_Temp.Image.Save(sBMPFile)
@@ -411,7 +411,7 @@ PrintToTIF_Error:
             ' remove bmp
             LibFileIO.DeleteFile(sBMPFile)
         Else
-            newGraphics.ReleaseHdc(New System.IntPtr(hdc_Renamed))
+            newGraphics.ReleaseHdc()
             newGraphics.Dispose()
         End If
 
@@ -528,7 +528,7 @@ PrintToGIF_Error:
             ' Create bmp file
             sBMPFile = LibGen.GetTempFile("~gv", oDimC.sWorkDir)
 
-            newGraphics.ReleaseHdc(New System.IntPtr(hdc_Renamed))
+            newGraphics.ReleaseHdc()
             newGraphics.Dispose()
 
             Pic_Temp.Image.Save(sBMPFile)
@@ -540,7 +540,7 @@ PrintToGIF_Error:
             ' remove bmp
             LibFileIO.DeleteFile(sBMPFile)
         Else
-            newGraphics.ReleaseHdc(New System.IntPtr(hdc_Renamed))
+            newGraphics.ReleaseHdc()
             newGraphics.Dispose()
         End If
 
@@ -630,7 +630,7 @@ PrintToPNG_Error:
             ' Create bmp file
             sBMPFile = LibGen.GetTempFile("~gv", oDimC.sWorkDir)
 
-            newGraphics.ReleaseHdc(New System.IntPtr(hdc_Renamed))
+            newGraphics.ReleaseHdc()
             newGraphics.Dispose()
 
             Pic_Temp.Image.Save(sBMPFile)
@@ -642,7 +642,7 @@ PrintToPNG_Error:
             ' remove bmp
             LibFileIO.DeleteFile(sBMPFile)
         Else
-            newGraphics.ReleaseHdc(New System.IntPtr(hdc_Renamed))
+            newGraphics.ReleaseHdc()
             newGraphics.Dispose()
         End If
 

@@ -609,7 +609,8 @@ Partial Public Class cCyrazo
     End Property
 
     Private Function MyHdc() As Int32
-        MyHdc = oGraphNet.GetHdc.ToInt32
+        m_hDCNet = oGraphNet.GetHdc
+        MyHdc = m_hDCNet.ToInt32
     End Function
     <System.ComponentModel.Browsable(False)> Public ReadOnly Property hdc() As Int32
         Get

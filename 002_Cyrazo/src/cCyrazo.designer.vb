@@ -92,6 +92,7 @@ Partial Class cCyrazo
    Private sUName As String
    Private sUSerialNumber As String
    Private oGraphNet As System.Drawing.Graphics
+   Private m_hDCNet As IntPtr
    Private D_ScrollBars As Short = 3
    Private Const D_Enabled As Boolean = True
    Private Const D_LockEdit As Boolean = False

@@ -59,6 +59,7 @@ Partial Friend Class cSVG
 
             IncludePictureFile = SavePictureToWMF2(sBmpFile, sTmpBmpFile, BmpCopy.Picture1.Image, 0, 0, BmpCopy.Picture1.Image.Width, BmpCopy.Picture1.Image.Height, 0, 0, BmpCopy.Picture1.Image.Width, BmpCopy.Picture1.Image.Height, avIndex, nMapMode, (&HCC0020))
 
+            bmpMain.ReleaseHdc()
             bmpMain.Dispose()
 
         End If

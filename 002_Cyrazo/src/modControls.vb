@@ -1414,6 +1414,7 @@ GetPictureSizeErr:
             With frm.Picture1
                 IncludePictureFile = LibMetafile.SavePictureToWMF2(sBmpFile, sTmpBmpFile, .Image, 0, 0, frm.Picture1.Image.Width, frm.Picture1.Image.Height, 0, 0, frm.Picture1.Image.Width, frm.Picture1.Image.Height, mIndex, nMapMode, &HCC0020)
             End With
+            mgraph.ReleaseHdc()
             mgraph.Dispose()
         End If
 

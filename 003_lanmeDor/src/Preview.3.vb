@@ -119,6 +119,8 @@ Inherits System.Windows.Forms.UserControl
                 m_Cyrazo = Nothing
             End If
         End If
+        ' The DC that hdc handed out goes back before its Graphics.
+        If m_oGraphNet IsNot Nothing Then m_oGraphNet.ReleaseHdc(m_hDCNet) : m_oGraphNet.Dispose() : m_oGraphNet = Nothing
         Exit Sub
 ExitSub:
         Resume Next
@@ -226,9 +228,12 @@ ExitSub:
         End Get
     End Property
 
+    ' The Graphics and the whole handle of the DC that hdc hands out, kept for the control's life.
+    Private m_oGraphNet As Graphics, m_hDCNet As IntPtr
     Public ReadOnly Property hdc As Integer
         Get
-            Return CInt(CreateGraphics().GetHdc())
+            If m_oGraphNet Is Nothing Then m_oGraphNet = CreateGraphics() : m_hDCNet = m_oGraphNet.GetHdc()
+            Return CInt(m_hDCNet)
         End Get
     End Property
 

@@ -325,6 +325,7 @@ Partial Public Class Preview
             If Me.m_mouseIcon IsNot Nothing Then
                 Dim g As Graphics = Graphics.FromImage(Me.m_mouseIcon)
                 Me.Cursor = New Cursor(g.GetHdc)
+                g.ReleaseHdc()
                 RaiseEvent MouseIconChange()
             End If
         End Set

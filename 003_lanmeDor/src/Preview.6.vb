@@ -544,7 +544,8 @@ EndPreviewToImage:
         'work with the device context of the image
         'and not with the picture background
 
-        hDC = pic.CreateGraphics.GetHdc.ToInt32()
+        Dim g As Graphics = pic.CreateGraphics
+        hDC = g.GetHdc.ToInt32()
 
         ' A zero handle means no device context was obtained, so nothing is filled.
         If hDC Then
@@ -573,6 +574,8 @@ EndPreviewToImage:
             If RetVal <> 0 Then ColorCls = True
 
         End If
+        g.ReleaseHdc()
+        g.Dispose()
 
     End Function
 

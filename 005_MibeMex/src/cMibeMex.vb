@@ -29,6 +29,7 @@ Imports Microsoft.VisualBasic.Compatibility
 	Public Event ForeColorChange()
 
     Private oGraphNet As System.Drawing.Graphics
+    Private m_hDCNet As IntPtr
 	
 	Dim m_SavedDC As Integer
 	Dim m_OldBitmap As Integer
@@ -278,7 +279,8 @@ Imports Microsoft.VisualBasic.Compatibility
             MyHdc = m_hDC
         Else
             If oGraphNet Is Nothing Then oGraphNet = CreateGraphics()
-            MyHdc = oGraphNet.GetHdc.ToInt32
+            m_hDCNet = oGraphNet.GetHdc
+            MyHdc = m_hDCNet.ToInt32
         End If
 
     End Function
@@ -1258,6 +1260,9 @@ Imports Microsoft.VisualBasic.Compatibility
         m_ScaleFactor = 1
         mat2d = Nothing
         oMath = Nothing
+        ' The screen DC taken in MyHdc goes back before its Graphics.
+        If m_hDCNet <> IntPtr.Zero Then oGraphNet.ReleaseHdc(m_hDCNet)
+        If oGraphNet IsNot Nothing Then oGraphNet.Dispose()
     End Sub
     Private Sub cMibeMex_Resize(ByVal eventSender As Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Resize
         ' The bitmap DC is rebuilt on every resize so that its Width + 1 by Height + 1 bitmap

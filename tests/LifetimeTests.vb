@@ -1,0 +1,105 @@
+Imports System.Drawing
+Imports System.Reflection
+Imports System.Reflection.Emit
+
+' The program stays alive through the jobs that take a device context from a Graphics (GetHdc):
+' each gives it back before the Graphics goes, so no finalizer ends the program.
+<Collection("Engine globals")>
+Public Class LifetimeTests
+    Private Shared Sub DrawLine(ByVal main As MDIFormMain)
+        For Each sLine As String In {"LINE", "0,0", "20,10", ""}
+            TypeLine(main, sLine)
+        Next
+    End Sub
+
+    ' Exit of a drawing with a line, the save question answered No; Main of a process of its own
+    ' (below), so that the end of the process finalizes every object the run left.
+    Public Shared Sub ExitRun()
+        Dim n As Integer
+        RunApp(Sub(main, child)
+                   DrawLine(main)
+                   n = Items(child.cCyrazo1).Count
+                   ClickMenu(main, "EXIT")
+               End Sub)
+        GC.Collect() : GC.WaitForPendingFinalizers()
+        Console.WriteLine("run: " & n & ":" & String.Join(",", Closed))
+    End Sub
+
+    ' The test host lets an exception of a finalizer pass unseen; a process of its own that runs
+    ' ExitRun as its Main does not.
+    <Fact>
+    Public Sub ExitOfAChangedDrawingAnsweredNoEndsMainAndItsFinalizers()
+        Dim sDir As String = IO.Path.GetDirectoryName(GetType(LifetimeTests).Assembly.Location)
+        Dim ab As AssemblyBuilder = AppDomain.CurrentDomain.DefineDynamicAssembly(New AssemblyName("ExitRun"), AssemblyBuilderAccess.Save, sDir)
+        Dim tb As TypeBuilder = ab.DefineDynamicModule("ExitRun", "ExitRun.exe").DefineType("ExitRun")
+        Dim mb As MethodBuilder = tb.DefineMethod("Main", MethodAttributes.Public Or MethodAttributes.Static)
+        mb.GetILGenerator().Emit(OpCodes.Call, GetType(LifetimeTests).GetMethod("ExitRun"))
+        mb.GetILGenerator().Emit(OpCodes.Ret)
+        tb.CreateType()
+        ab.SetEntryPoint(mb)
+        ab.Save("ExitRun.exe")
+        Dim p As Process = Process.Start(New ProcessStartInfo("mono", "ExitRun.exe") With {
+            .WorkingDirectory = sDir, .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+        Dim sErr As Threading.Tasks.Task(Of String) = p.StandardError.ReadToEndAsync()
+        Dim sOut As String = p.StandardOutput.ReadToEnd()
+        Assert.True(p.WaitForExit(180000), "the program did not end")
+        Assert.Contains("run: 1:MessageBoxForm" & vbLf, sOut)
+        Assert.True(p.ExitCode = 0, sErr.Result)
+    End Sub
+
+    <Fact>
+    Public Sub PrintPreviewShowsThePreviewOfADrawingWithALine()
+        Dim shown As Boolean
+        RunApp(Sub(main, child)
+                   DrawLine(main)
+                   ClickMenu(main, "PRINT_PREVIEW")
+               End Sub,
+               Function(f)
+                   If TypeOf f Is frmPrintPreview Then shown = True
+                   Return False
+               End Function)
+        GC.Collect() : GC.WaitForPendingFinalizers()
+        Assert.True(shown)
+    End Sub
+
+    <Fact>
+    Public Sub PngAndBmpPicturesImportAsItemsOfTheDrawing()
+        Dim sDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "Lifetime-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(sDir)
+        Dim sFiles() As String = {IO.Path.Combine(sDir, "p.png"), IO.Path.Combine(sDir, "p.bmp")}
+        Using b As New Drawing.Bitmap(40, 30, Imaging.PixelFormat.Format24bppRgb)
+            Using g As Graphics = Graphics.FromImage(b)
+                g.Clear(Color.White) : g.DrawLine(Pens.Black, 0, 0, 39, 29)
+            End Using
+            b.Save(sFiles(0), Imaging.ImageFormat.Png)
+            b.Save(sFiles(1), Imaging.ImageFormat.Bmp)
+        End Using
+        Dim counts As New List(Of Integer)
+        Dim sGive As String = Nothing
+        RunApp(Sub(main, child)
+                   DrawLine(main)
+                   counts.Add(Items(child.cCyrazo1).Count)
+                   For Each sGive In sFiles
+                       ClickMenu(main, "IMPORT")
+                       counts.Add(Items(child.cCyrazo1).Count)
+                   Next
+               End Sub,
+               Function(f)
+                   Dim open As Button = FindButton(f, "Open")
+                   If open Is Nothing Then Return False
+                   Dim name As ComboBox = Nothing
+                   Dim pending As New Queue(Of Control)(f.Controls.Cast(Of Control))
+                   While pending.Count > 0
+                       Dim c As Control = pending.Dequeue()
+                       If TypeOf c Is ComboBox AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then name = c
+                       For Each k As Control In c.Controls : pending.Enqueue(k) : Next
+                   End While
+                   name.Text = sGive
+                   open.PerformClick()
+                   Return True
+               End Function)
+        GC.Collect() : GC.WaitForPendingFinalizers()
+        IO.Directory.Delete(sDir, True)
+        Assert.Equal({1, 2, 3}, counts.ToArray())
+    End Sub
+End Class
