@@ -48,18 +48,21 @@ Public Class LifetimeTests
     End Sub
 
     <Fact>
-    Public Sub PrintPreviewShowsThePreviewOfADrawingWithALine()
-        Dim shown As Boolean
+    Public Sub PrintPreviewShowsThePageOfADrawingWithALine()
+        Dim sPage As String = Nothing
         RunApp(Sub(main, child)
                    DrawLine(main)
                    ClickMenu(main, "PRINT_PREVIEW")
                End Sub,
                Function(f)
-                   If TypeOf f Is frmPrintPreview Then shown = True
+                   If TypeOf f Is frmPrintPreview Then
+                       With CType(f, frmPrintPreview)
+                           sPage = .Preview1.MaxPage & ":" & .Label1.Text
+                       End With
+                   End If
                    Return False
                End Function)
-        GC.Collect() : GC.WaitForPendingFinalizers()
-        Assert.True(shown)
+        Assert.Equal("1:Page 1 of 1", sPage)
     End Sub
 
     <Fact>
