@@ -105,7 +105,7 @@ Public Module LibApi
     Public Declare Function GlobalUnlock Lib "kernel32" (ByVal hMem As Integer) As Integer
     Public Declare Function GlobalFree Lib "kernel32" (ByVal hMem As Integer) As Integer
     Public Declare Function GlobalAlloc Lib "kernel32" (ByVal wFlags As Integer, ByVal dwBytes As Integer) As Integer
-    Public Declare Function CreateMetaFile Lib "gdi32" Alias "CreateMetaFileA" (ByVal lpString As String) As Integer
+    Public Declare Function CreateMetaFile Lib "gdi32" Alias "CreateMetaFileA" (<Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPStr)> ByVal lpString As String) As Integer
     ''' <summary>
     ''' Window and viewport extents only take effect in MM_ISOTROPIC and MM_ANISOTROPIC, so
     ''' SetMapMode must come first.
