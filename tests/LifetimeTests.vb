@@ -12,8 +12,28 @@ Public Class LifetimeTests
         Next
     End Sub
 
-    ' Exit of a drawing with a line, the save question answered No; Main of a process of its own
-    ' (below), so that the end of the process finalizes every object the run left.
+    ' Runs the named Shared Sub of this class as the Main of a process of its own, so that the end
+    ' of the process finalizes every object the run left (the test host lets an exception of a
+    ' finalizer pass unseen), and gives what it wrote; the process must end normally.
+    Private Shared Function RunAlone(ByVal sSub As String) As String
+        Dim sDir As String = IO.Path.GetDirectoryName(GetType(LifetimeTests).Assembly.Location)
+        Dim ab As AssemblyBuilder = AppDomain.CurrentDomain.DefineDynamicAssembly(New AssemblyName(sSub), AssemblyBuilderAccess.Save, sDir)
+        Dim tb As TypeBuilder = ab.DefineDynamicModule(sSub, sSub & ".exe").DefineType(sSub)
+        Dim mb As MethodBuilder = tb.DefineMethod("Main", MethodAttributes.Public Or MethodAttributes.Static)
+        mb.GetILGenerator().Emit(OpCodes.Call, GetType(LifetimeTests).GetMethod(sSub))
+        mb.GetILGenerator().Emit(OpCodes.Ret)
+        tb.CreateType()
+        ab.SetEntryPoint(mb)
+        ab.Save(sSub & ".exe")
+        Dim p As Process = Process.Start(New ProcessStartInfo("mono", sSub & ".exe") With {
+            .WorkingDirectory = sDir, .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
+        Dim sErr As Threading.Tasks.Task(Of String) = p.StandardError.ReadToEndAsync()
+        RunAlone = p.StandardOutput.ReadToEnd()
+        Assert.True(p.WaitForExit(180000), "the program did not end")
+        Assert.True(p.ExitCode = 0, sErr.Result)
+    End Function
+
+    ' Exit of a drawing with a line, the save question answered No.
     Public Shared Sub ExitRun()
         Dim n As Integer
         RunApp(Sub(main, child)
@@ -25,30 +45,13 @@ Public Class LifetimeTests
         Console.WriteLine("run: " & n & ":" & String.Join(",", Closed))
     End Sub
 
-    ' The test host lets an exception of a finalizer pass unseen; a process of its own that runs
-    ' ExitRun as its Main does not.
     <Fact>
     Public Sub ExitOfAChangedDrawingAnsweredNoEndsMainAndItsFinalizers()
-        Dim sDir As String = IO.Path.GetDirectoryName(GetType(LifetimeTests).Assembly.Location)
-        Dim ab As AssemblyBuilder = AppDomain.CurrentDomain.DefineDynamicAssembly(New AssemblyName("ExitRun"), AssemblyBuilderAccess.Save, sDir)
-        Dim tb As TypeBuilder = ab.DefineDynamicModule("ExitRun", "ExitRun.exe").DefineType("ExitRun")
-        Dim mb As MethodBuilder = tb.DefineMethod("Main", MethodAttributes.Public Or MethodAttributes.Static)
-        mb.GetILGenerator().Emit(OpCodes.Call, GetType(LifetimeTests).GetMethod("ExitRun"))
-        mb.GetILGenerator().Emit(OpCodes.Ret)
-        tb.CreateType()
-        ab.SetEntryPoint(mb)
-        ab.Save("ExitRun.exe")
-        Dim p As Process = Process.Start(New ProcessStartInfo("mono", "ExitRun.exe") With {
-            .WorkingDirectory = sDir, .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
-        Dim sErr As Threading.Tasks.Task(Of String) = p.StandardError.ReadToEndAsync()
-        Dim sOut As String = p.StandardOutput.ReadToEnd()
-        Assert.True(p.WaitForExit(180000), "the program did not end")
-        Assert.Contains("run: 1:MessageBoxForm" & vbLf, sOut)
-        Assert.True(p.ExitCode = 0, sErr.Result)
+        Assert.Contains("run: 1:MessageBoxForm" & vbLf, RunAlone("ExitRun"))
     End Sub
 
-    <Fact>
-    Public Sub PrintPreviewShowsThePageOfADrawingWithALine()
+    ' File > Print Preview of a drawing with a line: the preview form's pages and page label.
+    Public Shared Sub PreviewRun()
         Dim sPage As String = Nothing
         RunApp(Sub(main, child)
                    DrawLine(main)
@@ -62,7 +65,13 @@ Public Class LifetimeTests
                    End If
                    Return False
                End Function)
-        Assert.Equal("1:Page 1 of 1", sPage)
+        GC.Collect() : GC.WaitForPendingFinalizers()
+        Console.WriteLine("page: " & sPage)
+    End Sub
+
+    <Fact>
+    Public Sub PrintPreviewShowsThePageOfADrawingWithALine()
+        Assert.Contains("page: 1:Page 1 of 1" & vbLf, RunAlone("PreviewRun"))
     End Sub
 
     <Fact>
@@ -101,7 +110,6 @@ Public Class LifetimeTests
                    open.PerformClick()
                    Return True
                End Function)
-        GC.Collect() : GC.WaitForPendingFinalizers()
         IO.Directory.Delete(sDir, True)
         Assert.Equal({1, 2, 3}, counts.ToArray())
     End Sub
