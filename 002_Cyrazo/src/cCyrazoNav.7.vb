@@ -507,7 +507,7 @@ Partial Friend Class cCyrazoNav
 								
 								' The DC must be released before the Graphics is disposed and the
 								' bitmap saved.
-								gBmp.ReleaseHdc((New IntPtr(gDC)))
+								gBmp.ReleaseHdc()
 								gBmp.Dispose()
 								
 								bi.Save(ssFile)

@@ -1,0 +1,145 @@
+' Import and export of the formats the File dialogs offer, from the program's start: File > Import
+' and File > Export, the file dialog answered with a file made for the purpose.
+<Collection("Engine globals")>
+Public Class ImportExportTests
+    Private Shared ReadOnly Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "ImportExportTests")
+
+    ' Answers the open or save dialog with sFile.
+    Private Shared Function GiveFile(ByVal sFile As String) As Func(Of Form, Boolean)
+        Return Function(f)
+                   Dim ok As Button = If(FindButton(f, "Open"), FindButton(f, "Save"))
+                   If ok Is Nothing Then Return False
+                   Dim box As ComboBox = FindBox(f)
+                   box.Text = sFile
+                   ok.PerformClick()
+                   Return True
+               End Function
+    End Function
+
+    Private Shared Function FindBox(ByVal c As Control) As ComboBox
+        For Each k As Control In c.Controls
+            If TypeOf k Is ComboBox AndAlso CType(k, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then Return k
+            Dim b As ComboBox = FindBox(k)
+            If b IsNot Nothing Then Return b
+        Next
+        Return Nothing
+    End Function
+
+    ' File > Import (or Export) of sFile in the active drawing.
+    Private Shared Sub Menu(ByVal main As MDIFormMain, ByVal sCommand As String, ByVal sFile As String)
+        Answer = GiveFile(sFile)
+        ClickMenu(main, sCommand)
+        Answer = Nothing
+    End Sub
+
+    ' A polyline shapefile (.shp and its .shx index) of one record: (0,0) (10,0) (10,5).
+    Private Shared Sub WriteShp(ByVal sBase As String)
+        Dim pts(,) As Double = {{0, 0}, {10, 0}, {10, 5}}
+        Dim rec As New IO.MemoryStream, w As New IO.BinaryWriter(rec)
+        w.Write(3) : w.Write(0.0) : w.Write(0.0) : w.Write(10.0) : w.Write(5.0) : w.Write(1) : w.Write(3) : w.Write(0)
+        For i As Integer = 0 To 2 : w.Write(pts(i, 0)) : w.Write(pts(i, 1)) : Next
+        Dim content() As Byte = rec.ToArray()
+        Dim be As Func(Of Integer, Byte()) = Function(v) BitConverter.GetBytes(Net.IPAddress.HostToNetworkOrder(v))
+        For Each sExt As String In {".shp", ".shx"}
+            Using o As New IO.BinaryWriter(IO.File.Create(sBase & sExt))
+                Dim nLen As Integer = If(sExt = ".shp", 100 + 8 + content.Length, 108)
+                o.Write(be(9994)) : o.Write(New Byte(19) {}) : o.Write(be(nLen \ 2)) : o.Write(1000) : o.Write(3)
+                o.Write(0.0) : o.Write(0.0) : o.Write(10.0) : o.Write(5.0) : o.Write(New Byte(31) {})
+                If sExt = ".shp" Then
+                    o.Write(be(1)) : o.Write(be(content.Length \ 2)) : o.Write(content)
+                Else
+                    o.Write(be(50)) : o.Write(be(content.Length \ 2))
+                End If
+            End Using
+        Next
+    End Sub
+
+    ' A placeable Windows metafile of a line and a rectangle.
+    Private Shared Sub WriteWmf(ByVal sFile As String)
+        Dim recs()() As Short = {New Short() {&H214, 0, 0}, New Short() {&H213, 50, 100}, New Short() {&H41B, 10, 20, 80, 90}, New Short() {3}}
+        Using o As New IO.BinaryWriter(IO.File.Create(sFile))
+            o.Write(&H9AC6CDD7UI) : o.Write(0S) : o.Write(0S) : o.Write(0S) : o.Write(200S) : o.Write(200S) : o.Write(1440S) : o.Write(0) : o.Write(21169S)
+            Dim nWords As Integer = 9
+            For Each r In recs : nWords += 2 + r.Length : Next
+            o.Write(1S) : o.Write(9S) : o.Write(&H300S) : o.Write(nWords) : o.Write(0S) : o.Write(5) : o.Write(0S)
+            For Each r In recs
+                o.Write(2 + r.Length) : o.Write(r(0))
+                For i As Integer = r.Length - 1 To 1 Step -1 : o.Write(r(i)) : Next
+            Next
+        End Using
+    End Sub
+
+    ' Writes the input files, the SHP and WMF by their formats' own layouts.
+    Private Shared Sub WriteInputs()
+        If IO.Directory.Exists(Dir) Then IO.Directory.Delete(Dir, True)
+        IO.Directory.CreateDirectory(Dir)
+        Dim n As String = vbCrLf
+        IO.File.WriteAllText(IO.Path.Combine(Dir, "in.DXF"), Join({"0", "SECTION", "2", "ENTITIES", "0", "LINE", "8", "0", "10", "0", "20", "0", "11", "20", "21", "10",
+                                                                 "0", "CIRCLE", "8", "0", "10", "5", "20", "5", "40", "3", "0", "ENDSEC", "0", "EOF", ""}, n))
+        IO.File.WriteAllText(IO.Path.Combine(Dir, "in.SVG"), "<?xml version=""1.0""?><svg xmlns=""http://www.w3.org/2000/svg"" width=""100"" height=""100"">" &
+                             "<line x1=""0"" y1=""0"" x2=""50"" y2=""20"" stroke=""black""/><rect x=""10"" y=""10"" width=""20"" height=""10"" stroke=""black""/></svg>")
+        IO.File.WriteAllText(IO.Path.Combine(Dir, "in.PLT"), "IN;SP1;PU0,0;PD4000,0,4000,2000;PU;")
+        IO.File.WriteAllText(IO.Path.Combine(Dir, "in.TXT"), "Hello" & n & "World" & n)
+        Using b As New System.Drawing.Bitmap(40, 30)
+            b.Save(IO.Path.Combine(Dir, "in.BMP"), System.Drawing.Imaging.ImageFormat.Bmp)
+        End Using
+        WriteShp(IO.Path.Combine(Dir, "in"))
+        WriteWmf(IO.Path.Combine(Dir, "in.WMF"))
+    End Sub
+
+    ' File > Import of each format in the new drawing adds its items; the XML that File > Export
+    ' wrote of them brings them all back into another drawing.
+    <Fact>
+    Public Sub ImportOfEachFormatAddsItsItems()
+        WriteInputs()
+        Dim added As New Dictionary(Of String, Integer)
+        RunApp(Sub(main, child)
+                   For Each sFile As String In {"in.DXF", "in.SVG", "in.shp", "in.PLT", "in.TXT", "in.BMP", "in.WMF"}
+                       Dim n0 As Integer = Items(child.cCyrazo1).Count
+                       Menu(main, "IMPORT", IO.Path.Combine(Dir, sFile))
+                       added(sFile) = Items(child.cCyrazo1).Count - n0
+                   Next
+                   added("all") = Items(child.cCyrazo1).Count
+                   Menu(main, "EXPORT", IO.Path.Combine(Dir, "all.XML"))
+                   ClickMenu(main, "NEW")
+                   Menu(main, "IMPORT", IO.Path.Combine(Dir, "all.XML"))
+                   added("all.XML") = Items(CType(main.ActiveMdiChild, frmCyrazo).cCyrazo1).Count
+               End Sub)
+        ' A line and a circle, a line and a rectangle, one polyline, the plot's two strokes, one text,
+        ' the picture, the metafile.
+        Assert.Equal("in.DXF 2 in.SVG 2 in.shp 1 in.PLT 2 in.TXT 1 in.BMP 1 in.WMF 1", String.Join(" ", From k In added.Keys Where k.StartsWith("in.") Select k & " " & added(k)))
+        Assert.Equal(added("all"), added("all.XML"))
+    End Sub
+
+    ' File > Export of a line to each format the dialog offers: XML holds its coordinates, the
+    ' metafile, the pictures (at the export size), the PDF and the RTF are written; DXF and SVG
+    ' are refused in demo mode.
+    <Fact>
+    Public Sub ExportOfALineWritesEachFormat()
+        WriteInputs()
+        Dim notes As New List(Of String)
+        RunApp(Sub(main, child)
+                   TypeLine(main, "LINE") : TypeLine(main, "0,0") : TypeLine(main, "20,10") : TypeLine(main, "")
+                   For Each sExt As String In {"XML", "WMF", "BMP", "JPG", "PNG", "GIF", "TIF", "PDF", "RTF", "DXF", "SVG"}
+                       Closed.Clear()
+                       Menu(main, "EXPORT", IO.Path.Combine(Dir, "out." & sExt))
+                       If Closed.Count > 0 Then notes.Add(sExt & " " & Closed(0))
+                   Next
+               End Sub)
+        Dim xml As New Xml.XmlDocument()
+        xml.Load(IO.Path.Combine(Dir, "out.XML"))
+        Assert.Contains("20", xml.InnerXml)
+        Assert.Equal(&H9AC6CDD7UI, BitConverter.ToUInt32(IO.File.ReadAllBytes(IO.Path.Combine(Dir, "out.WMF")), 0))
+        For Each sExt As String In {"BMP", "JPG", "PNG", "GIF", "TIF"}
+            Using img As System.Drawing.Image = System.Drawing.Image.FromFile(IO.Path.Combine(Dir, "out." & sExt))
+                Assert.Equal(sExt & " 641x321", sExt & " " & img.Width & "x" & img.Height)
+            End Using
+        Next
+        Assert.Equal("BM", IO.File.ReadAllText(IO.Path.Combine(Dir, "out.BMP")).Substring(0, 2))
+        Assert.StartsWith("%PDF", IO.File.ReadAllText(IO.Path.Combine(Dir, "out.PDF")))
+        Assert.Contains("{\pict\wmetafile8", IO.File.ReadAllText(IO.Path.Combine(Dir, "out.RTF")))
+        Assert.False(IO.File.Exists(IO.Path.Combine(Dir, "out.DXF")))
+        Assert.False(IO.File.Exists(IO.Path.Combine(Dir, "out.SVG")))
+        Assert.Equal({"DXF", "SVG"}, notes.Select(Function(sNote) sNote.Split(" "c)(0)).ToArray())
+    End Sub
+End Class
