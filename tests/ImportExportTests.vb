@@ -142,4 +142,63 @@ Public Class ImportExportTests
         Assert.False(IO.File.Exists(IO.Path.Combine(Dir, "out.SVG")))
         Assert.Equal({"DXF", "SVG"}, notes.Select(Function(sNote) sNote.Split(" "c)(0)).ToArray())
     End Sub
+
+    ' File > Print Preview of a long line: page setup to landscape changes the page, the scale box
+    ' changes the page count, Next and Prev move between the pages, PDF... writes the PDF, Print is
+    ' refused in demo mode.
+    <Fact>
+    Public Sub PrintPreviewSetupScaleMovesAndWritesPDF()
+        WriteInputs()
+        Dim sPDF As String = IO.Path.Combine(Dir, "preview.PDF")
+        Dim seen As New List(Of String)
+        Dim started As Boolean, done As Boolean
+        Dim answer As Func(Of Form, Boolean) =
+            Function(f)
+                If TypeOf f Is frmPrintPreview Then
+                    If started Then Return Not done
+                    started = True
+                    f.BeginInvoke(New MethodInvoker(
+                        Sub()
+                            Dim pv As frmPrintPreview = f
+                            Dim note As Action(Of String) = Sub(s) seen.Add(s & " " & pv.Preview1.CurrentPage & "/" & pv.Preview1.MaxPage & If(pv.Preview1.Orientation = lanmeDor.Preview.OrientationConstants.vbLandscape, " landscape", ""))
+                            note("open")
+                            pv.cmdPrintSetup.PerformClick() : Pump(1000)
+                            note("setup")
+                            pv.TXT_unitMM.Text = "2" : pv.ValidateChildren() : Pump(1000)
+                            note("scale")
+                            pv.cmdPrintNext.PerformClick() : note("next")
+                            pv.cmdPrintPrev.PerformClick() : note("prev")
+                            pv.cmdPDF.PerformClick() : Pump(500)
+                            Closed.Clear()
+                            pv.cmdPrintPrint.PerformClick() : Pump(500)
+                            seen.Add("print " & String.Join(",", Closed))
+                            done = True
+                            pv.Close()
+                        End Sub))
+                    Return True
+                End If
+                Dim landscape As RadioButton = AllControls(f).OfType(Of RadioButton).FirstOrDefault(Function(r) Replace(r.Text, "&", "") = "Landscape")
+                If landscape IsNot Nothing Then
+                    landscape.Checked = True
+                    FindButton(f, "OK").PerformClick()
+                    Return True
+                End If
+                Return GiveFile(sPDF)(f)
+            End Function
+        RunApp(Sub(main, child)
+                   TypeLine(main, "LINE") : TypeLine(main, "0,0") : TypeLine(main, "200,100") : TypeLine(main, "")
+                   ClickMenu(main, "PRINT_PREVIEW")
+               End Sub, answer)
+        ' At 2 mm a unit the line takes two landscape pages.
+        Assert.Equal({"open 1/1", "setup 1/1 landscape", "scale 1/2 landscape", "next 2/2 landscape", "prev 1/2 landscape", "print MessageBoxForm"}, seen.ToArray())
+        Assert.StartsWith("%PDF", IO.File.ReadAllText(sPDF))
+    End Sub
+
+    Private Shared Function AllControls(ByVal c As Control) As List(Of Control)
+        Dim r As New List(Of Control)
+        For Each k As Control In c.Controls
+            r.Add(k) : r.AddRange(AllControls(k))
+        Next
+        Return r
+    End Function
 End Class

@@ -866,6 +866,7 @@ Partial Public Class Preview
                     ' Margins are in hundredths of an inch, and only the left margin feeds
                     ' PaperMarginMM. For example, 100 becomes 100 / 100 * 25.4 = 25.4 mm.
                     PaperMarginMM = m_pageSettings.Margins.Left / 100 * 25.4F
+                    Orientation = If(m_pageSettings.Landscape, OrientationConstants.vbLandscape, OrientationConstants.vbPortrait)
                     pUpdatePageMargins()
                     picWorkspace_Resize(picWorkspace, New System.EventArgs())
                     Return True
