@@ -85,30 +85,36 @@ Public Class ImportExportTests
         End Using
         WriteShp(IO.Path.Combine(Dir, "in"))
         WriteWmf(IO.Path.Combine(Dir, "in.WMF"))
+        IO.File.WriteAllBytes(IO.Path.Combine(Dir, "in.AVI"), Text.Encoding.ASCII.GetBytes("RIFF" & ChrW(4) & ChrW(0) & ChrW(0) & ChrW(0) & "AVI "))
     End Sub
 
     ' File > Import of each format in the new drawing adds its items; the XML that File > Export
-    ' wrote of them brings them all back into another drawing.
+    ' wrote of them brings them all into another drawing, the AVX that File > Save As wrote comes
+    ' in as one block.
     <Fact>
     Public Sub ImportOfEachFormatAddsItsItems()
         WriteInputs()
         Dim added As New Dictionary(Of String, Integer)
         RunApp(Sub(main, child)
-                   For Each sFile As String In {"in.DXF", "in.SVG", "in.shp", "in.PLT", "in.TXT", "in.BMP", "in.WMF"}
+                   For Each sFile As String In {"in.DXF", "in.SVG", "in.shp", "in.PLT", "in.TXT", "in.BMP", "in.WMF", "in.AVI"}
                        Dim n0 As Integer = Items(child.cCyrazo1).Count
                        Menu(main, "IMPORT", IO.Path.Combine(Dir, sFile))
                        added(sFile) = Items(child.cCyrazo1).Count - n0
                    Next
                    added("all") = Items(child.cCyrazo1).Count
                    Menu(main, "EXPORT", IO.Path.Combine(Dir, "all.XML"))
+                   Menu(main, "SAVE_AS", IO.Path.Combine(Dir, "all.AVX"))
                    ClickMenu(main, "NEW")
                    Menu(main, "IMPORT", IO.Path.Combine(Dir, "all.XML"))
                    added("all.XML") = Items(CType(main.ActiveMdiChild, frmCyrazo).cCyrazo1).Count
+                   Menu(main, "IMPORT", IO.Path.Combine(Dir, "all.AVX"))
+                   added("all.AVX") = Items(CType(main.ActiveMdiChild, frmCyrazo).cCyrazo1).Count - added("all.XML")
                End Sub)
         ' A line and a circle, a line and a rectangle, one polyline, the plot's two strokes, one text,
-        ' the picture, the metafile.
-        Assert.Equal("in.DXF 2 in.SVG 2 in.shp 1 in.PLT 2 in.TXT 1 in.BMP 1 in.WMF 1", String.Join(" ", From k In added.Keys Where k.StartsWith("in.") Select k & " " & added(k)))
+        ' the picture, the metafile, the video.
+        Assert.Equal("in.DXF 2 in.SVG 2 in.shp 1 in.PLT 2 in.TXT 1 in.BMP 1 in.WMF 1 in.AVI 1", String.Join(" ", From k In added.Keys Where k.StartsWith("in.") Select k & " " & added(k)))
         Assert.Equal(added("all"), added("all.XML"))
+        Assert.Equal(1, added("all.AVX"))
     End Sub
 
     ' File > Export of a line to each format the dialog offers: XML holds its coordinates, the
