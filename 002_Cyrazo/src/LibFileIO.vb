@@ -808,7 +808,8 @@ InputArr1:
     End Sub
     Public Function sTrimFileName(ByVal sFile As String) As String
         Dim sTmp As String, t As Single, t_prime As String, pos_sTmp As Single
-        sTmp = Trim$(sFile).Replace(IO.Path.DirectorySeparatorChar, "\"c)
+        ' "/" parts a path as "\" does.
+        sTmp = Trim$(sFile).Replace("/"c, "\"c)
         If Len(sTmp) Then
             pos_sTmp = 0 : t = 1 : t_prime = "\" : findinstrlast(t, sTmp, t_prime, pos_sTmp)
             If pos_sTmp Then sTmp = Mid$(sTmp, pos_sTmp + 1, Len(sTmp) - pos_sTmp)

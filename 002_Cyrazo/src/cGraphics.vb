@@ -583,6 +583,8 @@ Friend Class cGraphics
 
         If Not prgGlobals.oMemBMP(avIndex).PopData(prgSxd4.sBMPId(sFile), vData) Then Exit Function
         bData = vData
+        ' The picture may be a metafile (IncludePictureFile writes one): drawn into a new bitmap,
+        ' as GDI+ on Windows does, since libgdiplus keeps it a metafile that GetHbitmap can't take.
         Using oBitmap As New System.Drawing.Bitmap(System.Drawing.Image.FromStream(New System.IO.MemoryStream(bData)))
             hBmp = oBitmap.GetHbitmap().ToInt32()
             hMemDC = LibApi.CreateCompatibleDC(m_hDC)

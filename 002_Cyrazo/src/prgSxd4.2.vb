@@ -23,7 +23,7 @@ Partial Module prgSxd4
             Exit Function
         End If
 
-        index = 1 : myFstring = "\" : Call findinstrlast(index, sFile.Replace(IO.Path.DirectorySeparatorChar, "\"c), myFstring, indSlash)
+        index = 1 : myFstring = "\" : Call findinstrlast(index, sFile.Replace("/"c, "\"c), myFstring, indSlash)
         index = 1 : myFstring = "." : Call findinstrlast(index, sFile, myFstring, indDot)
         ' With no period, the name runs to the end of the text.
         If indDot = 0 Then indDot = Len(sFile) + 1
