@@ -117,24 +117,28 @@ Public Class ImportExportTests
         Assert.Equal(1, added("all.AVX"))
     End Sub
 
-    ' File > Export of a line to each format the dialog offers: XML holds its coordinates, the
-    ' metafile, the pictures (at the export size), the PDF and the RTF are written; DXF and SVG
-    ' are refused in demo mode.
+    ' File > Export of a line to each format the dialog offers: XML and the plot hold its
+    ' coordinates, the metafile, the pictures (at the export size), the PDF and the RTF are
+    ' written; DXF and SVG are refused in demo mode.
     <Fact>
     Public Sub ExportOfALineWritesEachFormat()
         WriteInputs()
         Dim notes As New List(Of String)
         RunApp(Sub(main, child)
                    TypeLine(main, "LINE") : TypeLine(main, "0,0") : TypeLine(main, "20,10") : TypeLine(main, "")
-                   For Each sExt As String In {"XML", "WMF", "BMP", "JPG", "PNG", "GIF", "TIF", "PDF", "RTF", "DXF", "SVG"}
+                   For Each sExt As String In {"XML", "PLT", "WMF", "BMP", "JPG", "PNG", "GIF", "TIF", "PDF", "RTF", "DXF", "SVG"}
                        Closed.Clear()
                        Menu(main, "EXPORT", IO.Path.Combine(Dir, "out." & sExt))
                        If Closed.Count > 0 Then notes.Add(sExt & " " & Closed(0))
                    Next
+                   notes.Add("items " & Items(child.cCyrazo1).Count)
                End Sub)
         Dim xml As New Xml.XmlDocument()
         xml.Load(IO.Path.Combine(Dir, "out.XML"))
         Assert.Contains("20", xml.InnerXml)
+        ' The plot draws the line from its start to its end (in the plotter's units), and the
+        ' drawing keeps it.
+        Assert.Contains("PA0,0;PD;PA8000,4000;", IO.File.ReadAllText(IO.Path.Combine(Dir, "out.PLT")))
         Assert.Equal(&H9AC6CDD7UI, BitConverter.ToUInt32(IO.File.ReadAllBytes(IO.Path.Combine(Dir, "out.WMF")), 0))
         For Each sExt As String In {"BMP", "JPG", "PNG", "GIF", "TIF"}
             Using img As System.Drawing.Image = System.Drawing.Image.FromFile(IO.Path.Combine(Dir, "out." & sExt))
@@ -146,7 +150,8 @@ Public Class ImportExportTests
         Assert.Contains("{\pict\wmetafile8", IO.File.ReadAllText(IO.Path.Combine(Dir, "out.RTF")))
         Assert.False(IO.File.Exists(IO.Path.Combine(Dir, "out.DXF")))
         Assert.False(IO.File.Exists(IO.Path.Combine(Dir, "out.SVG")))
-        Assert.Equal({"DXF", "SVG"}, notes.Select(Function(sNote) sNote.Split(" "c)(0)).ToArray())
+        Assert.Equal({"DXF", "SVG", "items"}, notes.Select(Function(sNote) sNote.Split(" "c)(0)).ToArray())
+        Assert.Equal("items 1", notes.Last())
     End Sub
 
     ' File > Print Preview of a long line: page setup to landscape changes the page, the scale box

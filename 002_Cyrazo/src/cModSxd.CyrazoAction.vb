@@ -335,6 +335,8 @@ Partial Friend Class cModSxd
                 CyrazoAction_DxfIn()
             Case CyrazoCommand.Dxf_Out_c, CyrazoCommand.Dwg_Out_c
                 CyrazoAction_DxfOut()
+            Case CyrazoCommand.PLT_Out_c, CyrazoCommand.PIC_Out_c
+                CyrazoAction_PlotOut()
             Case CyrazoCommand.Snap_c
                 ' SetSnapDxy hands the new step in NewGridMdx/NewGridMdy with AutoAction set.
                 If oDim(avIndex).AutoAction Then GridMdx = NewGridMdx : GridMdy = NewGridMdy
@@ -586,6 +588,31 @@ Partial Friend Class cModSxd
             oDim(avIndex).IsChanged = True
             CyrazoAction_Redraw()
         End If
+    End Sub
+
+    ' The drawing plotted to the file PrintToFile names (sPlotFile): each line segment goes to the
+    ' plot's .TPL file, which PlotExec hands to avPlot to write the PLT or PIC file.
+    Private Sub CyrazoAction_PlotOut()
+        Dim h() As Integer, t() As CyrazoItemType, sProps() As Object, vData() As Object
+        Dim xyz() As Single
+        Dim i, j As Integer
+        Dim ern, boxans As Short
+        ' CheckOverPltFiles takes the file type from the command (PLT or PIC) for PlotExec.
+        oModLb1(avIndex).CheckOverPltFiles(oDim(avIndex).sPlotFile, boxans, energty, True)
+        If boxans = 0 Then Exit Sub
+        oModCyrazo(avIndex).OpenPrintFile()
+        If GetAllHandles(h, 0, False) > 0 AndAlso GetSxdProperties(h, t, sProps, vData) Then
+            For i = 1 To UBound(vData)
+                If TypeOf vData(i) Is Single() Then
+                    xyz = vData(i)
+                    For j = 1 To UBound(xyz) - 5 Step 6
+                        oModCyrazo(avIndex).PushPlotLine(xyz(j), xyz(j + 1), xyz(j + 3), xyz(j + 4), 1, 0, 1)
+                    Next j
+                End If
+            Next i
+        End If
+        oModCyrazo(avIndex).ClosePrintFile()
+        oModLb1(avIndex).PlotExec(ern)
     End Sub
 
     ' The selection written to the DXF file PrintToDXF names, with its base point; lines,

@@ -2,6 +2,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
 Namespace avPlot
     Friend Module prgPlot
+        Private nPlt As Integer
         Dim textmauro As Short
         Dim monoxrv As Short
         Dim textxrv As Short
@@ -272,9 +273,9 @@ Namespace avPlot
             ' for a line end.
             If prgGlobals.PrnByH = 0 Then
                 If h = Nothing Then
-                    FileSystem.PrintLine(7)
+                    FileSystem.PrintLine(nPlt)
                 Else
-                    Print(7, h)
+                    Print(nPlt, h)
                 End If
             Else
                 Dim st As String
@@ -417,7 +418,7 @@ Namespace avPlot
                 Else
                     ' On a serial port, command and data go out in one PrintLine, which adds a
                     ' line end. The 26-to-25 change is not made on this path.
-                    FileSystem.PrintLine(7, isk & Chr(nivrq) & Chr(nivrq2) & spaces)
+                    FileSystem.PrintLine(nPlt, isk & Chr(nivrq) & Chr(nivrq2) & spaces)
                 End If
                 If prgGlobals.Ektyp = 0 Then
                 End If
@@ -532,7 +533,9 @@ greshka:
         Public Sub OpenPrinter1()
             Dim mydrv, mydrct As String
             On Error GoTo greshka8
-            FileClose(7) : prgGlobals.PrnByH = 0
+            ' The plot's own file number, free in the program that runs it (the engine keeps its files open).
+            If nPlt <> 0 Then FileClose(nPlt)
+            nPlt = FreeFile() : prgGlobals.PrnByH = 0
             Dim vx As Short, pr As Single
             If prgGlobals.Ektyp = 1 Then
                 ' The port number is kept in pr before a named printer in Myprn zeroes LptNb. The
@@ -575,7 +578,7 @@ greshka:
                     Else
                         komm = Fnst(pr) & ":" & Fnst(prgGlobals.ComSpeed) & "," & prgGlobals.ComParity & "," & Fnsti(prgGlobals.ComDataB) & "," & Fnst(prgGlobals.ComStopB)
                     End If
-                    FileOpen(7, "COM" & komm, OpenMode.Output)
+                    FileOpen(nPlt, "COM" & komm, OpenMode.Output)
                     komm = Nothing
                 End If
             ElseIf prgGlobals.Ektyp = 2 Then
@@ -598,9 +601,9 @@ greshka:
                         If drs <> Nothing Then drs = drs & "\"
                         Call SearchExistPoli(mydrv, mydrct)
                         If mydrv <> Nothing And mydrct <> Nothing Then
-                            FileOpen(7, mydrv & ":\" & mydrct & "\lastw_pl.opt", OpenMode.Output)
-                            FileSystem.PrintLine(7, drs & fileou1)
-                            FileClose(7)
+                            FileOpen(nPlt, mydrv & ":\" & mydrct & "\lastw_pl.opt", OpenMode.Output)
+                            FileSystem.PrintLine(nPlt, drs & fileou1)
+                            FileClose(nPlt)
                             mydrv = Nothing : mydrct = Nothing
                         End If
                     End If
@@ -608,17 +611,17 @@ greshka:
                     ' record by record, so any old file is deleted first: binary mode does not
                     ' truncate, and bytes past the new end would remain.
                     If prgGlobals.PLTF = 1 Then
-                        FileOpen(7, fileou1, OpenMode.Output)
+                        FileOpen(nPlt, fileou1, OpenMode.Output)
                     ElseIf prgGlobals.PLTF = 4 Then
                         DeleteFile(fileou1)
-                        FileOpen(7, fileou1, OpenMode.Binary)
+                        FileOpen(nPlt, fileou1, OpenMode.Binary)
                         ' APL records are 20 bytes. Other binary output is written one byte per
                         ' record, with recb counting from 0.
                         prgGlobals.vByte = New String(Chr(0), 20)
                     Else
                         DeleteFile(fileou1)
                         prgGlobals.recb = 0
-                        FileOpen(7, fileou1, OpenMode.Binary)
+                        FileOpen(nPlt, fileou1, OpenMode.Binary)
                         prgGlobals.vByte = New String(Chr(0), 1)
                     End If
                     fileou1 = Nothing
@@ -642,14 +645,14 @@ greshka8:
             If prgGlobals.PLTF = 1 Or prgGlobals.PLTF = 3 Then
                 Dim i1 As Integer
                 For i1 = 1 To MaxAdditionalPltLines
-                    FileSystem.PrintLine(7, AdditionalPltLines(i1))
+                    FileSystem.PrintLine(nPlt, AdditionalPltLines(i1))
                 Next
-                FileSystem.PrintLine(7, "IN;")
+                FileSystem.PrintLine(nPlt, "IN;")
             End If
             If prgGlobals.PrnByH = 1 Then
                 Closef(prgGlobals.PRNHandle, ss) : prgGlobals.PrnByH = 0
             Else
-                FileClose(7)
+                FileClose(nPlt) : nPlt = 0
             End If
             prgGlobals.Ektyp = 0
             If piraa1 = 1 Then
@@ -667,7 +670,7 @@ greshka8:
             For i = 1 To Len(h)
                 prgGlobals.recb = prgGlobals.recb + 1
                 prgGlobals.vByte = Mid(h, i, 1)
-                FilePut(7, prgGlobals.vByte, (prgGlobals.recb - 1) * 1 + 1)
+                FilePut(nPlt, prgGlobals.vByte, (prgGlobals.recb - 1) * 1 + 1)
             Next
         End Sub
         Public Function Fnstl(ByRef l As Integer) As String
@@ -712,7 +715,7 @@ greshka8:
                 End If
                 ' oldx2/oldy2 always hold where the pen now rests, including after a swap.
                 oldx2 = x2 : oldy2 = y2
-                FileSystem.PrintLine(7, st)
+                FileSystem.PrintLine(nPlt, st)
             ElseIf prgGlobals.PLTF = 2 Then
                 ' PLTF 2 segment: byte 160, the start point, byte 162, then the end point. Each
                 ' coordinate takes two bytes in the reverse of Mki's order. Coordinates outside
@@ -827,7 +830,7 @@ greshka10:
                     MBF_Format = Temp1
                     prgGlobals.vByte = LSet(stori, Len(prgGlobals.vByte))
                     ' Record n is written at byte (n - 1) * 20 + 1, so record 3 starts at byte 41.
-                    FilePut(7, prgGlobals.vByte, (prgGlobals.recApl - 1) * Len(prgGlobals.vByte) + 1)
+                    FilePut(nPlt, prgGlobals.vByte, (prgGlobals.recApl - 1) * Len(prgGlobals.vByte) + 1)
                 ElseIf prgGlobals.PLTF <> 1 And prgGlobals.PLTF <> 3 Then
                     Call PointXY(x1, y1, X1inter, Y1inter)
                     Call PointXY(x2, y2, X2inter, Y2inter)
@@ -1507,7 +1510,7 @@ greshka10:
                         ' Str puts a space before non-negative numbers, so a 400 by 280 page
                         ' writes IN;IP 0, 0, 16000, 11200;.
                         popa1 = "IN;" & "IP" & Str(mny) & "," & Str(mxy) & "," & Str(hh1) & "," & Str(hh2) & ";"
-                        FileSystem.PrintLine(7, popa1)
+                        FileSystem.PrintLine(nPlt, popa1)
                         ' NowPen 0 makes the first record select a pen.
                         prgGlobals.NowPen = 0
                     ElseIf prgGlobals.PLTF = 2 Then
@@ -1529,7 +1532,7 @@ greshka10:
                         MBF_Format = Temp1
                         prgGlobals.vByte = LSet(stori, Len(prgGlobals.vByte))
                         stori = Nothing
-                        FilePut(7, prgGlobals.vByte, (prgGlobals.recApl - 1) * Len(prgGlobals.vByte) + 1)
+                        FilePut(nPlt, prgGlobals.vByte, (prgGlobals.recApl - 1) * Len(prgGlobals.vByte) + 1)
                     End If
                 End If
                 If prgGlobals.PLTF = 1 Or prgGlobals.PLTF = 3 Then
@@ -1882,7 +1885,7 @@ PutRec:
                             Lxrv = PlrA(J) Mod prgGlobals.PlrPens
                             If Lxrv = 0 Then Lxrv = prgGlobals.PlrPens
                             If prgGlobals.NowPen <> Lxrv Then
-                                FileSystem.PrintLine(7, "SP" & Fnsti(Lxrv) & ";")
+                                FileSystem.PrintLine(nPlt, "SP" & Fnsti(Lxrv) & ";")
                                 prgGlobals.NowPen = Lxrv
                             End If
                             okdraw = True
@@ -1897,7 +1900,7 @@ PutRec:
                     Lxrv = prgGlobals.PlrClr(clcn + 1)
                     If Lxrv = 0 Then Lxrv = 1
                     If prgGlobals.NowPen <> Lxrv Then
-                        FileSystem.PrintLine(7, "SP" & Fnsti(Lxrv) & ";")
+                        FileSystem.PrintLine(nPlt, "SP" & Fnsti(Lxrv) & ";")
                         prgGlobals.NowPen = Lxrv
                     End If
                 End If
