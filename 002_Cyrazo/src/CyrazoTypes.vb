@@ -21,7 +21,8 @@ Public Enum CyrazoCommand
 	Redraw_c = 31
 	REDRAW = Redraw_c
 	ftfREDRAW = Redraw_c
-	CyrazoZoomExtents = 32
+	' Not 32: the application sends an Undo before command 32, as before Erase (frmCyrazo.CyrazoCommand).
+	CyrazoZoomExtents = 30
 	dZoomExtents = CyrazoZoomExtents
 	ZOOM_EXTENT = CyrazoZoomExtents
 	Cyrazo_ZoomExtends = CyrazoZoomExtents
