@@ -99,6 +99,8 @@ Public Class ToolsDialogTests
         Dim listed As New List(Of String)
         Dim picked As String = Nothing, pickedExists As Boolean
         Dim asked As New List(Of String)
+        Dim before, after As Integer
+        Dim x1, y1, z1, x2, y2, z2 As Single
         RunApp(Sub(main, child)
                    ' A library folder of the user's with one drawing in the program's XML.
                    Dim sLib As String = g_sOptDir.Replace("\", "/") & "Libraries/Parts"
@@ -106,11 +108,16 @@ Public Class ToolsDialogTests
                    TypeLine(main, "LINE")
                    TypeLine(main, "0,0")
                    TypeLine(main, "10,5")
-                   TypeLine(main, "")
+                   ' Esc alone ends the line (an Enter would call "10,5" back into the line).
+                   GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(main.Prompt1, {Message.Create(main.Prompt1.Handle, &H102, New IntPtr(27), IntPtr.Zero)})
                    child.cCyrazo1.PrintToXML(sLib & "/part.xml")
                    AddHandler child.cCyrazo1.SelectedPoints, Sub(sender, e) asked.Add(e.SelectId)
+                   before = Items(child.cCyrazo1).Count
                    ClickMenu(main, "SELECT_LIBRARY")
                    TypeLine(main, "50,50")
+                   Dim it = Items(child.cCyrazo1)
+                   after = it.Count
+                   child.cCyrazo1.GetBorder({0, it.Last().Item3}, x1, y1, z1, x2, y2, z2)
                End Sub,
                Function(f)
                    Dim o As frmLibraries = TryCast(f, frmLibraries)
@@ -132,6 +139,9 @@ Public Class ToolsDialogTests
         Assert.EndsWith("part.AVX", picked)
         Assert.True(pickedExists)
         Assert.Equal({"Import Library"}, asked.ToArray())
+        ' The picked drawing's line arrives in the drawing.
+        Assert.True(after > before, "no item arrived")
+        Assert.Equal({50.0F, 50.0F, 60.0F, 55.0F}, {x1, y1, x2, y2})
     End Sub
 
     <Fact>

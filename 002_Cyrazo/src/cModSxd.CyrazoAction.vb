@@ -559,7 +559,7 @@ Partial Friend Class cModSxd
         Dim problem, newblk, BlockLib, iTrns As Short
         Dim t2(3, 3) As Single
         oDirect(avIndex).Get_AvxInData(sAvxFile, sBlockName, X, Y, z, sScale, sAngle, sProperties)
-        If Len(sBlockName) = 0 Then sBlockName = LibFileIO.sTrimExt3(prgSxd4.sTrimFName(sAvxFile))
+        If Len(sBlockName) = 0 Then sBlockName = LibFileIO.sTrimFileName(sAvxFile)
         sBlkFile = sAvxFile
         BlockLib = 2
         ' A block named without a file is the one in the library folder (DirsSet), as
