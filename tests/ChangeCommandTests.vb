@@ -8,7 +8,8 @@ Public Class ChangeCommandTests
         TypeLine(main, "LINE")
         TypeLine(main, "0,0")
         TypeLine(main, "20,10")
-        TypeLine(main, Chr(27))
+        ' Esc alone, as a user ends the line (an Enter after it would call "20,10" back into the line).
+        GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(main.Prompt1, {Message.Create(main.Prompt1.Handle, &H102, New IntPtr(27), IntPtr.Zero)})
         Dim it = Items(c)
         Return it(it.Count - 1).Item3
     End Function
@@ -211,8 +212,6 @@ Public Class ChangeCommandTests
                             End Function
                    ClickMenu(main, CStr(CInt(Cyrazo.CyrazoCommand.Block_c)))
                    Pump(300)
-                   ' Esc ends the Block command, as a user leaves it.
-                   TypeLine(main, Chr(27))
                    ClickMenu(main, "INSERT_BLOCK")
                    TypeLine(main, "45,35")
                    it = Items(c)
