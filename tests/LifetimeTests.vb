@@ -74,6 +74,28 @@ Public Class LifetimeTests
         Assert.Contains("page: 1:Page 1 of 1" & vbLf, RunAlone("PreviewRun"))
     End Sub
 
+    ' A new drawing made and closed (which clears the work folders no drawing holds), then a line
+    ' in the first drawing and Exit answered No: the first drawing's work folders stay while it is open.
+    Public Shared Sub SecondDrawingRun()
+        Dim sRun As String = Nothing
+        RunApp(Sub(main, child)
+                   Dim sDirs() As String = Cyrazo.prgGlobals.oDim.Where(Function(d) d IsNot Nothing AndAlso d.sWorkDir <> "").Select(Function(d) d.sWorkDir.TrimEnd("\"c)).ToArray()
+                   TypeLine(main, "NEW")
+                   main.ActiveMdiChild.Close()
+                   Pump(500, Function() main.MdiChildren.Length = 1)
+                   DrawLine(main)
+                   sRun = Items(child.cCyrazo1).Count & ":" & (sDirs.Length > 0 AndAlso sDirs.All(AddressOf IO.Directory.Exists))
+                   ClickMenu(main, "EXIT")
+               End Sub)
+        GC.Collect() : GC.WaitForPendingFinalizers()
+        Console.WriteLine("run: " & sRun)
+    End Sub
+
+    <Fact>
+    Public Sub ClosingASecondDrawingKeepsTheFirstsWorkFoldersAndExitEndsMain()
+        Assert.Contains("run: 1:True" & vbLf, RunAlone("SecondDrawingRun"))
+    End Sub
+
     <Fact>
     Public Sub PngAndBmpPicturesImportAsItemsOfTheDrawing()
         Dim sDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "Lifetime-" & Guid.NewGuid().ToString("N"))

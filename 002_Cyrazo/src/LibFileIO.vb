@@ -679,7 +679,9 @@ RD1:
     Public Sub DeleteFile(ByRef sFile As String)
         On Error Resume Next
         If System.IO.File.Exists(sFile) Then
-            System.IO.File.Delete(sFile)
+            ' A file this program holds open is kept, as on Windows: the open without sharing fails.
+            Dim fs As System.IO.FileStream = System.IO.File.Open(sFile, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.None)
+            If fs IsNot Nothing Then fs.Close() : System.IO.File.Delete(sFile)
         End If
     End Sub
 

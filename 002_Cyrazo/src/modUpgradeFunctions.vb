@@ -720,7 +720,7 @@ Public Module modUpgradeFunctions
         ' rest are still attempted.
         For Each sFile In Directory.GetFiles(sPath, sPattern, SearchOption.TopDirectoryOnly)
             Try
-                File.Delete(sFile)
+                DeleteFile(sFile)
             Catch
                 'Just ignore
             End Try
