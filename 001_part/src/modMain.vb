@@ -196,10 +196,13 @@ _AddFile:
                 frmSplash.Dispose()
             End If
             ' Call main window and open drawing if necessary.
-            MDIFormMain.ShowDialog()
-            ' A window shown modally is only hidden when it closes: disposing it disposes its
-            ' drawings, which give back the device contexts they keep.
-            MDIFormMain.Dispose()
+            Try
+                MDIFormMain.ShowDialog()
+            Finally
+                ' A window shown modally is only hidden when it closes (or an error ends its run):
+                ' disposing it disposes its drawings, which give back the device contexts they keep.
+                MDIFormMain.Dispose()
+            End Try
         Catch ex As Exception
             ' Any exception during startup ends in this message and Main returns without a main
             ' window.
