@@ -69,6 +69,15 @@ Public Class ImportExportTests
         End Using
     End Sub
 
+    ' The line from 0,0 to sEnd typed at the command line, once the engine's timer has reported
+    ' the repaints the start left (cCyrazo.SetEvents), as it has before a user types: one
+    ' reported after LINE would end the line mode LINE began.
+    Private Shared Sub TypedLine(ByVal main As MDIFormMain, ByVal child As frmCyrazo, ByVal sEnd As String)
+        Dim d As Object = GetType(Cyrazo.cCyrazo).GetField("oDimC", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(child.cCyrazo1)
+        Pump(2000, Function() Not d.fDrawingRepainted)
+        TypeLine(main, "LINE") : TypeLine(main, "0,0") : TypeLine(main, sEnd) : TypeLine(main, "")
+    End Sub
+
     ' Writes the input files, the SHP and WMF by their formats' own layouts.
     Private Shared Sub WriteInputs()
         If IO.Directory.Exists(Dir) Then IO.Directory.Delete(Dir, True)
@@ -125,7 +134,7 @@ Public Class ImportExportTests
         WriteInputs()
         Dim notes As New List(Of String)
         RunApp(Sub(main, child)
-                   TypeLine(main, "LINE") : TypeLine(main, "0,0") : TypeLine(main, "20,10") : TypeLine(main, "")
+                   TypedLine(main, child, "20,10")
                    For Each sExt As String In {"XML", "PLT", "WMF", "BMP", "JPG", "PNG", "GIF", "TIF", "PDF", "RTF", "DXF", "SVG"}
                        Closed.Clear()
                        Menu(main, "EXPORT", IO.Path.Combine(Dir, "out." & sExt))
@@ -197,7 +206,7 @@ Public Class ImportExportTests
                 Return GiveFile(sPDF)(f)
             End Function
         RunApp(Sub(main, child)
-                   TypeLine(main, "LINE") : TypeLine(main, "0,0") : TypeLine(main, "200,100") : TypeLine(main, "")
+                   TypedLine(main, child, "200,100")
                    ClickMenu(main, "PRINT_PREVIEW")
                End Sub, answer)
         ' At 2 mm a unit the line takes two landscape pages.
