@@ -126,7 +126,7 @@ Public Class ImportExportTests
         Assert.Equal(1, added("all.AVX"))
     End Sub
 
-    ' File > Export of a line to each format the dialog offers: XML and the plot hold its
+    ' File > Export of a line to each format the dialog offers: XML, the plot and the PIC hold its
     ' coordinates, the metafile, the pictures (at the export size), the PDF and the RTF are
     ' written; DXF and SVG are refused in demo mode.
     <Fact>
@@ -135,7 +135,7 @@ Public Class ImportExportTests
         Dim notes As New List(Of String)
         RunApp(Sub(main, child)
                    TypedLine(main, child, "20,10")
-                   For Each sExt As String In {"XML", "PLT", "WMF", "BMP", "JPG", "PNG", "GIF", "TIF", "PDF", "RTF", "DXF", "SVG"}
+                   For Each sExt As String In {"XML", "PLT", "PIC", "WMF", "BMP", "JPG", "PNG", "GIF", "TIF", "PDF", "RTF", "DXF", "SVG"}
                        Closed.Clear()
                        Menu(main, "EXPORT", IO.Path.Combine(Dir, "out." & sExt))
                        If Closed.Count > 0 Then notes.Add(sExt & " " & Closed(0))
@@ -148,6 +148,9 @@ Public Class ImportExportTests
         ' The plot draws the line from its start to its end (in the plotter's units), and the
         ' drawing keeps it.
         Assert.Contains("PA0,0;PD;PA8000,4000;", IO.File.ReadAllText(IO.Path.Combine(Dir, "out.PLT")))
+        ' The PIC after its header: the line as one segment (a start at the margin, an end twice as
+        ' far right as up), then the end byte.
+        Assert.Equal("A0-00-4C-00-4C-A2-0C-33-06-40-60", BitConverter.ToString(IO.File.ReadAllBytes(IO.Path.Combine(Dir, "out.PIC")), 18))
         Assert.Equal(&H9AC6CDD7UI, BitConverter.ToUInt32(IO.File.ReadAllBytes(IO.Path.Combine(Dir, "out.WMF")), 0))
         For Each sExt As String In {"BMP", "JPG", "PNG", "GIF", "TIF"}
             Using img As System.Drawing.Image = System.Drawing.Image.FromFile(IO.Path.Combine(Dir, "out." & sExt))

@@ -277,6 +277,7 @@ Partial Friend Class cCyrazoNav
                 oProp(avIndex).PrintPaperMarginXY_MM = sPrintPaperMarginXY_MM
             Case "PIC"
                 oDim(avIndex).OldVectors = True
+                oModLb1(avIndex).SetPrintProperties()
                 Command = CyrazoCommand.PIC_Out_c 'Set_PicOut_Window
         End Select
 

@@ -670,7 +670,7 @@ greshka8:
             For i = 1 To Len(h)
                 prgGlobals.recb = prgGlobals.recb + 1
                 prgGlobals.vByte = Mid(h, i, 1)
-                FilePut(nPlt, prgGlobals.vByte, (prgGlobals.recb - 1) * 1 + 1)
+                FilePut(nPlt, prgGlobals.vByte, CLng((prgGlobals.recb - 1) * 1 + 1))
             Next
         End Sub
         Public Function Fnstl(ByRef l As Integer) As String
