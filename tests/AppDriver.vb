@@ -59,6 +59,7 @@ Friend Module AppDriver
                                             If main Is Nothing OrElse TypeOf main.ActiveMdiChild IsNot frmCyrazo Then Exit Sub
                                             driver.Stop()
                                             Try
+                                                Settle(CType(main.ActiveMdiChild, frmCyrazo).cCyrazo1)
                                                 Closed.Clear()
                                                 body(main, main.ActiveMdiChild)
                                             Catch e As Exception
@@ -94,6 +95,13 @@ Friend Module AppDriver
         Next
         Return Nothing
     End Function
+
+    ' Lets the engine's timer report the repaints the drawing has pending (cCyrazo.SetEvents), as
+    ' it has before a user types: one reported after a command begins ends that command.
+    Public Sub Settle(ByVal c As Cyrazo.cCyrazo)
+        Dim d As Cyrazo.cCyrazoDim = GetType(Cyrazo.cCyrazo).GetField("oDimC", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(c)
+        Pump(2000, Function() Not d.fDrawingRepainted)
+    End Sub
 
     ' Answers a file dialog with the file's path, as a user types it and presses Open or Save;
     ' False for any other window.

@@ -3,12 +3,10 @@
 ' block made with Block and inserted again.
 <Collection("Engine globals")>
 Public Class ChangeCommandTests
-    ' Draws a line from 0,0 to 20,10 as typed at the command line; its handle. The engine's timer
-    ' first reports the repaints still pending (cCyrazo.SetEvents), as it has before a user types:
-    ' one reported after LINE ends the line mode LINE began.
+    ' Draws a line from 0,0 to 20,10 as typed at the command line, once the repaints still pending
+    ' are reported (Settle); its handle.
     Private Shared Function TypedLine(ByVal main As MDIFormMain, ByVal c As Cyrazo.cCyrazo) As Integer
-        Dim d As Cyrazo.cCyrazoDim = GetType(Cyrazo.cCyrazo).GetField("oDimC", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(c)
-        Pump(2000, Function() Not d.fDrawingRepainted)
+        Settle(c)
         TypeLine(main, "LINE")
         TypeLine(main, "0,0")
         TypeLine(main, "20,10")

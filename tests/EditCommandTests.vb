@@ -10,12 +10,8 @@ Public Class EditCommandTests
                                                                                                      End Function).ToList()
     End Function
 
-    ' Draws the line from a to b and leaves line mode for select mode. The engine's timer first
-    ' reports the repaints the start left (cCyrazo.SetEvents), as it has before a user types: one
-    ' reported after SELECTADD ends the line mode SELECTADD began.
+    ' Draws the line from a to b and leaves line mode for select mode.
     Private Shared Sub DrawLine(ByVal main As MDIFormMain, ByVal a As String, ByVal b As String)
-        Dim d As Cyrazo.cCyrazoDim = GetType(Cyrazo.cCyrazo).GetField("oDimC", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(CType(main.ActiveMdiChild, frmCyrazo).cCyrazo1)
-        Pump(2000, Function() Not d.fDrawingRepainted)
         TypeLine(main, "SELECTADD")
         TypeLine(main, a)
         TypeLine(main, b)

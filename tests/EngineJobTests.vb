@@ -34,10 +34,6 @@ Public Class EngineJobTests
                    Dim count As Func(Of Integer) = Function() Items(CType(main.ActiveMdiChild, frmCyrazo).cCyrazo1).Count
                    ' The pointer rests on the drawing, as when the user types there.
                    Cursor.Position = child.cCyrazo1.PointToScreen(New Drawing.Point(child.cCyrazo1.Width \ 2, child.cCyrazo1.Height \ 2))
-                   ' The engine's timer first reports the repaints the start left (cCyrazo.SetEvents),
-                   ' as it has before a user types: one reported after LINE ends the line mode.
-                   Dim d As Cyrazo.cCyrazoDim = GetType(Cyrazo.cCyrazo).GetField("oDimC", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(child.cCyrazo1)
-                   Pump(2000, Function() Not d.fDrawingRepainted)
                    TypeLine(main, "LINE")
                    TypeLine(main, "0,0")
                    TypeLine(main, "100,50")

@@ -69,12 +69,8 @@ Public Class ImportExportTests
         End Using
     End Sub
 
-    ' The line from 0,0 to sEnd typed at the command line, once the engine's timer has reported
-    ' the repaints the start left (cCyrazo.SetEvents), as it has before a user types: one
-    ' reported after LINE would end the line mode LINE began.
+    ' The line from 0,0 to sEnd typed at the command line.
     Private Shared Sub TypedLine(ByVal main As MDIFormMain, ByVal child As frmCyrazo, ByVal sEnd As String)
-        Dim d As Object = GetType(Cyrazo.cCyrazo).GetField("oDimC", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(child.cCyrazo1)
-        Pump(2000, Function() Not d.fDrawingRepainted)
         TypeLine(main, "LINE") : TypeLine(main, "0,0") : TypeLine(main, sEnd) : TypeLine(main, "")
     End Sub
 

@@ -6,11 +6,7 @@ Imports System.Reflection.Emit
 ' each gives it back before the Graphics goes, so no finalizer ends the program.
 <Collection("Engine globals")>
 Public Class LifetimeTests
-    ' The engine's timer first reports the repaints the start left (cCyrazo.SetEvents), as it has
-    ' before a user types: one reported after LINE ends the line mode LINE began.
     Private Shared Sub DrawLine(ByVal main As MDIFormMain)
-        Dim d As Cyrazo.cCyrazoDim = GetType(Cyrazo.cCyrazo).GetField("oDimC", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(CType(main.ActiveMdiChild, frmCyrazo).cCyrazo1)
-        Pump(2000, Function() Not d.fDrawingRepainted)
         For Each sLine As String In {"LINE", "0,0", "20,10", ""}
             TypeLine(main, sLine)
         Next

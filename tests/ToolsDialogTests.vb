@@ -94,13 +94,6 @@ Public Class ToolsDialogTests
         Assert.Equal({"MessageBoxForm"}, Closed.ToArray())
     End Sub
 
-    ' Waits until the engine's timer has reported the repaints the start left (cCyrazo.SetEvents),
-    ' as it has before a user types: one reported after a command begins ends that command.
-    Private Shared Sub Settle(ByVal child As frmCyrazo)
-        Dim d As Cyrazo.cCyrazoDim = GetType(Cyrazo.cCyrazo).GetField("oDimC", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(child.cCyrazo1)
-        Pump(2000, Function() Not d.fDrawingRepainted)
-    End Sub
-
     <Fact>
     Public Sub SelectLibraryListsTheFolderAndHandsOnThePickedFileForItsPoint()
         Dim listed As New List(Of String)
@@ -112,7 +105,6 @@ Public Class ToolsDialogTests
                    ' A library folder of the user's with one drawing in the program's XML.
                    Dim sLib As String = g_sOptDir.Replace("\", "/") & "Libraries/Parts"
                    IO.Directory.CreateDirectory(sLib)
-                   Settle(child)
                    TypeLine(main, "LINE")
                    TypeLine(main, "0,0")
                    TypeLine(main, "10,5")
@@ -185,7 +177,6 @@ Public Class ToolsDialogTests
         Dim before, after As Integer
         RunApp(Sub(main, child)
                    before = Items(child.cCyrazo1).Count
-                   Settle(child)
                    TypeLine(main, "TAKE_PHOTO")
                    TypeLine(main, "0,0")
                    TypeLine(main, "20,10")
