@@ -1,6 +1,6 @@
 ' The engine's clipboard and change commands from the program's start: Cut, Copy and Paste
-' Cyrazo, the changes of 3D elevation and height, text and text height, fill, line style, and a
-' block made with Block and inserted again.
+' Cyrazo, the changes of 3D elevation and height, text, text height and font (also from the text
+' panel and Match Properties), fill, line style, and a block made with Block and inserted again.
 <Collection("Engine globals")>
 Public Class ChangeCommandTests
     ' Draws a line from 0,0 to 20,10 as typed at the command line, once the repaints still pending
@@ -57,16 +57,17 @@ Public Class ChangeCommandTests
         Return Not Seen.Add(f)
     End Function
 
-    ' The Set dialog of a change command answered with sValue in its one visible field; the
-    ' value it showed first goes to shown.
+    ' The Set dialog of a change command answered with sValue in its one visible field (Nothing:
+    ' the value it shows) or as the font's number; the value it showed first goes to shown.
     Private Shared Function SetAnswer(ByVal sValue As String, ByVal shown As List(Of String)) As Func(Of Form, Boolean)
         Return Function(f)
                    Dim fs As FrmSet = TryCast(f, FrmSet)
                    If fs Is Nothing Then Return False
                    If Not Ready(f) Then Return True
                    For Each t As TextBox In {fs.TXT_3dElevation, fs.TXT_3dHeight, fs.TXT_fontheight}
-                       If t.Visible Then shown.Add(t.Text) : t.Text = sValue
+                       If t.Visible Then shown.Add(t.Text) : t.Text = If(sValue, t.Text)
                    Next
+                   If fs.CMB_Font.Visible Then shown.Add(fs.CMB_Font.Text) : fs.CMB_Font.SelectedIndex = CInt(sValue) - 1
                    fs.CMD_OK.PerformClick()
                    Return True
                End Function
@@ -91,50 +92,114 @@ Public Class ChangeCommandTests
         Assert.Equal({12.5F, 7.0F}, {elev(1), height(1)})
     End Sub
 
+    ' The drawing saved as sFile with SAVE and opened again in a new window with OPEN, as a user
+    ' does; the opened drawing's control.
+    Private Shared Function SavedAndOpened(ByVal main As MDIFormMain, ByVal sFile As String) As Cyrazo.cCyrazo
+        Answer = Function(f) GiveFile(f, sFile)
+        ClickMenu(main, "SAVE")
+        Pump(20000, Function() IO.File.Exists(sFile))
+        ClickMenu(main, "NEW")
+        TypeLine(main, "OPEN")
+        Dim c As Cyrazo.cCyrazo = CType(main.ActiveMdiChild, frmCyrazo).cCyrazo1
+        Pump(20000, Function() Items(c).Count > 0)
+        IO.File.Delete(sFile)
+        Return c
+    End Function
+
+    ' The text's content, font, place, size (its height over the initial text height) and angle.
+    Private Shared Function TextNow(ByVal c As Cyrazo.cCyrazo, ByVal h As Integer) As String
+        Dim x, y, w, ht, a As Single, n As Integer
+        c.GetTextGeometry(h, x, y, w, ht, a, n)
+        Return String.Format("{0} font {1} at {2:0.###},{3:0.###} size {4:0.###} angle {5:0.###}", c.GetText(h), c.GetTextFontNumber(h), x, y, ht / c.GetCyrazoProperty(Cyrazo.CyrazoProp.TextInitHeight_p), a)
+    End Function
+
+    ' A new drawing file's name in the temporary folder.
+    Private Shared Function TempAvx() As String
+        Return IO.Path.Combine(IO.Path.GetTempPath(), "Text" & Guid.NewGuid().ToString("N").Substring(0, 6) & ".AVX")
+    End Function
+
     <Fact>
-    Public Sub TextContentAndHeightChangeAndItsAngleStays()
-        Dim sType As String = "HelloB2"
+    Public Sub TextContentHeightAndFontChangeAndTheRestStays()
+        Dim sType As String = "HelloB2", sValue As String = Nothing
         Dim shown As New List(Of String)
         Dim texts As New List(Of String)
-        Dim geo As New List(Of Single())
         RunApp(Sub(main, child)
                    Dim c As Cyrazo.cCyrazo = child.cCyrazo1
                    Dim last As Func(Of Integer) = Function() Items(c).Last().Item3
-                   Dim x, y, w, ht, a As Single, n As Integer
-                   Dim measure As Action = Sub()
-                                               c.GetTextGeometry(last(), x, y, w, ht, a, n)
-                                               geo.Add({x, y, ht, a})
-                                               texts.Add(c.GetText(last()))
-                                           End Sub
                    Answer = Function(f)
                                 If TypeOf f Is FrmText Then
                                     CType(f, FrmText).Text_Renamed.Text = sType
                                     CType(f, FrmText).CMD_OK.PerformClick()
                                     Return True
                                 End If
-                                Return SetAnswer("2", shown)(f)
+                                Return SetAnswer(sValue, shown)(f)
                             End Function
                    PreviewFolders(c)
                    ClickMenu(main, "TEXT")
                    TypeLine(main, "10,20")
-                   measure()
-                   c.SelectItems({0, last()})
+                   texts.Add(TextNow(c, last()))
                    sType = "ByeB2"
-                   ClickMenu(main, "CHANGE_TEXT")
-                   measure()
-                   c.SelectItems({0, last()})
-                   ClickMenu(main, "CHANGE_TEXTHEIGHT")
-                   measure()
-                   texts.Add(CStr(Items(c).Count))
+                   ' The last Nothing is OK on the height shown, which keeps it.
+                   For Each job As String() In {({"CHANGE_TEXT", Nothing}), ({"CHANGE_TEXTHEIGHT", "2"}), ({"CHANGE_TEXTHEIGHT", Nothing}), ({"CHANGE_FONT", "3"})}
+                       c.SelectItems({0, last()})
+                       sValue = job(1)
+                       ClickMenu(main, job(0))
+                       texts.Add(TextNow(c, last()))
+                   Next
+                   Dim opened As Cyrazo.cCyrazo = SavedAndOpened(main, TempAvx())
+                   texts.AddRange(Items(opened).Select(Function(x) TextNow(opened, x.Item3)))
                End Sub)
-        Assert.Equal({"HelloB2", "ByeB2", "ByeB2", "1"}, texts.ToArray())
-        ' The Set dialog showed the height the text had, and the text took the new one.
-        Assert.Single(shown)
-        Assert.Equal(geo(0)(2) / 1.6666135F, CSng(Val(shown(0))), 2)
-        Assert.True(geo(0)(2) > 0)
-        Assert.Equal(geo(0), geo(1))
-        Assert.Equal(2 * geo(0)(2), geo(2)(2), 3)
-        Assert.Equal({10.0F, 20.0F, 0.0F}, {geo(2)(0), geo(2)(1), geo(2)(3)})
+        Assert.Equal({"HelloB2 font 1 at 10,20 size 1 angle 0", "ByeB2 font 1 at 10,20 size 1 angle 0",
+                      "ByeB2 font 1 at 10,20 size 2 angle 0", "ByeB2 font 1 at 10,20 size 2 angle 0",
+                      "ByeB2 font 3 at 10,20 size 2 angle 0", "ByeB2 font 3 at 10,20 size 2 angle 0"}, texts.ToArray())
+        ' The Set dialog showed the size the text had, as it takes it, and the font.
+        Assert.Equal({"1", "2", "1"}, shown.Select(Function(v) Trim(Split(v, "(")(0))).ToArray())
+    End Sub
+
+    ' Adds a text of font 2, size 2, turned by 30 degrees at 10,20, and notes how it stands.
+    Private Shared Function TurnedText(ByVal c As Cyrazo.cCyrazo, ByVal texts As List(Of String)) As Integer
+        Dim h As Integer = c.Add_Text("Hello", 10, 20, 0, Nothing, 2, 2, 30, -1, -1, -1, -1, False, False, False, False, -1)
+        texts.Add(TextNow(c, h))
+        Return h
+    End Function
+
+    <Fact>
+    Public Sub TextPanelChangesTheTextAndTheRestStays()
+        Dim texts As New List(Of String)
+        RunApp(Sub(main, child)
+                   Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                   c.SelectItems({0, TurnedText(c, texts)})
+                   Pump(500)
+                   Dim panel As TextProperties = main.TextProperties1
+                   texts.Add(panel.txtFontScale.Text & " " & panel.txtAngle.Text)
+                   panel.txtText.Text = "World"
+                   panel.cmdApply.PerformClick()
+                   Pump(300)
+                   texts.Add(TextNow(c, Items(c).Last().Item3))
+                   Dim opened As Cyrazo.cCyrazo = SavedAndOpened(main, TempAvx())
+                   texts.AddRange(Items(opened).Select(Function(x) TextNow(opened, x.Item3)))
+               End Sub)
+        Assert.Equal({"Hello font 2 at 10,20 size 2 angle 30", "2 30", "World font 2 at 10,20 size 2 angle 30", "World font 2 at 10,20 size 2 angle 30"}, texts.ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub MatchPropertiesGivesATextTheReferenceFontAndSizeOnly()
+        Dim texts As New List(Of String)
+        Dim widths As New List(Of Integer)
+        RunApp(Sub(main, child)
+                   Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                   Dim h As Integer = TurnedText(c, texts)
+                   Dim hRef As Integer = c.Add_Text("Ref", 50, 50, 0, Nothing, 3, 1, 0, -1, -1, -1, -1, False, False, False, False, -1)
+                   ' The reference is picked last.
+                   c.SelectItems({0, h, hRef})
+                   widths.Add(child.Width)
+                   ClickMenu(main, "MATCH_PROPERTIES")
+                   widths.Add(child.Width)
+                   Dim opened As Cyrazo.cCyrazo = SavedAndOpened(main, TempAvx())
+                   texts.AddRange(Items(opened).Select(Function(x) TextNow(opened, x.Item3)))
+               End Sub)
+        Assert.Equal({"Hello font 2 at 10,20 size 2 angle 30", "Ref font 1 at 50,50 size 3 angle 0", "Hello font 1 at 10,20 size 3 angle 30"}, texts.ToArray())
+        Assert.Equal(widths(0), widths(1))
     End Sub
 
     <Fact>

@@ -356,3 +356,39 @@ Public Class StoreTests
         Assert.False(b.ExistStream())
     End Sub
 End Class
+
+<Collection("Engine globals")>
+Public Class CyrazoTextTests
+    ' The text's type, content, angle and the centre of its border.
+    Private Shared Function Placed(ByVal c As cCyrazo, ByVal h As Integer) As String
+        Dim x1, y1, z1, x2, y2, z2, x, y, w, ht, a As Single, n As Integer
+        c.GetBorder({0, h}, x1, y1, z1, x2, y2, z2)
+        c.GetTextGeometry(h, x, y, w, ht, a, n)
+        Return String.Format("{0} {1} angle {2:0.##} centre {3:0.0},{4:0.0}", c.GetCyrazoItemType(h), c.GetText(h), a, (x1 + x2) / 2, (y1 + y2) / 2)
+    End Function
+
+    <Fact>
+    Public Sub AddTextCReturnsTheTextCentredOnThePoint()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "TextC" & Guid.NewGuid().ToString("N").Substring(0, 6) & ".AVX")
+        Dim texts As New List(Of String)
+        Using f As New Form()
+            Dim c As New cCyrazo With {.Size = New System.Drawing.Size(400, 300)}
+            f.Controls.Add(c)
+            f.Show()
+            Assert.True(c.StartCyrazo())
+            texts.Add(Placed(c, c.Add_TextC("Centre", 30, 60, 0)))
+            texts.Add(Placed(c, c.Add_TextC("Turned", 30, 60, 0, Nothing, 2, 1, 90, -1, -1, -1, -1, False, False, False, False, -1)))
+            Assert.True(c.SaveAs(sFile))
+            Dim opened As New cCyrazo
+            f.Controls.Add(opened)
+            Assert.True(opened.StartCyrazo(sFile))
+            Dim h() As Integer = Nothing
+            For i As Integer = 1 To opened.GetAllHandlesArr(h)
+                texts.Add(Placed(opened, h(i)))
+            Next
+        End Using
+        IO.File.Delete(sFile)
+        Assert.Equal({"Text_i Centre angle 0 centre 30.0,60.0", "Text_i Turned angle 90 centre 30.0,60.0"}, texts.Take(2).ToArray())
+        Assert.Equal(texts.Take(2), texts.Skip(2))
+    End Sub
+End Class

@@ -388,7 +388,7 @@ exitpoint:
 
 				'Change TEXT font number
 				nFontNum = cCyrazo1.GetTextFontNumber([handleS](1))
-				cCyrazo1.GetTextGeometry([handleS](1), textpX, textpY, Me.Width, textHeigth, textAngle, nTextAlignD)
+				cCyrazo1.GetTextGeometry([handleS](1), textpX, textpY, 0, textHeigth, textAngle, nTextAlignD)
 				nItemD = ChangeTextFontNumber(hH(1), nFontNum)
 				' Changing the font replaces the item and returns a new handle. hH(1) must be
 				' updated before the later changes, or they would target the deleted item.

@@ -36,7 +36,7 @@ Partial Friend Class frmCyrazo
     Const WM_CAP_FILE_SAVEDIB As Decimal = &H419
     Public Function ChangeTextFontNumber(ByVal Handle_Renamed As Integer, ByVal iFont As Short) As Integer
         Dim bSuccess As Integer
-        Dim pX, pY, pZ As Single
+        Dim pX, pY, pZ, pWidth As Single
         Dim aFontName As String
         Dim Obj(1) As Integer
         Dim ObjType(1) As Cyrazo.CyrazoItemType
@@ -64,15 +64,14 @@ Partial Friend Class frmCyrazo
         oNames = oPropValues(1)
         cCyrazo1.GetAttributes(Obj, ObjType, ObjLayer, ObjLType, ObjInherit, ObjColor, ObjNx, ObjNy)
         Text = cCyrazo1.GetTextAttributes(Handle_Renamed, aFontName, bBold, bItalic, bFixed, pAlign, CodePage)
-        cCyrazo1.GetTextGeometry(Handle_Renamed, pX, pY, pZ, pAngle, pHeight, NumObj)
+        cCyrazo1.GetTextGeometry(Handle_Renamed, pX, pY, pWidth, pHeight, pAngle, NumObj)
         If (NumObj > 1) Then
             ' Multi-line text holds bare carriage returns between lines; they become CR/LF before
             ' the text is added again.
             modFunctions.Replacement(Text, LibMath.Chr(13), vbCrLf)
         End If
-        ' The height is divided by the current zoom factor before re-adding, e.g. height 10 read
-        ' at zoom 2 is passed as 5.
-        pHeight = pHeight / cCyrazo1.GetCyrazoProperty(Cyrazo.CyrazoProp.ZOOMFACTOR)
+        ' The drawn height becomes the text's size, the scale Add_Text takes.
+        pHeight = pHeight / cCyrazo1.GetCyrazoProperty(Cyrazo.CyrazoProp.avAutoCadFontHScale)
 
         ' we now add it
         Dim bIsRecorderOn As Boolean = cCyrazo1.UndoRecorderOn

@@ -464,7 +464,7 @@ Partial Public Class cCyrazo
     Public Function Add_TextC(ByRef sText As String, ByRef xTextCenter As Single, ByRef yTextCenter As Single, ByRef zTextCenter As Single) As Integer
 
         Dim vItemProperties As Object = Nothing
-        Dim TextScale As Single = 0
+        Dim TextScale As Single = 1
         Dim iFontNumber As Short = 1, Angle As Single = 0
         Dim iClr As Short = -1
         Dim iWidth As Short = -1
@@ -500,10 +500,12 @@ Partial Public Class cCyrazo
         x = xTextCenter - xSize / 2
         y = yTextCenter - ySize / 2
 
-        ' The text is added unrotated and then turned about its center by Angle, so the
-        ' rotation pivots on the center rather than the insertion corner.
-        myavhandles(1) = Add_Text(sText, x, y, zTextCenter, vItemProperties, TextScale, iFontNumber, 0, iClr, iWidth, iStyle, iLayer, fBold, fItalic, fUnderline, fStrikeOut, lCharSet)
-        RotateItems(myavhandles, xTextCenter, yTextCenter, Angle)
+        ' The corner is turned about the center by Angle and the text added turned by Angle
+        ' about it, so the rotation pivots on the center and the text keeps its handle.
+        Dim mRot(3, 3) As Single
+        Call oMathC.Rot2dMat(Angle, xTextCenter, yTextCenter, 0, mRot)
+        Call oMathC.Transform2xy(x, y, mRot)
+        myavhandles(1) = Add_Text(sText, x, y, zTextCenter, vItemProperties, TextScale, iFontNumber, Angle, iClr, iWidth, iStyle, iLayer, fBold, fItalic, fUnderline, fStrikeOut, lCharSet)
 
         Add_TextC = myavhandles(1)
 

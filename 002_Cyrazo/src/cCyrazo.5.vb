@@ -42,8 +42,8 @@ Partial Public Class cCyrazo
         ' exceptions are the font cases, FillType, OLEDropMode and CancelArray.
         Select Case iProp
             Case CyrazoProp.avAutoCadFontHScale
-                ' A text's drawn height over the height the user gives it (as frmText divides).
-                GetCyrazoProperty = 1.6666135!
+                ' A text's drawn height over its size, the scale Add_Text takes.
+                GetCyrazoProperty = oPropC.TextInitHeight
             Case CyrazoProp.SaveOnExit_p
                 GetCyrazoProperty = oPropC.SaveOnExit
             Case CyrazoProp.SelectContinuousOn_p
