@@ -168,9 +168,11 @@ Public Class ChangeCommandTests
         Dim texts As New List(Of String)
         RunApp(Sub(main, child)
                    Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                   ' Set as an earlier program in this test host closed; it keeps the panel shut.
+                   fProgramIsTerminating = False
                    c.SelectItems({0, TurnedText(c, texts)})
-                   Pump(500)
                    Dim panel As TextProperties = main.TextProperties1
+                   Pump(10000, Function() panel.txtText.Text = "Hello")
                    texts.Add(panel.txtFontScale.Text & " " & panel.txtAngle.Text)
                    panel.txtText.Text = "World"
                    panel.cmdApply.PerformClick()
