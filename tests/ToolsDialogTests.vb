@@ -12,11 +12,13 @@ Public Class ToolsDialogTests
     Public Sub ProgramOptionsKeepChangedValuesAfterOkAndANewStart()
         Dim saveDir As String = NewFolder()
         Dim reopened As Boolean
-        Dim timerMinutes As Integer, sIni As String = Nothing
+        Dim timerMinutes, timerPeriod As Integer, sIni As String = Nothing
         Dim kept As New List(Of String)
         RunApp(Sub(main, child)
                    ClickMenu(main, "PROGRAM_OPTIONS")
                    timerMinutes = child.m_TimerMinutes
+                   ' Timer1_Tick counts its ticks up to m_TimerMinutes.
+                   timerPeriod = child.Timer1.Interval * child.m_TimerMinutes
                    sIni = IO.File.ReadAllText(g_sCyrazoOptionsFile)
                    ' What a new start reads: the user's settings (MDIFormMain_Load), then the
                    ' options XML when the dialog loads.
@@ -42,8 +44,9 @@ Public Class ToolsDialogTests
                End Function)
         Assert.Equal({"7", NormalizePath(saveDir), ".5", "False"}, kept.ToArray())
         Assert.Contains("SaveTime=7", sIni)
-        ' The open drawing saves at the new interval.
+        ' The open drawing saves at the new interval: 7 minutes.
         Assert.Equal(7, timerMinutes)
+        Assert.Equal(7 * 60000, timerPeriod)
         IO.Directory.Delete(saveDir, True)
     End Sub
 

@@ -12,7 +12,7 @@ Partial Friend Class frmCyrazo
 	Private Sub frmCyrazo_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 		ChangeControlsFont(Me)
 
-		Timer1.Interval = 30000 '30 sec
+		Timer1.Interval = 60000 '1 min
 
 		g_FormCyrazoCnt = g_FormCyrazoCnt + 1
 		

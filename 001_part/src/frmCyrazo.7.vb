@@ -203,8 +203,8 @@ Partial Friend Class frmCyrazo
 
         If g_StopToLoadOtherForm Then Exit Sub
 
-        ' Counts ticks, one per minute going by the field names; the save fires on exact equality,
-        ' so a period of zero or less never triggers it.
+        ' Counts ticks, one a minute; the save fires on exact equality, so a period of zero or less
+        ' never triggers it.
         m_TimerCntMinutes = m_TimerCntMinutes + 1
 
         If m_TimerCntMinutes = m_TimerMinutes Then
