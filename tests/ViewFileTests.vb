@@ -66,6 +66,8 @@ Public Class ViewFileTests
                        Closed.Add("file dialog")
                        Return True
                    End Function)
+            ' The first EXTENDS shows the whole drawing, 0,0 to 40,20.
+            Assert.True(extView(0) <= 0 AndAlso extView(1) <= 0 AndAlso extView(2) >= 40 AndAlso extView(3) >= 20, "EXTENDS showed " & String.Join(", ", extView))
             ' The rulers took the view of EXTENDS, then the narrower one of Zoom In.
             Assert.NotEqual(0.0F, extRuler(2) - extRuler(0))
             Assert.Equal(New Single() {extView(0), extView(1), extView(2), extView(3)}, extRuler.Take(4).ToArray())

@@ -228,7 +228,7 @@ Partial Friend Class cModSxd
             Case CyrazoCommand.All_c
                 CyrazoAction_Zoom(wdminx, wdminy, wdmaxx, wdmaxy)
             Case CyrazoCommand.CyrazoZoomExtents
-                CalcBoundsDrawing()
+                FindSxdMaxMinXYZ()
                 If dmaxx > dminx And dmaxy > dminy Then CyrazoAction_Zoom(dminx, dminy, dmaxx, dmaxy)
             Case CyrazoCommand.ZoomPrevious_c, CyrazoCommand.Previous_c
                 If zoompoint > 1 Then
