@@ -51,6 +51,45 @@ Public Class ToolsDialogTests
     End Sub
 
     <Fact>
+    Public Sub ProgramOptionsPenTabShowsThePenWhenItIsChosen()
+        Dim shown(), pen() As Integer
+        RunApp(Sub(main, child) ClickMenu(main, "PROGRAM_OPTIONS"),
+               Function(f)
+                   Dim o As FrmGeneralOptions = TryCast(f, FrmGeneralOptions)
+                   If o Is Nothing Then Return False
+                   ' The Pen tab chosen from the keyboard or by code, not by a click on its tab.
+                   o.TabControl1.SelectedTab = o.TabPage3
+                   shown = {o.CMB_Layers.SelectedIndex, o.LineStylesCombo.SelectedIndex, o.PointStylesCombo.SelectedIndex, o.CMB_Width.SelectedIndex + 1, o.CMB_Font.SelectedIndex + 1}
+                   pen = {o.cCyrazo1.PenLayer, o.cCyrazo1.PenLineStyle, o.cCyrazo1.PenPointStyle, o.cCyrazo1.PenWidth, o.cCyrazo1.PenFontNumber}
+                   o.Close()
+                   Return True
+               End Function)
+        Assert.Equal(pen, shown)
+    End Sub
+
+    <Fact>
+    Public Sub FindByObjectTypeSelectsOnlyItemsOfThatType()
+        Dim hPoint As Integer, selected() As Integer = Nothing
+        Dim finds As Integer
+        RunApp(Sub(main, child)
+                   child.cCyrazo1.Add_Line(0, 0, 0, 10, 10, 0)
+                   hPoint = child.cCyrazo1.Add_Point(5, 5, 0)
+                   ClickMenu(main, "FIND")
+                   child.cCyrazo1.GetSelectedHandlesArr(selected)
+               End Sub,
+               Function(f)
+                   Dim o As FRMFind = TryCast(f, FRMFind)
+                   If o Is Nothing Then Return False
+                   finds += 1
+                   ' Object = Point; a Find that selects nothing leaves the dialog open.
+                   If finds = 1 Then o.CMB_Objects.SelectedIndex = 1 : o.CMD_Find.PerformClick() Else o.Close()
+                   Return True
+               End Function)
+        Assert.Equal(1, finds)
+        Assert.Equal({hPoint}, selected.Skip(1).ToArray())
+    End Sub
+
+    <Fact>
     Public Sub FontListChecksTheFontsOfTheDrawingsList()
         ' An installed family that the list of families names once.
         Dim family As String = Drawing.FontFamily.Families.GroupBy(Function(ff) ff.Name).First(Function(g) g.Count() = 1 AndAlso Not g.Key.StartsWith("@")).Key

@@ -52,11 +52,11 @@ Partial Friend Class FrmGeneralOptions
 		
 	End Sub
 	
-	Private Sub TabControl1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TabControl1.Click
+	Private Sub TabControl1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TabControl1.SelectedIndexChanged
 		Dim I As Integer
 		
 		With TabControl1
-			'Check, what tab is visible under clicking
+			'Check, what tab is visible
 			For I = 0 To .TabCount - 1
 				' The first visible page decides which tab gets filled. Its Tag must match one of
 				' these strings, or nothing is filled.
