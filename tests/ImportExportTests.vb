@@ -69,6 +69,17 @@ Public Class ImportExportTests
         End Using
     End Sub
 
+    ' A 6 x 4 PCX, run-length coded: one plane with its 256-colour palette at the end, or three
+    ' (24-bit), each row one run of a plane's value.
+    Private Shared Sub WritePcx(ByVal sFile As String, ByVal nPlanes As Integer)
+        Using o As New IO.BinaryWriter(IO.File.Create(sFile))
+            o.Write(New Byte() {10, 5, 1, 8}) : o.Write(0S) : o.Write(0S) : o.Write(5S) : o.Write(3S) : o.Write(72S) : o.Write(72S)
+            o.Write(New Byte(48) {}) : o.Write(CByte(nPlanes)) : o.Write(6S) : o.Write(1S) : o.Write(New Byte(57) {})
+            For i As Integer = 1 To 4 * nPlanes : o.Write(New Byte() {&HC6, CByte(i * 20)}) : Next
+            If nPlanes = 1 Then o.Write(CByte(12)) : o.Write(Enumerable.Range(0, 768).Select(Function(k) CByte(k Mod 256)).ToArray())
+        End Using
+    End Sub
+
     ' The line from 0,0 to sEnd typed at the command line.
     Private Shared Sub TypedLine(ByVal main As MDIFormMain, ByVal child As frmCyrazo, ByVal sEnd As String)
         TypeLine(main, "LINE") : TypeLine(main, "0,0") : TypeLine(main, sEnd) : TypeLine(main, "")
@@ -90,6 +101,8 @@ Public Class ImportExportTests
         End Using
         WriteShp(IO.Path.Combine(Dir, "in"))
         WriteWmf(IO.Path.Combine(Dir, "in.WMF"))
+        WritePcx(IO.Path.Combine(Dir, "in.PCX"), 1)
+        WritePcx(IO.Path.Combine(Dir, "in.24.PCX"), 3)
         IO.File.WriteAllBytes(IO.Path.Combine(Dir, "in.AVI"), Text.Encoding.ASCII.GetBytes("RIFF" & ChrW(4) & ChrW(0) & ChrW(0) & ChrW(0) & "AVI "))
     End Sub
 
@@ -101,7 +114,7 @@ Public Class ImportExportTests
         WriteInputs()
         Dim added As New Dictionary(Of String, Integer)
         RunApp(Sub(main, child)
-                   For Each sFile As String In {"in.DXF", "in.SVG", "in.shp", "in.PLT", "in.TXT", "in.BMP", "in.WMF", "in.AVI"}
+                   For Each sFile As String In {"in.DXF", "in.SVG", "in.shp", "in.PLT", "in.TXT", "in.BMP", "in.WMF", "in.AVI", "in.PCX", "in.24.PCX"}
                        Dim n0 As Integer = Items(child.cCyrazo1).Count
                        Menu(main, "IMPORT", IO.Path.Combine(Dir, sFile))
                        added(sFile) = Items(child.cCyrazo1).Count - n0
@@ -116,15 +129,16 @@ Public Class ImportExportTests
                    added("all.AVX") = Items(CType(main.ActiveMdiChild, frmCyrazo).cCyrazo1).Count - added("all.XML")
                End Sub)
         ' A line and a circle, a line and a rectangle, one polyline, the plot's two strokes, one text,
-        ' the picture, the metafile, the video.
-        Assert.Equal("in.DXF 2 in.SVG 2 in.shp 1 in.PLT 2 in.TXT 1 in.BMP 1 in.WMF 1 in.AVI 1", String.Join(" ", From k In added.Keys Where k.StartsWith("in.") Select k & " " & added(k)))
+        ' the picture, the metafile, the video, the two PCX pictures.
+        Assert.Equal("in.DXF 2 in.SVG 2 in.shp 1 in.PLT 2 in.TXT 1 in.BMP 1 in.WMF 1 in.AVI 1 in.PCX 1 in.24.PCX 1", String.Join(" ", From k In added.Keys Where k.StartsWith("in.") Select k & " " & added(k)))
         Assert.Equal(added("all"), added("all.XML"))
         Assert.Equal(1, added("all.AVX"))
     End Sub
 
     ' File > Export of a line to each format the dialog offers: XML, the plot and the PIC hold its
     ' coordinates, the metafile, the pictures (at the export size), the PDF and the RTF are
-    ' written; DXF and SVG are refused in demo mode.
+    ' written; DXF and SVG are refused in demo mode. The plot, imported into a new drawing, is a
+    ' line of the same size.
     <Fact>
     Public Sub ExportOfALineWritesEachFormat()
         WriteInputs()
@@ -137,13 +151,17 @@ Public Class ImportExportTests
                        If Closed.Count > 0 Then notes.Add(sExt & " " & Closed(0))
                    Next
                    notes.Add("items " & Items(child.cCyrazo1).Count)
+                   ClickMenu(main, "NEW")
+                   Menu(main, "IMPORT", IO.Path.Combine(Dir, "out.PLT"))
+                   Dim p() As Single = Items(CType(main.ActiveMdiChild, frmCyrazo).cCyrazo1).Single().Item2
+                   notes.Add("plot " & (p(4) - p(1)) & "x" & (p(5) - p(2)))
                End Sub)
         Dim xml As New Xml.XmlDocument()
         xml.Load(IO.Path.Combine(Dir, "out.XML"))
         Assert.Contains("20", xml.InnerXml)
-        ' The plot draws the line from its start to its end (in the plotter's units), and the
-        ' drawing keeps it.
-        Assert.Contains("PA0,0;PD;PA8000,4000;", IO.File.ReadAllText(IO.Path.Combine(Dir, "out.PLT")))
+        ' The plot draws the line from its start to its end in the plotter's units (0.025 mm, a
+        ' millimetre a drawing unit), on a page of the drawing's size, and the drawing keeps it.
+        Assert.Contains("IP 0, 0, 800, 400;SP1;PA0,0;PD;PA800,400;", IO.File.ReadAllText(IO.Path.Combine(Dir, "out.PLT")).Replace(vbCrLf, ""))
         ' The PIC after its header: the line as one segment (a start at the margin, an end twice as
         ' far right as up), then the end byte.
         Assert.Equal("A0-00-4C-00-4C-A2-0C-33-06-40-60", BitConverter.ToString(IO.File.ReadAllBytes(IO.Path.Combine(Dir, "out.PIC")), 18))
@@ -158,8 +176,8 @@ Public Class ImportExportTests
         Assert.Contains("{\pict\wmetafile8", IO.File.ReadAllText(IO.Path.Combine(Dir, "out.RTF")))
         Assert.False(IO.File.Exists(IO.Path.Combine(Dir, "out.DXF")))
         Assert.False(IO.File.Exists(IO.Path.Combine(Dir, "out.SVG")))
-        Assert.Equal({"DXF", "SVG", "items"}, notes.Select(Function(sNote) sNote.Split(" "c)(0)).ToArray())
-        Assert.Equal("items 1", notes.Last())
+        Assert.Equal({"DXF", "SVG", "items", "plot"}, notes.Select(Function(sNote) sNote.Split(" "c)(0)).ToArray())
+        Assert.Equal({"items 1", "plot 20x10"}, notes.Skip(2).ToArray())
     End Sub
 
     ' File > Print Preview of a long line: page setup to landscape changes the page, the scale box

@@ -73,9 +73,8 @@ Partial Friend Class frmCyrazo
         cCyrazo1.GetBoundsDrawing(sngMinX, sngMinY, sngMaxX, sngMaxPY, sngMaxY, sngMinPY)
         cCyrazo1.AutoRedraw = False
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
-        ' Success here is only the value -1, which is True in VB. Any other non-zero result counts
-        ' as failure, unlike the plain If tests on Add_SHP or Add_RTF.
-        If cCyrazo1.Add_PCX(sPCXFile, sngMinX, sngMinY) = -1 Then
+        ' Add_PCX returns the new picture's handle, 0 when nothing was added.
+        If cCyrazo1.Add_PCX(sPCXFile, sngMinX, sngMinY) <> 0 Then
             ImportPCX = True
             Call CyrazoCommand(Cyrazo.CyrazoCommand.CyrazoZoomExtents)
         End If
@@ -140,10 +139,10 @@ Partial Friend Class frmCyrazo
         cCyrazo1.AutoRedraw = False
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
         Dim values As String()
-        ' Same -1 success rule as Add_PCX. The file is added with the control's current
+        ' Add_TextFile returns the new text's handle. The file is added with the control's current
         ' PenFontScale and PenFontNumber, so the result follows whatever pen font settings are
         ' active when this runs.
-        If cCyrazo1.Add_TextFile(sTXTFile, sngMinX, sngMinY, sngMaxX, cCyrazo1.PenFontScale, cCyrazo1.PenFontNumber, 0, values, 0, 0, 1, -1) = -1 Then
+        If cCyrazo1.Add_TextFile(sTXTFile, sngMinX, sngMinY, sngMaxX, cCyrazo1.PenFontScale, cCyrazo1.PenFontNumber, 0, values, 0, 0, 1, -1) <> 0 Then
             ImportTXT = True
             Call CyrazoCommand(Cyrazo.CyrazoCommand.CyrazoZoomExtents)
         End If
@@ -160,8 +159,8 @@ Partial Friend Class frmCyrazo
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
         Dim values As String()
         ' Add_AVI gets the fixed numbers 5, 5, 15, 15 instead of the bounds fetched above, so its
-        ' arguments do not depend on the existing drawing. Success is only -1.
-        If cCyrazo1.Add_AVI(sAVIFile, 5, 5, 15, 15, 0, values, 0) = -1 Then
+        ' arguments do not depend on the existing drawing. It returns the new item's handle.
+        If cCyrazo1.Add_AVI(sAVIFile, 5, 5, 15, 15, 0, values, 0) <> 0 Then
             ImportAVI = True
             Call CyrazoCommand(Cyrazo.CyrazoCommand.CyrazoZoomExtents)
         End If

@@ -94,8 +94,8 @@ Partial Friend Class frmCyrazo
 
 			hImage = cCyrazo1.Add_PCX(sPCXFile, X, y)
 
-			' Only a return of -1 from Add_PCX counts as success here.
-			If (hImage = -1) Then
+			' Add_PCX returns the new picture's handle, 0 when nothing was added.
+			If (hImage <> 0) Then
 				ImportPCXAtPoint = True
 				CyrazoCommand(Cyrazo.CyrazoCommand.avito)
 			End If
@@ -112,9 +112,8 @@ Partial Friend Class frmCyrazo
 			cCyrazo1.AutoRedraw = False
 			Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
 			Dim aBorder() As String
-			' The initial extent is 10 units from the drop point. Only a return of -1 counts as
-			' success.
-			If (cCyrazo1.Add_AVI(sAVIFile, X, y, X + 10, y + 10, 0, aBorder, 0) = -1) Then
+			' The initial extent is 10 units from the drop point. It returns the new item's handle.
+			If (cCyrazo1.Add_AVI(sAVIFile, X, y, X + 10, y + 10, 0, aBorder, 0) <> 0) Then
 				ImportAVIAtPoint = True
 				CyrazoCommand(Cyrazo.CyrazoCommand.avito)
 			End If

@@ -464,8 +464,8 @@ L0:
         cCyrazo1.GetBoundsDrawing(x1, y1, LayerIndex, x2, y2, ItemIndex)
         cCyrazo1.AutoRedraw = False
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
-        ' Success is tested as -1, the value of True.
-        If cCyrazo1.Add_PCX(sPCXFile, x1, y1) = -1 Then
+        ' Add_PCX returns the new picture's handle, 0 when nothing was added.
+        If cCyrazo1.Add_PCX(sPCXFile, x1, y1) <> 0 Then
             ImportPCX = True
             cCyrazo1.Command = CType(50, Cyrazo.CyrazoCommand)
         End If
@@ -481,8 +481,8 @@ L0:
         cCyrazo1.AutoRedraw = False
         System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
         ' The clip goes into the fixed box (5,5)-(15,15). The bounds read above are not used.
-        ' Success is tested as -1, the value of True.
-        If cCyrazo1.Add_AVI(sAVIFile, 5.0!, 5.0!, 15.0!, 15.0!, 0, Layers, 0) = -1 Then
+        ' Add_AVI returns the new item's handle, 0 when nothing was added.
+        If cCyrazo1.Add_AVI(sAVIFile, 5.0!, 5.0!, 15.0!, 15.0!, 0, Layers, 0) <> 0 Then
             ImportAVI = True
             cCyrazo1.Command = CType(50, Cyrazo.CyrazoCommand)
         End If

@@ -1279,7 +1279,7 @@ End Sub
                     'Erase the temp picture because new file will be drawn
                     EraseZoomFiles()
 
-                    arrsFiles(1) = LibGen.GetTempFile("~gv")
+                    arrsFiles(1) = LibGen.GetTempFile("~gv").Replace("\"c, IO.Path.DirectorySeparatorChar)
                     ' The temporary name is reserved and then its file deleted, so the path is
                     ' free for the converted bitmap.
                     LibFileIO.DeleteFile(arrsFiles(1))

@@ -138,24 +138,24 @@ Partial Friend Class cCyrazoNav
             sDataDir = prgGlobals.oDim(avIndex).sDataDir
             sLibDir = prgGlobals.oDim(avIndex).sLibDir
             sComDir = prgGlobals.oDim(avIndex).sComDir
-            sBlkFile = sLibDir & sBlockName & ".blk"
+            sBlkFile = sLibDir & UCase(sBlockName) & ".BLK"
             ' A cached copy of an existing block is removed before its file is deleted, so
             ' re-export does not pick up stale data. The id is only looked up while the file still
             ' exists.
             If IsFile(sBlkFile) Then
-                sId = prgSxd4.sBlockId(sLibDir & sBlockName & ".blk")
+                sId = prgSxd4.sBlockId(sLibDir & UCase(sBlockName) & ".BLK")
                 If prgGlobals.oMemBLK(avIndex).ExistData(sId, i) Then prgGlobals.oMemBLK(avIndex).DeleteData(sId)
             End If
-            sBlkFile = sLibDir & sBlockName & ".blk"
+            sBlkFile = sLibDir & UCase(sBlockName) & ".BLK"
             DeleteFile(sBlkFile)
             ' Str gives the insertion point as text, and a positive number gets a leading space.
             mData = VB6.CopyArray(New String() {Nothing, sBlockName, Str(xIns), Str(yIns)})
             DoCyrazoAction(lHandles, mData, CyrazoCommand.Block_c, False, RetHandles, mKey, 0)
             ' Clears the selection or action left by the block command.
             Call SmallCancel()
-            ' Success is judged only by the .blk file existing afterwards; otherwise 0 is
+            ' Success is judged only by the .BLK file existing afterwards; otherwise 0 is
             ' returned.
-            sBlkFile = sLibDir & sBlockName & ".blk"
+            sBlkFile = sLibDir & UCase(sBlockName) & ".BLK"
             If IsFile(sBlkFile) Then CreateBlock = prgGlobals.oHandle(avIndex).Handle
         End If
 

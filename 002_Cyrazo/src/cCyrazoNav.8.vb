@@ -248,10 +248,13 @@ Partial Friend Class cCyrazoNav
                 sPrintPaperX_MM = oProp(avIndex).PrintPaperX_MM
                 sPrintPaperY_MM = oProp(avIndex).PrintPaperY_MM
                 sPrintPaperMarginXY_MM = oProp(avIndex).PrintPaperMarginXY_MM
-                ' The paper size is set to the bounds extent with no margin, and X and Y are
+                ' The paper size is set to the bounds extent with no margin, at one millimetre a
+                ' drawing unit (the plotter units a PLT import reads back), and X and Y are
                 ' swapped in landscape. For example, bounds 0..210 by 0..297 give paper 210 x 297
                 ' in portrait and 297 x 210 in landscape. The saved values are put back after the
                 ' command.
+                Dim sPrintUnit_MM As Single = oProp(avIndex).PrintUnit_MM
+                oProp(avIndex).PrintUnit_MM = 1
                 oProp(avIndex).PrintPaperMarginXY_MM = 0
                 If Not oProp(avIndex).PrintLandScapeOn Then
                     If Math.Abs(xMax1 - xMin1) > 0 Then
@@ -275,6 +278,7 @@ Partial Friend Class cCyrazoNav
                 oProp(avIndex).PrintPaperX_MM = sPrintPaperX_MM
                 oProp(avIndex).PrintPaperY_MM = sPrintPaperY_MM
                 oProp(avIndex).PrintPaperMarginXY_MM = sPrintPaperMarginXY_MM
+                oProp(avIndex).PrintUnit_MM = sPrintUnit_MM
             Case "PIC"
                 oDim(avIndex).OldVectors = True
                 oModLb1(avIndex).SetPrintProperties()

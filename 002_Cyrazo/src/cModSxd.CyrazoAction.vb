@@ -579,6 +579,9 @@ Partial Friend Class cModSxd
         Dim t2(3, 3) As Single
         oDirect(avIndex).Get_AvxInData(sAvxFile, sBlockName, X, Y, z, sScale, sAngle, sProperties)
         If Len(sBlockName) = 0 Then sBlockName = LibFileIO.sTrimFileName(sAvxFile)
+        ' A block name holds at most 8 characters (NearInsertBLOCK pads it to 8): a longer one
+        ' inserts nothing.
+        If Len(sBlockName) > 8 Then Exit Sub
         sBlkFile = sAvxFile
         BlockLib = 2
         ' A block named without a file is the one in the library folder (DirsSet), as
@@ -723,6 +726,7 @@ Partial Friend Class cModSxd
         ShowObjects(0)
         eraseon = 0
         EraseSelStr()
+        LibMath.MATidn(t2)
         InsertBlock(newblk, sName, xBase, yBase, 0, iTrns, t2, sProperties)
         oDim(avIndex).IsChanged = True
         CyrazoAction_Redraw()

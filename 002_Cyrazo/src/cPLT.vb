@@ -271,8 +271,8 @@ LABEL008:
 NextPltChar:
         End While
 
-        ' Only this path returns True. Every other jump to ExitSKIPGARB_RET leaves the result
-        ' False.
+        ' This path and the end of the file met inside a command's numbers return True. Every
+        ' other jump to ExitSKIPGARB_RET leaves the result False.
         ImportPLTFile = True
         GoTo ExitSKIPGARB_RET
 
@@ -309,6 +309,7 @@ getxy_Sub:
             GoTo NextData
         End If
         If lEndOfFile Then
+            ImportPLTFile = True
             GoTo ExitSKIPGARB_RET
         End If
 

@@ -162,8 +162,7 @@ EH:
     End Function
 
     ''' <summary>
-    ''' Same rules as SVGValX, using m_Dy and m_HeightCM. The one difference is that px here is
-    ''' multiplied only by Scale, without the 0.028 factor SVGValX applies.
+    ''' Same rules as SVGValX, using m_Dy and m_HeightCM.
     ''' </summary>
     Public Function SVGValY(ByVal sStr As String) As Double
         Dim sUnit As String
@@ -191,7 +190,7 @@ EH:
                         SVGValY = CSng(m_FontSize) * CDbl(Val(sStr))
                         Exit Function
                     End If
-                Case "px" : SVGValY = CDbl(Val(sStr)) * Scale : Exit Function
+                Case "px" : SVGValY = CDbl(Val(sStr)) * 0.028 * Scale : Exit Function
                 Case "pt" : SVGValY = CDbl(Val(sStr)) * 0.035277777777777776 * Scale : Exit Function
                 Case "pc" : SVGValY = CDbl(Val(sStr)) * 0.42333333333333334 * Scale : Exit Function
                 Case "cm" : SVGValY = CDbl(Val(sStr)) * Scale : Exit Function
