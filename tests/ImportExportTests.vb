@@ -135,6 +135,26 @@ Public Class ImportExportTests
         Assert.Equal(1, added("all.AVX"))
     End Sub
 
+    ' File > Import of a video, a PCX picture or a text, each in a new drawing, reports the item it
+    ' added: the view is zoomed in to it.
+    <Fact>
+    Public Sub ImportOfAVideoPictureOrTextZoomsToIt()
+        WriteInputs()
+        Dim seen As New List(Of String)
+        RunApp(Sub(main, child)
+                   For Each sFile As String In {"in.AVI", "in.PCX", "in.TXT"}
+                       ClickMenu(main, "NEW")
+                       Dim c As Cyrazo.cCyrazo = CType(main.ActiveMdiChild, frmCyrazo).cCyrazo1
+                       Dim v(3), w(3) As Single
+                       c.GetBoundsZoom(v(0), v(1), v(2), v(3))
+                       Menu(main, "IMPORT", IO.Path.Combine(Dir, sFile))
+                       c.GetBoundsZoom(w(0), w(1), w(2), w(3))
+                       seen.Add(sFile & " " & Items(c).Count & " " & (w(2) - w(0) < (v(2) - v(0)) / 2))
+                   Next
+               End Sub)
+        Assert.Equal({"in.AVI 1 True", "in.PCX 1 True", "in.TXT 1 True"}, seen.ToArray())
+    End Sub
+
     ' File > Export of a line to each format the dialog offers: XML, the plot and the PIC hold its
     ' coordinates, the metafile, the pictures (at the export size), the PDF and the RTF are
     ' written; DXF and SVG are refused in demo mode. The plot, imported into a new drawing, is a
@@ -238,4 +258,68 @@ Public Class ImportExportTests
         Next
         Return r
     End Function
+End Class
+
+' The control's own Add calls and CreateBlock, as a program that hosts cCyrazo makes them: a form
+' with the control, StartCyrazo, the calls, SaveAs.
+<Collection("Engine globals")>
+Public Class ControlImportTests
+    Private Shared ReadOnly Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "ControlImportTests") & "/"
+
+    ' A started control on a shown form, with its data and library folder in Dir.
+    Private Shared Function NewCyrazo(ByVal f As Form) As Cyrazo.cCyrazo
+        Dim c As New Cyrazo.cCyrazo() With {.Size = New System.Drawing.Size(400, 300)}
+        f.Controls.Add(c)
+        f.Show()
+        Assert.True(c.StartCyrazo())
+        c.DirsSet("", Dir, Dir, "")
+        Return c
+    End Function
+
+    ' Add_PLT of a plot that ends right after its last command returns True and the handles of
+    ' its two strokes; Add_SVG scales x and y alike; a saved drawing comes back by Add_AVX as one
+    ' block, but not under a name longer than a block name's 8 characters: that call adds
+    ' nothing and returns 0.
+    <Fact>
+    Public Sub AddPLTSVGAndAVXReturnWhatTheyAdded()
+        If IO.Directory.Exists(Dir) Then IO.Directory.Delete(Dir, True)
+        IO.Directory.CreateDirectory(Dir)
+        IO.File.WriteAllText(Dir & "a.PLT", "PU0,0;PD4000,0,4000,2000;PU;")
+        IO.File.WriteAllText(Dir & "a.SVG", "<svg width=""100"" height=""100""><line x1=""0"" y1=""0"" x2=""50"" y2=""20""/></svg>")
+        Dim vHandles As Object = Nothing, svgHandles() As Integer = Nothing
+        Using f As New Form()
+            Dim c As Cyrazo.cCyrazo = NewCyrazo(f)
+            Assert.True(c.Add_PLT(Dir & "a.PLT", 0, 0, 0, 1, 0, Nothing, -1, vHandles))
+            Assert.Equal(Items(c).Select(Function(x) x.Item3).ToArray(), CType(vHandles, Integer()).Skip(1).ToArray())
+            Assert.True(c.Add_SVG(Dir & "a.SVG", 100, 200, 0, Nothing, svgHandles))
+            Dim p() As Single = Items(c).Last().Item2
+            Assert.Equal({100.0F, 200.0F, 101.4F, 199.44F}, {p(1), p(2), p(4), p(5)})
+            Assert.True(c.SaveAs(Dir & "PART.AVX") AndAlso c.SaveAs(Dir & "PARTLONGNAME.AVX"))
+        End Using
+        Using f As New Form()
+            Dim c As Cyrazo.cCyrazo = NewCyrazo(f)
+            Assert.NotEqual(0, c.Add_AVX(Dir & "PART.AVX", 0, 0, 0))
+            Assert.Equal(0, c.Add_AVX(Dir & "PARTLONGNAME.AVX", 0, 0, 0))
+            Assert.Equal({Cyrazo.CyrazoItemType.Block_i}, Items(c).Select(Function(x) x.Item1).ToArray())
+        End Using
+    End Sub
+
+    ' CreateBlock of two lines writes NAME.BLK in the library folder and returns the handle of the
+    ' block left in their place, which has their bounds.
+    <Fact>
+    Public Sub CreateBlockReturnsTheBlockWithTheLinesBounds()
+        If IO.Directory.Exists(Dir) Then IO.Directory.Delete(Dir, True)
+        IO.Directory.CreateDirectory(Dir)
+        Dim b(5) As Single
+        Using f As New Form()
+            Dim c As Cyrazo.cCyrazo = NewCyrazo(f)
+            Dim h As Integer = c.CreateBlock({0, c.Add_Line(0, 0, 0, 100, 50, 0), c.Add_Line(0, 50, 0, 100, 0, 0)}, "BLK1", 400, 0)
+            Dim it = Items(c)
+            Assert.Equal({Cyrazo.CyrazoItemType.Block_i}, it.Select(Function(x) x.Item1).ToArray())
+            Assert.Equal(it(0).Item3, h)
+            c.GetBorder({0, h}, b(0), b(1), b(2), b(3), b(4), b(5))
+        End Using
+        Assert.True(IO.File.Exists(Dir & "BLK1.BLK"))
+        Assert.Equal({0.0F, 0.0F, 100.0F, 50.0F}, {b(0), b(1), b(3), b(4)})
+    End Sub
 End Class
