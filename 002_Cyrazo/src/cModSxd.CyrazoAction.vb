@@ -726,6 +726,8 @@ Partial Friend Class cModSxd
         ShowObjects(0)
         eraseon = 0
         EraseSelStr()
+        ' The insert's matrix, through which NearInsertBLOCK takes the block's box, starts as the
+        ' identity.
         LibMath.MATidn(t2)
         InsertBlock(newblk, sName, xBase, yBase, 0, iTrns, t2, sProperties)
         oDim(avIndex).IsChanged = True
