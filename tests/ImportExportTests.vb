@@ -69,6 +69,17 @@ Public Class ImportExportTests
         End Using
     End Sub
 
+    ' A 6 x 4 PCX, run-length coded: one plane with its 256-colour palette at the end, or three
+    ' (24-bit), each row one run of a plane's value.
+    Private Shared Sub WritePcx(ByVal sFile As String, ByVal nPlanes As Integer)
+        Using o As New IO.BinaryWriter(IO.File.Create(sFile))
+            o.Write(New Byte() {10, 5, 1, 8}) : o.Write(0S) : o.Write(0S) : o.Write(5S) : o.Write(3S) : o.Write(72S) : o.Write(72S)
+            o.Write(New Byte(48) {}) : o.Write(CByte(nPlanes)) : o.Write(6S) : o.Write(1S) : o.Write(New Byte(57) {})
+            For i As Integer = 1 To 4 * nPlanes : o.Write(New Byte() {&HC6, CByte(i * 20)}) : Next
+            If nPlanes = 1 Then o.Write(CByte(12)) : o.Write(Enumerable.Range(0, 768).Select(Function(k) CByte(k Mod 256)).ToArray())
+        End Using
+    End Sub
+
     ' The line from 0,0 to sEnd typed at the command line.
     Private Shared Sub TypedLine(ByVal main As MDIFormMain, ByVal child As frmCyrazo, ByVal sEnd As String)
         TypeLine(main, "LINE") : TypeLine(main, "0,0") : TypeLine(main, sEnd) : TypeLine(main, "")
@@ -90,6 +101,8 @@ Public Class ImportExportTests
         End Using
         WriteShp(IO.Path.Combine(Dir, "in"))
         WriteWmf(IO.Path.Combine(Dir, "in.WMF"))
+        WritePcx(IO.Path.Combine(Dir, "in.PCX"), 1)
+        WritePcx(IO.Path.Combine(Dir, "in.24.PCX"), 3)
         IO.File.WriteAllBytes(IO.Path.Combine(Dir, "in.AVI"), Text.Encoding.ASCII.GetBytes("RIFF" & ChrW(4) & ChrW(0) & ChrW(0) & ChrW(0) & "AVI "))
     End Sub
 
@@ -101,7 +114,7 @@ Public Class ImportExportTests
         WriteInputs()
         Dim added As New Dictionary(Of String, Integer)
         RunApp(Sub(main, child)
-                   For Each sFile As String In {"in.DXF", "in.SVG", "in.shp", "in.PLT", "in.TXT", "in.BMP", "in.WMF", "in.AVI"}
+                   For Each sFile As String In {"in.DXF", "in.SVG", "in.shp", "in.PLT", "in.TXT", "in.BMP", "in.WMF", "in.AVI", "in.PCX", "in.24.PCX"}
                        Dim n0 As Integer = Items(child.cCyrazo1).Count
                        Menu(main, "IMPORT", IO.Path.Combine(Dir, sFile))
                        added(sFile) = Items(child.cCyrazo1).Count - n0
@@ -116,15 +129,36 @@ Public Class ImportExportTests
                    added("all.AVX") = Items(CType(main.ActiveMdiChild, frmCyrazo).cCyrazo1).Count - added("all.XML")
                End Sub)
         ' A line and a circle, a line and a rectangle, one polyline, the plot's two strokes, one text,
-        ' the picture, the metafile, the video.
-        Assert.Equal("in.DXF 2 in.SVG 2 in.shp 1 in.PLT 2 in.TXT 1 in.BMP 1 in.WMF 1 in.AVI 1", String.Join(" ", From k In added.Keys Where k.StartsWith("in.") Select k & " " & added(k)))
+        ' the picture, the metafile, the video, the two PCX pictures.
+        Assert.Equal("in.DXF 2 in.SVG 2 in.shp 1 in.PLT 2 in.TXT 1 in.BMP 1 in.WMF 1 in.AVI 1 in.PCX 1 in.24.PCX 1", String.Join(" ", From k In added.Keys Where k.StartsWith("in.") Select k & " " & added(k)))
         Assert.Equal(added("all"), added("all.XML"))
         Assert.Equal(1, added("all.AVX"))
     End Sub
 
+    ' File > Import of a video, a PCX picture or a text, each in a new drawing, reports the item it
+    ' added: the view is zoomed in to it.
+    <Fact>
+    Public Sub ImportOfAVideoPictureOrTextZoomsToIt()
+        WriteInputs()
+        Dim seen As New List(Of String)
+        RunApp(Sub(main, child)
+                   For Each sFile As String In {"in.AVI", "in.PCX", "in.TXT"}
+                       ClickMenu(main, "NEW")
+                       Dim c As Cyrazo.cCyrazo = CType(main.ActiveMdiChild, frmCyrazo).cCyrazo1
+                       Dim v(3), w(3) As Single
+                       c.GetBoundsZoom(v(0), v(1), v(2), v(3))
+                       Menu(main, "IMPORT", IO.Path.Combine(Dir, sFile))
+                       c.GetBoundsZoom(w(0), w(1), w(2), w(3))
+                       seen.Add(sFile & " " & Items(c).Count & " " & (w(2) - w(0) < (v(2) - v(0)) / 2))
+                   Next
+               End Sub)
+        Assert.Equal({"in.AVI 1 True", "in.PCX 1 True", "in.TXT 1 True"}, seen.ToArray())
+    End Sub
+
     ' File > Export of a line to each format the dialog offers: XML, the plot and the PIC hold its
     ' coordinates, the metafile, the pictures (at the export size), the PDF and the RTF are
-    ' written; DXF and SVG are refused in demo mode.
+    ' written; DXF and SVG are refused in demo mode. The plot, imported into a new drawing, is a
+    ' line of the same size.
     <Fact>
     Public Sub ExportOfALineWritesEachFormat()
         WriteInputs()
@@ -137,13 +171,17 @@ Public Class ImportExportTests
                        If Closed.Count > 0 Then notes.Add(sExt & " " & Closed(0))
                    Next
                    notes.Add("items " & Items(child.cCyrazo1).Count)
+                   ClickMenu(main, "NEW")
+                   Menu(main, "IMPORT", IO.Path.Combine(Dir, "out.PLT"))
+                   Dim p() As Single = Items(CType(main.ActiveMdiChild, frmCyrazo).cCyrazo1).Single().Item2
+                   notes.Add("plot " & (p(4) - p(1)) & "x" & (p(5) - p(2)))
                End Sub)
         Dim xml As New Xml.XmlDocument()
         xml.Load(IO.Path.Combine(Dir, "out.XML"))
         Assert.Contains("20", xml.InnerXml)
-        ' The plot draws the line from its start to its end (in the plotter's units), and the
-        ' drawing keeps it.
-        Assert.Contains("PA0,0;PD;PA8000,4000;", IO.File.ReadAllText(IO.Path.Combine(Dir, "out.PLT")))
+        ' The plot draws the line from its start to its end in the plotter's units (0.025 mm, a
+        ' millimetre a drawing unit), on a page of the drawing's size, and the drawing keeps it.
+        Assert.Contains("IP 0, 0, 800, 400;SP1;PA0,0;PD;PA800,400;", IO.File.ReadAllText(IO.Path.Combine(Dir, "out.PLT")).Replace(vbCrLf, ""))
         ' The PIC after its header: the line as one segment (a start at the margin, an end twice as
         ' far right as up), then the end byte.
         Assert.Equal("A0-00-4C-00-4C-A2-0C-33-06-40-60", BitConverter.ToString(IO.File.ReadAllBytes(IO.Path.Combine(Dir, "out.PIC")), 18))
@@ -158,8 +196,8 @@ Public Class ImportExportTests
         Assert.Contains("{\pict\wmetafile8", IO.File.ReadAllText(IO.Path.Combine(Dir, "out.RTF")))
         Assert.False(IO.File.Exists(IO.Path.Combine(Dir, "out.DXF")))
         Assert.False(IO.File.Exists(IO.Path.Combine(Dir, "out.SVG")))
-        Assert.Equal({"DXF", "SVG", "items"}, notes.Select(Function(sNote) sNote.Split(" "c)(0)).ToArray())
-        Assert.Equal("items 1", notes.Last())
+        Assert.Equal({"DXF", "SVG", "items", "plot"}, notes.Select(Function(sNote) sNote.Split(" "c)(0)).ToArray())
+        Assert.Equal({"items 1", "plot 20x10"}, notes.Skip(2).ToArray())
     End Sub
 
     ' File > Print Preview of a long line: page setup to landscape changes the page, the scale box
@@ -220,4 +258,68 @@ Public Class ImportExportTests
         Next
         Return r
     End Function
+End Class
+
+' The control's own Add calls and CreateBlock, as a program that hosts cCyrazo makes them: a form
+' with the control, StartCyrazo, the calls, SaveAs.
+<Collection("Engine globals")>
+Public Class ControlImportTests
+    Private Shared ReadOnly Dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "ControlImportTests") & "/"
+
+    ' A started control on a shown form, with its data and library folder in Dir.
+    Private Shared Function NewCyrazo(ByVal f As Form) As Cyrazo.cCyrazo
+        Dim c As New Cyrazo.cCyrazo() With {.Size = New System.Drawing.Size(400, 300)}
+        f.Controls.Add(c)
+        f.Show()
+        Assert.True(c.StartCyrazo())
+        c.DirsSet("", Dir, Dir, "")
+        Return c
+    End Function
+
+    ' Add_PLT of a plot that ends right after its last command returns True and the handles of
+    ' its two strokes; Add_SVG scales x and y alike; a saved drawing comes back by Add_AVX as one
+    ' block, but not under a name longer than a block name's 8 characters: that call adds
+    ' nothing and returns 0.
+    <Fact>
+    Public Sub AddPLTSVGAndAVXReturnWhatTheyAdded()
+        If IO.Directory.Exists(Dir) Then IO.Directory.Delete(Dir, True)
+        IO.Directory.CreateDirectory(Dir)
+        IO.File.WriteAllText(Dir & "a.PLT", "PU0,0;PD4000,0,4000,2000;PU;")
+        IO.File.WriteAllText(Dir & "a.SVG", "<svg width=""100"" height=""100""><line x1=""0"" y1=""0"" x2=""50"" y2=""20""/></svg>")
+        Dim vHandles As Object = Nothing, svgHandles() As Integer = Nothing
+        Using f As New Form()
+            Dim c As Cyrazo.cCyrazo = NewCyrazo(f)
+            Assert.True(c.Add_PLT(Dir & "a.PLT", 0, 0, 0, 1, 0, Nothing, -1, vHandles))
+            Assert.Equal(Items(c).Select(Function(x) x.Item3).ToArray(), CType(vHandles, Integer()).Skip(1).ToArray())
+            Assert.True(c.Add_SVG(Dir & "a.SVG", 100, 200, 0, Nothing, svgHandles))
+            Dim p() As Single = Items(c).Last().Item2
+            Assert.Equal({100.0F, 200.0F, 101.4F, 199.44F}, {p(1), p(2), p(4), p(5)})
+            Assert.True(c.SaveAs(Dir & "PART.AVX") AndAlso c.SaveAs(Dir & "PARTLONGNAME.AVX"))
+        End Using
+        Using f As New Form()
+            Dim c As Cyrazo.cCyrazo = NewCyrazo(f)
+            Assert.NotEqual(0, c.Add_AVX(Dir & "PART.AVX", 0, 0, 0))
+            Assert.Equal(0, c.Add_AVX(Dir & "PARTLONGNAME.AVX", 0, 0, 0))
+            Assert.Equal({Cyrazo.CyrazoItemType.Block_i}, Items(c).Select(Function(x) x.Item1).ToArray())
+        End Using
+    End Sub
+
+    ' CreateBlock of two lines writes NAME.BLK in the library folder and returns the handle of the
+    ' block left in their place, which has their bounds.
+    <Fact>
+    Public Sub CreateBlockReturnsTheBlockWithTheLinesBounds()
+        If IO.Directory.Exists(Dir) Then IO.Directory.Delete(Dir, True)
+        IO.Directory.CreateDirectory(Dir)
+        Dim b(5) As Single
+        Using f As New Form()
+            Dim c As Cyrazo.cCyrazo = NewCyrazo(f)
+            Dim h As Integer = c.CreateBlock({0, c.Add_Line(0, 0, 0, 100, 50, 0), c.Add_Line(0, 50, 0, 100, 0, 0)}, "BLK1", 400, 0)
+            Dim it = Items(c)
+            Assert.Equal({Cyrazo.CyrazoItemType.Block_i}, it.Select(Function(x) x.Item1).ToArray())
+            Assert.Equal(it(0).Item3, h)
+            c.GetBorder({0, h}, b(0), b(1), b(2), b(3), b(4), b(5))
+        End Using
+        Assert.True(IO.File.Exists(Dir & "BLK1.BLK"))
+        Assert.Equal({0.0F, 0.0F, 100.0F, 50.0F}, {b(0), b(1), b(3), b(4)})
+    End Sub
 End Class
