@@ -94,6 +94,25 @@ Public Class EditCommandTests
         AssertLine({2, 15, 25, 15}, seen(1)(1))
     End Sub
 
+    <Fact>
+    Public Sub OneUndoTakesBackAWholeMoveAndRedoMovesAgain()
+        Dim seen As New List(Of List(Of Single()))
+        RunApp(Sub(main, child)
+                   DrawLine(main, "1,0", "3,0")
+                   SelectOnly(child, Items(child.cCyrazo1).Last().Item3)
+                   For Each sLine As String In {"MOVE", "0,0", "5,0"}
+                       TypeLine(main, sLine)
+                   Next
+                   ' Draw > Undo and Draw > Redo.
+                   For Each sCommand As String In {"24", "25"}
+                       ClickMenu(main, sCommand)
+                       seen.Add(Lines(child))
+                   Next
+               End Sub)
+        AssertLine({1, 0, 3, 0}, seen(0).Single())
+        AssertLine({6, 0, 8, 0}, seen(1).Single())
+    End Sub
+
     ' Clicks the drawing at the drawing point x, y as a user does: the pointer there, the left
     ' button down and up, the click; with a press point (px, py) the pointer goes there first and
     ' drags to x, y. The pixels come from the engine's own mapping of pixels to units.

@@ -1143,6 +1143,9 @@ NextRecord:
         Dim kind, iLayer, iClr, iWidth, iStyle As Short
         Dim i, n, nV As Integer
         Dim sNew As String
+        ' The writers' own undo records are paused: the new items are recorded once, below.
+        Dim fPause As Boolean = oDim(avIndex).UndoPause
+        oDim(avIndex).UndoPause = True
         For Each item In m_TransItems
             kind = item(0) : sProps = item(2)
             iLayer = item(3) : iClr = item(4) : iWidth = item(5) : iStyle = item(6)
@@ -1195,6 +1198,7 @@ NextRecord:
             End If
             sNew = sNew & LastRec
         Next item
+        oDim(avIndex).UndoPause = fPause
         m_TransItems = Nothing
         If Len(sNew) Then
             SelectStr = sNew
