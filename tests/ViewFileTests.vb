@@ -1,6 +1,6 @@
 ' The view and file jobs from the program's start: the rulers follow Zoom In after EXTENDS; Save As
-' binds the drawing to the new file, so that File > Save writes there with its description; a file
-' given on the command line is opened; a run leaves no file in the current folder.
+' binds the drawing to the new file (title, Recent Files), so that File > Save writes there with its
+' description, and keeps its view, selection and undo; a file given on the command line is opened; a run leaves no file in the current folder.
 <Collection("Engine globals")>
 Public Class ViewFileTests
     ' The top ruler's range and the drawing's view (GetBoundsZoom: x min, y min, x max, y max).
@@ -84,6 +84,50 @@ Public Class ViewFileTests
             Assert.Equal(3, count)
             Assert.Equal("Plan of the yard", Trim(labels(0)))
             Assert.Equal(before.OrderBy(Function(s) s), IO.Directory.GetFileSystemEntries(here).OrderBy(Function(s) s))
+        Finally
+            IO.Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SaveAsKeepsViewSelectionAndUndoAndASecondSaveAsBindsTheSecondName()
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "ViewFile-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(dir)
+        Dim sFirst As String = IO.Path.Combine(dir, "s1.AVX"), sSecond As String = IO.Path.Combine(dir, "s2.AVX")
+        Dim names As New Queue(Of String)({sFirst, sSecond})
+        Dim before(), after() As Single
+        Dim undone, selected As Integer, sTitle As String = Nothing, recent() As String = Nothing
+        Try
+            RunApp(Sub(main, child)
+                       Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                       For Each sLine As String In {"SELECTADD", "1,0", "3,0", "SELECTSUB", "SELECTADD", "2,15", "25,15", "SELECTSUB"}
+                           TypeLine(main, sLine)
+                       Next
+                       before = View(child)
+                       ClickMenu(main, "SAVE_AS")
+                       ' Draw > Undo takes back the second line.
+                       ClickMenu(main, "24")
+                       undone = Items(c).Count
+                       c.SelectItems(New Integer() {0, Items(c)(0).Item3})
+                       ClickMenu(main, "SAVE_AS")
+                       Dim h() As Integer = Nothing
+                       selected = c.GetSelectedHandlesArr(h)
+                       after = View(child) : sTitle = child.Text
+                       c.Add_Line(0, 20, 0, 40, 0, 0)
+                       ClickMenu(main, "SAVE")
+                       recent = CType(g_RecentFiles.Clone(), String())
+                   End Sub,
+                   Function(f) names.Count > 0 AndAlso FindButton(f, "Save") IsNot Nothing AndAlso GiveFile(f, names.Dequeue()))
+            Assert.Equal(1, undone)
+            Assert.Equal(1, selected)
+            Assert.Equal(before, after)
+            Assert.Equal(sSecond, sTitle)
+            Assert.Equal({sSecond, sFirst}, recent.Skip(1).Take(2))
+            Assert.Empty(Closed)
+            ' Save asked for no name, and wrote the kept line and the new one into the second file.
+            Dim saved As List(Of Tuple(Of Cyrazo.CyrazoItemType, Object, Integer)) = Nothing
+            RunApp(Sub(main, child) saved = Items(child.cCyrazo1), args:=sSecond)
+            Assert.Equal(2, saved.Count)
         Finally
             IO.Directory.Delete(dir, True)
         End Try

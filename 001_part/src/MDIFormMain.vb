@@ -294,7 +294,7 @@ Partial Friend Class MDIFormMain
 				oChild.Close()
 			Case "SAVE_AS"
 				sText = oChild.SaveFileAs()
-				If sText <> "" Then oChild.LoadFile(sText, False) : AddToFilesHistory(sText, g_RecentFiles)
+				If sText <> "" Then AddToFilesHistory(sText, g_RecentFiles)
 			Case "PRINT_PREVIEW"
 				oChild.PrintPreview()
 			Case "IMPORT"
