@@ -1,6 +1,7 @@
 ' The view and file jobs from the program's start: the rulers follow Zoom In after EXTENDS; Save As
 ' binds the drawing to the new file (title, Recent Files), so that File > Save writes there with its
-' description, and keeps its view, selection and undo; a file given on the command line is opened; a run leaves no file in the current folder.
+' description, and keeps its view, selection and undo; a file given on the command line is opened;
+' a run leaves no file in the current folder.
 <Collection("Engine globals")>
 Public Class ViewFileTests
     ' The top ruler's range and the drawing's view (GetBoundsZoom: x min, y min, x max, y max).
