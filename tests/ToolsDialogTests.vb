@@ -101,6 +101,7 @@ Public Class ToolsDialogTests
         Dim asked As New List(Of String)
         Dim before, after As Integer
         Dim x1, y1, z1, x2, y2, z2 As Single
+        Dim typedTo As Control = Nothing
         RunApp(Sub(main, child)
                    ' A library folder of the user's with one drawing in the program's XML.
                    Dim sLib As String = g_sOptDir.Replace("\", "/") & "Libraries/Parts"
@@ -114,6 +115,7 @@ Public Class ToolsDialogTests
                    AddHandler child.cCyrazo1.SelectedPoints, Sub(sender, e) asked.Add(e.SelectId)
                    before = Items(child.cCyrazo1).Count
                    ClickMenu(main, "SELECT_LIBRARY")
+                   typedTo = child.ActiveControl
                    TypeLine(main, "50,50")
                    Dim it = Items(child.cCyrazo1)
                    after = it.Count
@@ -139,6 +141,8 @@ Public Class ToolsDialogTests
         Assert.EndsWith("part.AVX", picked)
         Assert.True(pickedExists)
         Assert.Equal({"Import Library"}, asked.ToArray())
+        ' Keys typed for the point go to the canvas, which hands them to the command line.
+        Assert.IsType(Of Cyrazo.cCyrazo)(typedTo)
         ' The picked drawing's line arrives in the drawing.
         Assert.True(after > before, "no item arrived")
         Assert.Equal({50.0F, 50.0F, 60.0F, 55.0F}, {x1, y1, x2, y2})

@@ -339,6 +339,8 @@ Partial Friend Class MDIFormMain
 					If oLib.m_fEdit Then
 						pOpenFile(oLib.File)
 					Else
+						' Its point is typed at the command line, to which the drawing's canvas hands its keys.
+						oChild.ActiveControl = oChild.cCyrazo1
 						oChild.ImportLibrary(oLib.File, oLib.m_Angle, oLib.m_Scale)
 					End If
 				End If
