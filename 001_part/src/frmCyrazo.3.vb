@@ -554,6 +554,7 @@ OpenFileCancel:
             If cCyrazo1.SaveAs(sDefaultPath) = True Then
 
                 SaveFileAs = sDefaultPath
+                cCyrazo1.filename = sDefaultPath
                 SetFileLabel(sDefaultPath, g_FileLabel)
                 Me.Text = sDefaultPath
             End If

@@ -334,9 +334,9 @@ Partial Friend Class cCyrazoNav
 		Command = CyrazoCommand.Save_As_c
 		' The stored save-as name is erased whether or not the file was written.
 		prgGlobals.oDirect(avIndex).Erase_SaveAsFile()
-		' The drawing goes on under the file written, as its nowfile does: Save writes there and
-		' filename gives it.
-		If LibFileIO.IsFile(sNewPathSpec) Then m_FileName = prgSxd4.TrimCyrazoExt(sNewPathSpec) : prgGlobals.oDim(avIndex).sCyrazoFile = m_FileName
+		' The file written, which the drawing takes as its name without being loaded again when the
+		' host names it so (filename).
+		If LibFileIO.IsFile(sNewPathSpec) Then m_SavedAs = prgSxd4.TrimCyrazoExt(sNewPathSpec)
 
 		' The old file is deleted first, so success is judged only by a file written by this save.
 		' A file left over from an earlier save cannot make this return True.

@@ -35,6 +35,8 @@ Partial Friend Class cCyrazoNav
     Private m_PrintWidth As Integer
     Private m_PrintHeight As Integer
     Private m_FileName As String
+    ' The file FileSaveAs last wrote the drawing to.
+    Private m_SavedAs As String
     Private m_xMin As Single
     Private m_yMin As Single
     Private m_zMin As Single
@@ -339,6 +341,8 @@ err_:
             If m_FileName <> Value Then
                 If Len(m_FileName) Then fExistedBefore = True
                 m_FileName = Value
+                ' The file the drawing was just saved as holds it already: Save writes there from now on.
+                If Value = m_SavedAs Then oDim(avIndex).sCyrazoFile = Value : Exit Property
                 If fExistedBefore Then
                     If Len(Value) Then
                         ' In bitmap mode the old drawing is replaced and the screen cleared before
