@@ -294,7 +294,7 @@ Partial Friend Class MDIFormMain
 				oChild.Close()
 			Case "SAVE_AS"
 				sText = oChild.SaveFileAs()
-				If sText <> "" Then oChild.LoadFile(sText, False) : AddToFilesHistory(sText, g_RecentFiles)
+				If sText <> "" Then AddToFilesHistory(sText, g_RecentFiles)
 			Case "PRINT_PREVIEW"
 				oChild.PrintPreview()
 			Case "IMPORT"
@@ -339,6 +339,8 @@ Partial Friend Class MDIFormMain
 					If oLib.m_fEdit Then
 						pOpenFile(oLib.File)
 					Else
+						' Its point is typed at the command line, to which the drawing's canvas hands its keys.
+						oChild.ActiveControl = oChild.cCyrazo1
 						oChild.ImportLibrary(oLib.File, oLib.m_Angle, oLib.m_Scale)
 					End If
 				End If
