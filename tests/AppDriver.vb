@@ -16,10 +16,10 @@ Friend Module AppDriver
     ' Microsoft.VisualBasic.Command (modFunctions.GetCommandLine) read.
     Private Declare Function mono_runtime_set_main_args Lib "__Internal" (ByVal argc As Integer, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.LPArray, ArraySubType:=Runtime.InteropServices.UnmanagedType.LPStr)> ByVal argv() As String) As Integer
 
-    ' Starts the program for a new user with the command line's arguments and runs body once the
-    ' main window shows its drawing. Every modal window that opens meanwhile (the demo nag screen,
-    ' a command's dialog) goes to Answer first, else a question is answered No and any other
-    ' window closed, and noted in Closed.
+    ' Starts the program for a new user with args as its command line (not the test host's) and
+    ' runs body once the main window shows its drawing. Every modal window that opens meanwhile
+    ' (the demo nag screen, a command's dialog) goes to Answer first, else a question is answered
+    ' No and any other window closed, and noted in Closed.
     Public Sub RunApp(ByVal body As Action(Of MDIFormMain, frmCyrazo), Optional ByVal answerWith As Func(Of Form, Boolean) = Nothing, Optional ByVal args As String = "")
         Dim home As String = IO.Path.Combine(IO.Path.GetTempPath(), "AppTests-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(home)
@@ -27,27 +27,31 @@ Friend Module AppDriver
         Answer = answerWith
         Closed.Clear()
         Dim argv() As String = Environment.GetCommandLineArgs()
-        If args <> "" Then mono_runtime_set_main_args(2, {argv(0), args})
+        mono_runtime_set_main_args(If(args = "", 1, 2), {argv(0), args})
         Dim err As Exception = Nothing
+        Dim ticked As Date = Now
         Dim t As New Threading.Thread(
             Sub()
                 Dim main As MDIFormMain = Nothing
                 Dim closer As New Timer With {.Interval = 300}
                 AddHandler closer.Tick, Sub()
+                                            ticked = Now
                                             For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
                                                 If f.Modal AndAlso f.Visible AndAlso Not TypeOf f Is MDIFormMain Then
+                                                    ' Mono leaves a timer whose Tick threw stopped for good (and the
+                                                    ' error's own window open): nothing may leave this one.
                                                     Try
                                                         If Answer IsNot Nothing AndAlso Answer(f) Then Continue For
+                                                        Dim note As String = f.GetType().Name
+                                                        Dim child As frmCyrazo = If(main Is Nothing, Nothing, TryCast(main.ActiveMdiChild, frmCyrazo))
+                                                        If child IsNot Nothing AndAlso ((TypeOf f Is frmLayers AndAlso CType(f, frmLayers).m_Cyrazo Is child.cCyrazo1) OrElse
+                                                            (TypeOf f Is FRMFind AndAlso CType(f, FRMFind).m_Cyrazo Is child.cCyrazo1)) Then note &= "+drawing"
+                                                        Closed.Add(note)
+                                                        Dim no As Button = FindButton(f, "No")
+                                                        If no IsNot Nothing Then no.PerformClick() Else f.Close()
                                                     Catch e As Exception
                                                         If err Is Nothing Then err = e
                                                     End Try
-                                                    Dim note As String = f.GetType().Name
-                                                    Dim child As frmCyrazo = If(main Is Nothing, Nothing, TryCast(main.ActiveMdiChild, frmCyrazo))
-                                                    If child IsNot Nothing AndAlso ((TypeOf f Is frmLayers AndAlso CType(f, frmLayers).m_Cyrazo Is child.cCyrazo1) OrElse
-                                                        (TypeOf f Is FRMFind AndAlso CType(f, FRMFind).m_Cyrazo Is child.cCyrazo1)) Then note &= "+drawing"
-                                                    Closed.Add(note)
-                                                    Dim no As Button = FindButton(f, "No")
-                                                    If no IsNot Nothing Then no.PerformClick() Else f.Close()
                                                 End If
                                             Next
                                         End Sub
@@ -78,8 +82,15 @@ Friend Module AppDriver
         t.IsBackground = True
         t.SetApartmentState(Threading.ApartmentState.STA)
         t.Start()
-        Assert.True(t.Join(180000), "the program did not end")
-        If args <> "" Then mono_runtime_set_main_args(argv.Length, argv)
+        ' The program ends when its main window has closed: it is waited for while its message loop
+        ' still runs (the closer ticks), however slow a busy machine makes it, up to half an hour.
+        Dim started As Date = Now
+        Do Until t.Join(1000)
+            Assert.True(Now < ticked.AddMinutes(3) AndAlso Now < started.AddMinutes(30), "the program did not end")
+        Loop
+        ' What the run left is finalized before the next start, as the end of its process would.
+        GC.Collect() : GC.WaitForPendingFinalizers()
+        mono_runtime_set_main_args(argv.Length, argv)
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", Nothing)
         IO.Directory.Delete(home, True)
         Answer = Nothing

@@ -1001,4 +1001,8 @@ L0:
         End If
         m_Frm.Dispose()
     End Sub
+    Protected Overrides Sub Finalize()
+        Class_Terminate_Renamed()
+        MyBase.Finalize()
+    End Sub
 End Class

@@ -809,6 +809,9 @@ ErrHandler:
         If m_hDCNet <> IntPtr.Zero Then oGraphNet.ReleaseHdc(m_hDCNet)
         oGraphNet.Dispose()
 
+        ' The shared arrays let go of this instance's objects, so that they end with it.
+        TerminateObject(avIndex)
+
     End Sub
     Private Sub HScroll_HScroll(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ScrollEventArgs) Handles HScroll.Scroll
         Dim widthRet As Single

@@ -12,6 +12,7 @@
 #define STOCK 0x800                   /* STOCK + type: the object a new DC starts with */
 typedef struct {
     int type;
+    I4 hself;                         /* the handle given out */
     I4 sel[10];                       /* DC: selected object per type */
     I4 bk, fg, bkmode, align, rop2, mapmode, stretch, fill, saved;
     I4 w, h, bpp;                     /* bitmap; font height in h */
@@ -22,6 +23,7 @@ typedef struct {
 } obj_t;
 static obj_t objs[NOBJ];
 static int onext;
+static unsigned uses;                 /* handles carry a reuse count, as Windows' do: a deleted one names no later object */
 
 I4 gdi_new(int type)
 {
@@ -32,15 +34,15 @@ I4 gdi_new(int type)
             memset(&objs[k], 0, sizeof objs[k]);
             objs[k].type = type;
             objs[k].bk = 0xFFFFFF; objs[k].bkmode = 2; objs[k].rop2 = 13; objs[k].mapmode = 1;
-            return HBASE + 4 * k;
+            return objs[k].hself = HBASE + 4 * k + ((I4)(++uses & 0xFFF) << 16);
         }
     }
     return 0;
 }
 static obj_t *O(I4 h)
 {
-    unsigned k = (unsigned)(h - HBASE) / 4;
-    return h >= HBASE && k < NOBJ && objs[k].type ? &objs[k] : 0;
+    unsigned k = (unsigned)((h & 0xFFFF) - HBASE) / 4;
+    return h >= HBASE && k < NOBJ && objs[k].type && objs[k].hself == h ? &objs[k] : 0;
 }
 static I4 dc_font_h(I4 hdc)
 {
