@@ -809,8 +809,11 @@ ErrHandler:
         If m_hDCNet <> IntPtr.Zero Then oGraphNet.ReleaseHdc(m_hDCNet)
         oGraphNet.Dispose()
 
-        ' The shared arrays let go of this instance's objects, so that they end with it.
+        ' The shared arrays let go of this instance's objects, so that they end with it, and so
+        ' does the control, which can outlive its Dispose: the screen bitmap's finalizer gives
+        ' back its memory DC and DIB section.
         TerminateObject(avIndex)
+        oBmpScreenC = Nothing
 
     End Sub
     Private Sub HScroll_HScroll(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ScrollEventArgs) Handles HScroll.Scroll
