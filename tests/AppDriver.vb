@@ -26,6 +26,8 @@ Friend Module AppDriver
         Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", home)
         Answer = answerWith
         Closed.Clear()
+        ' Set as an earlier program in this test host closed (MDIFormMain); a new process starts without it.
+        fProgramIsTerminating = False
         Dim argv() As String = Environment.GetCommandLineArgs()
         mono_runtime_set_main_args(If(args = "", 1, 2), {argv(0), args})
         Dim err As Exception = Nothing

@@ -168,8 +168,6 @@ Public Class ChangeCommandTests
         Dim texts As New List(Of String)
         RunApp(Sub(main, child)
                    Dim c As Cyrazo.cCyrazo = child.cCyrazo1
-                   ' Set as an earlier program in this test host closed; it keeps the panel shut.
-                   fProgramIsTerminating = False
                    c.SelectItems({0, TurnedText(c, texts)})
                    Dim panel As TextProperties = main.TextProperties1
                    Pump(10000, Function() panel.txtText.Text = "Hello")
