@@ -71,7 +71,7 @@ Public Class ImportExportTests
 
     ' A 6 x 4 PCX, run-length coded: one plane with its 256-colour palette at the end, or three
     ' (24-bit), each row one run of a plane's value.
-    Private Shared Sub WritePcx(ByVal sFile As String, ByVal nPlanes As Integer)
+    Friend Shared Sub WritePcx(ByVal sFile As String, ByVal nPlanes As Integer)
         Using o As New IO.BinaryWriter(IO.File.Create(sFile))
             o.Write(New Byte() {10, 5, 1, 8}) : o.Write(0S) : o.Write(0S) : o.Write(5S) : o.Write(3S) : o.Write(72S) : o.Write(72S)
             o.Write(New Byte(48) {}) : o.Write(CByte(nPlanes)) : o.Write(6S) : o.Write(1S) : o.Write(New Byte(57) {})
@@ -102,7 +102,6 @@ Public Class ImportExportTests
         WriteShp(IO.Path.Combine(Dir, "in"))
         WriteWmf(IO.Path.Combine(Dir, "in.WMF"))
         WritePcx(IO.Path.Combine(Dir, "in.PCX"), 1)
-        WritePcx(IO.Path.Combine(Dir, "in.24.PCX"), 3)
         IO.File.WriteAllBytes(IO.Path.Combine(Dir, "in.AVI"), Text.Encoding.ASCII.GetBytes("RIFF" & ChrW(4) & ChrW(0) & ChrW(0) & ChrW(0) & "AVI "))
     End Sub
 
@@ -114,7 +113,7 @@ Public Class ImportExportTests
         WriteInputs()
         Dim added As New Dictionary(Of String, Integer)
         RunApp(Sub(main, child)
-                   For Each sFile As String In {"in.DXF", "in.SVG", "in.shp", "in.PLT", "in.TXT", "in.BMP", "in.WMF", "in.AVI", "in.PCX", "in.24.PCX"}
+                   For Each sFile As String In {"in.DXF", "in.SVG", "in.shp", "in.PLT", "in.TXT", "in.BMP", "in.WMF", "in.AVI"}
                        Dim n0 As Integer = Items(child.cCyrazo1).Count
                        Menu(main, "IMPORT", IO.Path.Combine(Dir, sFile))
                        added(sFile) = Items(child.cCyrazo1).Count - n0
@@ -129,8 +128,8 @@ Public Class ImportExportTests
                    added("all.AVX") = Items(CType(main.ActiveMdiChild, frmCyrazo).cCyrazo1).Count - added("all.XML")
                End Sub)
         ' A line and a circle, a line and a rectangle, one polyline, the plot's two strokes, one text,
-        ' the picture, the metafile, the video, the two PCX pictures.
-        Assert.Equal("in.DXF 2 in.SVG 2 in.shp 1 in.PLT 2 in.TXT 1 in.BMP 1 in.WMF 1 in.AVI 1 in.PCX 1 in.24.PCX 1", String.Join(" ", From k In added.Keys Where k.StartsWith("in.") Select k & " " & added(k)))
+        ' the picture, the metafile, the video (the PCX pictures: LifetimeTests).
+        Assert.Equal("in.DXF 2 in.SVG 2 in.shp 1 in.PLT 2 in.TXT 1 in.BMP 1 in.WMF 1 in.AVI 1", String.Join(" ", From k In added.Keys Where k.StartsWith("in.") Select k & " " & added(k)))
         Assert.Equal(added("all"), added("all.XML"))
         Assert.Equal(1, added("all.AVX"))
     End Sub

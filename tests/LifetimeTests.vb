@@ -96,11 +96,12 @@ Public Class LifetimeTests
         Assert.Contains("run: 1:True" & vbLf, RunAlone("SecondDrawingRun"))
     End Sub
 
-    <Fact>
-    Public Sub PngAndBmpPicturesImportAsItemsOfTheDrawing()
+    ' File > Import of a PNG, a BMP and the two PCX pictures (8-bit with its palette, 24-bit), a
+    ' line, File > Save As: each picture is an item, and the saved drawing, opened, holds them all.
+    Public Shared Sub PicturesRun()
         Dim sDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "Lifetime-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(sDir)
-        Dim sFiles() As String = {IO.Path.Combine(sDir, "p.png"), IO.Path.Combine(sDir, "p.bmp")}
+        Dim sFiles() As String = {"p.png", "p.bmp", "p.PCX", "p24.PCX", "p.AVX"}.Select(Function(s) IO.Path.Combine(sDir, s)).ToArray()
         Using b As New Drawing.Bitmap(40, 30, Imaging.PixelFormat.Format24bppRgb)
             Using g As Graphics = Graphics.FromImage(b)
                 g.Clear(Color.White) : g.DrawLine(Pens.Black, 0, 0, 39, 29)
@@ -108,31 +109,23 @@ Public Class LifetimeTests
             b.Save(sFiles(0), Imaging.ImageFormat.Png)
             b.Save(sFiles(1), Imaging.ImageFormat.Bmp)
         End Using
-        Dim counts As New List(Of Integer)
-        Dim sGive As String = Nothing
+        ImportExportTests.WritePcx(sFiles(2), 1) : ImportExportTests.WritePcx(sFiles(3), 3)
+        Dim counts As New List(Of Integer), sOpened As String = Nothing
         RunApp(Sub(main, child)
-                   DrawLine(main)
-                   counts.Add(Items(child.cCyrazo1).Count)
-                   For Each sGive In sFiles
-                       ClickMenu(main, "IMPORT")
+                   For Each sFile As String In sFiles
+                       Answer = Function(f) GiveFile(f, sFile)
+                       If sFile.EndsWith(".AVX") Then DrawLine(main) : ClickMenu(main, "SAVE_AS") Else ClickMenu(main, "IMPORT")
                        counts.Add(Items(child.cCyrazo1).Count)
                    Next
-               End Sub,
-               Function(f)
-                   Dim open As Button = FindButton(f, "Open")
-                   If open Is Nothing Then Return False
-                   Dim name As ComboBox = Nothing
-                   Dim pending As New Queue(Of Control)(f.Controls.Cast(Of Control))
-                   While pending.Count > 0
-                       Dim c As Control = pending.Dequeue()
-                       If TypeOf c Is ComboBox AndAlso CType(c, ComboBox).DropDownStyle = ComboBoxStyle.DropDown Then name = c
-                       For Each k As Control In c.Controls : pending.Enqueue(k) : Next
-                   End While
-                   name.Text = sGive
-                   open.PerformClick()
-                   Return True
-               End Function)
+                   TypeLine(main, "NEW") : TypeLine(main, "OPEN")
+                   sOpened = String.Join(",", Items(CType(main.ActiveMdiChild, frmCyrazo).cCyrazo1).Select(Function(x) x.Item1))
+               End Sub)
         IO.Directory.Delete(sDir, True)
-        Assert.Equal({1, 2, 3}, counts.ToArray())
+        Console.WriteLine("run: " & String.Join(",", counts) & ":" & sOpened)
+    End Sub
+
+    <Fact>
+    Public Sub PicturesImportAsItemsOfTheDrawingAndAreSavedWithIt()
+        Assert.Contains("run: 1,2,3,4,5:Shape_i,Shape_i,Shape_i,Shape_i,itmLine" & vbLf, RunAlone("PicturesRun"))
     End Sub
 End Class

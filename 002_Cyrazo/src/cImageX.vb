@@ -440,7 +440,7 @@ PCXError:
 
         Pic.Refresh()
 
-        picGraphics.ReleaseHdc(hDC)
+        picGraphics.ReleaseHdc()
         picGraphics.Dispose()
     End Sub
 
