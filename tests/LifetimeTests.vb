@@ -13,8 +13,9 @@ Public Class LifetimeTests
     End Sub
 
     ' Runs the named Shared Sub of this class as the Main of a process of its own, so that the end
-    ' of the process finalizes every object the run left (the test host lets an exception of a
-    ' finalizer pass unseen), and gives what it wrote; the process must end normally.
+    ' of the process finalizes every object the run left (the test host's config sets
+    ' legacyUnhandledExceptionPolicy, under which Mono drops a finalizer's exception unseen), and
+    ' gives what it wrote; the process must end normally.
     Private Shared Function RunAlone(ByVal sSub As String) As String
         Dim sDir As String = IO.Path.GetDirectoryName(GetType(LifetimeTests).Assembly.Location)
         Dim ab As AssemblyBuilder = AppDomain.CurrentDomain.DefineDynamicAssembly(New AssemblyName(sSub), AssemblyBuilderAccess.Save, sDir)
