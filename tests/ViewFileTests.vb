@@ -1,6 +1,7 @@
 ' The view and file jobs from the program's start: the rulers follow Zoom In after EXTENDS; Save As
 ' binds the drawing to the new file (title, Recent Files), so that File > Save writes there with its
-' description, and keeps its view, selection and undo; a file given on the command line is opened;
+' description, and keeps its view, selection and undo, while a file saved as is loaded when opened
+' later; a file given on the command line is opened;
 ' a run leaves no file in the current folder.
 <Collection("Engine globals")>
 Public Class ViewFileTests
@@ -131,6 +132,35 @@ Public Class ViewFileTests
             Dim saved As List(Of Tuple(Of Cyrazo.CyrazoItemType, Object, Integer)) = Nothing
             RunApp(Sub(main, child) saved = Items(child.cCyrazo1), args:=sSecond)
             Assert.Equal(2, saved.Count)
+        Finally
+            IO.Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    ' After Save As b and a1, File > Open b then a1 in that window loads a1; and a host's SaveAs,
+    ' StartCyrazo(), StartCyrazo of that file loads it.
+    <Fact>
+    Public Sub OpenAfterSaveAsLoadsTheFileSavedAsBefore()
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "ViewFile-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(dir)
+        Dim sB As String = IO.Path.Combine(dir, "b.AVX"), sA1 As String = IO.Path.Combine(dir, "a1.AVX")
+        Dim names As New Queue(Of String)({sB, sA1, sB, sA1})
+        Dim opened, started As Integer
+        Try
+            RunApp(Sub(main, child)
+                       Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                       c.Add_Line(0, 0, 0, 30, 40, 0)
+                       ClickMenu(main, "SAVE_AS")
+                       c.Add_Line(5, 5, 0, 6, 6, 0)
+                       ClickMenu(main, "SAVE_AS")
+                       ' File > Open b, then a1.
+                       ClickMenu(main, "OPEN") : ClickMenu(main, "OPEN")
+                       opened = Items(c).Count
+                       c.SaveAs(IO.Path.Combine(dir, "all.AVX")) : c.StartCyrazo() : c.StartCyrazo(IO.Path.Combine(dir, "all.AVX"))
+                       started = Items(c).Count
+                   End Sub,
+                   Function(f) names.Count > 0 AndAlso GiveFile(f, names.Peek()) AndAlso names.Dequeue() <> "")
+            Assert.Equal({2, 2}, {opened, started})
         Finally
             IO.Directory.Delete(dir, True)
         End Try

@@ -335,7 +335,7 @@ Partial Friend Class cCyrazoNav
 		' The stored save-as name is erased whether or not the file was written.
 		prgGlobals.oDirect(avIndex).Erase_SaveAsFile()
 		' The file written, which the drawing takes as its name without being loaded again when the
-		' host names it so (filename).
+		' host names it so next (filename).
 		If LibFileIO.IsFile(sNewPathSpec) Then m_SavedAs = prgSxd4.TrimCyrazoExt(sNewPathSpec)
 
 		' The old file is deleted first, so success is judged only by a file written by this save.

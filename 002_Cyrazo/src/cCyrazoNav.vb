@@ -35,7 +35,7 @@ Partial Friend Class cCyrazoNav
     Private m_PrintWidth As Integer
     Private m_PrintHeight As Integer
     Private m_FileName As String
-    ' The file FileSaveAs last wrote the drawing to.
+    ' The file FileSaveAs last wrote the drawing to, until the drawing's name next changes.
     Private m_SavedAs As String
     Private m_xMin As Single
     Private m_yMin As Single
@@ -342,7 +342,9 @@ err_:
                 If Len(m_FileName) Then fExistedBefore = True
                 m_FileName = Value
                 ' The file the drawing was just saved as holds it already: Save writes there from now on.
-                If Value = m_SavedAs Then oDim(avIndex).sCyrazoFile = Value : Exit Property
+                ' Only the next name given is taken so.
+                If Value = m_SavedAs Then m_SavedAs = vbNullString : oDim(avIndex).sCyrazoFile = Value : Exit Property
+                m_SavedAs = vbNullString
                 If fExistedBefore Then
                     If Len(Value) Then
                         ' In bitmap mode the old drawing is replaced and the screen cleared before
