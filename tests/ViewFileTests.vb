@@ -137,15 +137,16 @@ Public Class ViewFileTests
         End Try
     End Sub
 
-    ' After Save As b and a1, File > Open b then a1 in that window loads a1; and a host's SaveAs,
-    ' StartCyrazo(), StartCyrazo of that file loads it.
+    ' After Save As b and a1, File > Open b then a1 in that window loads a1; a host's SaveAs,
+    ' StartCyrazo(), StartCyrazo of that file loads it, as its name does after SaveAs and
+    ' DeleteAllItems (the library viewer's conversion).
     <Fact>
     Public Sub OpenAfterSaveAsLoadsTheFileSavedAsBefore()
         Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "ViewFile-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(dir)
         Dim sB As String = IO.Path.Combine(dir, "b.AVX"), sA1 As String = IO.Path.Combine(dir, "a1.AVX")
         Dim names As New Queue(Of String)({sB, sA1, sB, sA1})
-        Dim opened, started As Integer
+        Dim opened, started, viewed As Integer
         Try
             RunApp(Sub(main, child)
                        Dim c As Cyrazo.cCyrazo = child.cCyrazo1
@@ -158,9 +159,11 @@ Public Class ViewFileTests
                        opened = Items(c).Count
                        c.SaveAs(IO.Path.Combine(dir, "all.AVX")) : c.StartCyrazo() : c.StartCyrazo(IO.Path.Combine(dir, "all.AVX"))
                        started = Items(c).Count
+                       c.SaveAs(IO.Path.Combine(dir, "lib.AVX")) : c.DeleteAllItems() : c.filename = IO.Path.Combine(dir, "lib.AVX")
+                       viewed = Items(c).Count
                    End Sub,
                    Function(f) names.Count > 0 AndAlso GiveFile(f, names.Peek()) AndAlso names.Dequeue() <> "")
-            Assert.Equal({2, 2}, {opened, started})
+            Assert.Equal({2, 2, 2}, {opened, started, viewed})
         Finally
             IO.Directory.Delete(dir, True)
         End Try

@@ -325,6 +325,8 @@ ErrAlignItem:
 
     Public Function DeleteAllItems() As Boolean
         ' Returns False when there are no items. True only when the count is zero after erasing.
+        ' The file last saved as no longer holds the drawing (filename loads it again).
+        m_SavedAs = vbNullString
         If GetAllHandlesCnt(CShort(0), avIndex) Then
             If ActionInProgress() Or isSelected() Then
                 Command = CyrazoCommand.Cancel_c
