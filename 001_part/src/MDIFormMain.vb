@@ -872,6 +872,18 @@ Partial Friend Class MDIFormMain
 		End With
 	End Sub
 
+	''' <summary>
+	''' Selects the drawing's last item, so that the panel goes on showing an item the drawing wrote
+	''' again (moved, turned or set) under a new handle as its last one; its handle.
+	''' </summary>
+	Private Function pSelectLast() As Integer
+		Dim c As Cyrazo.cCyrazo = pActiveChild().cCyrazo1
+		Dim h() As Integer
+		Dim n As Integer = c.GetAllHandlesArr(h)
+		pSelectLast = h(n)
+		c.SelectItems(New Integer() {0, pSelectLast})
+	End Function
+
 	Private Sub LineProperties1_SetLine(ByVal Sender As Object, ByVal e As Object) Handles LineProperties1.SetLine
 		Dim p() As Single = {0, e.x1, e.y1, e.z1, e.x2, e.y2, e.z2}
 		pSetItem(e.lHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, 0, 0)
@@ -894,19 +906,26 @@ Partial Friend Class MDIFormMain
 	End Sub
 
 	Private Sub PointProperties1_SetPoint(ByVal Sender As Object, ByVal e As Object) Handles PointProperties1.SetPoint
-		pSetItem(e.lHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, True, e.X - m_PropX, e.y - m_PropY)
-		m_PropX = e.X : m_PropY = e.y
+		Dim p() As Single = {0, e.X, e.y, e.z, e.X, e.y, e.z}
+		pSetItem(e.lHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, True, 0, 0)
+		pSetCoordinates(e.lHandle, p)
+		pSelectLast()
 	End Sub
 
 	Private Sub TextProperties1_SetText(ByVal Sender As Object, ByVal e As Object) Handles TextProperties1.SetText
 		Dim oChild As frmCyrazo = pActiveChild()
 		If oChild Is Nothing Then Exit Sub
 		Dim lHandle As Integer = e.lHandle
+		Dim x, y, w, dTextHeight, dAngle As Single
+		oChild.cCyrazo1.GetTextGeometry(lHandle, x, y, w, dTextHeight, dAngle, 0)
 		pSetItem(lHandle, e.iColor, 0, -1, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, e.X - m_PropX, e.y - m_PropY)
+		If e.X <> m_PropX Or e.y <> m_PropY Then lHandle = pSelectLast()
 		m_PropX = e.X : m_PropY = e.y
+		If e.angle <> CSng(System.Math.Round(dAngle, 6)) Then oChild.cCyrazo1.RotateItems(New Integer() {0, lHandle}, e.X, e.y, e.angle - dAngle) : lHandle = pSelectLast()
 		lHandle = oChild.cCyrazo1.ChangeText(lHandle, e.sText, e.bBold, e.bItalic, e.bUnderline, e.bStrikeout, oChild.cCyrazo1.FontCharset)
 		If lHandle <> 0 Then lHandle = oChild.ChangeTextFontNumber(lHandle, e.iFontIndex)
 		If lHandle <> 0 Then oChild.ChangeTextHeight(lHandle, e.dFontScale)
+		pSelectLast()
 	End Sub
 
 	Private Sub BlockProperties1_SetBlock(ByVal Sender As Object, ByVal e As Object) Handles BlockProperties1.SetBlock
