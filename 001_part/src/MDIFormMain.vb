@@ -924,8 +924,7 @@ Partial Friend Class MDIFormMain
 		If e.angle <> CSng(System.Math.Round(dAngle, 6)) Then oChild.cCyrazo1.RotateItems(New Integer() {0, lHandle}, e.X, e.y, e.angle - dAngle) : lHandle = pSelectLast()
 		lHandle = oChild.cCyrazo1.ChangeText(lHandle, e.sText, e.bBold, e.bItalic, e.bUnderline, e.bStrikeout, oChild.cCyrazo1.FontCharset)
 		If lHandle <> 0 Then lHandle = oChild.ChangeTextFontNumber(lHandle, e.iFontIndex)
-		If lHandle <> 0 Then oChild.ChangeTextHeight(lHandle, e.dFontScale)
-		pSelectLast()
+		If lHandle <> 0 Then oChild.ChangeTextHeight(lHandle, e.dFontScale) : pSelectLast()
 	End Sub
 
 	Private Sub BlockProperties1_SetBlock(ByVal Sender As Object, ByVal e As Object) Handles BlockProperties1.SetBlock
