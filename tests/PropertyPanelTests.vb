@@ -12,16 +12,7 @@ Public Class PropertyPanelTests
 
     ' The data of the one item of the drawing saved and opened in a new window.
     Private Shared Function SavedItem(ByVal main As MDIFormMain) As Single()
-        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "Panel" & Guid.NewGuid().ToString("N").Substring(0, 6) & ".AVX")
-        Answer = Function(f) GiveFile(f, sFile)
-        ClickMenu(main, "SAVE")
-        Pump(20000, Function() IO.File.Exists(sFile))
-        ClickMenu(main, "NEW")
-        TypeLine(main, "OPEN")
-        Dim c As Cyrazo.cCyrazo = CType(main.ActiveMdiChild, frmCyrazo).cCyrazo1
-        Pump(20000, Function() Items(c).Count > 0)
-        IO.File.Delete(sFile)
-        Return Items(c).Single().Item2
+        Return Items(ChangeCommandTests.SavedAndOpened(main, ChangeCommandTests.TempAvx())).Single().Item2
     End Function
 
     <Fact>
