@@ -94,7 +94,7 @@ Public Class ChangeCommandTests
 
     ' The drawing saved as sFile with SAVE and opened again in a new window with OPEN, as a user
     ' does; the opened drawing's control.
-    Private Shared Function SavedAndOpened(ByVal main As MDIFormMain, ByVal sFile As String) As Cyrazo.cCyrazo
+    Friend Shared Function SavedAndOpened(ByVal main As MDIFormMain, ByVal sFile As String) As Cyrazo.cCyrazo
         Answer = Function(f) GiveFile(f, sFile)
         ClickMenu(main, "SAVE")
         Pump(20000, Function() IO.File.Exists(sFile))
@@ -114,7 +114,7 @@ Public Class ChangeCommandTests
     End Function
 
     ' A new drawing file's name in the temporary folder.
-    Private Shared Function TempAvx() As String
+    Friend Shared Function TempAvx() As String
         Return IO.Path.Combine(IO.Path.GetTempPath(), "Text" & Guid.NewGuid().ToString("N").Substring(0, 6) & ".AVX")
     End Function
 

@@ -879,11 +879,17 @@ Partial Friend Class MDIFormMain
 	End Sub
 
 	Private Sub ArcProperties1_SetArc(ByVal Sender As Object, ByVal e As Object) Handles ArcProperties1.SetArc
-		pSetItem(e.lHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, 0, 0)
+		Dim c As Cyrazo.cCyrazo = pActiveChild().cCyrazo1
+		c.DeleteItems(New Integer() {0, e.lHandle})
+		ArcProperties1.SetHandle(c.Add_Arc(e.x1, e.y1, e.z1, e.x2, e.y2, e.z2, e.xc, e.yc, e.zc))
+		pSetItem(c.LastHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, 0, 0)
 	End Sub
 
 	Private Sub EllipseProperties1_SetEllipse(ByVal Sender As Object, ByVal e As Object) Handles EllipseProperties1.SetEllipse
-		pSetItem(e.lHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, 0, 0)
+		Dim c As Cyrazo.cCyrazo = pActiveChild().cCyrazo1
+		c.DeleteItems(New Integer() {0, e.lHandle})
+		EllipseProperties1.SetHandle(c.Add_Ellipse(e.xc, e.yc, e.zc, e.a, e.b))
+		pSetItem(c.LastHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, 0, 0)
 	End Sub
 
 	Private Sub PolylineProperties1_SetPolyline(ByVal Sender As Object, ByVal e As Object) Handles PolylineProperties1.SetPolyline
@@ -891,6 +897,15 @@ Partial Friend Class MDIFormMain
 		If e.bIsShape Then
 			pActiveChild().cCyrazo1.ChangeShapeFill(e.lHandle, e.Fill_iType, e.Fill_lHatchIndex, e.Fill_iInForeColor, e.Fill_iInBackColor, e.Fill_sPattern, e.lZOrder, e.Fill_lFlags)
 		End If
+		' The vertices as the item's data: six values a segment, or three a vertex for a shape.
+		Dim i As Integer, p(6 * UBound(e.X) - 6) As Single
+		For i = 1 To UBound(e.X) - 1
+			p(6 * i - 5) = e.X(i) : p(6 * i - 4) = e.y(i) : p(6 * i - 3) = e.z(i)
+			p(6 * i - 2) = e.X(i + 1) : p(6 * i - 1) = e.y(i + 1) : p(6 * i) = e.z(i + 1)
+		Next i
+		If e.bIsShape Then Call New Cyrazo.avMath.cCyrazoMath().SetCyrazoShapeVertices(e.X, e.y, e.z, p)
+		pSetCoordinates(e.lHandle, p)
+		PolylineProperties1.SetHandle(pActiveChild().cCyrazo1.LastHandle)
 	End Sub
 
 	Private Sub PointProperties1_SetPoint(ByVal Sender As Object, ByVal e As Object) Handles PointProperties1.SetPoint
