@@ -1,5 +1,6 @@
 ' The item panels from the program's start: a value typed into the arc, ellipse or polyline
-' panel and Enter pressed, as the user does, changes the item in the saved drawing.
+' panel and Enter pressed, as the user does, changes the item in the saved drawing; a second
+' value typed into the panel still showing it changes the item written again.
 <Collection("Engine globals")>
 Public Class PropertyPanelTests
     ' Types s into the panel's box and presses Enter there.
@@ -21,32 +22,37 @@ Public Class PropertyPanelTests
     End Function
 
     <Fact>
-    Public Sub ArcCentreTypedInItsPanelMovesTheArc()
+    Public Sub ArcCentreAndEndAngleTypedInItsPanelChangeTheArc()
         Dim saved As String = Nothing
         RunApp(Sub(main, child)
                    Dim c As Cyrazo.cCyrazo = child.cCyrazo1
                    Dim sLayers() As String = Nothing, iStatus() As Short = Nothing
                    c.GetLayers(sLayers, iStatus)
-                   ' The quarter arc of radius 10 about 20,20 from 30,20 to 20,30, shown in the arc panel.
+                   ' The quarter arc of radius 10 about 20,20 from 30,20 to 20,30, shown in the arc panel
+                   ' (the program shows an arc, a polyline, in the polyline panel).
                    main.ArcProperties1.SetHandle(c.Add_Arc(30, 20, 0, 20, 30, 0, 20, 20, 0))
                    main.ArcProperties1.SetProps(c, 30, 20, 0, 20, 30, 0, 20, 20, 0, 1, 0, 0, 0, sLayers, 0, 0, "")
                    Enter(main.ArcProperties1.txtXc, "25")
+                   Enter(main.ArcProperties1.txtEndAngle, "180")
                    saved = SavedItem(main)
                End Sub)
-        Assert.Equal("25-35 20-30", saved)
+        Assert.Equal("15-35 20-30", saved)
     End Sub
 
     <Fact>
-    Public Sub EllipseATypedInItsPanelWidensTheEllipse()
+    Public Sub EllipseAAndBTypedInItsPanelChangeTheEllipse()
         Dim saved As String = Nothing
         RunApp(Sub(main, child)
                    Dim c As Cyrazo.cCyrazo = child.cCyrazo1
-                   c.SelectItems({0, c.Add_Ellipse(50, 50, 0, 10, 5)})
+                   Dim h As Integer = c.Add_Ellipse(50, 50, 0, 10, 5)
+                   c.SetHandleKey(h, "E1")
+                   c.SelectItems({0, h})
                    Pump(10000, Function() main.EllipseProperties1.Visible AndAlso main.EllipseProperties1.txta.Text = "10")
                    Enter(main.EllipseProperties1.txta, "20")
-                   saved = SavedItem(main)
+                   Enter(main.EllipseProperties1.txtb, "8")
+                   saved = c.GetHandleKey(Items(c).Single().Item3) & " " & SavedItem(main)
                End Sub)
-        Assert.Equal("50 50 20 5", saved)
+        Assert.Equal("E1 50 50 20 8", saved)
     End Sub
 
     <Fact>

@@ -888,15 +888,11 @@ Partial Friend Class MDIFormMain
 	Private Sub EllipseProperties1_SetEllipse(ByVal Sender As Object, ByVal e As Object) Handles EllipseProperties1.SetEllipse
 		Dim c As Cyrazo.cCyrazo = pActiveChild().cCyrazo1
 		c.DeleteItems(New Integer() {0, e.lHandle})
-		EllipseProperties1.SetHandle(c.Add_Ellipse(e.xc, e.yc, e.zc, e.a, e.b))
-		pSetItem(c.LastHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, 0, 0)
+		pSetItem(c.Add_Ellipse(e.xc, e.yc, e.zc, e.a, e.b), e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, 0, 0)
+		pShowProperties()
 	End Sub
 
 	Private Sub PolylineProperties1_SetPolyline(ByVal Sender As Object, ByVal e As Object) Handles PolylineProperties1.SetPolyline
-		pSetItem(e.lHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, 0, 0)
-		If e.bIsShape Then
-			pActiveChild().cCyrazo1.ChangeShapeFill(e.lHandle, e.Fill_iType, e.Fill_lHatchIndex, e.Fill_iInForeColor, e.Fill_iInBackColor, e.Fill_sPattern, e.lZOrder, e.Fill_lFlags)
-		End If
 		' The vertices as the item's data: six values a segment, or three a vertex for a shape.
 		Dim i As Integer, p(6 * UBound(e.X) - 6) As Single
 		For i = 1 To UBound(e.X) - 1
@@ -905,7 +901,12 @@ Partial Friend Class MDIFormMain
 		Next i
 		If e.bIsShape Then Call New Cyrazo.avMath.cCyrazoMath().SetCyrazoShapeVertices(e.X, e.y, e.z, p)
 		pSetCoordinates(e.lHandle, p)
-		PolylineProperties1.SetHandle(pActiveChild().cCyrazo1.LastHandle)
+		Dim lHandle As Integer = pActiveChild().cCyrazo1.LastHandle
+		PolylineProperties1.SetHandle(lHandle)
+		pSetItem(lHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, 0, 0)
+		If e.bIsShape Then
+			pActiveChild().cCyrazo1.ChangeShapeFill(lHandle, e.Fill_iType, e.Fill_lHatchIndex, e.Fill_iInForeColor, e.Fill_iInBackColor, e.Fill_sPattern, e.lZOrder, e.Fill_lFlags)
+		End If
 	End Sub
 
 	Private Sub PointProperties1_SetPoint(ByVal Sender As Object, ByVal e As Object) Handles PointProperties1.SetPoint
