@@ -113,6 +113,22 @@ Public Class EditCommandTests
         AssertLine({6, 0, 8, 0}, seen(1).Single())
     End Sub
 
+    <Fact>
+    Public Sub TypedMoveAndRotateMoveAndTurnABlock()
+        Dim p() As Single = Nothing
+        RunApp(Sub(main, child)
+                   SelectOnly(child, child.cCyrazo1.CreateBlock({0, child.cCyrazo1.Add_Line(0, 0, 0, 20, 10, 0)}, "BLKM", 0, 0))
+                   For Each sLine As String In {"MOVE", "0,0", "5,5", "ROTATE", "0,0", "#90"}
+                       If sLine = "ROTATE" Then SelectOnly(child, Items(child.cCyrazo1).Single().Item3)
+                       TypeLine(main, sLine)
+                   Next
+                   p = Items(ChangeCommandTests.SavedAndOpened(main, ChangeCommandTests.TempAvx())).Single().Item2
+               End Sub)
+        IO.File.Delete(g_BlocksDir.Replace("\"c, "/"c) & "BLKM.BLK")
+        ' The block's box, 5,5 to 25,15 after the move, a quarter turn about 0,0.
+        Assert.Equal({-15.0F, 5.0F, -5.0F, 25.0F}, {p(1), p(2), p(4), p(5)})
+    End Sub
+
     ' Clicks the drawing at the drawing point x, y as a user does: the pointer there, the left
     ' button down and up, the click; with a press point (px, py) the pointer goes there first and
     ' drags to x, y. The pixels come from the engine's own mapping of pixels to units.

@@ -1092,6 +1092,8 @@ Partial Friend Class cModSxd
                                 vItem = New Object() {xS, yS, zS, ShapeT, ShapeType}
                             ElseIf kindline = XPolyline_i Or kindline = XBlockPolyline_i Then
                                 vItem = ShowObjects_XPolyData(idx, kindline)
+                            ElseIf kindline = CyrazoItemType.Block_i Then
+                                vItem = ShowObjects_BlockData(p, xyz)
                             ElseIf ShowObjects_IsLineKind(kindline) Then
                                 vItem = xyz
                             End If
@@ -1099,6 +1101,7 @@ Partial Friend Class cModSxd
                         If Not vItem Is Nothing Then
                             If k > 0 Then ShowObjects_NewData(k, xyz, sProps)
                             If k > 0 AndAlso ShowObjects_IsLineKind(kindline) Then vItem = xyz
+                            If k > 0 AndAlso kindline = CyrazoItemType.Block_i Then vItem(3) = xyz
                             If k > 0 AndAlso kindline = CyrazoItemType.Shape_i AndAlso oMath(avIndex).GetCyrazoShapeVertices(xyz, xS, yS, zS, False) Then vItem = New Object() {xS, yS, zS, ShapeT, ShapeType}
                             m_TransItems.Add(New Object() {kindline, vItem, sProps, DrawLay, DrawClr, DrawPax1, DrawStyle1})
                             If StayOld = 0 Then
@@ -1157,6 +1160,8 @@ NextRecord:
             iLayer = item(3) : iClr = item(4) : iWidth = item(5) : iStyle = item(6)
             If kind = CyrazoItemType.Text_i Or kind = CyrazoItemType.Ellipse_i Then
                 ShowObjects_WriteArc(kind, item(1), iClr, iWidth, iStyle, iLayer, sProps)
+            ElseIf kind = CyrazoItemType.Block_i Then
+                ShowObjects_WriteBlock(item(1), iClr, iWidth, iStyle, iLayer, sProps)
             ElseIf kind = CyrazoItemType.Shape_i Then
                 Dim xS() As Single = item(1)(0), yS() As Single = item(1)(1), zS() As Single = item(1)(2)
                 Dim ShapeT As CyrazoFill_t = item(1)(3)
@@ -1253,6 +1258,27 @@ NextRecord:
             End If
         End If
         Direct_SxdEllipse(v(7), v(8), v(9), v(10), v(11), v(12), v(1), v(2), v(3), v(4), v(5), v(6), iClr, iWidth, iStyle, iLayer, sProps)
+    End Sub
+
+    ' A block insert written again under m_TransMat: its matrix takes the transform, after a move
+    ' by the change of its box's first corner where SetProperties gave it new data. InsertBlock
+    ' takes the block's base point moved by the matrix's translation, and the z that puts the
+    ' box's lowest z at the data's.
+    Private Sub ShowObjects_WriteBlock(ByVal vItem() As Object, ByVal iClr As Short, ByVal iWidth As Short, ByVal iStyle As Short, ByVal iLayer As Short, ByRef sProps() As String)
+        Dim tMat(,) As Single = CType(vItem(1), Single(,)).Clone()
+        Dim d0() As Single = vItem(2), d() As Single = vItem(3)
+        Dim sName As String = vItem(0), sBlk As String
+        Dim mxx, mnx, mxy, mny, mxz, mnz, bsX, bsY, bsZ As Single
+        Dim done, iTrns As Short
+        tMat(3, 1) = tMat(3, 1) + d(1) - d0(1) : tMat(3, 2) = tMat(3, 2) + d(2) - d0(2)
+        LibMath.MATmul(tMat, m_TransMat, done)
+        LibMath.MATputres(tMat, done)
+        If prgSxd4.ArrayHasTrans(tMat) Then iTrns = 1
+        oModSxd1(avIndex).GiveMeBlock(sName, sBlk)
+        oModSxd1(avIndex).GetBlocksRange(sBlk, mxx, mnx, mxy, mny, mxz, mnz, bsX, bsY, bsZ)
+        oDim(avIndex).sMySets = LibMath.Chr(iLayer) & LibMath.Chr(iClr) & LibMath.Chr(iWidth) & LibMath.Chr(iStyle)
+        InsertBlock(0, sName, tMat(3, 1) + bsX, tMat(3, 2) + bsY, d(3) - mnz + bsZ, iTrns, tMat, sProps)
+        oDim(avIndex).sMySets = vbNullString
     End Sub
 
     ' Geometry and properties SetSxdProperties gave for item k: a Single array of xyz triples,
@@ -1412,6 +1438,16 @@ NextRecord:
             Next j
         Next i
         Return xyz
+    End Function
+
+    ' A block insert as cAnalyze reads it: its name and matrix 49 bytes past the record start,
+    ' after its box xyz; the box twice, the second for the data SetProperties gives.
+    Private Function ShowObjects_BlockData(ByVal p As Single, ByVal xyz() As Single) As Object()
+        Dim sName, sParam As String
+        Dim iDim3, fTrans As Short
+        Dim mat(3, 3) As Single
+        oModSxd2(avIndex).GetBlocksParam(sxdarr, p + 49, sName, sParam, mat, iDim3, fTrans, 68)
+        Return New Object() {Trim(sName), mat, xyz, xyz}
     End Function
 
     ' Fill and vertices of a shape record (GetShapeData); the vertex count, 0 for other kinds.
