@@ -116,4 +116,22 @@ Public Class PropertyPanelTests
                                               TypeInto(main.PolylineProperties1.txtY1, "-5")
                                           End Sub))
     End Sub
+
+    <Fact>
+    Public Sub BlockZAndXTypedInItsPanelMoveTheBlockAndItKeepsItsKey()
+        Dim p() As Single = Nothing, sKey As String = Nothing
+        RunApp(Sub(main, child)
+                   Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                   Dim h As Integer = c.CreateBlock({0, c.Add_Line(0, 0, 0, 20, 10, 0)}, "BLKP", 0, 0)
+                   c.SetHandleKey(h, "B1")
+                   Shown(c, h, main.BlockProperties1.txtKey, "B1")
+                   TypeInto(main.BlockProperties1.txtZ, "5")
+                   TypeInto(main.BlockProperties1.txtX, "35")
+                   sKey = c.GetHandleKey(Items(c).Single().Item3)
+                   p = SavedItem(main)
+               End Sub)
+        IO.File.Delete(g_BlocksDir.Replace("\"c, "/"c) & "BLKP.BLK")
+        Assert.Equal("B1", sKey)
+        Assert.Equal({35.0F, 0.0F, 5.0F, 55.0F}, {p(1), p(2), p(3), p(4)})
+    End Sub
 End Class

@@ -21,7 +21,7 @@ Partial Friend Class MDIFormMain
 	Private Shared m_Instance As MDIFormMain
 	Private m_oPromptItem As cPromptItem
 	Private m_ShownPanel As System.Windows.Forms.Control
-	' The one position, in Cyrazo's item data, of the point, text or block shown in a panel, so
+	' The one position, in Cyrazo's item data, of the point or text shown in a panel, so
 	' that an edit of it moves the item by the difference.
 	Private m_PropX, m_PropY As Single
 
@@ -795,7 +795,6 @@ Partial Friend Class MDIFormMain
 							Exit Sub
 						End If
 					Case Cyrazo.CyrazoItemType.Block_i
-						m_PropX = p(1) : m_PropY = p(2)
 						BlockProperties1.SetHandle(h(1))
 						BlockProperties1.SetProps(c, p(1), p(2), p(3), sKey)
 						pShowPanel(BlockProperties1)
@@ -946,11 +945,10 @@ Partial Friend Class MDIFormMain
 	Private Sub BlockProperties1_SetBlock(ByVal Sender As Object, ByVal e As Object) Handles BlockProperties1.SetBlock
 		Dim oChild As frmCyrazo = pActiveChild()
 		If oChild Is Nothing Then Exit Sub
-		Dim h(1) As Integer
-		h(1) = e.lHandle
-		If e.x <> m_PropX Or e.y <> m_PropY Then oChild.cCyrazo1.MoveItems(h, e.x - m_PropX, e.y - m_PropY)
-		m_PropX = e.x : m_PropY = e.y
-		oChild.cCyrazo1.SetHandleKey(h(1), e.sKey)
+		Dim p() As Single = {0, e.X, e.y, e.z}
+		pSetCoordinates(e.lHandle, p)
+		oChild.cCyrazo1.SetHandleKey(oChild.cCyrazo1.LastHandle, e.sKey)
+		pSelectLast()
 	End Sub
 
 	Private Sub CommonProperties1_SetElements(ByVal Sender As Object, ByVal e As Object) Handles CommonProperties1.SetElements
