@@ -17,7 +17,7 @@ Public Class PropertyPanelTests
 
     ' Runs body in the program's first drawing, then saves it and opens it again (the drawing
     ' holds one item): the item's key before the save, and the saved item's data, the box of its
-    ' points (polylines) or its ellipse.
+    ' points (polylines) or its ellipse (centre, a, b, angle).
     Private Shared Function Saved(ByVal body As Action(Of MDIFormMain, Cyrazo.cCyrazo)) As String
         Dim s As String = Nothing
         RunApp(Sub(main, child)
@@ -29,7 +29,7 @@ Public Class PropertyPanelTests
                    Dim p() As Single = it.Item2
                    Dim x = p.Where(Function(v, i) i Mod 3 = 1), y = p.Where(Function(v, i) i Mod 3 = 2)
                    If c.GetEllipseGeometry(it.Item3, cx, cy, a, b, an) Then
-                       s = Trim(String.Format("{0} {1:0.###} {2:0.###} {3:0.###} {4:0.###}", s, cx, cy, a, b))
+                       s = Trim(String.Format("{0} {1:0.###} {2:0.###} {3:0.###} {4:0.###} {5:0.###}", s, cx, cy, a, b, an))
                    Else
                        s = Trim(String.Format("{0} {1:0.###}-{2:0.###} {3:0.###}-{4:0.###}", s, x.Min(), x.Max(), y.Min(), y.Max()))
                    End If
@@ -100,7 +100,7 @@ Public Class PropertyPanelTests
 
     <Fact>
     Public Sub EllipseAAndBTypedInItsPanelChangeTheEllipseAndItKeepsItsKey()
-        Assert.Equal("E1 50 50 20 8", Saved(Sub(main, c)
+        Assert.Equal("E1 50 50 20 8 0", Saved(Sub(main, c)
                                                  Dim h As Integer = c.Add_Ellipse(50, 50, 0, 10, 5)
                                                  c.SetHandleKey(h, "E1")
                                                  Shown(c, h, main.EllipseProperties1.txta, "10")
@@ -115,5 +115,30 @@ Public Class PropertyPanelTests
                                               Shown(c, c.Add_PolyLine({0, 0, 10, 20}, {0, 0, 0, 10}, {0, 0, 0, 0}), main.PolylineProperties1.txtX1, "0")
                                               TypeInto(main.PolylineProperties1.txtY1, "-5")
                                           End Sub))
+    End Sub
+
+    <Fact>
+    Public Sub TextZTypedInThePanelSetsTheText()
+        Dim sZ As String = Nothing
+        Dim p() As Single = Nothing
+        RunApp(Sub(main, child)
+                   Shown(child.cCyrazo1, child.cCyrazo1.Add_Text("HelloZ", 10, 20, 0), main.TextProperties1.txtText, "HelloZ")
+                   TypeInto(main.TextProperties1.txtZ, "5")
+                   TypeInto(main.TextProperties1.txtX, "40")
+                   sZ = main.TextProperties1.txtZ.Text
+                   p = SavedItem(main)
+               End Sub)
+        Assert.Equal("5", sZ)
+        ' Its point as drawn at 7 and 8, its Z at 15.
+        Assert.Equal({40.0F, 20.0F, 5.0F}, {p(7), p(8), p(15)}.Select(Function(v) CSng(Math.Round(v, 3))))
+    End Sub
+
+    <Fact>
+    Public Sub EllipseAngleTypedInItsPanelTurnsTheEllipse()
+        Assert.Equal("50 50 20 5 30", Saved(Sub(main, c)
+                                                 Shown(c, c.Add_Ellipse(50, 50, 0, 10, 5), main.EllipseProperties1.txta, "10")
+                                                 TypeInto(main.EllipseProperties1.txtAngle, "30")
+                                                 TypeInto(main.EllipseProperties1.txta, "20")
+                                             End Sub))
     End Sub
 End Class

@@ -790,7 +790,7 @@ Partial Friend Class MDIFormMain
 							sText = c.GetTextAttributes(h(1), sFont, bBold, bItalic, bUnderline, bStrike, lCharset)
 							m_PropX = x : m_PropY = y
 							TextProperties1.SetHandle(h(1))
-							TextProperties1.SetProps(c, x, y, p(3), sText, c.GetTextFontNumber(h(1)), dTextHeight / c.GetCyrazoProperty(Cyrazo.CyrazoProp.avAutoCadFontHScale), bBold, bItalic, bUnderline, bStrike, dAngle, iColor(1), iLayer(1), sLayers, dElev(1), dHeight(1), sKey)
+							TextProperties1.SetProps(c, x, y, p(15), sText, c.GetTextFontNumber(h(1)), dTextHeight / c.GetCyrazoProperty(Cyrazo.CyrazoProp.avAutoCadFontHScale), bBold, bItalic, bUnderline, bStrike, dAngle, iColor(1), iLayer(1), sLayers, dElev(1), dHeight(1), sKey)
 							pShowPanel(TextProperties1)
 							Exit Sub
 						End If
@@ -884,6 +884,16 @@ Partial Friend Class MDIFormMain
 		c.SelectItems(New Integer() {0, pSelectLast})
 	End Function
 
+	''' <summary>
+	''' The data of one item as the drawing hands it (GetProperties).
+	''' </summary>
+	Private Function pGetData(ByVal lHandle As Integer) As Single()
+		Dim iType() As Cyrazo.CyrazoItemType
+		Dim vProps(), vData() As Object
+		If pActiveChild().cCyrazo1.GetProperties(New Integer() {0, lHandle}, iType, vProps, vData) Then Return vData(1)
+		Return Nothing
+	End Function
+
 	Private Sub LineProperties1_SetLine(ByVal Sender As Object, ByVal e As Object) Handles LineProperties1.SetLine
 		Dim p() As Single = {0, e.x1, e.y1, e.z1, e.x2, e.y2, e.z2}
 		pSetItem(e.lHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, 0, 0)
@@ -900,7 +910,12 @@ Partial Friend Class MDIFormMain
 	Private Sub EllipseProperties1_SetEllipse(ByVal Sender As Object, ByVal e As Object) Handles EllipseProperties1.SetEllipse
 		Dim c As Cyrazo.cCyrazo = pActiveChild().cCyrazo1
 		c.DeleteItems(New Integer() {0, e.lHandle})
-		pSetItem(c.Add_Ellipse(e.xc, e.yc, e.zc, e.a, e.b), e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, 0, 0)
+		' Its axes turned by the angle about its centre: the ellipse's matrix, at 19 to 27 of its data.
+		Dim p() As Single = pGetData(c.Add_Ellipse(e.xc, e.yc, e.zc, e.a, e.b)), m(3, 3) As Single
+		Call New Cyrazo.avMath.cCyrazoMath().Rot2dMat(e.angle, e.xc, e.yc, 0, m)
+		For i As Integer = 0 To 8 : p(19 + i) = m(1 + i \ 3, 1 + i Mod 3) : Next
+		pSetCoordinates(c.LastHandle, p)
+		pSetItem(c.LastHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, 0, 0)
 		pShowProperties()
 	End Sub
 
@@ -938,6 +953,9 @@ Partial Friend Class MDIFormMain
 		If e.X <> m_PropX Or e.y <> m_PropY Then lHandle = pSelectLast()
 		m_PropX = e.X : m_PropY = e.y
 		If e.angle <> CSng(System.Math.Round(dAngle, 6)) Then oChild.cCyrazo1.RotateItems(New Integer() {0, lHandle}, e.X, e.y, e.angle - dAngle) : lHandle = pSelectLast()
+		' Its Z at 15 of its data.
+		Dim p() As Single = pGetData(lHandle)
+		If p(15) <> e.z Then p(15) = e.z : pSetCoordinates(lHandle, p) : lHandle = pSelectLast()
 		lHandle = oChild.cCyrazo1.ChangeText(lHandle, e.sText, e.bBold, e.bItalic, e.bUnderline, e.bStrikeout, oChild.cCyrazo1.FontCharset)
 		If lHandle <> 0 Then lHandle = oChild.ChangeTextFontNumber(lHandle, e.iFontIndex)
 		If lHandle <> 0 Then oChild.ChangeTextHeight(lHandle, e.dFontScale) : pSelectLast()

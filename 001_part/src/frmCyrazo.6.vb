@@ -755,7 +755,6 @@ exitellipse:
 
 		Dim pmyX As Single
 		Dim pmyY As Single
-		Dim pmyAngle As Single
 		Dim pmyWidth As Single
 		Dim pmyAlignD As Integer
 
@@ -828,7 +827,7 @@ exitellipse:
 			cCyrazo1.DeleteItems(ItemS)
 
 			cCyrazo1.ContinueUndo = True
-			ChangeTextHeight = cCyrazo1.Add_Text(sFontS, pmyX, pmyY, pmyAngle, sExtData, Newheight, FindFontNumber(FontName, nFontNum), myscW, ColorS(1), WidthS(1), layerS(1), BB3DHeigth(1), bUnderlLine, bFlipHoriz, bFlipVert, bTrueType, nFontNum)
+			ChangeTextHeight = cCyrazo1.Add_Text(sFontS, pmyX, pmyY, StyleS(1)(15), sExtData, Newheight, FindFontNumber(FontName, nFontNum), myscW, ColorS(1), WidthS(1), layerS(1), BB3DHeigth(1), bUnderlLine, bFlipHoriz, bFlipVert, bTrueType, nFontNum)
 
 			If (bUndoWasOn = False) Then
 				cCyrazo1.ContinueUndo = False

@@ -62,6 +62,8 @@ Partial Friend Class frmCyrazo
         Obj(1) = Handle_Renamed
         cCyrazo1.GetProperties(Obj, ObjType, oPropValues, oPropNames)
         oNames = oPropValues(1)
+        ' The text's Z, at 15 of its data.
+        pZ = oPropNames(1)(15)
         cCyrazo1.GetAttributes(Obj, ObjType, ObjLayer, ObjLType, ObjInherit, ObjColor, ObjNx, ObjNy)
         Text = cCyrazo1.GetTextAttributes(Handle_Renamed, aFontName, bBold, bItalic, bFixed, pAlign, CodePage)
         cCyrazo1.GetTextGeometry(Handle_Renamed, pX, pY, pWidth, pHeight, pAngle, NumObj)

@@ -6,7 +6,7 @@ Imports System.IO
 
 Partial Friend Class cModCyrazo
 
-	Public Sub NearWriteSxdArc(ByRef x1 As Single, ByRef y1 As Single, ByRef z1 As Single, ByRef x2 As Single, ByRef y2 As Single, ByRef z2 As Single, ByRef xc1 As Single, ByRef yc1 As Single, ByRef zc1 As Single, ByRef xr1 As Single, ByRef yr1 As Single, ByRef zr1 As Single, ByRef telch As Short, ByRef sObjStr As cAddString, ByRef BLKlen As Short, ByRef sProperties() As String) 'UPGRADE_WARNING: Arrays in parameter 'sProperties' may need to be declared with an explicit bound. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="92AFA7C3-DA73-4645-8DAA-8483B4BD5F24"'
+	Public Sub NearWriteSxdArc(ByRef x1 As Single, ByRef y1 As Single, ByRef z1 As Single, ByRef x2 As Single, ByRef y2 As Single, ByRef z2 As Single, ByRef xc1 As Single, ByRef yc1 As Single, ByRef zc1 As Single, ByRef xr1 As Single, ByRef yr1 As Single, ByRef zr1 As Single, ByRef telch As Short, ByRef sObjStr As cAddString, ByRef BLKlen As Short, ByRef sProperties() As String, Optional ByVal mat(,) As Single = Nothing) 'UPGRADE_WARNING: Arrays in parameter 'sProperties' may need to be declared with an explicit bound. Click for more: 'ms-help://MS.VSCC.v90/dv_commoner/local/redirect.htm?keyword="92AFA7C3-DA73-4645-8DAA-8483B4BD5F24"'
 		Dim AVec4(,) As Single
 		Dim ACodAlik2, AOpCodAlik As Short
 		ACodAlik2 = 5
@@ -17,8 +17,10 @@ Partial Friend Class cModCyrazo
 		prgGlobals.oModSxd1(avIndex).WriteLinesPoints(x1, y1, z1, x2, y2, z2)
 		ReDim AVec4(3, 3)
 		LibMath.MATidn(AVec4)
+		' An ellipse with a matrix of its own (its axes turned) keeps it.
+		If Not mat Is Nothing Then AVec4 = mat.Clone()
 		AOpCodAlik = 0
-		sObjStr.AddString(sBinaryTrans(AOpCodAlik, 0, telch, AVec4, Space(8)))
+		sObjStr.AddString(sBinaryTrans(AOpCodAlik, If(mat Is Nothing, 0S, 1S), telch, AVec4, Space(8)))
 		prgSxd4.SetProperties(sObjStr, sProperties, avIndex)
 		If prgGlobals.oDim(avIndex).Properties_On Then sObjStr.AddString(Chr(telch))
 		Erase AVec4

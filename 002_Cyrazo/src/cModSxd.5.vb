@@ -402,13 +402,13 @@ Partial Friend Class cModSxd
     Public Sub WriteSxdArc(ByRef x1 As Single, ByRef y1 As Single, ByRef z1 As Single, _
     ByRef x2 As Single, ByRef y2 As Single, ByRef z2 As Single, _
     ByRef xc1 As Single, ByRef yc1 As Single, ByRef zc1 As Single, ByRef xr1 As Single, _
-    ByRef yr1 As Single, ByRef zr1 As Single, ByRef sProperties() As String)
+    ByRef yr1 As Single, ByRef zr1 As Single, ByRef sProperties() As String, Optional ByVal mat(,) As Single = Nothing)
 
         prgGlobals.oModCyrazo(avIndex).NearWriteSxdArc(x1, y1, z1, _
                                                      x2, y2, z2, xc1, yc1, zc1, _
                                                      xr1, yr1, zr1, _
                                                      telch, oObjStr, BLKlen, _
-                                                     sProperties)
+                                                     sProperties, mat)
 
         asisobj = 2
 
@@ -422,7 +422,7 @@ Partial Friend Class cModSxd
                                      ByRef xc1 As Single, ByRef yc1 As Single, ByRef zc1 As Single, _
                                      ByRef xr1 As Single, ByRef yr1 As Single, ByRef zr1 As Single, _
                                      ByRef iClr As Short, ByRef iWidth As Short, ByRef iStyle As Short, _
-                                     ByRef iLayer As Short, ByRef sProperties() As String) As Integer
+                                     ByRef iLayer As Short, ByRef sProperties() As String, Optional ByVal mat(,) As Single = Nothing) As Integer
 
         prgGlobals.oDim(avIndex).WriteTohDC = True
 
@@ -431,7 +431,7 @@ Partial Friend Class cModSxd
         prgGlobals.oDim(avIndex).sMySets = LibMath.Chr(iLayer) & LibMath.Chr(iClr) & LibMath.Chr(iWidth) & LibMath.Chr(iStyle)
 
         WriteSxdArc(x1, y1, z1, x2, y2, z2, xc1, yc1, zc1, xr1, yr1, zr1, _
-                    sProperties)
+                    sProperties, mat)
 
         prgGlobals.oDim(avIndex).sMySets = vbNullString
 

@@ -1086,8 +1086,8 @@ Partial Friend Class cModSxd
                         Dim vItem As Object = Nothing
                         If k <> 0 AndAlso ShowObjects_RecData(p, reclen, kindline, xyz, sProps) Then
                             If ShowObjects_ArcData(p, kindline, xyS, sText, TStyle, aMat, fTrans) Then
-                                ' An ellipse with a matrix of its own stays where it is.
-                                If kindline = CyrazoItemType.Text_i Or fTrans = 0 Then vItem = New Object() {xyS, sText, TStyle, aMat}
+                                ' An ellipse with a matrix of its own stays where it is, unless SetProperty sets it.
+                                If kindline = CyrazoItemType.Text_i Or fTrans = 0 Or k > 0 Then vItem = New Object() {xyS, sText, TStyle, aMat}
                             ElseIf ShowObjects_ShapeData(p, kindline, ShapeT, xS, yS, zS, ShapeType) > 0 Then
                                 vItem = New Object() {xS, yS, zS, ShapeT, ShapeType}
                             ElseIf kindline = XPolyline_i Or kindline = XBlockPolyline_i Then
@@ -1100,6 +1100,12 @@ Partial Friend Class cModSxd
                             If k > 0 Then ShowObjects_NewData(k, xyz, sProps)
                             If k > 0 AndAlso ShowObjects_IsLineKind(kindline) Then vItem = xyz
                             If k > 0 AndAlso kindline = CyrazoItemType.Shape_i AndAlso oMath(avIndex).GetCyrazoShapeVertices(xyz, xS, yS, zS, False) Then vItem = New Object() {xS, yS, zS, ShapeT, ShapeType}
+                            ' A text or ellipse from the data as GetProperties hands it: an ellipse's at 7
+                            ' to 18, a text's Z at 15 (its 7 to 12 are measured), the matrix at 19 to 27.
+                            If k > 0 AndAlso UBound(xyz) >= 27 AndAlso (kindline = CyrazoItemType.Text_i Or kindline = CyrazoItemType.Ellipse_i) Then
+                                If kindline = CyrazoItemType.Text_i Then xyS(3) = xyz(15) Else Array.Copy(xyz, 7, xyS, 1, 12)
+                                For j As Integer = 0 To 8 : aMat(1 + j \ 3, 1 + j Mod 3) = xyz(19 + j) : Next
+                            End If
                             m_TransItems.Add(New Object() {kindline, vItem, sProps, DrawLay, DrawClr, DrawPax1, DrawStyle1})
                             If StayOld = 0 Then
                                 ShowObjects_DisAble(ssegkm, soff0, flag1, enb)
@@ -1252,7 +1258,9 @@ NextRecord:
                 t = v(8) : v(8) = v(11) : v(11) = t
             End If
         End If
-        Direct_SxdEllipse(v(7), v(8), v(9), v(10), v(11), v(12), v(1), v(2), v(3), v(4), v(5), v(6), iClr, iWidth, iStyle, iLayer, sProps)
+        ' An ellipse's own matrix (only SetProperty writes one with it) goes with it.
+        tMat = vItem(3)
+        Direct_SxdEllipse(v(7), v(8), v(9), v(10), v(11), v(12), v(1), v(2), v(3), v(4), v(5), v(6), iClr, iWidth, iStyle, iLayer, sProps, If(prgSxd4.ArrayHasTrans(tMat), tMat, Nothing))
     End Sub
 
     ' Geometry and properties SetSxdProperties gave for item k: a Single array of xyz triples,
