@@ -44,7 +44,7 @@ Public Class PropertyPanelTests
     End Sub
 
     <Fact>
-    Public Sub TextAngleTypedInThePanelTurnsTheText()
+    Public Sub TextAngleAndZTypedInThePanelTurnAndRaiseTheText()
         Dim shown As String = Nothing
         Dim p() As Single = Nothing
         RunApp(Sub(main, child)
@@ -61,13 +61,14 @@ Public Class PropertyPanelTests
                    Dim panel As TextProperties = main.TextProperties1
                    Pump(10000, Function() panel.Visible AndAlso panel.txtText.Text = "HelloB2")
                    TypeInto(panel.txtAngle, "30")
-                   shown = panel.txtAngle.Text
+                   TypeInto(panel.txtZ, "5")
+                   shown = panel.txtAngle.Text & " " & panel.txtZ.Text
                    TypeInto(panel.txtX, "40")
                    p = SavedItem(main)
                End Sub)
-        Assert.Equal("30", shown)
-        ' Its point and its angle, which GetProperties measures on the text's matrix.
-        Assert.Equal({40.0F, 20.0F, 30.0F}, {p(7), p(8), p(10)}.Select(Function(v) CSng(Math.Round(v, 3))))
+        Assert.Equal("30 5", shown)
+        ' Its point and its angle, which GetProperties measures on the text's matrix, and its Z at 15.
+        Assert.Equal({40.0F, 20.0F, 30.0F, 5.0F}, {p(7), p(8), p(10), p(15)}.Select(Function(v) CSng(Math.Round(v, 3))))
     End Sub
 
     <Fact>
@@ -99,11 +100,12 @@ Public Class PropertyPanelTests
     End Sub
 
     <Fact>
-    Public Sub EllipseAAndBTypedInItsPanelChangeTheEllipseAndItKeepsItsKey()
-        Assert.Equal("E1 50 50 20 8 0", Saved(Sub(main, c)
+    Public Sub EllipseAngleAAndBTypedInItsPanelChangeTheEllipseAndItKeepsItsKey()
+        Assert.Equal("E1 50 50 20 8 30", Saved(Sub(main, c)
                                                  Dim h As Integer = c.Add_Ellipse(50, 50, 0, 10, 5)
                                                  c.SetHandleKey(h, "E1")
                                                  Shown(c, h, main.EllipseProperties1.txta, "10")
+                                                 TypeInto(main.EllipseProperties1.txtAngle, "30")
                                                  TypeInto(main.EllipseProperties1.txta, "20")
                                                  TypeInto(main.EllipseProperties1.txtb, "8")
                                              End Sub))
@@ -133,30 +135,5 @@ Public Class PropertyPanelTests
         IO.File.Delete(g_BlocksDir.Replace("\"c, "/"c) & "BLKP.BLK")
         Assert.Equal("B1", sKey)
         Assert.Equal({35.0F, 0.0F, 5.0F, 55.0F}, {p(1), p(2), p(3), p(4)})
-    End Sub
-
-    <Fact>
-    Public Sub TextZTypedInThePanelSetsTheText()
-        Dim sZ As String = Nothing
-        Dim p() As Single = Nothing
-        RunApp(Sub(main, child)
-                   Shown(child.cCyrazo1, child.cCyrazo1.Add_Text("HelloZ", 10, 20, 0), main.TextProperties1.txtText, "HelloZ")
-                   TypeInto(main.TextProperties1.txtZ, "5")
-                   TypeInto(main.TextProperties1.txtX, "40")
-                   sZ = main.TextProperties1.txtZ.Text
-                   p = SavedItem(main)
-               End Sub)
-        Assert.Equal("5", sZ)
-        ' Its point as drawn at 7 and 8, its Z at 15.
-        Assert.Equal({40.0F, 20.0F, 5.0F}, {p(7), p(8), p(15)}.Select(Function(v) CSng(Math.Round(v, 3))))
-    End Sub
-
-    <Fact>
-    Public Sub EllipseAngleTypedInItsPanelTurnsTheEllipse()
-        Assert.Equal("50 50 20 5 30", Saved(Sub(main, c)
-                                                 Shown(c, c.Add_Ellipse(50, 50, 0, 10, 5), main.EllipseProperties1.txta, "10")
-                                                 TypeInto(main.EllipseProperties1.txtAngle, "30")
-                                                 TypeInto(main.EllipseProperties1.txta, "20")
-                                             End Sub))
     End Sub
 End Class
