@@ -141,6 +141,13 @@ Friend Module AppDriver
         Pump(500)
     End Sub
 
+    ' The line from 0,0 to sEnd typed at the command line, ended with an empty line.
+    Public Sub TypedLine(ByVal main As MDIFormMain, Optional ByVal sEnd As String = "20,10")
+        For Each sLine As String In {"LINE", "0,0", sEnd, ""}
+            TypeLine(main, sLine)
+        Next
+    End Sub
+
     ' Clicks the menu item of the command.
     Public Sub ClickMenu(ByVal main As MDIFormMain, ByVal sCommand As String)
         For Each top As ToolStripMenuItem In main.MenuStrip1.Items

@@ -80,11 +80,6 @@ Public Class ImportExportTests
         End Using
     End Sub
 
-    ' The line from 0,0 to sEnd typed at the command line.
-    Private Shared Sub TypedLine(ByVal main As MDIFormMain, ByVal child As frmCyrazo, ByVal sEnd As String)
-        TypeLine(main, "LINE") : TypeLine(main, "0,0") : TypeLine(main, sEnd) : TypeLine(main, "")
-    End Sub
-
     ' Writes the input files, the SHP and WMF by their formats' own layouts.
     Private Shared Sub WriteInputs()
         If IO.Directory.Exists(Dir) Then IO.Directory.Delete(Dir, True)
@@ -163,7 +158,7 @@ Public Class ImportExportTests
         WriteInputs()
         Dim notes As New List(Of String)
         RunApp(Sub(main, child)
-                   TypedLine(main, child, "20,10")
+                   TypedLine(main)
                    For Each sExt As String In {"XML", "PLT", "PIC", "WMF", "BMP", "JPG", "PNG", "GIF", "TIF", "PDF", "RTF", "DXF", "SVG"}
                        Closed.Clear()
                        Menu(main, "EXPORT", IO.Path.Combine(Dir, "out." & sExt))
@@ -242,7 +237,7 @@ Public Class ImportExportTests
                 Return GiveFile(sPDF)(f)
             End Function
         RunApp(Sub(main, child)
-                   TypedLine(main, child, "200,100")
+                   TypedLine(main, "200,100")
                    ClickMenu(main, "PRINT_PREVIEW")
                End Sub, answer)
         ' At 2 mm a unit the line takes two landscape pages.

@@ -6,12 +6,6 @@ Imports System.Reflection.Emit
 ' each gives it back before the Graphics goes, so no finalizer ends the program.
 <Collection("Engine globals")>
 Public Class LifetimeTests
-    Private Shared Sub DrawLine(ByVal main As MDIFormMain)
-        For Each sLine As String In {"LINE", "0,0", "20,10", ""}
-            TypeLine(main, sLine)
-        Next
-    End Sub
-
     ' Runs the named Shared Sub of this class as the Main of a process of its own, so that the end
     ' of the process finalizes every object the run left (the test host's config sets
     ' legacyUnhandledExceptionPolicy, under which Mono drops a finalizer's exception unseen), and
@@ -38,7 +32,7 @@ Public Class LifetimeTests
     Public Shared Sub ExitRun()
         Dim n As Integer
         RunApp(Sub(main, child)
-                   DrawLine(main)
+                   TypedLine(main)
                    n = Items(child.cCyrazo1).Count
                    ClickMenu(main, "EXIT")
                End Sub)
@@ -55,7 +49,7 @@ Public Class LifetimeTests
     Public Shared Sub PreviewRun()
         Dim sPage As String = Nothing
         RunApp(Sub(main, child)
-                   DrawLine(main)
+                   TypedLine(main)
                    ClickMenu(main, "PRINT_PREVIEW")
                End Sub,
                Function(f)
@@ -84,7 +78,7 @@ Public Class LifetimeTests
                    TypeLine(main, "NEW")
                    main.ActiveMdiChild.Close()
                    Pump(500, Function() main.MdiChildren.Length = 1)
-                   DrawLine(main)
+                   TypedLine(main)
                    sRun = Items(child.cCyrazo1).Count & ":" & (sDirs.Length > 0 AndAlso sDirs.All(AddressOf IO.Directory.Exists))
                    ClickMenu(main, "EXIT")
                End Sub)
@@ -115,7 +109,7 @@ Public Class LifetimeTests
         RunApp(Sub(main, child)
                    For Each sFile As String In sFiles
                        Answer = Function(f) GiveFile(f, sFile)
-                       If sFile.EndsWith(".AVX") Then DrawLine(main) : ClickMenu(main, "SAVE_AS") Else ClickMenu(main, "IMPORT")
+                       If sFile.EndsWith(".AVX") Then TypedLine(main) : ClickMenu(main, "SAVE_AS") Else ClickMenu(main, "IMPORT")
                        counts.Add(Items(child.cCyrazo1).Count)
                    Next
                    TypeLine(main, "NEW") : TypeLine(main, "OPEN")
