@@ -112,10 +112,22 @@ Public Class PropertyPanelTests
     End Sub
 
     <Fact>
+    Public Sub LineEndTypedInItsPanelMovesTheLineAndItKeepsItsKey()
+        Assert.Equal("L1 0-30 0-40", Saved(Sub(main, c)
+                                                Dim h As Integer = c.Add_Line(0, 0, 0, 20, 10, 0)
+                                                c.SetHandleKey(h, "L1")
+                                                Shown(c, h, main.LineProperties1.txtX2, "20")
+                                                TypeInto(main.LineProperties1.txtX2, "30")
+                                                TypeInto(main.LineProperties1.txtY2, "40")
+                                            End Sub))
+    End Sub
+
+    <Fact>
     Public Sub PolylineVertexTypedInItsPanelMovesTheVertex()
-        Assert.Equal("0-20 -5-10", Saved(Sub(main, c)
+        Assert.Equal("5-20 -5-10", Saved(Sub(main, c)
                                               Shown(c, c.Add_PolyLine({0, 0, 10, 20}, {0, 0, 0, 10}, {0, 0, 0, 0}), main.PolylineProperties1.txtX1, "0")
                                               TypeInto(main.PolylineProperties1.txtY1, "-5")
+                                              TypeInto(main.PolylineProperties1.txtX1, "5")
                                           End Sub))
     End Sub
 

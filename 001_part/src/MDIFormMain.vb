@@ -895,8 +895,9 @@ Partial Friend Class MDIFormMain
 
 	Private Sub LineProperties1_SetLine(ByVal Sender As Object, ByVal e As Object) Handles LineProperties1.SetLine
 		Dim p() As Single = {0, e.x1, e.y1, e.z1, e.x2, e.y2, e.z2}
-		pSetItem(e.lHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, 0, 0)
 		pSetCoordinates(e.lHandle, p)
+		pSetItem(pActiveChild().cCyrazo1.LastHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, 0, 0)
+		pSelectLast() : pShowProperties()
 	End Sub
 
 	Private Sub ArcProperties1_SetArc(ByVal Sender As Object, ByVal e As Object) Handles ArcProperties1.SetArc
@@ -937,9 +938,9 @@ Partial Friend Class MDIFormMain
 
 	Private Sub PointProperties1_SetPoint(ByVal Sender As Object, ByVal e As Object) Handles PointProperties1.SetPoint
 		Dim p() As Single = {0, e.X, e.y, e.z, e.X, e.y, e.z}
-		pSetItem(e.lHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, True, 0, 0)
 		pSetCoordinates(e.lHandle, p)
-		pSelectLast()
+		pSetItem(pActiveChild().cCyrazo1.LastHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, True, 0, 0)
+		pSelectLast() : pShowProperties()
 	End Sub
 
 	Private Sub TextProperties1_SetText(ByVal Sender As Object, ByVal e As Object) Handles TextProperties1.SetText
