@@ -44,7 +44,7 @@ Public Class PropertyPanelTests
     End Sub
 
     <Fact>
-    Public Sub TextAngleAndZTypedInThePanelTurnAndRaiseTheText()
+    Public Sub TextKeyAngleAndZTypedInThePanelTurnAndRaiseTheTextWithItsKey()
         Dim shown As String = Nothing
         Dim p() As Single = Nothing
         RunApp(Sub(main, child)
@@ -60,13 +60,14 @@ Public Class PropertyPanelTests
                    c.SelectItems({0, Items(c).Last().Item3})
                    Dim panel As TextProperties = main.TextProperties1
                    Pump(10000, Function() panel.Visible AndAlso panel.txtText.Text = "HelloB2")
+                   TypeInto(panel.txtKey, "T1")
                    TypeInto(panel.txtAngle, "30")
                    TypeInto(panel.txtZ, "5")
-                   shown = panel.txtAngle.Text & " " & panel.txtZ.Text
                    TypeInto(panel.txtX, "40")
+                   shown = String.Join(" ", panel.txtAngle.Text, panel.txtZ.Text, panel.txtKey.Text, c.GetHandleKey(Items(c).Single().Item3))
                    p = SavedItem(main)
                End Sub)
-        Assert.Equal("30 5", shown)
+        Assert.Equal("30 5 T1 T1", shown)
         ' Its point and its angle, which GetProperties measures on the text's matrix, and its Z at 15.
         Assert.Equal({40.0F, 20.0F, 30.0F, 5.0F}, {p(7), p(8), p(10), p(15)}.Select(Function(v) CSng(Math.Round(v, 3))))
     End Sub

@@ -958,7 +958,7 @@ Partial Friend Class MDIFormMain
 		If p(15) <> e.z Then p(15) = e.z : pSetCoordinates(lHandle, p) : lHandle = pSelectLast()
 		lHandle = oChild.cCyrazo1.ChangeText(lHandle, e.sText, e.bBold, e.bItalic, e.bUnderline, e.bStrikeout, oChild.cCyrazo1.FontCharset)
 		If lHandle <> 0 Then lHandle = oChild.ChangeTextFontNumber(lHandle, e.iFontIndex)
-		If lHandle <> 0 Then oChild.ChangeTextHeight(lHandle, e.dFontScale) : pSelectLast()
+		If lHandle <> 0 Then oChild.ChangeTextHeight(lHandle, e.dFontScale) : oChild.cCyrazo1.SetHandleKey(pSelectLast(), e.sKey) : pShowProperties()
 	End Sub
 
 	Private Sub BlockProperties1_SetBlock(ByVal Sender As Object, ByVal e As Object) Handles BlockProperties1.SetBlock
