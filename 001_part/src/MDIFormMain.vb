@@ -21,7 +21,7 @@ Partial Friend Class MDIFormMain
 	Private Shared m_Instance As MDIFormMain
 	Private m_oPromptItem As cPromptItem
 	Private m_ShownPanel As System.Windows.Forms.Control
-	' The one position, in Cyrazo's item data, of the point or text shown in a panel, so
+	' The one position, in Cyrazo's item data, of the text shown in a panel, so
 	' that an edit of it moves the item by the difference.
 	Private m_PropX, m_PropY As Single
 
@@ -776,7 +776,6 @@ Partial Friend Class MDIFormMain
 							Exit Sub
 						End If
 					Case Cyrazo.CyrazoItemType.Point_i
-						m_PropX = p(1) : m_PropY = p(2)
 						PointProperties1.SetHandle(h(1))
 						PointProperties1.SetProps(c, p(1), p(2), p(3), iWidth(1), iStyle(1), iColor(1), iLayer(1), sLayers, dElev(1), dHeight(1), sKey)
 						pShowPanel(PointProperties1)
@@ -872,14 +871,12 @@ Partial Friend Class MDIFormMain
 	End Sub
 
 	''' <summary>
-	''' Selects the drawing's last item, so that the panel goes on showing an item the drawing wrote
-	''' again (moved, turned or set) under a new handle as its last one; its handle.
+	''' Selects the item the drawing wrote last (LastHandle), so that the panel goes on showing an
+	''' item written again (moved, turned or set) under a new handle; its handle.
 	''' </summary>
 	Private Function pSelectLast() As Integer
 		Dim c As Cyrazo.cCyrazo = pActiveChild().cCyrazo1
-		Dim h() As Integer
-		Dim n As Integer = c.GetAllHandlesArr(h)
-		pSelectLast = h(n)
+		pSelectLast = c.LastHandle
 		c.SelectItems(New Integer() {0, pSelectLast})
 	End Function
 
