@@ -129,6 +129,40 @@ Public Class EditCommandTests
         Assert.Equal({-15.0F, 5.0F, -5.0F, 25.0F}, {p(1), p(2), p(4), p(5)})
     End Sub
 
+    <Fact>
+    Public Sub TypedRotateTurnsAnEllipseAndMoveCopyScaleAndMirrorTakeATurnedOne()
+        Dim seen As New List(Of String)
+        RunApp(Sub(main, child)
+                   Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                   ' Each ellipse's centre, a, b and angle, as its panel shows them.
+                   Dim geometry = Function() String.Join(" | ", Items(c).Select(Function(x)
+                                                                                   Dim cx, cy, a, b, an As Single
+                                                                                   c.GetEllipseGeometry(x.Item3, cx, cy, a, b, an)
+                                                                                   Return String.Format("{0:0.###} {1:0.###} {2:0.###} {3:0.###} {4:0.###}", cx, cy, a, b, an)
+                                                                               End Function))
+                   c.Add_Ellipse(0, 0, 0, 12, 8)
+                   For Each cmd As String() In {New String() {"ROTATE", "0,0", "#90"}, New String() {"MOVE", "0,0", "5,0"},
+                                                New String() {"COPY", "0,0", "0,10"}, New String() {"SCALE", "0,0", "2"},
+                                                New String() {"MIRROR", "0,0", "0,10"}}
+                       SelectOnly(child, Items(c).Last().Item3)
+                       For Each sLine As String In cmd
+                           TypeLine(main, sLine)
+                       Next
+                       seen.Add(geometry())
+                       If cmd(0) = "ROTATE" Then
+                           ' Its panel's Angle shows the turn; 30 typed there turns it to 30.
+                           PropertyPanelTests.Shown(c, Items(c).Last().Item3, main.EllipseProperties1.txtAngle, "90")
+                           seen.Add(main.EllipseProperties1.txtAngle.Text)
+                           PropertyPanelTests.TypeInto(main.EllipseProperties1.txtAngle, "30")
+                       End If
+                   Next
+               End Sub)
+        ' A quarter turn about 0,0; the 12 x 8 ellipse turned 30 moved by 5,0, copied by 0,10,
+        ' the copy twice the size from 0,0, then over the Y axis (its first axis at 150 degrees).
+        Assert.Equal({"0 0 12 8 90", "90", "5 0 12 8 30", "5 0 12 8 30 | 5 10 12 8 30",
+                      "5 0 12 8 30 | 10 20 24 16 30", "5 0 12 8 30 | -10 20 24 16 150"}, seen.ToArray())
+    End Sub
+
     ' Clicks the drawing at the drawing point x, y as a user does: the pointer there, the left
     ' button down and up, the click; with a press point (px, py) the pointer goes there first and
     ' drags to x, y. The pixels come from the engine's own mapping of pixels to units.

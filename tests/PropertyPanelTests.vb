@@ -4,7 +4,7 @@
 <Collection("Engine globals")>
 Public Class PropertyPanelTests
     ' Types s into the panel's field and presses Enter there, as the window hands the field the key.
-    Private Shared Sub TypeInto(ByVal t As TextBox, ByVal s As String)
+    Friend Shared Sub TypeInto(ByVal t As TextBox, ByVal s As String)
         t.Text = s
         GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(t, {Message.Create(t.Handle, &H100, New IntPtr(13), IntPtr.Zero)})
         Pump(500)
@@ -38,7 +38,7 @@ Public Class PropertyPanelTests
     End Function
 
     ' Selects item h, waits until its panel shows sShown in box t.
-    Private Shared Sub Shown(ByVal c As Cyrazo.cCyrazo, ByVal h As Integer, ByVal t As TextBox, ByVal sShown As String)
+    Friend Shared Sub Shown(ByVal c As Cyrazo.cCyrazo, ByVal h As Integer, ByVal t As TextBox, ByVal sShown As String)
         c.SelectItems({0, h})
         Pump(10000, Function() t.Visible AndAlso t.Text = sShown)
     End Sub

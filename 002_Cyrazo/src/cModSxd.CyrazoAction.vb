@@ -1086,8 +1086,7 @@ Partial Friend Class cModSxd
                         Dim vItem As Object = Nothing
                         If k <> 0 AndAlso ShowObjects_RecData(p, reclen, kindline, xyz, sProps) Then
                             If ShowObjects_ArcData(p, kindline, xyS, sText, TStyle, aMat, fTrans) Then
-                                ' An ellipse with a matrix of its own stays where it is, unless SetProperty sets it.
-                                If kindline = CyrazoItemType.Text_i Or fTrans = 0 Or k > 0 Then vItem = New Object() {xyS, sText, TStyle, aMat}
+                                vItem = New Object() {xyS, sText, TStyle, aMat}
                             ElseIf ShowObjects_ShapeData(p, kindline, ShapeT, xS, yS, zS, ShapeType) > 0 Then
                                 vItem = New Object() {xS, yS, zS, ShapeT, ShapeType}
                             ElseIf kindline = XPolyline_i Or kindline = XBlockPolyline_i Then
@@ -1229,14 +1228,18 @@ NextRecord:
     End Sub
 
     ' A text or ellipse written again under m_TransMat. A text's matrix works on the drawn text
-    ' itself, so the text keeps its insertion point and scale and its matrix takes the transform. An ellipse's centre and arc ends move, its
-    ' radii take the transform's scale, and a mirror swaps the arc's ends; corners of a whole
+    ' itself, so the text keeps its insertion point and scale and its matrix takes the transform.
+    ' An ellipse is drawn through its own matrix, a turn about its centre: its centre moves, its
+    ' radii take the transform's scale, and its matrix becomes its turn times the transform's
+    ' turn (the transform's linear part over the scale), about the new centre, so it stands where
+    ' the transform puts the drawn ellipse. A mirror's turn is made one by the ellipse's own
+    ' mirror about its first axis, which flips its arc ends and swaps them; corners of a whole
     ' ellipse are made again about the new centre.
     Private Sub ShowObjects_WriteArc(ByVal kind As Short, ByVal vItem() As Object, ByVal iClr As Short, ByVal iWidth As Short, ByVal iStyle As Short, ByVal iLayer As Short, ByRef sProps() As String)
         Dim v() As Single = CType(vItem(0), Single()).Clone()
         Dim tMat(,) As Single
         Dim done, iTrns, TStyle As Short
-        Dim fDet, fScale As Single
+        Dim fDet, fScale, fSign, x0, y0, xc, yc As Single
         Dim fCorners As Boolean
         If kind = CyrazoItemType.Text_i Then
             tMat = CType(vItem(3), Single(,)).Clone()
@@ -1249,22 +1252,34 @@ NextRecord:
         End If
         fDet = m_TransMat(1, 1) * m_TransMat(2, 2) - m_TransMat(1, 2) * m_TransMat(2, 1)
         fScale = CSng(System.Math.Sqrt(System.Math.Abs(fDet)))
+        fSign = If(fDet < 0, -1, 1)
         fCorners = LibMath.fSamePoint(v(7), v(8), v(1) - v(4), v(2) - v(5)) And LibMath.fSamePoint(v(10), v(11), v(1) + v(4), v(2) + v(5))
+        ' The drawn centre, under its own matrix and the transform.
+        tMat = CType(vItem(3), Single(,)).Clone()
+        xc = v(1) : yc = v(2) : x0 = v(1) : y0 = v(2)
+        LibMath.Transform2xy(xc, yc, tMat)
+        LibMath.Transform2xy(xc, yc, m_TransMat)
+        tMat(3, 1) = 0 : tMat(3, 2) = 0
+        LibMath.MATmul(tMat, m_TransMat, done)
+        LibMath.MATputres(tMat, done)
+        For j As Integer = 1 To 2
+            tMat(1, j) = tMat(1, j) / fScale : tMat(2, j) = tMat(2, j) * fSign / fScale
+        Next j
         LibMath.Transform2xy(v(1), v(2), m_TransMat)
+        tMat(3, 1) = xc - v(1) * tMat(1, 1) - v(2) * tMat(2, 1)
+        tMat(3, 2) = yc - v(1) * tMat(1, 2) - v(2) * tMat(2, 2)
         v(4) = v(4) * fScale : v(5) = v(5) * fScale
         If fCorners Then
             v(7) = v(1) - v(4) : v(8) = v(2) - v(5) : v(10) = v(1) + v(4) : v(11) = v(2) + v(5)
         Else
-            LibMath.Transform2xy(v(7), v(8), m_TransMat)
-            LibMath.Transform2xy(v(10), v(11), m_TransMat)
+            v(7) = v(1) + (v(7) - x0) * fScale : v(8) = v(2) + (v(8) - y0) * fScale * fSign
+            v(10) = v(1) + (v(10) - x0) * fScale : v(11) = v(2) + (v(11) - y0) * fScale * fSign
             If fDet < 0 Then
                 Dim t As Single
                 t = v(7) : v(7) = v(10) : v(10) = t
                 t = v(8) : v(8) = v(11) : v(11) = t
             End If
         End If
-        ' An ellipse's own matrix (only SetProperty writes one with it) goes with it.
-        tMat = vItem(3)
         Direct_SxdEllipse(v(7), v(8), v(9), v(10), v(11), v(12), v(1), v(2), v(3), v(4), v(5), v(6), iClr, iWidth, iStyle, iLayer, sProps, If(prgSxd4.ArrayHasTrans(tMat), tMat, Nothing))
     End Sub
 
