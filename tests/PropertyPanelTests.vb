@@ -43,6 +43,47 @@ Public Class PropertyPanelTests
         Pump(10000, Function() t.Visible AndAlso t.Text = sShown)
     End Sub
 
+    ' Every item of the drawing, its type and data.
+    Private Shared Function Drawn(ByVal c As Cyrazo.cCyrazo) As String
+        Return String.Join("; ", Items(c).Select(Function(it) it.Item1.ToString() & " " & String.Join(" ", CType(it.Item2, Single()).Select(Function(v) Math.Round(v, 3)))))
+    End Function
+
+    <Fact>
+    Public Sub OneUndoTakesBackAnEditInAnyPanelAndOneRedoMakesItAgain()
+        Dim seen As New List(Of String)
+        RunApp(Sub(main, child)
+                   Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                   ' Item h selected (the arc panel is set by hand), s typed into box t of its panel,
+                   ' then Draw > Cancel, Undo and Redo: whether the undo gave back the drawing before
+                   ' the edit, and the redo the drawing after it.
+                   Dim edit = Sub(h As Integer, t As TextBox, s As String)
+                                  If h <> 0 Then c.SelectItems({0, h}) : Pump(10000, Function() t.Visible)
+                                  Dim before As String = Drawn(c)
+                                  TypeInto(t, s)
+                                  Dim after As String = Drawn(c)
+                                  ClickMenu(main, "1") : ClickMenu(main, "24")
+                                  Dim undone As String = Drawn(c)
+                                  ClickMenu(main, "25")
+                                  seen.Add(String.Join(" ", t.Parent.Parent.Name, t.Name, before <> after, undone = before, Drawn(c) = after))
+                              End Sub
+                   edit(c.Add_Text("Hello", 10, 20, 0), main.TextProperties1.txtAngle, "30")
+                   edit(c.Add_Ellipse(50, 50, 0, 10, 5), main.EllipseProperties1.txta, "12")
+                   edit(c.Add_Line(0, 0, 0, 20, 10, 0), main.LineProperties1.txtX2, "30")
+                   edit(c.Add_Point(30, 40, 0), main.PointProperties1.txtZ, "5")
+                   edit(c.Add_PolyLine({0, 0, 10, 20}, {0, 0, 0, 10}, {0, 0, 0, 0}), main.PolylineProperties1.txtX1, "5")
+                   edit(c.CreateBlock({0, c.Add_Line(0, 0, 0, 20, 10, 0)}, "BLKU", 0, 0), main.BlockProperties1.txtX, "35")
+                   Dim sLayers() As String = Nothing, iStatus() As Short = Nothing
+                   c.GetLayers(sLayers, iStatus)
+                   main.ArcProperties1.SetHandle(c.Add_Arc(30, 20, 0, 20, 30, 0, 20, 20, 0))
+                   main.ArcProperties1.SetProps(c, 30, 20, 0, 20, 30, 0, 20, 20, 0, 1, 0, 0, 0, sLayers, 0, 0, "")
+                   edit(0, main.ArcProperties1.txtXc, "25")
+               End Sub)
+        IO.File.Delete(g_BlocksDir.Replace("\"c, "/"c) & "BLKU.BLK")
+        Assert.Equal("TextProperties txtAngle True True True, EllipseProperties txta True True True, LineProperties txtX2 True True True, " &
+                     "PointProperties txtZ True True True, PolylineProperties txtX1 True True True, BlockProperties txtX True True True, " &
+                     "ArcProperties txtXc True True True", String.Join(", ", seen))
+    End Sub
+
     <Fact>
     Public Sub TextKeyAngleAndZTypedInThePanelTurnAndRaiseTheTextWithItsKey()
         Dim shown As String = Nothing

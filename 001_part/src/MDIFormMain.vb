@@ -825,8 +825,10 @@ Partial Friend Class MDIFormMain
 	End Sub
 
 	''' <summary>
-	''' Applies a panel's values to one item as one undo step: colour, width, style, layer and 3D
-	''' values, its key, and a move of the item by the change of its position.
+	''' Applies a panel's values to one item: colour, width, style, layer and 3D values, its key,
+	''' and a move of the item by the change of its position. Its writes go in as one recording,
+	''' which continues the caller's undo step (the caller raises ContinueUndo after the first write
+	''' of its edit), so that one Undo takes back the whole edit.
 	''' </summary>
 	Private Sub pSetItem(ByVal lHandle As Integer, ByVal iColor As Short, ByVal iWidth As Short, ByVal iStyle As Short, ByVal iLayer As Short, ByVal dElev As Single, ByVal dHeight As Single, ByVal sKey As String, ByVal bPointStyle As Boolean, ByVal dx As Single, ByVal dy As Single)
 		Dim oChild As frmCyrazo = pActiveChild()
@@ -836,7 +838,6 @@ Partial Friend Class MDIFormMain
 		h(1) = lHandle
 		c.UndoRecorderOn = True
 		c.ChangeColor(h, iColor)
-		c.ContinueUndo = True
 		If iWidth > 0 Then c.ChangeWidth(h, iWidth)
 		If bPointStyle Then
 			c.ChangePointStyle(h, iStyle)
@@ -847,7 +848,6 @@ Partial Friend Class MDIFormMain
 		c.ChangeElevation3D(h, dElev)
 		c.ChangeHeight3D(h, dHeight)
 		If dx <> 0 Or dy <> 0 Then c.MoveItems(h, dx, dy)
-		c.ContinueUndo = False
 		c.UndoRecorderOn = False
 		c.SetHandleKey(h(1), sKey)
 	End Sub
@@ -892,27 +892,33 @@ Partial Friend Class MDIFormMain
 
 	Private Sub LineProperties1_SetLine(ByVal Sender As Object, ByVal e As Object) Handles LineProperties1.SetLine
 		Dim p() As Single = {0, e.x1, e.y1, e.z1, e.x2, e.y2, e.z2}
-		pSetCoordinates(e.lHandle, p)
+		' One undo step: the writes after the first continue its record (ContinueUndo).
+		pSetCoordinates(e.lHandle, p) : pActiveChild().cCyrazo1.ContinueUndo = True
 		pSetItem(pActiveChild().cCyrazo1.LastHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, 0, 0)
+		pActiveChild().cCyrazo1.ContinueUndo = False
 		pSelectLast() : pShowProperties()
 	End Sub
 
 	Private Sub ArcProperties1_SetArc(ByVal Sender As Object, ByVal e As Object) Handles ArcProperties1.SetArc
 		Dim c As Cyrazo.cCyrazo = pActiveChild().cCyrazo1
-		c.DeleteItems(New Integer() {0, e.lHandle})
+		' One undo step: the writes after the first continue its record (ContinueUndo).
+		c.DeleteItems(New Integer() {0, e.lHandle}) : c.ContinueUndo = True
 		ArcProperties1.SetHandle(c.Add_Arc(e.x1, e.y1, e.z1, e.x2, e.y2, e.z2, e.xc, e.yc, e.zc))
 		pSetItem(c.LastHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, 0, 0)
+		c.ContinueUndo = False
 	End Sub
 
 	Private Sub EllipseProperties1_SetEllipse(ByVal Sender As Object, ByVal e As Object) Handles EllipseProperties1.SetEllipse
 		Dim c As Cyrazo.cCyrazo = pActiveChild().cCyrazo1
-		c.DeleteItems(New Integer() {0, e.lHandle})
+		' One undo step: the writes after the first continue its record (ContinueUndo).
+		c.DeleteItems(New Integer() {0, e.lHandle}) : c.ContinueUndo = True
 		' Its axes turned by the angle about its centre: the ellipse's matrix, at 19 to 27 of its data.
 		Dim p() As Single = pGetData(c.Add_Ellipse(e.xc, e.yc, e.zc, e.a, e.b)), m(3, 3) As Single
 		Call New Cyrazo.avMath.cCyrazoMath().Rot2dMat(e.angle, e.xc, e.yc, 0, m)
 		For i As Integer = 0 To 8 : p(19 + i) = m(1 + i \ 3, 1 + i Mod 3) : Next
 		pSetCoordinates(c.LastHandle, p)
 		pSetItem(c.LastHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, 0, 0)
+		c.ContinueUndo = False
 		pShowProperties()
 	End Sub
 
@@ -924,26 +930,34 @@ Partial Friend Class MDIFormMain
 			p(6 * i - 2) = e.X(i + 1) : p(6 * i - 1) = e.y(i + 1) : p(6 * i) = e.z(i + 1)
 		Next i
 		If e.bIsShape Then Call New Cyrazo.avMath.cCyrazoMath().SetCyrazoShapeVertices(e.X, e.y, e.z, p)
-		pSetCoordinates(e.lHandle, p)
+		' One undo step: the writes after the first continue its record (ContinueUndo).
+		pSetCoordinates(e.lHandle, p) : pActiveChild().cCyrazo1.ContinueUndo = True
 		Dim lHandle As Integer = pActiveChild().cCyrazo1.LastHandle
 		PolylineProperties1.SetHandle(lHandle)
 		pSetItem(lHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, 0, 0)
 		If e.bIsShape Then
 			pActiveChild().cCyrazo1.ChangeShapeFill(lHandle, e.Fill_iType, e.Fill_lHatchIndex, e.Fill_iInForeColor, e.Fill_iInBackColor, e.Fill_sPattern, e.lZOrder, e.Fill_lFlags)
 		End If
+		pActiveChild().cCyrazo1.ContinueUndo = False
 	End Sub
 
 	Private Sub PointProperties1_SetPoint(ByVal Sender As Object, ByVal e As Object) Handles PointProperties1.SetPoint
 		Dim p() As Single = {0, e.X, e.y, e.z, e.X, e.y, e.z}
-		pSetCoordinates(e.lHandle, p)
+		' One undo step: the writes after the first continue its record (ContinueUndo).
+		pSetCoordinates(e.lHandle, p) : pActiveChild().cCyrazo1.ContinueUndo = True
 		pSetItem(pActiveChild().cCyrazo1.LastHandle, e.iColor, e.iWidth, e.iStyle, e.iLayer, e.dElevation, e.dHeight, e.sKey, True, 0, 0)
+		pActiveChild().cCyrazo1.ContinueUndo = False
 		pSelectLast() : pShowProperties()
 	End Sub
 
 	Private Sub TextProperties1_SetText(ByVal Sender As Object, ByVal e As Object) Handles TextProperties1.SetText
 		Dim oChild As frmCyrazo = pActiveChild()
 		If oChild Is Nothing Then Exit Sub
-		Dim lHandle As Integer = e.lHandle
+		' One undo step: the font goes first, as it always writes the text again (a delete and an
+		' add), so the edit's first record is a normal one; the writes after it continue that record
+		' (ContinueUndo, which ChangeTextFontNumber lowers after its own write).
+		Dim lHandle As Integer = oChild.ChangeTextFontNumber(e.lHandle, e.iFontIndex)
+		oChild.cCyrazo1.ContinueUndo = True
 		Dim x, y, w, dTextHeight, dAngle As Single
 		oChild.cCyrazo1.GetTextGeometry(lHandle, x, y, w, dTextHeight, dAngle, 0)
 		pSetItem(lHandle, e.iColor, 0, -1, e.iLayer, e.dElevation, e.dHeight, e.sKey, False, e.X - m_PropX, e.y - m_PropY)
@@ -954,8 +968,8 @@ Partial Friend Class MDIFormMain
 		Dim p() As Single = pGetData(lHandle)
 		If p(15) <> e.z Then p(15) = e.z : pSetCoordinates(lHandle, p) : lHandle = pSelectLast()
 		lHandle = oChild.cCyrazo1.ChangeText(lHandle, e.sText, e.bBold, e.bItalic, e.bUnderline, e.bStrikeout, oChild.cCyrazo1.FontCharset)
-		If lHandle <> 0 Then lHandle = oChild.ChangeTextFontNumber(lHandle, e.iFontIndex)
 		If lHandle <> 0 Then oChild.ChangeTextHeight(lHandle, e.dFontScale) : oChild.cCyrazo1.SetHandleKey(pSelectLast(), e.sKey) : pShowProperties()
+		oChild.cCyrazo1.ContinueUndo = False
 	End Sub
 
 	Private Sub BlockProperties1_SetBlock(ByVal Sender As Object, ByVal e As Object) Handles BlockProperties1.SetBlock
