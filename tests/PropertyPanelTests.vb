@@ -43,6 +43,15 @@ Public Class PropertyPanelTests
         Pump(10000, Function() t.Visible AndAlso t.Text = sShown)
     End Sub
 
+    ' The quarter arc of radius 10 about 20,20 from 30,20 to 20,30 in the arc panel, set by hand
+    ' (the program shows an arc, a polyline, in the polyline panel).
+    Private Shared Sub ArcInItsPanel(ByVal main As MDIFormMain, ByVal c As Cyrazo.cCyrazo)
+        Dim sLayers() As String = Nothing, iStatus() As Short = Nothing
+        c.GetLayers(sLayers, iStatus)
+        main.ArcProperties1.SetHandle(c.Add_Arc(30, 20, 0, 20, 30, 0, 20, 20, 0))
+        main.ArcProperties1.SetProps(c, 30, 20, 0, 20, 30, 0, 20, 20, 0, 1, 0, 0, 0, sLayers, 0, 0, "")
+    End Sub
+
     ' Every item of the drawing, its type and data.
     Private Shared Function Drawn(ByVal c As Cyrazo.cCyrazo) As String
         Return String.Join("; ", Items(c).Select(Function(it) it.Item1.ToString() & " " & String.Join(" ", CType(it.Item2, Single()).Select(Function(v) Math.Round(v, 3)))))
@@ -72,10 +81,7 @@ Public Class PropertyPanelTests
                    edit(c.Add_Point(30, 40, 0), main.PointProperties1.txtZ, "5")
                    edit(c.Add_PolyLine({0, 0, 10, 20}, {0, 0, 0, 10}, {0, 0, 0, 0}), main.PolylineProperties1.txtX1, "5")
                    edit(c.CreateBlock({0, c.Add_Line(0, 0, 0, 20, 10, 0)}, "BLKU", 0, 0), main.BlockProperties1.txtX, "35")
-                   Dim sLayers() As String = Nothing, iStatus() As Short = Nothing
-                   c.GetLayers(sLayers, iStatus)
-                   main.ArcProperties1.SetHandle(c.Add_Arc(30, 20, 0, 20, 30, 0, 20, 20, 0))
-                   main.ArcProperties1.SetProps(c, 30, 20, 0, 20, 30, 0, 20, 20, 0, 1, 0, 0, 0, sLayers, 0, 0, "")
+                   ArcInItsPanel(main, c)
                    edit(0, main.ArcProperties1.txtXc, "25")
                End Sub)
         IO.File.Delete(g_BlocksDir.Replace("\"c, "/"c) & "BLKU.BLK")
@@ -130,12 +136,7 @@ Public Class PropertyPanelTests
     <Fact>
     Public Sub ArcCentreAndEndAngleTypedInItsPanelChangeTheArc()
         Assert.Equal("15-35 20-30", Saved(Sub(main, c)
-                                               Dim sLayers() As String = Nothing, iStatus() As Short = Nothing
-                                               c.GetLayers(sLayers, iStatus)
-                                               ' The quarter arc of radius 10 about 20,20 from 30,20 to 20,30 in the arc
-                                               ' panel (the program shows an arc, a polyline, in the polyline panel).
-                                               main.ArcProperties1.SetHandle(c.Add_Arc(30, 20, 0, 20, 30, 0, 20, 20, 0))
-                                               main.ArcProperties1.SetProps(c, 30, 20, 0, 20, 30, 0, 20, 20, 0, 1, 0, 0, 0, sLayers, 0, 0, "")
+                                               ArcInItsPanel(main, c)
                                                TypeInto(main.ArcProperties1.txtXc, "25")
                                                TypeInto(main.ArcProperties1.txtEndAngle, "180")
                                            End Sub))
