@@ -1,7 +1,7 @@
 ' The view and file jobs from the program's start: the rulers follow Zoom In after EXTENDS; Save As
 ' binds the drawing to the new file (title, Recent Files), so that File > Save writes there with its
 ' description, and keeps its view, selection and undo, while a file saved as is loaded when opened
-' later; a file given on the command line is opened;
+' later; a file given on the command line is opened; File > Send Mail sends the saved drawing;
 ' a run leaves no file in the current folder.
 <Collection("Engine globals")>
 Public Class ViewFileTests
@@ -164,6 +164,41 @@ Public Class ViewFileTests
                    End Sub,
                    Function(f) names.Count > 0 AndAlso GiveFile(f, names.Peek()) AndAlso names.Dequeue() <> "")
             Assert.Equal({2, 2, 2}, {opened, started, viewed})
+        Finally
+            IO.Directory.Delete(dir, True)
+        End Try
+    End Sub
+
+    ' File > Send Mail of a drawing saved as m1 goes through the mail program's automation object
+    ' (stubs/Outlook): the box titled Email says OK, and the one message sent holds the window's
+    ' caption as subject and the drawing's .AVX as attachment.
+    <Fact>
+    Public Sub SendMailOfASavedDrawingSendsItsCaptionAndFile()
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "ViewFile-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(dir)
+        Dim sFile As String = IO.Path.Combine(dir, "m1.AVX"), sOutbox As String = IO.Path.Combine(IO.Path.GetTempPath(), "Outbox")
+        Dim sent() As String = If(IO.Directory.Exists(sOutbox), IO.Directory.GetFiles(sOutbox), {})
+        Dim sTitle As String = Nothing, boxes As New List(Of String)
+        Try
+            RunApp(Sub(main, child)
+                       TypedLine(main)
+                       ClickMenu(main, "SAVE_AS")
+                       sTitle = child.Text
+                       boxes.Clear()
+                       ClickMenu(main, "SEND_MAIL")
+                   End Sub,
+                   Function(f)
+                       If GiveFile(f, IO.Path.Combine(dir, "m1")) Then Return True
+                       boxes.Add(f.Text) : Return False
+                   End Function)
+            Assert.Equal({"Email"}, boxes)
+            Dim mails() As String = IO.Directory.GetFiles(sOutbox).Except(sent).ToArray()
+            Assert.Single(mails)
+            Dim lines() As String = IO.File.ReadAllLines(mails(0))
+            Assert.Equal(sFile, sTitle)
+            Assert.Contains("Subject: " & sTitle, lines)
+            ' The engine names its file in the Windows form, with backslashes.
+            Assert.Equal({"Attachment: " & sFile}, lines.Where(Function(l) l.StartsWith("Attachment: ")).Select(Function(l) l.Replace("\", "/")))
         Finally
             IO.Directory.Delete(dir, True)
         End Try
