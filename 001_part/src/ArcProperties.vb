@@ -137,7 +137,7 @@ Friend Class ArcProperties
         If Len(sTmp) Then Frame5.Text = sTmp
         sTmp = g_oTranslator.GetText(Frame6.Tag)
         If Len(sTmp) Then Frame6.Text = sTmp
-        sTmp = g_oTranslator.GetText(CStr(lblColor.Tag))
+        sTmp = g_oTranslator.GetText(Frame7.Tag)
         If Len(sTmp) Then Frame7.Text = sTmp
         sTmp = g_oTranslator.GetText(CStr(lblColor.Tag))
         If Len(sTmp) Then lblColor.Text = sTmp
@@ -381,7 +381,7 @@ Friend Class ArcProperties
         Dim Shift As Short = System.Windows.Forms.Control.ModifierKeys \ &H10000
         Dim X As Single = VB6.PixelsToTwipsX(eventArgs.X)
         Dim y As Single = VB6.PixelsToTwipsY(eventArgs.Y)
-        m_oPic.Cursor = System.Windows.Forms.Cursors.Default
+        If m_oPic IsNot Nothing Then m_oPic.Cursor = System.Windows.Forms.Cursors.Default
     End Sub
     Private Sub lblElevation_MouseMove(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles lblElevation.MouseMove
         Dim Button As Short = eventArgs.Button \ &H100000
@@ -562,6 +562,12 @@ Friend Class ArcProperties
                 m_x2 = m_x2 + dx
                 m_y1 = m_y1 + dy
                 m_y2 = m_y2 + dy
+                txtX1.Text = CStr(m_x1)
+                txtY1.Text = CStr(m_y1)
+                txtX2.Text = CStr(m_x2)
+                txtY2.Text = CStr(m_y2)
+                txtXc.Text = CStr(m_xc)
+                txtYc.Text = CStr(m_yc)
                 ' Set explicitly before raising SetArc, so the result is reported even if a load
                 ' left events paused.
                 m_bPauseEvents = False
@@ -590,6 +596,7 @@ Friend Class ArcProperties
             ' On cancel, the button colour is restored from m_lColor.
             PaletteButton1.BackColor = m_lColor
         End If
+        m_frmPalette.Dispose()
         m_frmPalette = Nothing
     End Sub
     ''' <summary>
