@@ -176,6 +176,8 @@ Partial Friend Class BlockProperties
 				' Only X and Y are taken from the pick; m_z keeps its previous value.
 				m_x = e.x1(2)
 				m_y = e.y1(2)
+				txtX.Text = CStr(m_x)
+				txtY.Text = CStr(m_y)
 				
 				m_bPauseEvents = False
 				
