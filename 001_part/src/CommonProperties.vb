@@ -597,6 +597,7 @@ Friend Class CommonProperties
             ' the last accepted pick is restored.
             Me.PaletteButton1.BackColor = m_lColor
         End If
+        m_frmPalette.Dispose()
         m_frmPalette = Nothing
     End Sub
 
