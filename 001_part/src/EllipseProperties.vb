@@ -442,6 +442,8 @@ Partial Friend Class EllipseProperties
 			If e.lPointNumber = 2 Then
 				m_xc = e.x1(2)
 				m_yc = e.y1(2)
+				txtXc.Text = m_xc
+				txtYc.Text = m_yc
 				' Event pausing is switched off here before the new centre is reported.
 				m_bPauseEvents = False
                 pSetAttributes()
@@ -479,6 +481,7 @@ Partial Friend Class EllipseProperties
             PaletteButton1.BackColor = m_lColor
         End If
 
+        m_frmPalette.Dispose()
         m_frmPalette = Nothing
 
 
