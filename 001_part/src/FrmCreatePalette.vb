@@ -200,11 +200,6 @@ Friend Class FrmCreatePalette
 			Beep()
 			Exit Sub
 		End If
-		If Index = m_MaxClr Then
-			m_MaxClr = m_MaxClr + 1
-			If m_MaxClr > 256 Then m_MaxClr = 256
-		End If
-		
 		With cColorPicker1
 			.Color = picColor(Index).BackColor
 			lOldClr = ColorTranslator.ToOle(picColor(Index).BackColor)
@@ -214,6 +209,10 @@ Friend Class FrmCreatePalette
 		' untouched.
 		If Not (lOldClr = ColorTranslator.ToOle(cColorPicker1.Color)) Then
 			m_fChanged = True
+			If Index = m_MaxClr Then
+				m_MaxClr = m_MaxClr + 1
+				If m_MaxClr > 256 Then m_MaxClr = 256
+			End If
 		End If
 		m_lClrPalette(Index) = ColorTranslator.ToOle(cColorPicker1.Color)
 		picColor(Index).BackColor = cColorPicker1.Color
@@ -282,8 +281,9 @@ L0:
 			sDefExt = g_oTranslator.GetText("FILES")
 			If sDefExt = "" Then sDefExt = "Files"
 			.Filter = sExt & " " & sDefExt & " (*." & sExt & ")|*." & sExt
-			.ShowDialog()
-			sRes = .FileName
+			If .ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+				sRes = .FileName
+			End If
 		End With
 		
 		If sRes <> "" Then
