@@ -19,7 +19,7 @@ Friend Class FrmEmail
 	Private Sub FrmEmail_Load(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles MyBase.Load
 		ChangeControlsFont(Me)
 
-		Me.SetBounds(CInt(System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width - Me.Width / 2), CInt(System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height - Me.Height / 2), 0, 0, Windows.Forms.BoundsSpecified.X Or Windows.Forms.BoundsSpecified.Y)
+		Me.SetBounds(CInt((System.Windows.Forms.Screen.PrimaryScreen.Bounds.Width - Me.Width) / 2), CInt((System.Windows.Forms.Screen.PrimaryScreen.Bounds.Height - Me.Height) / 2), 0, 0, Windows.Forms.BoundsSpecified.X Or Windows.Forms.BoundsSpecified.Y)
 
 	End Sub
 
@@ -92,8 +92,8 @@ Friend Class FrmEmail
 		'show the Message object
 		objMessage.Display()
 
-		'send the message
-		objMessage.Send()
+		'send the message when an address was given; otherwise the user sends it from the shown window
+		If TNotification.Address <> "" Then objMessage.Send()
 
 		'clean up
 		objMessage = Nothing
