@@ -225,7 +225,7 @@ errHandler:
 
         With FolderBrowserDialog1
             .Description = Lab_AVXDir.Text
-            .ShowDialog()
+            If .ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
         End With
 
         sPath = FolderBrowserDialog1.SelectedPath
@@ -240,7 +240,7 @@ errHandler:
 
         With FolderBrowserDialog1
             .Description = Label_BlocksDir.Text
-            .ShowDialog()
+            If .ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
         End With
 
         sPath = FolderBrowserDialog1.SelectedPath
@@ -254,7 +254,7 @@ errHandler:
 
         With FolderBrowserDialog1
             .Description = Lab_XMLBackupDir.Text
-            .ShowDialog()
+            If .ShowDialog() <> System.Windows.Forms.DialogResult.OK Then Exit Sub
         End With
 
         sPath = FolderBrowserDialog1.SelectedPath
@@ -301,13 +301,13 @@ errHandler:
             Me.CMB_Font1.Items.Clear()
             For i = 1 To lFonts
                 ' The list is 1-based. An empty first entry takes the control's current font name,
-                ' and later empty entries are skipped without using a number. For example, "",
-                ' "A", "", "B" gives "1 (name)", "2 (A)", "3 (B)".
+                ' and later empty entries are skipped; each item shows its slot number. For example,
+                ' "", "A", "", "B" gives "1 (name)", "2 (A)", "4 (B)".
                 If Trim(sFonts(i)) = "" And i = 1 Then sFonts(i) = cCyrazo1.Font.Name
                 If Trim(sFonts(i)) <> "" Then
                     iFont = iFont + 1
-                    Me.CMB_Font.Items.Add(Trim(Str(iFont)) & " (" & sFonts(i) & ")")
-                    Me.CMB_Font1.Items.Add(Trim(Str(iFont)) & " (" & sFonts(i) & ")")
+                    Me.CMB_Font.Items.Add(Trim(Str(i)) & " (" & sFonts(i) & ")")
+                    Me.CMB_Font1.Items.Add(Trim(Str(i)) & " (" & sFonts(i) & ")")
                 End If
             Next i
             ' If every entry was empty, both combos still get one item, so neither is left empty.
@@ -363,7 +363,9 @@ errHandler:
         sID = LineInput(iFile)
         FileClose(iFile)
         If UCase(sID) <> "CYRAZO-PAL" Then Exit Sub
-        If cCyrazo1.LoadPalette(sFile) Then
+        Dim fLoaded As Boolean
+        fLoaded = cCyrazo1.LoadPalette(sFile)
+        If fLoaded Then
             ' After a new palette loads, the pen resets to index 0, and the swatch and label show
             ' that index with its RGB value.
             cCyrazo1.PenColor = 0
