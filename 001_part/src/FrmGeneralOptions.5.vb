@@ -109,13 +109,10 @@ Partial Friend Class FrmGeneralOptions
 		' CMB_Width holds the widths "1" to "255", so the index is width minus one. For example,
 		' width 3 is index 2.
 		CMB_Width.SelectedIndex = cCyrazo1.PenWidth - 1
-		' Font numbers are 1-based. A number beyond the list falls back to the first font, and an
-		' empty list leaves the selection alone.
-		If CMB_Font.Items.Count >= cCyrazo1.PenFontNumber Then
-			CMB_Font.SelectedIndex = cCyrazo1.PenFontNumber - 1
-		ElseIf CMB_Font.Items.Count > 0 Then 
-			CMB_Font.SelectedIndex = 0
-		End If
+		' Font numbers are slots. A number not listed falls back to the first font, and an empty
+		' list leaves the selection alone.
+		CMB_Font.SelectedIndex = CMB_Font.FindString(Trim(Str(cCyrazo1.PenFontNumber)) & " (")
+		If CMB_Font.SelectedIndex < 0 And CMB_Font.Items.Count > 0 Then CMB_Font.SelectedIndex = 0
 		
 		CMD_APPLY.Enabled = bApplyState
 	End Sub
@@ -144,11 +141,8 @@ Partial Friend Class FrmGeneralOptions
 		'Save Apply state
 		bApplyState = CMD_APPLY.Enabled
 		
-		If CMB_Font1.Items.Count >= cCyrazo1.PenFontNumber Then
-			CMB_Font1.SelectedIndex = cCyrazo1.GetCyrazoProperty(CyrazoProp.CyrazoDimFont) - 1
-		ElseIf CMB_Font1.Items.Count > 0 Then 
-			CMB_Font1.SelectedIndex = 0
-		End If
+		CMB_Font1.SelectedIndex = CMB_Font1.FindString(Trim(Str(cCyrazo1.GetCyrazoProperty(CyrazoProp.CyrazoDimFont))) & " (")
+		If CMB_Font1.SelectedIndex < 0 And CMB_Font1.Items.Count > 0 Then CMB_Font1.SelectedIndex = 0
 		
 		cmbArrowType.SelectedIndex = g_DimArrowType
 		
@@ -248,8 +242,8 @@ Partial Friend Class FrmGeneralOptions
 		
 		CMD_APPLY.Enabled = True
 		
-		' The combo index is 0-based and font numbers are 1-based, so index 2 means font 3.
-		g_DimTextFont = CMB_Font1.SelectedIndex + 1
+		' The item text starts with the font's slot number, e.g. "3 (Arial)" means font 3.
+		g_DimTextFont = Val(CStr(CMB_Font1.SelectedItem))
 		' Dimension settings are written to cCyrazo2 and redrawn at once to update the preview.
 		' Print options further down go to cCyrazo1 instead.
 		cCyrazo2.SetCyrazoProperty(CyrazoProp.CyrazoDimFont, g_DimTextFont)
@@ -314,12 +308,11 @@ Partial Friend Class FrmGeneralOptions
 			If Trim(Items(I)) = vbNullString And I = 1 Then
 				Items(I) = cCyrazo1.Font.Name
 			End If
-			' Blank entries are skipped, so the displayed numbers count only non-blank fonts. A
-			' blank in the middle shifts the numbering of every later font.
+			' Blank entries are skipped; each listed font shows its slot number I.
 			If Trim(Items(I)) <> vbNullString Then
 				nFont = nFont + 1
-				CMB_Font.Items.Add(Trim(Str(nFont)) & " (" & Items(I) & ")")
-				CMB_Font1.Items.Add(Trim(Str(nFont)) & " (" & Items(I) & ")")
+				CMB_Font.Items.Add(Trim(Str(I)) & " (" & Items(I) & ")")
+				CMB_Font1.Items.Add(Trim(Str(I)) & " (" & Items(I) & ")")
 				
 			End If
 		Next I
@@ -331,13 +324,10 @@ Partial Friend Class FrmGeneralOptions
 		
 		' With bSetDefault False the lists are refilled but no selection is made.
 		If bSetDefault = True Then
-			If CMB_Font.Items.Count >= cCyrazo1.PenFontNumber Then
-				CMB_Font.SelectedIndex = cCyrazo1.PenFontNumber - 1
-				CMB_Font1.SelectedIndex = cCyrazo1.GetCyrazoProperty(CyrazoProp.CyrazoDimFont) - 1
-			Else
-				If CMB_Font.Items.Count > 0 Then CMB_Font.SelectedIndex = 0
-				If CMB_Font1.Items.Count > 0 Then CMB_Font1.SelectedIndex = 0
-			End If
+			CMB_Font.SelectedIndex = CMB_Font.FindString(Trim(Str(cCyrazo1.PenFontNumber)) & " (")
+			If CMB_Font.SelectedIndex < 0 And CMB_Font.Items.Count > 0 Then CMB_Font.SelectedIndex = 0
+			CMB_Font1.SelectedIndex = CMB_Font1.FindString(Trim(Str(cCyrazo1.GetCyrazoProperty(CyrazoProp.CyrazoDimFont))) & " (")
+			If CMB_Font1.SelectedIndex < 0 And CMB_Font1.Items.Count > 0 Then CMB_Font1.SelectedIndex = 0
 		End If
 		'Init color
 		PColor.Tag = Trim(Str(cCyrazo1.PenColor))
@@ -460,7 +450,7 @@ Partial Friend Class FrmGeneralOptions
 		m_frmPal = New frmPalette2()
 		PreparePalette2(m_frmPal, cCyrazo1)
 		With m_frmPal
-			.SetBounds(IRect.rRight * VB.Support.TwipsPerPixelX - .Width, IRect.rBottom + 1 * VB.Support.TwipsPerPixelY, 0, 0, BoundsSpecified.X Or BoundsSpecified.Y)
+			.SetBounds(IRect.rRight - .Width, IRect.rBottom + 1, 0, 0, BoundsSpecified.X Or BoundsSpecified.Y)
 		End With
 		
 		BeforeLoadForm()
