@@ -209,12 +209,12 @@ Partial Friend Class FrmGeneralOptions
       Dim sNewValue As String
 
       sNewValue = Replace(txtBox.Text, ",", ".")
-      If Not IsNumeric(sNewValue) Then
+      If Not IsNumeric(sNewValue) OrElse Math.Round(Val(sNewValue)) > Short.MaxValue OrElse Math.Round(Val(sNewValue)) < Short.MinValue Then
          txtBox.Text = cCyrazo2.GetCyrazoProperty(prop)
       Else
          ' The Double is narrowed to Short implicitly under Option Strict Off. Halves round to
-         ' even, so "2.5" gives 2 and "3.5" gives 4. Values outside -32768..32767 throw
-         ' OverflowException.
+         ' even, so "2.5" gives 2 and "3.5" gives 4. Values outside -32768..32767 are reverted
+         ' above like non-numeric input.
          iGlobalValue = CDbl(Val(sNewValue))
          cCyrazo2.SetCyrazoProperty(prop, iGlobalValue)
          pRedrawCyrazo2()
@@ -226,11 +226,11 @@ Partial Friend Class FrmGeneralOptions
       Dim sNewValue As String
 
       sNewValue = Replace(txtBox.Text, ",", ".")
-      If Not IsNumeric(sNewValue) Then
+      If Not IsNumeric(sNewValue) OrElse Math.Round(Val(sNewValue)) > Short.MaxValue OrElse Math.Round(Val(sNewValue)) < Short.MinValue Then
          txtBox.Text = iGlobalValue
       Else
-         ' Same narrowing as pSetInteger: "7.5" stores 8, and anything outside the Short range
-         ' throws OverflowException.
+         ' Same narrowing as pSetInteger: "7.5" stores 8; anything outside the Short range is
+         ' reverted above like non-numeric input.
          iGlobalValue = CDbl(Val(sNewValue))
       End If
    End Sub
