@@ -269,7 +269,7 @@ Partial Friend Class FrmGeneralOptions
 		'Lab_XMLBackupDir
 		sText = g_oTranslator.GetText(CStr(Lab_XMLBackupDir.Tag))
 		If sText = "" Then
-			sText = "=XML backup folder"
+			sText = "XML backup folder"
 		End If
 		Lab_XMLBackupDir.Text = sText
 		
