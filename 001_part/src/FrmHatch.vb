@@ -267,8 +267,6 @@ Friend Class FrmHatch
 		cCyrazo1.LockEdit = True
 		cCyrazo1.SetCyrazoProperty(CyrazoProp.CyrazoPropGrid, True)
 		
-		Call LoadData()
-		
 		'show angles
 		Combo_Angle.Items.Clear()
 		Combo_Angle.Items.Add(("0"))
@@ -281,6 +279,8 @@ Friend Class FrmHatch
 		Combo_Angle.Items.Add(("315"))
 		Combo_Angle.Items.Add(("360"))
 		Combo_Angle.SelectedIndex = 0
+		
+		Call LoadData()
 		
 		'show hatch
 		ShowHatch()
