@@ -63,7 +63,7 @@ Friend Class FrmInsertBlock
             .ShowDialog()
         End With
 
-        sFilePath = OpenFileDialog1.FileName
+        sFilePath = VB.Left(OpenFileDialog1.FileName, InStrRev(Replace(OpenFileDialog1.FileName, "/", "\"), "\"))
         If sFilePath <> "" Then
             If IsDirectory(sFilePath) Then
                 m_BlockDir = sFilePath
@@ -179,6 +179,7 @@ Friend Class FrmInsertBlock
             '1. ============= LOAD THE BLOCK DEFINITION
             Me.cCyrazo1.AutoRedraw = False
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
+            Try
             Call ParsePath(sBLKFile, sDir, sFile, "")
             Me.cCyrazo1.DirsSet("", "", sDir, "")
             ' Layers(1) holds the block just added. It is the set that is scaled and rotated
@@ -198,8 +199,10 @@ Friend Class FrmInsertBlock
             End If
             '5. ============= COMMIT THE BLOCK
             Me.cCyrazo1.Command = Cyrazo.CyrazoCommand.Block_Done
+            Finally
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
             Me.cCyrazo1.AutoRedraw = True
+            End Try
             ImportBLK = True
         End If
     End Function
