@@ -45,6 +45,7 @@ Partial Friend Class FrmSet
 	''' there. Clearing the combo drops the current selection.
 	''' </summary>
 	Private Function pLoadFrmLayers() As Boolean
+		Dim iSel As Integer = CMB_Layers.SelectedIndex
 		Dim frmEl As New frmLayers
 		frmEl.m_Cyrazo = m_Cyrazo
 		BeforeLoadForm()
@@ -52,6 +53,7 @@ Partial Friend Class FrmSet
 		AfterLoadForm()
 		frmEl.Dispose()
 		FillLayersCombo()
+		If iSel < CMB_Layers.Items.Count Then CMB_Layers.SelectedIndex = iSel
 	End Function
 	
 	Private Sub FrmSet_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles Me.KeyPress
@@ -225,7 +227,7 @@ Partial Friend Class FrmSet
                 Label_Font.Top = l
                 CMB_Font.Visible = True
                 CMB_Font.Top = l
-                CMB_Font.SelectedIndex = m_InData - 1
+                CMB_Font.SelectedIndex = CMB_Font.FindString(Trim(Str(m_InData)) & " (")
             Case "TEXTHEIGHT"
                 Label_fontheight.Visible = True
                 Label_fontheight.Top = l
@@ -297,26 +299,22 @@ Partial Friend Class FrmSet
 
         CMB_Font.Items.Clear()
         Dim c As Integer
-        ' Only non-blank fonts are listed and numbered with c. An empty first slot shows the
-        ' current Font.Name instead. If nothing is listed, a single bare-name item keeps the combo
-        ' from being empty.
+        ' Only non-blank fonts are listed, numbered with their slot i and counted with c. An empty
+        ' first slot shows the current Font.Name instead. If nothing is listed, a single bare-name
+        ' item keeps the combo from being empty.
         For i = 1 To k
             If Trim(sFonts(i)) = "" And i = 1 Then sFonts(i) = m_Cyrazo.Font.Name
             If Trim(sFonts(i)) <> "" Then
                 c = c + 1
-                CMB_Font.Items.Add(Trim(Str(c)) & " (" & sFonts(i) & ")")
+                CMB_Font.Items.Add(Trim(Str(i)) & " (" & sFonts(i) & ")")
             End If
         Next
         If c = 0 Then
             CMB_Font.Items.Add((m_Cyrazo.Font.Name))
         End If
-        ' PenFontNumber is 1-based. If it is larger than the number of listed fonts, the first
-        ' item is selected.
-        If CMB_Font.Items.Count >= m_Cyrazo.PenFontNumber Then
-            CMB_Font.SelectedIndex = m_Cyrazo.PenFontNumber - 1
-        Else
-            If CMB_Font.Items.Count > 0 Then CMB_Font.SelectedIndex = 0
-        End If
+        ' PenFontNumber is the font's slot. If no item shows that number, the first item is selected.
+        CMB_Font.SelectedIndex = CMB_Font.FindString(Trim(Str(m_Cyrazo.PenFontNumber)) & " (")
+        If CMB_Font.SelectedIndex < 0 And CMB_Font.Items.Count > 0 Then CMB_Font.SelectedIndex = 0
 
         ' PColor.Tag holds the palette index as text, and OK reads it back with Val.
         PColor.Tag = Trim(Str(m_Cyrazo.PenColor))
@@ -450,11 +448,12 @@ Partial Friend Class FrmSet
 	End Sub
 	
 	''' <summary>
-	''' When the palette closes, the swatch returns to m_BackColor. Only ColorPicked changes that
-	''' value, so a hover that ends without a pick is undone.
+	''' When the palette closes, the swatch returns to m_BackColor and the label to it and the index
+	''' in Tag. Only ColorPicked changes those values, so a hover that ends without a pick is undone.
 	''' </summary>
 	Private Sub m_frmPal_Terminate() Handles m_frmPal.Terminate
 		PColor.BackColor = m_BackColor
+		Lb_Colorindex.Text = m_ColorindexCaption & " " & PColor.Tag & " - " & GetRGBString(m_BackColor)
     End Sub
 	
 	Private Sub PColor_Click(ByVal Sender As System.Object, ByVal e As System.EventArgs) Handles PColor.Click
@@ -517,7 +516,7 @@ Partial Friend Class FrmSet
                 If Trim(sFonts(i)) = "" And i = 1 Then sFonts(i) = m_Cyrazo.Font.Name
                 If Trim(sFonts(i)) <> "" Then
                     k = k + 1
-                    CMB_Font.Items.Add(Trim(Str(k)) & " (" & sFonts(i) & ")")
+                    CMB_Font.Items.Add(Trim(Str(i)) & " (" & sFonts(i) & ")")
                 End If
             Next
             If k = 0 Then
