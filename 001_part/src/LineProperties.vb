@@ -499,6 +499,7 @@ Friend Class LineProperties
 		Else
 			PaletteButton1.BackColor = m_lColor
 		End If
+		m_frmPalette.Dispose()
 		m_frmPalette = Nothing
 	End Sub
 	
