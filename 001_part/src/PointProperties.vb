@@ -366,8 +366,10 @@ Friend Class PointProperties
         If e.lPointNumber <> 2 Then Exit Sub
 
         ' Picking sets only X and Y from slot 2; Z keeps its value.
-        m_x = e.x1(2)
-        m_y = e.y1(2)
+        m_x = CSng(Math.Round(CDbl(e.x1(2)), 6))
+        m_y = CSng(Math.Round(CDbl(e.y1(2)), 6))
+        txtX.Text = CStr(m_x)
+        txtY.Text = CStr(m_y)
 
         m_bPauseEvents = False
 
