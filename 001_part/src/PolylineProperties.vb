@@ -203,6 +203,8 @@ Friend Class PolylineProperties
             ' Only fill type 254 offers saving the shape's image.
             If m_Fill_iType = 254 Then
                 cmdSavePhoto.Visible = True
+            Else
+                cmdSavePhoto.Visible = False
             End If
         Else
             lblZOrder.Visible = False
@@ -565,6 +567,14 @@ Friend Class PolylineProperties
         If (e.lPointNumber = 2) Then
             m_x(UDVertex.Value) = e.x1(2)
             m_y(UDVertex.Value) = e.y1(2)
+            If Not m_bIsShape Then
+                If (m_bClosed And (UDVertex.Value = 1)) Then
+                    m_x(UBound(m_x)) = e.x1(2)
+                    m_y(UBound(m_y)) = e.y1(2)
+                End If
+            End If
+            txtX1.Text = CStr(m_x(UDVertex.Value))
+            txtY1.Text = CStr(m_y(UDVertex.Value))
 
             m_bPauseEvents = False
 
@@ -612,6 +622,7 @@ Friend Class PolylineProperties
         End If
 
         'unload the form
+        m_frmPalette.Dispose()
         m_frmPalette = Nothing
 
     End Sub
@@ -1028,6 +1039,7 @@ Save_Error:
                     Dim iFile As Integer
                     iFile = VB.FreeFile
 
+                    System.IO.File.Delete(sImageFile)
                     VB.FileOpen(iFile, sImageFile, OpenMode.Binary, OpenAccess.Default, OpenShare.Default, -1)
 
                     VB.FilePut(iFile, BytesFromHexString(sImageData))
