@@ -215,7 +215,7 @@ Partial Public Class Prompt
 	
 	''' <summary>
 	''' Removes at most one leading line per call, so an overfull history shrinks by one line on
-	''' each Draw. For example "a" &amp; vbCrLf &amp; "b" becomes "b". The 10 pixels are kept free
+	''' each Draw. For example "a" &amp; vbCrLf &amp; "b" becomes "b". One line height is kept free
 	''' for the prompt line.
 	''' </summary>
 	Private Sub TrimToFit(ByRef g As System.Drawing.Graphics)
@@ -224,7 +224,7 @@ Partial Public Class Prompt
 		ypos = g.MeasureString(m_cHist, Font).Height
 		
 		Dim i As Integer
-		If ypos >= pnlPrompt.Height - 10 Then
+		If ypos >= pnlPrompt.Height - g.MeasureString(" ", Font).Height Then
 			' Searching from position 2 passes over a vbCrLf at the very start, which PrintLine
 			' leaves when Hist was empty.
 			i = InStr(2, m_cHist, vbCrLf)
@@ -255,7 +255,6 @@ Partial Public Class Prompt
 		lineHeight = g.MeasureString(" ", Font).Height
         TrimToFit(g)
         Dim B As New System.Drawing.SolidBrush(Forecolor)
-		If Forecolor = System.Drawing.Color.White Then Stop
 
         Dim sLine As String
 		If m_cHist <> vbNullString Then
@@ -280,6 +279,7 @@ Partial Public Class Prompt
 		Dim g As System.Drawing.Graphics = CreateGraphics
 		g.Clear(Backcolor)
 		g.Dispose()
+		Draw()
 	End Sub
 	
 	Private Sub pnlPrompt_Paint(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs) Handles pnlPrompt.Paint
