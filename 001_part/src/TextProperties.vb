@@ -40,6 +40,8 @@ Friend Class TextProperties
     Private m_bStrikeout As Boolean
     Private m_iLayer As Short
     Private m_iFontIndex As Short
+    ' The font slot of each FontsCombo position.
+    Private m_iFontSlot() As Short
     Private m_3DElevation As Single
     Private m_3DHeight As Single
     Private m_sKey As String
@@ -190,6 +192,8 @@ Friend Class TextProperties
         FontsCombo.Items.Clear()
         iFontsCount = m_oCyrazo.GetFonts(sFonts, lIndexes)
         lCount = 0
+        ReDim m_iFontSlot(iFontsCount)
+        m_iFontSlot(0) = 1
         For i = 1 To iFontsCount
             ' The font array is read from index 1. A blank first name is replaced by the editor's
             ' current font; blank names further on are not added to the combo.
@@ -197,6 +201,7 @@ Friend Class TextProperties
                 sFonts(i) = m_oCyrazo.Font.Name
             End If
             If Trim(sFonts(i)) <> "" Then
+                m_iFontSlot(lCount) = i
                 lCount = lCount + 1
                 FontsCombo.Items.Add(sFonts(i))
             End If
@@ -205,14 +210,10 @@ Friend Class TextProperties
         If lCount = 0 Then
             FontsCombo.Items.Add(m_oCyrazo.Font.Name)
         End If
-        ' m_iFontIndex is 1-based and the combo is 0-based. An index past the end of the list
-        ' falls back to the first font. An index of 0 passes the test and sets SelectedIndex to
-        ' -1, which leaves no font selected.
-        If FontsCombo.Items.Count >= m_iFontIndex Then
-            FontsCombo.SelectedIndex = m_iFontIndex - 1
-        Else
-            FontsCombo.SelectedIndex = 0
-        End If
+        ' m_iFontIndex is a font slot; the combo position listing that slot is selected. A slot
+        ' not listed falls back to the first font.
+        FontsCombo.SelectedIndex = System.Array.IndexOf(m_iFontSlot, m_iFontIndex, 0, FontsCombo.Items.Count)
+        If FontsCombo.SelectedIndex < 0 Then FontsCombo.SelectedIndex = 0
         PaletteButton1.BackColor = m_oCyrazo.GetPalColor(m_iColor)
         ' A colour index of -1 skips the palette lookup. Otherwise, if the button would show white
         ' on a black background or black on a white one, it shows the colour taken directly from
@@ -493,7 +494,7 @@ Friend Class TextProperties
     End Sub
 
 
-    Private Sub LayersCombo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles LayersCombo.Click
+    Private Sub LayersCombo_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles LayersCombo.SelectedIndexChanged
         If Not m_bPauseEvents Then
             ' The combo was filled in layer order from 0, so its position is the layer number.
             m_iLayer = LayersCombo.SelectedIndex
@@ -504,8 +505,8 @@ Friend Class TextProperties
 
     Private Sub FontsCombo_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles FontsCombo.SelectedIndexChanged
         If Not m_bPauseEvents Then
-            ' The combo position is 0-based and the reported font index is 1-based.
-            m_iFontIndex = FontsCombo.SelectedIndex + 1
+            ' The reported font index is the slot of the font at that combo position.
+            m_iFontIndex = m_iFontSlot(FontsCombo.SelectedIndex)
             pSetAttributes()
         End If
     End Sub
@@ -518,6 +519,8 @@ Friend Class TextProperties
             If e.lPointNumber = 2 Then
                 m_x = e.x1(2)
                 m_y = e.y1(2)
+                txtX.Text = CStr(m_x)
+                txtY.Text = CStr(m_y)
                 ' The pause flag is cleared before reporting, so the picked point is always sent.
                 m_bPauseEvents = False
                 pSetAttributes()
@@ -553,6 +556,7 @@ Friend Class TextProperties
         Else
             PaletteButton1.BackColor = m_lColor
         End If
+        m_frmPalette.Dispose()
         m_frmPalette = Nothing
     End Sub
 
