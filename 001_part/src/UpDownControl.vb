@@ -44,7 +44,12 @@ Friend Class UpDownControl
             ' Ignored until the item list has been built.
             If UpDown1.Items.Count = 0 Then Exit Property
 
+            ' A decimal box's change steps a tenth from the old value, so its item is selected
+            ' here with events paused.
+            m_bPauseEvents = m_bDecimalStep
+            If m_bDecimalStep Then UpDown1.SelectedIndex = UpDown1.Items.IndexOf(Math.Round(CDbl(dValue), 1))
             UpDown1.Text = CStr(dValue)
+            m_bPauseEvents = False
 
             m_dValue = dValue
 
@@ -132,13 +137,15 @@ Friend Class UpDownControl
     ''' </summary>
     Private Sub InitItemsList()
 
+        ' Mono keeps the old index through Clear and Add, past the new list's end.
+        UpDown1.SelectedIndex = -1
         UpDown1.Items.Clear()
 
         If m_bDecimalStep = True Then
             ' Items run from max down to min because the DomainUpDown up arrow moves to a lower
             ' index, so up shows a larger number.
-            For l As Double = m_lMaxValue To m_lMinValue Step -0.1
-                UpDown1.Items.Add(l)
+            For l As Long = CLng(m_lMaxValue) * 10 To CLng(m_lMinValue) * 10 Step -1
+                UpDown1.Items.Add(l / 10)
             Next l
         Else
             For l As Integer = m_lMaxValue To m_lMinValue Step -1
@@ -219,7 +226,7 @@ Friend Class UpDownControl
                 End If
             End If
 
-            UpDown1.SelectedIndex = UpDown1.Items.IndexOf(CInt(lTempValue))
+            UpDown1.SelectedIndex = If(m_bDecimalStep, UpDown1.Items.IndexOf(Math.Round(lTempValue, 1)), UpDown1.Items.IndexOf(CInt(lTempValue)))
 
             m_dValue = lTempValue
 
@@ -235,8 +242,7 @@ Exit_Change:
         Exit Sub
 Err_Change:
 
-        Stop
-        Resume Next
+        Resume Exit_Change
 
     End Sub
 
