@@ -56,6 +56,15 @@ Partial Public Class cIni
              <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpReturnedString As String, _
              ByVal nSize As Integer) _
         As Integer
+    Private Declare Function GetProfileString _
+        Lib "kernel32" _
+            Alias "GetProfileStringA" _
+            (<MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpAppName As String, _
+             ByVal lpKeyName As Integer, _
+             <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpDefault As String, _
+             <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpReturnedString As String, _
+             ByVal nSize As Integer) _
+        As Integer
     ''' <summary>
     ''' Section and key are Integer so that 0 arrives as a null pointer, which makes the API return
     ''' every section name, each ending in Chr(0).
@@ -134,6 +143,13 @@ Partial Public Class cIni
             (<MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpszSection As String, _
              <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpszKeyName As String, _
              <MarshalAs(UnmanagedType.VBByRefStr)> ByRef lpszString As String) _
+        As Integer
+    Private Declare Function WriteProfileString _
+        Lib "kernel32" _
+            Alias "WriteProfileStringA" _
+            (ByVal lpszSection As Integer, _
+             ByVal lpszKeyName As Integer, _
+             ByVal lpszString As Integer) _
         As Integer
     Private Declare Function SendMessageString _
         Lib "user32" _
