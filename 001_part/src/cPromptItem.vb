@@ -627,10 +627,10 @@ CleanUp:
             For i = 1 To lNumAddOn
                 If Not (Val(AddEnabled(i)) = 2) Then
                     ' Each kept add-on grows both arrays by one slot past the last entry written
-                    ' and raises g_lMaxCommands by one.
+                    ' and sets g_lMaxCommands to that new last index.
                     ReDim Preserve g_CYRAZOCommandCaption(x + 1)
                     ReDim Preserve g_CYRAZOCommandID(x + 1)
-                    g_lMaxCommands = g_lMaxCommands + 1
+                    g_lMaxCommands = x + 1
 
                     x = x + 1
                     g_CYRAZOCommandCaption(x) = UCase(AddCaption(i))
