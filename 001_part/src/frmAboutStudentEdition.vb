@@ -20,9 +20,9 @@ Friend Class frmAboutStudentEdition
       End If
 		
       On Error Resume Next
-      ' Outer form size in twips, set after the designer's ClientSize of 495 by 347 pixels.
-      Me.Width = VB6.TwipsToPixelsX(6675)
-      Me.Height = VB6.TwipsToPixelsY(5145)
+      ' Inner form size in twips, the designer's ClientSize of 495 by 347 pixels, plus the borders.
+      Me.Width = VB6.TwipsToPixelsX(7425) + Me.Width - Me.ClientSize.Width
+      Me.Height = VB6.TwipsToPixelsY(5205) + Me.Height - Me.ClientSize.Height
       Lab_DaysLeft.Top = VB6.TwipsToPixelsY(360)
       Lab_DaysLeft.Left = VB6.TwipsToPixelsX(120)
       Lab_DaysLeft.Width = VB6.TwipsToPixelsX(4335)
