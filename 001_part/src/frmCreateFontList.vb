@@ -178,6 +178,7 @@ Friend Class FrmCreateFontList
             Combo_DrawingLanguage.SelectedIndex = SelectDrawingLanguage(g_DrawingLanguage)
             Me.m_CharSet = Val(g_DrawingLanguage)
             List1.Items.Clear()
+            TXT_Selected.Text = "0"
             For Each [oF] In System.Drawing.FontFamily.Families
                 List1.Items.Add(CStr([oF].Name))
             Next
@@ -283,8 +284,9 @@ hError:
             sTitle = g_oTranslator.GetText("FILES")
             If sTitle = "" Then sTitle = "Files"
             .Filter = sExt & " " & sTitle & " (*." & sExt & ")|*." & sExt
-            .ShowDialog()
-            sFileName = .FileName
+            If .ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                sFileName = .FileName
+            End If
         End With
         If sFileName <> "" Then Return sFileName
         Return ""
@@ -324,6 +326,7 @@ hError:
         Dim ItmX As Integer
         Dim z As Integer
         If fStopCnt Then Exit Sub
+        m_fChanged = True
         For ItmX = 0 To (List1.Items.Count - 1)
             If ItmX = eventArgs.Index Then
                 If eventArgs.NewValue <> CheckState.Unchecked Then z = z + 1
@@ -332,5 +335,9 @@ hError:
             End If
         Next
         TXT_Selected.Text = CStr(z)
+    End Sub
+
+    Private Sub Combo_DrawingLanguage_SelectionChangeCommitted(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles Combo_DrawingLanguage.SelectionChangeCommitted
+        m_fChanged = True
     End Sub
 End Class
