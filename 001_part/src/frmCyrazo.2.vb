@@ -132,7 +132,7 @@ Partial Friend Class frmCyrazo
     End Sub
     Private Sub cCyrazo1_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cCyrazo1.MouseDown
         If e.Button = MouseButtons.Right Then
-            m_cMenu.Show(Me.PointToScreen(e.Location))
+            m_cMenu.Show(cCyrazo1.PointToScreen(e.Location))
         End If
     End Sub
     Private Sub cCyrazo1_Validating(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles cCyrazo1.Validating
