@@ -131,9 +131,11 @@ Partial Friend Class frmCyrazo
 
 		If g_TouchScreenOn = True Then
 			cCyrazo1.SetCyrazoProperty(CyrazoProp.dTouchScreen, True)
-			' The current properties, including touch screen, go into the options XML before Load
-			' calls LoadFile(""), which then reads them back.
-			SaveDefaultCyrazoPropertiesToXML()
+			' With no options XML yet, the current properties, including touch screen, are written
+			' to it before Load calls LoadFile(""), which then reads them back.
+			If Not IsFile(g_sCyrazoXMLOptions) Then
+				SaveDefaultCyrazoPropertiesToXML()
+			End If
 		End If
 
 	End Sub
@@ -429,6 +431,10 @@ OpenFileCancel:
 			cCyrazo1.SetCyrazoProperty(CyrazoProp.dPicturesAllwaysAtBottom, False)
 		End If
 		
+		If g_TouchScreenOn = True Then
+			cCyrazo1.SetCyrazoProperty(CyrazoProp.dTouchScreen, True)
+		End If
+
 		' Cleared again because the property changes above come after the earlier reset.
 		cCyrazo1.IsChanged = False
 		
