@@ -182,7 +182,7 @@ Partial Friend Class frmCyrazo
         If sExtension <> "" Then
             Select Case VB.UCase(sExtension)
                 Case "DXF"
-                    sFilter = "ACAD drawing (*.DXF)|*.DXF|"
+                    sFilter = "ACAD drawing (*.DXF)|*.DXF"
             End Select
         Else
             sFilter = "ACAD drawing (*.DXF)|*.DXF|"
@@ -256,6 +256,8 @@ Partial Friend Class frmCyrazo
         End If
         Exit Function
 ErrorHandler:
+        System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.Default
+        cCyrazo1.AutoRedraw = True
         Exit Function
     End Function
     ''' <summary>
@@ -265,19 +267,20 @@ ErrorHandler:
     Public Function ExportToFile(Optional ByRef sExtension As String = "") As Boolean
         Dim sFilter As String, sTitle As String
         Dim sFile As String, sExt As String
+        Dim oBackColor As Object = cCyrazo1.BackColor
         On Error GoTo ErrorHandler
         sTitle = g_oTranslator.GetText("EXPORTTOFILE")
         If sTitle = "" Then sTitle = "Export File..."
         If sExtension <> "" Then
             Select Case VB.UCase(sExtension)
                 Case "DXF"
-                    sFilter = "ACAD drawing (*.DXF)|*.DXF|"
+                    sFilter = "ACAD drawing (*.DXF)|*.DXF"
                 Case "BMP"
-                    sFilter = "Picture (*.BMP)|*.BMP|"
+                    sFilter = "Picture (*.BMP)|*.BMP"
                 Case "PLT"
-                    sFilter = "PLT drawing (*.PLT)|*.PLT|"
+                    sFilter = "PLT drawing (*.PLT)|*.PLT"
                 Case "PIC"
-                    sFilter = "Picture (*.PIC)|*.PIC|"
+                    sFilter = "Picture (*.PIC)|*.PIC"
             End Select
         Else
             sFilter = "ACAD drawing (*.DXF)|*.DXF|"
@@ -345,6 +348,7 @@ ErrorHandler:
         End Select
         Exit Function
 ErrorHandler:
+        cCyrazo1.BackColor = oBackColor
         Exit Function
     End Function
     ''' <summary>
