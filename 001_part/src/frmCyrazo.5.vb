@@ -130,6 +130,7 @@ Partial Friend Class frmCyrazo
         ' Nothing is written when the control has no XML document.
         If Not myXMLDoc Is Nothing Then
             myXMLDoc.Save(sXmlFile)
+            ExportXMLFile = True
         End If
         myXMLDoc = Nothing
 
