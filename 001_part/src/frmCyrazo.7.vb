@@ -397,6 +397,8 @@ ErrorHandler:
 
         If Stat = 0 Then
             StartCap = False
+            If mCapHwnd <> 0 Then DestroyWindow(mCapHwnd)
+            mCapHwnd = 0
             If bErrorMsg Then
                 MsgBox("Could not detect webcam device.")
                 cCyrazo1.Regen()
