@@ -301,9 +301,9 @@ Friend Class FRMFind
 			' name, and other empty names are skipped.
 			If ItemText(i) = "" And i = 1 Then ItemText(i) = m_Cyrazo.Font.Name
 			If ItemText(i) <> "" Then
-				' The shown number counts only the listed fonts. With names at 1, 2 and 4, the
-				' entries are numbered 1, 2 and 3.
-				oFIndex = oFIndex + 1
+				' The shown number is the font's position in the arrays. With names at 1, 2 and 4,
+				' the entries are numbered 1, 2 and 4.
+				oFIndex = i
 				CMB_Font.Items.Add(VB.Trim(Str(oFIndex)) & " (" & ItemText(i) & ")")
 			End If
 		Next i
@@ -449,7 +449,7 @@ Friend Class FRMFind
 		End If
 		If check_Font.CheckState Then
 			' Val reads only the leading number of an entry such as "3 (Arial)", giving 3. That is
-			' the running number assigned in LoadData.
+			' the font number assigned in LoadData.
 			iFontNumber = Val(CMB_Font.Text)
 		End If
 		If check_key.CheckState Then
@@ -529,7 +529,7 @@ Friend Class FRMFind
 					' In AND mode every active criterion can send the item to nextHandle, and only
 					' an item that gets past all of them is marked. The text and font tests skip
 					' non-text items instead of rejecting them.
-					If check_Object.CheckState And iTypes(i) = [Type] Then
+					If check_Object.CheckState = System.Windows.Forms.CheckState.Unchecked Or iTypes(i) = [Type] Then
 						'check only object
 						If check_layer.CheckState Then
 							'check only layer
