@@ -33,6 +33,7 @@ Friend Class FrmLanguage
             Case 0 : Language = "ENG"
             Case 1 : Language = "GRE"
             Case 2 : Language = "GER"
+            Case Else : Language = oldLanguage
         End Select
         If (oldLanguage = Language) Then
         Else
