@@ -231,7 +231,7 @@ Friend Class frmLayers
         m_Cyrazo = Nothing
     End Sub
 
-    Private Sub DataGridView1_CellBeginEdit(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellCancelEventArgs)
+    Private Sub DataGridView1_CellBeginEdit(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellCancelEventArgs) Handles DataGridView1.CellBeginEdit
         CMD_APPLY.Enabled = True
     End Sub
 
@@ -239,7 +239,7 @@ Friend Class frmLayers
     ''' Toggles a whole column for Hidden, Locked or Not Printable. The Layer and Name columns are
     ''' ignored.
     ''' </summary>
-    Private Sub DataGridView1_ColumnHeaderMouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs)
+    Private Sub DataGridView1_ColumnHeaderMouseClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.DataGridViewCellMouseEventArgs) Handles DataGridView1.ColumnHeaderMouseClick
         If e.ColumnIndex > 1 Then
             Dim i As Integer
             Dim b As Boolean = True
@@ -253,7 +253,7 @@ Friend Class frmLayers
 
             ' When that checks Hidden on every row, row 0 is unchecked again so the first layer
             ' stays visible.
-            If e.ColumnIndex = 2 And b Then DataGridView1.Rows(0).Cells(e.ColumnIndex).Value = False
+            If e.ColumnIndex = 2 And b And DataGridView1.Rows.Count > 0 Then DataGridView1.Rows(0).Cells(e.ColumnIndex).Value = False
         End If
     End Sub
 
