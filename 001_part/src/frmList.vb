@@ -17,8 +17,8 @@ Friend Class FrmList
     End Sub
 
     Private Sub CMD_OK_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CMD_OK.Click
-        Dim i As Short
-        Dim sCmd As String
+        Dim i As Short = -1
+        Dim sCmd As String = ""
         On Error Resume Next
         i = ListView1.FocusedItem.Index
         sCmd = ListView1.Items.Item(i).SubItems(0).Text
