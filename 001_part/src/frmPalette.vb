@@ -24,6 +24,14 @@ Friend Class frmPalette
 		
 		Timer1.Enabled = True
 		Timer1.Interval = 1
+		
+		Me.KeyPreview = True
+	End Sub
+	
+	Private Sub frmPalette_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
+		Dim KeyAscii As Short = CShort(Asc(eventArgs.KeyChar))
+		picContainer_KeyPress(KeyAscii)
+		If KeyAscii = 0 Then eventArgs.Handled = True
 	End Sub
 	
 	Public Sub SetPalette(ByRef lClrPalette() As Integer)
@@ -55,9 +63,9 @@ Friend Class frmPalette
 		
         ' Sq is the grid side, the square root rounded up: 20 entries give 4.47, CShort rounds
         ' that to 4, and it is then raised to 5.
-        Sq = CShort((itms ^ 0.5))
+        Sq = CShort(((itms + 1) ^ 0.5))
 		
-		If Sq < (itms ^ 0.5) Then Sq = Sq + 1
+		If Sq < ((itms + 1) ^ 0.5) Then Sq = Sq + 1
 		
 		picContainer.Visible = False
 		' Pop on a box for each entry
