@@ -21,8 +21,12 @@ Friend Class FrmArray
     Private Sub CMD_OK_Click(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CMD_OK.Click
         ' Val takes the leading number, so blank or "abc" gives 0, and "2.6" is rounded to 3 on
         ' assignment.
-        m_Cx = Val(TXT_CounterX.Text)
-        m_Cy = Val(TXT_CounterY.Text)
+        Dim dX As Double = System.Math.Round(Val(TXT_CounterX.Text))
+        Dim dY As Double = System.Math.Round(Val(TXT_CounterY.Text))
+        ' A count outside the Integer range keeps the dialog open.
+        If dX > Integer.MaxValue Or dX < Integer.MinValue Or dY > Integer.MaxValue Or dY < Integer.MinValue Then Exit Sub
+        m_Cx = dX
+        m_Cy = dY
         m_fOk = True
         Me.Close()
     End Sub
