@@ -209,7 +209,7 @@ Module modCode
         If My.Computer.Registry.LocalMachine.GetValue("SOFTWARE\CYRAZO-Software\CYRAZO-CAD R2\RecentFiles") Is Nothing Then
             ' CreateSubKey opens the key when it already exists, so existing values survive this
             ' call.
-            My.Computer.Registry.LocalMachine.CreateSubKey("SOFTWARE\CYRAZO-Software\CYRAZO-CAD R2\RecentFiles")
+            My.Computer.Registry.LocalMachine.CreateSubKey("SOFTWARE\CYRAZO-Software\CYRAZO-CAD R2\RecentFiles").Close()
         End If
 
 
@@ -324,6 +324,7 @@ L0:
                         ' Nothing.
                         Do
                             sData = LineInput(iFilno)
+                            If Left(Trim(sData), 1) = "[" Then Exit Do
                             Dim args As String()  'array to hold the split strings
                             ' Only the text between the first and second "=" is returned: "Dir =
                             ' a=b" yields "a". A matching key on a line without "=" raises an
