@@ -1,6 +1,7 @@
 Option Strict Off
 Option Explicit On
 Imports VB = Microsoft.VisualBasic
+Imports System.Runtime.InteropServices
 ''' <summary>
 ''' Declare statements with String parameters marshal as ANSI by default, which matches the A entry
 ''' points named in the aliases.
@@ -337,7 +338,7 @@ Module modGDI
     Public Const BF_TOP As Short = 2
     Public Const BF_RIGHT As Short = 4
     Public Const BF_BOTTOM As Short = 8
-    Public Const BF_RECT As Boolean = BF_LEFT Or BF_TOP Or BF_RIGHT Or BF_BOTTOM
+    Public Const BF_RECT As Short = BF_LEFT Or BF_TOP Or BF_RIGHT Or BF_BOTTOM
     Public Const BF_MIDDLE As Short = &H800S             'Fill in the middle
 
     ''' <summary>
@@ -375,7 +376,7 @@ Module modGDI
     Public Declare Function CreatePolyPolygonRgn Lib "gdi32" (ByRef lpPoint As modGDI.POINTAPI, ByRef lpPolyCounts As Integer, ByVal nCount As Integer, ByVal nPolyFillMode As Integer) As Integer
 
     ' PURPOSE: creates a polygon region
-    Public Declare Function CreatePolygonRgn Lib "gdi32" (ByRef lpPoint As modGDI.POINTAPI, ByVal nCount As Integer, ByVal nPolyFillMode As Integer) As Object
+    Public Declare Function CreatePolygonRgn Lib "gdi32" (ByRef lpPoint As modGDI.POINTAPI, ByVal nCount As Integer, ByVal nPolyFillMode As Integer) As Integer
 
     ' PURPOSE: saves the current state of the specified device context
     Public Declare Function SaveDC Lib "gdi32" (ByVal hdc As Integer) As Integer
@@ -485,7 +486,7 @@ Module modGDI
         ''' In a new LOGFONT this array is Nothing; call Initialize before filling the name or
         ''' passing the structure to CreateFontIndirect.
         ''' </summary>
-        <VBFixedArray(LF_FACESIZE)> Public lfFaceName() As Byte
+        <VBFixedArray(LF_FACESIZE), MarshalAs(UnmanagedType.ByValArray, SizeConst:=LF_FACESIZE)> Public lfFaceName() As Byte
 
         ' MANUALLY ADDED - ARRAYS IN STRUCTURES NOT RESIZED AUTOMATICALLY IN VB
         Public Sub Initialize()
