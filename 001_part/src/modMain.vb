@@ -180,10 +180,10 @@ _AddFile:
             System.Windows.Forms.Application.DoEvents()
             frmSplash.Refresh()
             System.Windows.Forms.Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
-            ' Timer is seconds since midnight; the loop busy-waits about 3 seconds with the splash
+            ' A stopwatch measures elapsed time; the loop busy-waits about 3 seconds with the splash
             ' shown.
-            Dim StartTime As Single = Microsoft.VisualBasic.DateAndTime.Timer
-            Do While Microsoft.VisualBasic.DateAndTime.Timer < StartTime + 3
+            Dim StartTime As System.Diagnostics.Stopwatch = System.Diagnostics.Stopwatch.StartNew()
+            Do While StartTime.ElapsedMilliseconds < 3000
             Loop
             '--░----------------------------------------------------------------------
             '--░------------- INIT GLOBAL ENVIRONEMENT                   -------------
