@@ -202,12 +202,15 @@ Partial Friend Class cGeometry
 
         Exit Sub
 FileNotFound:
-        ' Error 53 is file not found and ends the load with MyGeo already cleared. Any other error
-        ' resumes at the statement after the failing one, so loading carries on with that value
-        ' left unread.
+        ' Error 53 is file not found and ends the load with MyGeo already cleared. Error 9 is UBound
+        ' on a list that is still empty, which then starts at index 0. Any other error closes the
+        ' file and clears MyGeo again, so no partly read geometry is kept.
         If Err.Number = 53 Then Exit Sub
+        If Err.Number = 9 Then V1 = 0 : Resume Next
         iGeo = 0
-        Resume Next
+        Call FileClose(FileNum)
+        Call ClearGeo(MyGeo)
+        Exit Sub
 
     End Sub
 
@@ -262,6 +265,7 @@ FileNotFound:
         Dim iVert As Short
 
         MoveSpline = MySPline
+        MoveSpline.Vertex = MySPline.Vertex.Clone()
         For iVert = 0 To UBound(MoveSpline.Vertex)
 
             MoveSpline.Vertex(iVert) = MovePoint(MySPline.Vertex(iVert), dX, dY)
@@ -272,6 +276,7 @@ FileNotFound:
         Dim iVert As Short
 
         MovePolyLine = MyPolyLine
+        MovePolyLine.Vertex = MyPolyLine.Vertex.Clone()
         For iVert = 0 To UBound(MovePolyLine.Vertex)
 
             MovePolyLine.Vertex(iVert) = MovePoint(MyPolyLine.Vertex(iVert), dX, dY)
@@ -298,6 +303,7 @@ FileNotFound:
     Private Function MoveFace(ByRef MyFace As CadFace, ByRef dX As Single, ByRef dY As Single) As CadFace
 
         MoveFace = MyFace
+        MoveFace.Vertex = MyFace.Vertex.Clone()
         MoveFace.Vertex(0) = MovePoint(MyFace.Vertex(0), dX, dY)
         MoveFace.Vertex(1) = MovePoint(MyFace.Vertex(1), dX, dY)
         MoveFace.Vertex(2) = MovePoint(MyFace.Vertex(2), dX, dY)
@@ -553,6 +559,7 @@ FileNotFound:
         ' becomes 300 to 390.
         If (ArcAngle2 < ArcAngle1) Then ArcAngle2 = ArcAngle2 + 360
         PtAngle = ArcPtAngle(MyArc, MyPoint)
+        If (PtAngle < ArcAngle1) Then PtAngle = PtAngle + 360
         PtInArc = True
 
         If (PtAngle < ArcAngle1) Then
