@@ -122,7 +122,7 @@ Partial Friend Class cGeometry
 
         ' Draws a CADSpline into Canvas with the specified Mode,Color,Type & Width
         Dim I, J As Single
-        Dim X, Y As Single
+        Dim X, Y, X0, Y0 As Single
         Dim S As Single
         Dim B As Single ' B-Spline Base
         Dim N As Short
@@ -139,7 +139,8 @@ Partial Friend Class cGeometry
 
         ' Y is negated so points with Y growing upward appear correctly on a control whose Y grows
         ' downward.
-        PictureBox_PSet(Canvas, Drawing.Color.FromArgb(Color), MySPline.Vertex(0).X, -MySPline.Vertex(0).Y)
+        PictureBox_PSet(Canvas, Drawing.ColorTranslator.FromOle(Color), MySPline.Vertex(0).X, -MySPline.Vertex(0).Y)
+        X0 = MySPline.Vertex(0).X : Y0 = MySPline.Vertex(0).Y
 
         ' Accumulated Single steps of 0.025 can stop just short of 1, so the final vertex is drawn
         ' separately after the loop.
@@ -152,10 +153,11 @@ Partial Friend Class cGeometry
                 X = X + MySPline.Vertex(J).X * B
                 Y = Y + MySPline.Vertex(J).Y * B
             Next J
-            PictureBox_DrawLine(Canvas, Drawing.Color.FromArgb(Color), CInt(MySPline.Layer.style), CInt(Width), 0, 0, X, -Y)
+            PictureBox_DrawLine(Canvas, Drawing.ColorTranslator.FromOle(Color), CInt(MySPline.Layer.style), CInt(Width), X0, -Y0, X, -Y)
+            X0 = X : Y0 = Y
         Next I
 
-        PictureBox_DrawLine(Canvas, Drawing.Color.FromArgb(Color), CInt(MySPline.Layer.style), CInt(Width), 0, 0, MySPline.Vertex(N).X, -MySPline.Vertex(N).Y)
+        PictureBox_DrawLine(Canvas, Drawing.ColorTranslator.FromOle(Color), CInt(MySPline.Layer.style), CInt(Width), X0, -Y0, MySPline.Vertex(N).X, -MySPline.Vertex(N).Y)
 
     End Sub
 
@@ -170,10 +172,9 @@ Partial Friend Class cGeometry
         If Color = -1 Then Color = MySPline.Layer.Color
 
         SplinePoints(MySPline, Pol)
-        Canvas.Location = New Point(Pol(0).X, -Pol(0).Y)
         M = UBound(Pol)
         For N = 1 To M Step +1
-            PictureBox_DrawLine(Canvas, Drawing.Color.FromArgb(Color), CInt(MySPline.Layer.style), CInt(Width), 0, 0, Pol(N).X, -Pol(N).Y)
+            PictureBox_DrawLine(Canvas, Drawing.ColorTranslator.FromOle(Color), CInt(MySPline.Layer.style), CInt(Width), Pol(N - 1).X, -Pol(N - 1).Y, Pol(N).X, -Pol(N).Y)
         Next
 
     End Sub
