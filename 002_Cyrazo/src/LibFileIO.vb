@@ -65,8 +65,6 @@ Module LibFileIO
     Public Function FnExist(ByRef sFile As String) As Single
         On Error GoTo noexist1
 
-        If IsFile(sFile) = False Then FnExist = 1 : Exit Function
-
         If InStr(UCase$(sFile), "\NUL") > 1 Then
             If isDirectory(Mid$(sFile, 1, Len(sFile) - 4)) Then
                 FnExist = 0
@@ -83,6 +81,8 @@ Module LibFileIO
             End If
             Exit Function
         End If
+
+        If IsFile(sFile) = False Then FnExist = 1 : Exit Function
 
         ' Any attribute value leaves the default 0. A failing GetAttr jumps to noexist1, which
         ' returns 1.
@@ -669,7 +669,7 @@ RD1:
             MakeDirectory = System.IO.Directory.Exists(s)
 
         Catch
-            MakeDirectory = True
+            MakeDirectory = False
         End Try
     End Function
 
