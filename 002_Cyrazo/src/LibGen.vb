@@ -7,7 +7,7 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 ''' </summary>
 Module LibGen
     Private Declare Function WaitForSingleObject Lib "kernel32" (ByVal hHandle As Integer, ByVal dwMilliseconds As Integer) As Integer
-    Private Declare Function CreateProcessA Lib "kernel32" (ByVal lpApplicationName As Integer, ByVal lpCommandLine As String, ByVal lpProcessAttributes As Integer, ByVal lpThreadAttributes As Integer, ByVal bInheritHandles As Integer, ByVal dwCreationFlags As Integer, ByVal lpEnvironment As Integer, ByVal lpCurrentDirectory As Integer, lpStartupInfo As Win.STARTUPINFO, lpProcessInformation As Win.PROCESS_INFORMATION) As Integer
+    Private Declare Function CreateProcessA Lib "kernel32" (ByVal lpApplicationName As Integer, ByVal lpCommandLine As String, ByVal lpProcessAttributes As Integer, ByVal lpThreadAttributes As Integer, ByVal bInheritHandles As Integer, ByVal dwCreationFlags As Integer, ByVal lpEnvironment As Integer, ByVal lpCurrentDirectory As Integer, ByRef lpStartupInfo As Win.STARTUPINFO, ByRef lpProcessInformation As Win.PROCESS_INFORMATION) As Integer
     Private Declare Function CloseHandle Lib "kernel32" (ByVal hObject As Integer) As Integer
 
     ''' <summary>
@@ -26,6 +26,7 @@ Module LibGen
 
         ' Wait for the shelled application to finish:
         WaitForSingleObject(proc.hProcess, -1)
+        CloseHandle(proc.hThread)
         CloseHandle(proc.hProcess)
     End Sub
 
@@ -932,7 +933,7 @@ error1:
         Dim i As Integer
         Dim n As Integer
 
-        If UboundByteX(myByte) = 0 Then Exit Function
+        If myByte Is Nothing OrElse myByte.Length = 0 Then Exit Function
 
         ReDim tByte((2 * (UBound(myByte) + 1)) - 1)
         For i = 0 To UBound(myByte)
