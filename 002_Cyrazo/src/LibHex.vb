@@ -227,6 +227,7 @@ Module LibHex
 		CopyMemory(VarPtr(aTarget, 0), VarPtr(ArrSize), 4)
 		
 		' Now change the values.
+		Try
 		For i = 0 To elementCount - 1
 			' A sum past the Integer range stops with an overflow error, and elements before it
 			' stay changed.
@@ -234,9 +235,11 @@ Module LibHex
 		Next 
 		
 		
+		Finally
 		' This puts aTarget's own descriptor back, so it no longer refers to arr's data when it is
 		' released.
 		CopyMemory(VarPtr(aTarget, 0), VarPtr(lTemp), 4)
+		End Try
 	End Sub
 	
 	' The following routine differs from the above by operating
