@@ -395,7 +395,7 @@ fail:
         Dim mbf As Double
         On Error GoTo fail
         Call CdIEEEtoMBF(a, VarPtr(mbf))
-        MBFMkd = Mkd(mbf)
+        getDblBytes(mbf, MBFMkd)
         Exit Function
 fail:
         Resume Next
@@ -405,7 +405,7 @@ fail:
         Dim mbf As Single
         On Error GoTo fail
         Call CsIEEEtoMBF(a, VarPtr(mbf))
-        MBFMks = Mks(mbf)
+        getSngBytes(mbf, MBFMks)
         Exit Function
 fail:
         Resume Next
@@ -468,7 +468,7 @@ fail:
         Dim M As Single
         If K <= 0 Then Exit Sub
 
-        C = CShort(K - Int(K))
+        C = CShort(Int(K - Int(K) + 0.5))
         M = Int(K)
         K = M + C
     End Sub
@@ -479,7 +479,7 @@ fail:
         Dim sign As Double
         sign = System.Math.Sign(K)
         K = K * sign
-        C = CShort(K - Int(K))
+        C = CShort(Int(K - Int(K) + 0.5))
         K = Int(K) + C
         K = K * sign
     End Sub
@@ -1281,6 +1281,7 @@ fail:
         xx0 = 0
         xx1 = System.Math.Abs(X)
         Call Transform2xy(xx0, yy0, mat2)
+        yy0 = 0
         Call Transform2xy(xx1, yy0, mat2)
         Transform2X = System.Math.Abs(xx1 - xx0)
     End Function
@@ -1290,6 +1291,7 @@ fail:
         Y0 = 0
         Y1 = System.Math.Abs(Y)
         Call Transform2xy(xx0, Y0, mat2)
+        xx0 = 0
         Call Transform2xy(xx0, Y1, mat2)
         Transform2Y = System.Math.Abs(Y1 - Y0)
     End Function
