@@ -107,6 +107,7 @@ Module LibMemory
         ' mypoint is replaced by the converted bytes, so the size in the Dim above does not
         ' set its length.
         mypoint = modUpgradeFunctions.StrConv(SourceString, modUpgradeFunctions.Vb6StrConv.vbFromUnicode)
+        If Lng3 > mypoint.Length Then Lng3 = mypoint.Length
         modUpgradeFunctions.CopyMemory(wort, modUpgradeFunctions.VarPtr(mypoint, 0), Lng3)
     End Sub
 
@@ -354,7 +355,7 @@ Module LibMemory
             ' the value to match against the list below.
             Dim xx As Integer = xhandle
             DeallocXmem(xx)
-            If xx = -1 Or xx = 255 Then
+            If xx <> 0 Then
                 erk = 1
             Else
                 erk = 0
@@ -588,6 +589,7 @@ Module LibMemory
         PrintAllFileBytes = True
         Exit Function
 Mex:        'Note that function must be false if this part of code is executed
+        If fil1 <> 0 Then LibFileIO.FileClose(fil1)
     End Function
 
 
@@ -623,6 +625,7 @@ Mex:        'Note that function must be false if this part of code is executed
         InputAllFileBytes = True
         Exit Function
 mex:        'Note that function must be false if this part of code is executed
+        If fil1 <> 0 Then LibFileIO.FileClose((fil1))
     End Function
     Public Sub InputByteStream(ByRef myByte() As Byte, ByRef Offset0 As Integer, ByRef h As String)
         'input a string from byte stream myByte0 (copy from file)
