@@ -74,6 +74,8 @@ Module LibMetafile
 
 	Dim Angle As Single
 
+	Private Declare Function GlobalFree Lib "kernel32" (ByVal hMem As Integer) As Integer
+
 	Private Structure POINT
 		Dim x As Short
 		Dim y As Short
@@ -194,46 +196,48 @@ Module LibMetafile
 
 						Ptr = VarPtr(lpMFR)
 						If RecBytes >= 14 Then
-							CopyMemory(VarPtr(SA), Ptr + 10, 4)
+							CopyMemory(VarPtr(Num), Ptr + 10, 2)
 							' Escapement is in tenths of a degree, so Angle is scaled by 10. A
 							' single subtraction wraps it: 3500 plus 45 degrees gives 3950, which
 							' is stored as 350. Values below zero are not wrapped.
-							SA = SA + (Angle * 10)
+							SA = Num + (Angle * 10)
 							If SA >= 3600 Then SA = SA - 3600
-							CopyMemory(Ptr + 10, VarPtr(SA), 4)
+							CopyMemory(Ptr + 10, VarPtr(SA), 2)
 						End If
 
 					Case META_TEXTOUT
 
 						Ptr = VarPtr(lpMFR)
 						Num = lpMFR.rdParm(0)
-						' The start point is read up to byte 13 + Num. With Num = 5 the record
-						' must hold at least 18 bytes, and a zero or negative count skips the
-						' record.
-						If Num > 0 AndAlso 13 + CLng(Num) <= RecBytes Then
+						' The start point follows the string padded to an even length. With Num = 5
+						' the record must hold at least 18 bytes, and a zero or negative count skips
+						' the record.
+						If Num > 0 AndAlso 12 + ((CLng(Num) + 1) \ 2) * 2 <= RecBytes Then
+							Dim Ofs As Integer = 8 + ((CInt(Num) + 1) \ 2) * 2
 							ReDim bytes(Num - 1)
 							CopyMemory(VarPtr(bytes, 0), Ptr + 8, CInt(Num))
 							StrConv(bytes, Vb6StrConv.vbUnicode)
 
 							' Get start point
-							CopyMemory(VarPtr(P(0).x), Ptr + 8 + Num + 1, 2)
-							CopyMemory(VarPtr(P(0).y), Ptr + 10 + Num + 1, 2)
+							CopyMemory(VarPtr(P(0).x), Ptr + Ofs, 2)
+							CopyMemory(VarPtr(P(0).y), Ptr + Ofs + 2, 2)
 							P(0) = RotPnt(P(0), Angle)
-							CopyMemory(Ptr + 8 + Num + 1, VarPtr(P(0).x), 2)
-							CopyMemory(Ptr + 10 + Num + 1, VarPtr(P(0).y), 2)
+							CopyMemory(Ptr + Ofs, VarPtr(P(0).x), 2)
+							CopyMemory(Ptr + Ofs + 2, VarPtr(P(0).y), 2)
 						End If
 
 					Case META_SETPIXEL
 
 						Ptr = VarPtr(lpMFR)
-						' Twelve bytes cover the two coordinate words at offsets 8 and 10. y is
-						' read before x and is written back in the same order.
-						If RecBytes >= 12 Then
-							CopyMemory(VarPtr(P(0).y), Ptr + 8, 2)
-							CopyMemory(VarPtr(P(0).x), Ptr + 10, 2)
+						' Fourteen bytes cover the colour at offset 6 and the two coordinate words
+						' at offsets 10 and 12. y is read before x and is written back in the same
+						' order.
+						If RecBytes >= 14 Then
+							CopyMemory(VarPtr(P(0).y), Ptr + 10, 2)
+							CopyMemory(VarPtr(P(0).x), Ptr + 12, 2)
 							P(0) = RotPnt(P(0), Angle)
-							CopyMemory(Ptr + 8, VarPtr(P(0).y), 2)
-							CopyMemory(Ptr + 10, VarPtr(P(0).x), 2)
+							CopyMemory(Ptr + 10, VarPtr(P(0).y), 2)
+							CopyMemory(Ptr + 12, VarPtr(P(0).x), 2)
 						End If
 
 					Case META_POLYGON, META_POLYLINE
@@ -396,8 +400,9 @@ Module LibMetafile
 			'Get a handle to the metafile.
 			retVal = SetMetaFileBitsBuffer(lngBytes, pMeta)
 
-			'Unlock the memory and close the file
+			'Unlock and free the memory and close the file
 			GlobalUnlock(hMeta)
+			GlobalFree(hMeta)
 			lclose(hFile)
 			'And return an HMF to the windows
 			'metafile, just as you'd get out of
@@ -827,6 +832,8 @@ errHandler:
 		Dim size As Win.Size
 		Dim e As Boolean
 		Dim hDC As Integer
+		Dim hMem As Integer
+		Dim pMem As Integer
 
 
 		If 0 = mfhnd Then Exit Function
@@ -866,9 +873,14 @@ errHandler:
 		'Clear the current contents of the clipboard
 		EmptyClipboard()
 
+		hMem = GlobalAlloc(GMEM_MOVEABLE, 16)
+		pMem = GlobalLock(hMem)
+		CopyMemory(pMem, VarPtr(hdata(0)), 16)
+		GlobalUnlock(hMem)
+
 		SetClipboardData( _
 		   CF_METAFILEPICT, _
-		   CType(VarPtr(hdata(0)), System.IntPtr) _
+		   CType(hMem, System.IntPtr) _
 		   )
 
 
@@ -970,7 +982,8 @@ L0:
 			DeleteFile(sEMFFile)
 			myImage = Image.FromFile(sBmpFile)
 			' create graphics object to get hDC 
-			Dim gr As Graphics = Graphics.FromImage(New Bitmap(myImage.Width, myImage.Height))
+			Dim helperBmp As New Bitmap(myImage.Width, myImage.Height)
+			Dim gr As Graphics = Graphics.FromImage(helperBmp)
 			' get hdc 
 			hdcRef = gr.GetHdc()
 			rc = New RectangleF(0, 0, myImage.Width, myImage.Height)
@@ -990,6 +1003,9 @@ L0:
 			' destroy graphics objects 
 			gm.Dispose()
 			mt.Dispose()
+			gr.Dispose()
+			helperBmp.Dispose()
+			myImage.Dispose()
 			SaveToEMF = IsFile(sEMFFile)
 
 		End If
@@ -1313,6 +1329,7 @@ L0:
 
 modError:
 		' Any runtime error returns False.
+		If Fnum <> 0 Then FileClose(Fnum)
 		Exit Function
 	End Function
 
