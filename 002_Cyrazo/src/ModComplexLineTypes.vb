@@ -183,7 +183,10 @@ Module ModComplexLineTypes
         cHeader = Space$(Len("AutoCAD-86 shapes 1.0"))
         FileGet(b, cHeader, , False)
         ' Both the 1.0 header written here and 1.1 are accepted.
-        If cHeader <> "AutoCAD-86 shapes 1.0" And cHeader <> "AutoCAD-86 shapes 1.1" Then Exit Function
+        If cHeader <> "AutoCAD-86 shapes 1.0" And cHeader <> "AutoCAD-86 shapes 1.1" Then
+            FileClose(b)
+            Exit Function
+        End If
 
         ' Reads the header bytes in the order WriteSHXFile writes them; only the last one, the
         ' shape count, is kept in H.
@@ -246,6 +249,7 @@ Exit_pErr:
         Exit Function
 
 pErr:
+        FileClose(b)
         GoTo Exit_pErr
     End Function
 
@@ -648,8 +652,8 @@ pErr:
             ' Leftover space is split between both ends to centre the pattern. With xStart = 0,
             ' local length 10 and the pattern ending at x = 8, dSp is 2, halved to 1. The pattern
             ' shifts right by 1, and end pieces 0–1 and 9–10 are added.
-            dSp = lineLength - dXMax
-            ' Runs only when space is left over and the pattern's largest x is above 0.
+            dSp = lineLength - (dXMax - xStart)
+            ' Runs only when space is left over and the pattern's largest x is above xStart.
             If dSp > 0 And dSp < lineLength Then
                 dSp = dSp / 2
                 If dSp <> 0 Then
@@ -681,7 +685,7 @@ pErr:
                 xS(vectorCounter) = xStart
                 yS(vectorCounter) = yStart
 
-                xE(vectorCounter) = dSp
+                xE(vectorCounter) = xStart + dSp
                 yE(vectorCounter) = yStart
 
                 vectorCounter = vectorCounter + 1
@@ -949,17 +953,29 @@ pErr:
                         dBufferX = xe1
                         dBufferY = ye1
                     Case 9
-                        I = I + 1
-                        dBufferX = dBufferX + (GetSignNumber(bArray(I)) * scaler)
-                        I = I + 1
-                        dBufferY = dBufferY + (GetSignNumber(bArray(I)) * scaler)
-                        'POINTER RESIDES AT XX BYTE (I) READY TO CHECK FOR [0,0]...
-                        Do Until (GetSignNumber(bArray(I + 1)) = 0 And GetSignNumber(bArray(I + 2)) = 0)
+                        Do
                             I = I + 1
-                            dBufferX = dBufferX + (GetSignNumber(bArray(I)) * scaler)
+                            xe1 = dBufferX + (GetSignNumber(bArray(I)) * scaler)
                             I = I + 1
-                            dBufferY = dBufferY + (GetSignNumber(bArray(I)) * scaler)
-                        Loop
+                            ye1 = dBufferY + (GetSignNumber(bArray(I)) * scaler)
+                            If penDown = True Then
+                                k = k + 1
+                                ReDim Preserve x1(k)
+                                ReDim Preserve y1(k)
+                                ReDim Preserve z1(k)
+                                ReDim Preserve x2(k)
+                                ReDim Preserve y2(k)
+                                ReDim Preserve z2(k)
+                                x1(k) = dBufferX
+                                y1(k) = dBufferY
+                                x2(k) = xe1
+                                y2(k) = ye1
+                            End If
+                            dBufferX = xe1
+                            dBufferY = ye1
+                            'POINTER RESIDES AT XX BYTE (I) READY TO CHECK FOR [0,0]...
+                        Loop Until (GetSignNumber(bArray(I + 1)) = 0 And GetSignNumber(bArray(I + 2)) = 0)
+                        I = I + 2
 
                     Case 10
                         I = I + 1
@@ -1098,7 +1114,7 @@ pErr:
                         oMath1.LineCenter(dBufferX, dBufferY, dxe, dye, xc1, yc1)
                         oMath1.LineInclination(xc1, yc1, dBufferX, dBufferY, dAngleStart)
                         Dim dr1 As Single
-                        dr1 = ((((dLength / 2) ^ 2 + (DI) ^ 2) / 2) * DI)
+                        If DI <> 0 Then dr1 = ((((dLength / 2) ^ 2 + (DI) ^ 2) / 2) / DI) Else dr1 = 0
                         oMath1.PolarPoint(xc1, yc1, dr1 - DI, (dAngleStart - 90), xe1, ye1)
                         oMath1.GetArcVertices(dBufferX, dBufferY, dxe, dye, xe1, ye1, arcMaxVectors, c, i1, fee, 0) 'clockwise
                         dBufferX = dxe
@@ -1145,13 +1161,14 @@ pErr:
                             I = I + 1
                             bulge1 = (GetSignNumber(bArray(I)))
                         Loop
+                        I = I + 2
                         dxe = dBufferX + dxs
                         dye = dBufferY + dys
                         oMath1.Distance(dBufferX, dBufferY, dxe, dye, dLength)
                         DI = (dLength * bulge1) / 254
                         oMath1.LineCenter(dBufferX, dBufferY, dxe, dye, xc1, yc1)
                         oMath1.LineInclination(xc1, yc1, dBufferX, dBufferY, dAngleStart)
-                        dr = ((((dLength / 2) ^ 2 + (DI) ^ 2) / 2) * DI)
+                        If DI <> 0 Then dr = ((((dLength / 2) ^ 2 + (DI) ^ 2) / 2) / DI) Else dr = 0
                         oMath1.PolarPoint(xc1, yc1, dr - DI, (dAngleStart - 90), xe1, ye1)
                         oMath1.GetArcVertices(dBufferX, dBufferY, dxe, dye, xe1, ye1, arcMaxVectors, c, i1, fee, 0) 'clockwise
                         dBufferX = dxe
