@@ -225,7 +225,7 @@ Friend Class Shape
                         shapeDefinition = New Rectangle(ClientRectangle.X, ClientRectangle.Y, ClientRectangle.Width - 1, ClientRectangle.Height - 1)
                     ElseIf ClientRectangle.Width > ClientRectangle.Height Then
                         ' The circle is centred horizontally, offset by (Width - Height) / 2.
-                        shapeDefinition = New Rectangle(CInt(ClientRectangle.X + ClientRectangle.Width / 2 - ClientRectangle.Height / 2), ClientRectangle.Y, ClientRectangle.Height, ClientRectangle.Height - 1)
+                        shapeDefinition = New Rectangle(CInt(ClientRectangle.X + ClientRectangle.Width / 2 - ClientRectangle.Height / 2), ClientRectangle.Y, ClientRectangle.Height - 1, ClientRectangle.Height - 1)
                     Else
                         shapeDefinition = New Rectangle(ClientRectangle.X, CInt(ClientRectangle.Y + ClientRectangle.Height / 2 - ClientRectangle.Width / 2), ClientRectangle.Width - 1, ClientRectangle.Width - 1)
                     End If
