@@ -168,10 +168,10 @@ SmallDxf:
         Do Until EOF(1)
             s = LineInput(1)
             dejikena(s)
-            If s = "ENDDXF" Then GoTo mtet
+            If s = "ENDDXF" Then token = 3 : GoTo mtet
             PrintLine(fl, s)
         Loop
-        ' Only the end of file sets token to 3, and mtet returns to the caller only when token is
+        ' Both ENDDXF and the end of file set token to 3, and mtet returns to the caller only when token is
         ' 3. Nothing resets token.
         token = 3
         GoTo mtet
