@@ -533,8 +533,8 @@ mirexit:
         Dim slope As Single, islope As Single, cross As Single, cc As Single
 
         If x1 = x2 And y1 = y2 Then
-            x0 = x1
-            y0 = y1
+            xp = x1
+            yp = y1
             Exit Sub
         End If
         If Fnzero(x1 - x2) = 1 Then
@@ -859,7 +859,6 @@ mirexit:
             If (dim3 = 2) Then
                 x3d1 -= xc : y3d1 -= yc : z3d1 -= zc
                 x3d2 -= xc : y3d2 -= yc : z3d2 -= zc
-                Sz1 -= zc
             End If
             Transform2xy(x3d1, y3d1, mat2d)
             Transform2xy(x3d2, y3d2, mat2d)
@@ -949,9 +948,9 @@ lblai:
                 End If
 
                 Erase Vr
-                Vertex = vbNullString
                 frmemory()
             End If
+            Vertex = vbNullString
         End If
     End Sub
 
@@ -1468,7 +1467,7 @@ nxt1:
                                     FileSize(fname, fsz)
                                     If Not (fsz <= 40) Then
                                         hf2 = 3
-                                        FileOpen(hf2, fname, OpenMode.Random, , , fsz)
+                                        FileOpen(hf2, fname, OpenMode.Binary, , , fsz)
                                         buf = New String(LibMath.Chr(0), fsz)
                                         If LOF(hf2) <> 0 Then
                                             FileGet(hf2, buf, 1)
