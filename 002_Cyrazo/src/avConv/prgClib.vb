@@ -314,8 +314,8 @@ pgm:
 
         'checking for the same points given
         If x1 = x2 And y1 = y2 Then
-            x0 = x1
-            y0 = y1
+            xp = x1
+            yp = y1
             Exit Sub
         End If
 
