@@ -233,6 +233,9 @@ GETTOFIELD:
         Do Until EOF(2)
             FileGet(2, Rec1, ((Recno1 - 1) * RecLen1) + 1)
             If PointName2 = Rec1.NamePos Then
+                PosX0 = Rec1.PosX
+                PosY0 = Rec1.PosY
+                LenPos0 = Rec1.LenPos
                 Xstart = cvs(PosY0)
                 Ystart = cvs(PosX0)
                 Angle2 = cvs(LenPos0)
