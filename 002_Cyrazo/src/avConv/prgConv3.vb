@@ -18,7 +18,7 @@ Namespace avConv
 
             If Com = "*DALRETRA1" Then
                 Dalretra1(problem)
-            ElseIf Com = "*Dalretra2" Then
+            ElseIf Com = "*DALRETRA2" Then
                 Dalretra2(problem)
             ElseIf Com = "*DALRETRA3" Then
                 Dalretra3(problem)
@@ -615,6 +615,7 @@ Namespace avConv
                                                     y1 = L1
                                                     T = T + 1
                                                 Next M
+                                                T = 0
                                             Next N
                                             For M = 0 To AN
                                                 For N = 0 To ck
@@ -630,10 +631,14 @@ Namespace avConv
                                                     L = COS1 * px + COS2 * py + cos8 * pz + S2
                                                     S1 = scl * (S / L)
                                                     L1 = scl * (X / L)
-                                                    Call dxfLINE(x1, y1, z0, S1, L1, z1)
+                                                    If T <> 0.0# Then
+                                                        Call dxfLINE(x1, y1, z0, S1, L1, z1)
+                                                    End If
                                                     x1 = S1
                                                     y1 = L1
+                                                    T = T + 1
                                                 Next N
+                                                T = 0
                                             Next M
                                             Exit Sub
                                         End If
@@ -769,6 +774,7 @@ Namespace avConv
                                                         Dn = COS1 * T + COS5 * L + cos8 * Z + S2
                                                         sx = B8 * (U / Dn)
                                                         sy = B8 * (V / Dn)
+                                                        K = 0
                                                         For N = 0 To C
                                                             For M = 0 To AN
                                                                 If inkey() = Chr(27) Then
@@ -783,10 +789,14 @@ Namespace avConv
                                                                 Dn = COS1 * T + COS5 * L + cos8 * Z + S2
                                                                 sx = B8 * (U / Dn)
                                                                 sy = B8 * (V / Dn)
-                                                                Call dxfLINE(x1, y1, zA, sx, sy, zB)
+                                                                If K <> 0.0# Then
+                                                                    Call dxfLINE(x1, y1, zA, sx, sy, zB)
+                                                                End If
                                                                 x1 = sx
                                                                 y1 = sy
+                                                                K = K + 1
                                                             Next M
+                                                            K = 0
                                                         Next N
                                                         For M = 0 To C
                                                             For N = 0 To AN
@@ -802,10 +812,14 @@ Namespace avConv
                                                                 Dn = COS1 * T + COS5 * L + cos8 * Z + S2
                                                                 sx = B8 * (U / Dn)
                                                                 sy = B8 * (V / Dn)
-                                                                Call dxfLINE(x1, y1, zA, sx, sy, zB)
+                                                                If K <> 0.0# Then
+                                                                    Call dxfLINE(x1, y1, zA, sx, sy, zB)
+                                                                End If
                                                                 x1 = sx
                                                                 y1 = sy
+                                                                K = K + 1
                                                             Next N
+                                                            K = 0
                                                         Next M
                                                         Exit Sub
                                                     End If
@@ -909,9 +923,10 @@ Namespace avConv
                                                                 FileOpen(FILENAME, "temp.geo", OpenMode.Output)
                                                                 WriteLine(FILENAME, dist, ang1, ang2, scl)
                                                                 For N = 0 To H
-                                                                    For R = 0 To 1 + hstep Step hstep
+                                                                    For R = 0 To 1 + hstep / 2 Step hstep
                                                                         If inkey() = Chr(27) Then
                                                                             problem = 1
+                                                                            FileClose(FILENAME)
                                                                             Exit Sub
                                                                         End If
                                                                         ' Cubic Bernstein weights: w0 = (1-R)^3, w1 =
@@ -1953,7 +1968,7 @@ Namespace avConv
                                             ' ang goes straight to Math.Cos and Math.Sin, so it is
                                             ' in radians.
                                             Xn = X * Math.Cos(ang) - (Y - X * X) * Math.Sin(ang)
-                                            Yn = X * Math.Sin(ang) - (Y - X * X) * Math.Cos(ang)
+                                            Yn = X * Math.Sin(ang) + (Y - X * X) * Math.Cos(ang)
                                             ' A step is plotted and becomes the state only if both
                                             ' Xn and Yn are below dLim. Otherwise the state is
                                             ' kept, the same step repeats unchanged, and the rest
@@ -2484,6 +2499,7 @@ gagag:
             End If
             ' XH is the right edge of the time grid, moved out to the period tick after the last
             ' one drawn (OD).
+            XH = N1
             If N1 > OD Then
                 XH = OD + K1 * XF
             End If
@@ -2780,15 +2796,17 @@ gagag:
                         ' YZ, and it is passed on to Strogil through AREA_1508. Str always uses
                         ' "." and puts a leading space before positive numbers: Str(12.25) is "
                         ' 12.25", so POSD = 4 and the count is 6 - 4 = 2. With no point, InStr
-                        ' gives 0 and the count is the whole length.
+                        ' gives 0 and the count is 0.
                         XQ1 = Str(XZ)
                         POSD = InStr(XQ1, ".")
                         XDEK = Len(XQ1) - POSD
+                        If POSD = 0 Then XDEK = 0
                         Call GetAsciiFileDNum(YZ, problem)
                         If problem <> 1 Then
                             YQ1 = Str(YZ)
                             POSD = InStr(YQ1, ".")
                             YDEK = Len(YQ1) - POSD
+                            If POSD = 0 Then YDEK = 0
                             If XDEK > YDEK Then
                                 DEK = XDEK
                             Else
@@ -2838,6 +2856,10 @@ gagag:
                             ' by 10. YZ must be positive, or the exit test is never met.
                             Do
                                 IT = IT + 1
+                                If inkey() = Chr(27) Then
+                                    problem = 1
+                                    GoTo apog1
+                                End If
                                 Call AREA_2000(KE, YPT, YQT, I, NC, XK, XP, YP, XX, YY, SA, SB, MI, NI, LP, LQ, problem, ARE, LT, VIDX, V1, V2, OIDX, NV, ZT, HT, THETA, STYLE, GG, IT, TEXT, YY1, ECBL, TX, XZ, bExit)
                                 If bExit Then
                                     GoTo apog1
@@ -2915,6 +2937,7 @@ apog1:
                 End If
                 a1 = AR
 
+                KEY = inkey()
                 If KEY = Chr(27) Then
                     problem = 1
                     Exit Sub
