@@ -43,10 +43,7 @@ Namespace avConv
         Public Sub FileRend(ByRef problem As Short)
             '*************************************************************************************
             Dim Faces As Single
-            Dim Nodes(,) As Single
-            Dim FaceDef(,) As Single
-            Dim NoOfNodes() As Single
-            Dim VisFlag(), vector1(), vector2() As Single
+            Dim VisFlag() As Single
             '**********************************************************************************
 
             Dim ct, theta, phi, rho, xx, yy, zz, NodeNo As Single
@@ -67,7 +64,8 @@ Namespace avConv
             ReDim NoOfNodes(35)
             ReDim vector1(4)
             ReDim vector2(4)
-            ReDim VisFlag(NodeNo)
+            ReDim visible(NodeNo)
+            VisFlag = visible
 
             ' Rows are numbered from 1, so index 0 is never filled.
             ct = 1
@@ -132,7 +130,7 @@ Namespace avConv
                 Input(filenum, n)
                 ' This layout uses n + 2 face rows, so it is refused up front if they will not
                 ' fit.
-                If n + 2 > NodeNo Then
+                If n + 2 > NodeNo Or n > UBound(FaceDef, 2) Or n + 2 > UBound(NoOfNodes) Then
                     problem = 1
                     LibApi.Beep()
                     LibFileIO.FileClose(filenum)
@@ -173,7 +171,7 @@ Namespace avConv
             LibFileIO.FileClose(filenum)
             '************************************************************************************
 
-            ViewMatrix(theta, phi, rho)
+            ViewMatrix(rho, theta, phi)
 
             If Flag = 0 Then
                 Hidden(ct)
