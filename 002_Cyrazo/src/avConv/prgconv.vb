@@ -363,8 +363,10 @@ ErrorAction:
 
 	Public Sub Energeia1(ByRef coun As Single, ByRef d1 As Single, ByRef d2 As Single, ByRef D3 As Single, ByRef problem As Short)
 
-		Dim x0, y0, thita, th1 As Single
-		Dim x1, x2, y1, y2 As Single
+		Dim thita, th1 As Single
+		Static x0, y0 As Single
+		Dim x1, y1 As Single
+		Static x2, y2 As Single
 		Dim pp1 As Single = 0
 		Dim pp2 As Single = 0
 
@@ -2016,6 +2018,7 @@ Public Function StartConvert(ByRef a As String) As Boolean
 
                 Else
 
+                    FileClose(1)
                     GoTo LINESV
                 End If
             Else
