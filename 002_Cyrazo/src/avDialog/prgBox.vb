@@ -120,9 +120,9 @@ nextstr0:
         ' looking empty.
         If M = " " Then M = "0"
 
-        ' The value must not be longer than maxle, because Space rejects a negative count. For
+        ' A value longer than maxle is left unpadded, because Space rejects a negative count. For
         ' example, a 3-character value with maxle 8 gets 5 spaces.
-        M = M & Space(maxle - Len(M))
+        If Len(M) < maxle Then M = M & Space(maxle - Len(M))
 
 
     End Sub
@@ -214,6 +214,7 @@ nextstr0:
         ' The first thirteen values are read in the same order SaveAfile writes them. Text fields
         ' use LineInput and numbers use Input.
         FileOpen(1, afile, OpenMode.Input)
+        Try
 
         prgGlobals.file = LineInput(1)
         prgGlobals.sDirOpt = LineInput(1)
@@ -234,7 +235,9 @@ nextstr0:
         labelFile = LineInput(1)
         Input(1, dialogType)
 
+        Finally
         LibFileIO.FileClose(1)
+        End Try
 
         ' An init of 0 marks an unset file, which gets defaults and init 2.
         If prgGlobals.init = 0 Then
@@ -390,7 +393,7 @@ nextstr0:
 
             ElseIf dialogType = 2 Then
 
-                Input(1, namdescr)
+                namdescr = LineInput(1)
 
 
             End If
@@ -1294,7 +1297,7 @@ priv25:
 
             Do While Not EOF(1)
                 ekx = ekx + 1
-                If ekx > 20 Then Exit Do
+                If ekx > 20 Then ekx = 20 : Exit Do
 
                 ArxRecord(ekx) = LineInput(1)
 
