@@ -54,7 +54,7 @@ Module prgSxd1
         Dim fieldText As String
         Dim caption As String
         Dim isValid As Short
-        Dim intValue As Short
+        Dim intValue As Integer
         Dim numValue As Double
         Dim savedLines() As String
         Dim hasUnderscore() As Short
@@ -187,6 +187,7 @@ Module prgSxd1
                         End If
                     End If
                 End If
+                If nextPos = 0 Then nextPos = Len(bded(lineNo))
                 bded(lineNo) = Mid$(bded(lineNo), 1, markerStart - 1) & Microsoft.VisualBasic.Right(bded(lineNo), Len(bded(lineNo)) - nextPos)
             End If
 
@@ -282,6 +283,7 @@ Module prgSxd1
                     sepPos = pos
                 End If
 
+                labelText = bded(lineNo)
                 If sepPos <> 0 Then
                     fieldCount += 1
                     ' The value starts one character after the separator, for example sepPos 8
@@ -324,23 +326,25 @@ Module prgSxd1
 
 
                 'load and position text boxes
-                numTexts += 1
+                If sepPos <> 0 Then
+                    numTexts += 1
 
-                FormDiag.TXT_dialog.Load(numTexts)
+                    FormDiag.TXT_dialog.Load(numTexts)
 
-                caption = fieldText
+                    caption = fieldText
 
-                wingreek(caption)
+                    wingreek(caption)
 
-                FormDiag.TXT_dialog(numTexts).Text = caption
+                    FormDiag.TXT_dialog(numTexts).Text = caption
 
-                FormDiag.TXT_dialog(numTexts).Left = TwipsToPixelsX(labelRight)
+                    FormDiag.TXT_dialog(numTexts).Left = TwipsToPixelsX(labelRight)
 
-                FormDiag.TXT_dialog(numTexts).Width = _
-                          TwipsToPixelsX(charWidth * textStart(lineNo))
+                    FormDiag.TXT_dialog(numTexts).Width = _
+                              TwipsToPixelsX(charWidth * textLen(lineNo))
 
-                FormDiag.TXT_dialog(numTexts).Top = _
-                          TwipsToPixelsY((rowNo - 1) * charHeight)
+                    FormDiag.TXT_dialog(numTexts).Top = _
+                              TwipsToPixelsY((rowNo - 1) * charHeight)
+                End If
 
 
                 ' bded now holds only the field's initial value.
@@ -350,21 +354,6 @@ Module prgSxd1
             End If
 
         Next lineNo
-
-        hasUnderscore = Nothing
-        lineType = Nothing
-        textStart = Nothing
-        textRow = Nothing
-        textLen = Nothing
-        fieldLine = Nothing
-        btnX = Nothing
-        btnY = Nothing
-        lineName = Nothing
-        numType = Nothing
-        minValue = Nothing
-        maxValue = Nothing
-        btnText = Nothing
-        hasRange = Nothing
 
         ' With no fields the dialog is never shown.
         If fieldCount = 0 Then
@@ -434,9 +423,9 @@ Module prgSxd1
 
             ' maxRight and maxBottom are the largest control extents in twips; the form adds one
             ' character of margin on the right.
-            FormDiag.Width = maxRight + charWidth
+            FormDiag.Width = TwipsToPixelsX(maxRight + charWidth)
 
-            FormDiag.Height = maxBottom + 1.5 * charHeight + 8
+            FormDiag.Height = TwipsToPixelsY(maxBottom + 1.5 * charHeight + 8)
 
             Dim formTop As Integer
             Dim formLeft As Integer
@@ -469,8 +458,9 @@ Module prgSxd1
                 For ctlNo = 1 To numTexts
 
                     fieldText = FormDiag.rText(ctlNo)
+                    rangeIndex = fieldLine(ctlNo)
 
-                    If lineType(ctlNo) = 1 And _
+                    If lineType(rangeIndex) = 1 And _
                        (modUpgradeFunctions.InStr(fieldText, "D") <> 0 Or modUpgradeFunctions.InStr(fieldText, "E") <> 0 Or _
                         modUpgradeFunctions.InStr(fieldText, "d") <> 0 Or modUpgradeFunctions.InStr(fieldText, "e") <> 0) Then
 
@@ -483,7 +473,7 @@ Module prgSxd1
                         Exit For
                     End If
 
-                    If numType(ctlNo) = 0 Then
+                    If numType(rangeIndex) = 0 Then
 
                         CheckIfStrIsNumber(fieldText, isNumber, "+-")
 
@@ -522,7 +512,7 @@ Module prgSxd1
                         End If
 
 
-                    ElseIf numType(ctlNo) = 1 Then
+                    ElseIf numType(rangeIndex) = 1 Then
 
 
                         numValue = Val(fieldText)
@@ -539,7 +529,7 @@ Module prgSxd1
 
                             Else
 
-                                intValue = CShort(numValue)
+                                intValue = CInt(numValue)
                                 If intValue < minValue(rangeIndex) Or intValue > maxValue(rangeIndex) Then
 
                                     isValid = 0
@@ -567,7 +557,7 @@ Module prgSxd1
                     End If
 
 
-                    bded(ctlNo) = fieldText
+                    bded(fieldLine(ctlNo)) = fieldText
 
                 Next ctlNo
 
@@ -582,6 +572,22 @@ Module prgSxd1
             End If
         End If
 
+        hasUnderscore = Nothing
+        lineType = Nothing
+        textStart = Nothing
+        textRow = Nothing
+        textLen = Nothing
+        fieldLine = Nothing
+        btnX = Nothing
+        btnY = Nothing
+        lineName = Nothing
+        numType = Nothing
+        minValue = Nothing
+        maxValue = Nothing
+        btnText = Nothing
+        hasRange = Nothing
+
+        FormDiag.Dispose()
         FormDiag = Nothing
 
     End Sub
