@@ -23,8 +23,11 @@ Namespace avDxfApl
             ' back after it.
             previousMbfFormat = modUpgradeFunctions.MBF_Format
             modUpgradeFunctions.MBF_Format = False
-            ConvertAplToWMF = fConvertAplToWMF(sAplFile, sWMFFile, UnitCm)
-            modUpgradeFunctions.MBF_Format = previousMbfFormat
+            Try
+                ConvertAplToWMF = fConvertAplToWMF(sAplFile, sWMFFile, UnitCm)
+            Finally
+                modUpgradeFunctions.MBF_Format = previousMbfFormat
+            End Try
         End If
     End Function
 
