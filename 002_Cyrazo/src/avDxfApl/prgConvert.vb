@@ -246,7 +246,7 @@ Friend Module prgConvert
         mfh = CloseMetaFile(mfhnd)
         DeleteFile(sWMFFile)
         fConvertAplToWMF = SaveTheMetafile(sWMFFile, mfh, xExtent, yExtent, 8)
-        DeleteMetaFile(mfhnd)
+        DeleteMetaFile(mfh)
         fConvertAplToWMF = IsFile(sWMFFile)
     End Function
     ''' <summary>
@@ -283,12 +283,12 @@ Friend Module prgConvert
         mh.bbox.Left = 0
         mh.bbox.Top = 0
         ' The bounding box fields are 16-bit, so extents above 32767 twips are clamped.
-        If xExt > &H7FFF Then
+        If xExt >= &H7FFF Then
             mh.bbox.Right = &H7FFF
         Else
             mh.bbox.Right = CShort(xExt + 1)
         End If
-        If yExt > &H7FFF Then
+        If yExt >= &H7FFF Then
             mh.bbox.Bottom = &H7FFF
         Else
             mh.bbox.Bottom = CShort(yExt + 1)
