@@ -33,13 +33,13 @@ Namespace avDxfApl
 			Dim sty As Short = TStyle
 			'
 			If am <> sty Or an = 0 Then
-				If Text = vbNullString Then Exit Sub
 				' A file still open for another style is closed first. CloseSxdFont_Ret then goes
-				' on to OpenSxdFont.
+				' on to OpenSxdFont unless Text is empty.
 				If an = 1 Then
 					exitClose = 1
 					GoTo CloseSxdFont_Ret
 				End If
+				If Text = vbNullString Then Exit Sub
 				GoTo OpenSxdFont
 			End If
 			'
@@ -153,12 +153,12 @@ OpenSxdFont_Ret:
 			If LibFileIO.FnExist(sFile) = 1 Then
 				sFile = modGlobals.sDirOpt + "S1.OPT"
 			End If
-			' If that also returns 1, an empty header is loaded and an stays 0, so the next call
+			' If that also returns 1, nothing is drawn and an stays 0, so the next call
 			' tries again.
 			If LibFileIO.FnExist(sFile) = 1 Then
 				LibApi.Beep()
 				sFile = vbNullString
-				If exitOpen = 2 Then GoTo LoadHeaderFile
+				If exitOpen = 2 Then Exit Sub
 				MsgBox("OpenSxdFont_Ret error at LineText")
 			End If
 			Call LibFileIO.FileSize(sFile, fsize)
@@ -174,6 +174,7 @@ CloseSxdFont_Ret:
 			an = 0
 			Erase HeaderSpos
 			frmemory()
+			If Text = vbNullString Then Exit Sub
 			If exitClose = 1 Then GoTo OpenSxdFont
 			MsgBox("CloseSxdFont_Ret error at LineText")
 		End Sub
@@ -350,7 +351,7 @@ CloseSxdFont_Ret:
 				ic = 19
 				GoTo Lett
 				'
-			ElseIf asci = 175 Or asci = 176 Or asci = 177 Then
+			ElseIf asci = 178 Or asci = 176 Or asci = 177 Then
 				'dots
 				ling = 4
 				drw = New String(CChar(LibMath.Chr(0)), ling * lsdimm)
@@ -370,7 +371,7 @@ CloseSxdFont_Ret:
 				x1 = 0
 				y1 = -DY16
 				x2 = Xw
-				y2 = 0
+				y2 = -DY16
 				'
 				ic = 25
 				GoTo Lett
