@@ -1807,7 +1807,7 @@ Public Class cProp
         ' Accepts a table only when UboundStrX gives 1..255. Otherwise it returns False and the
         ' current styles are left as they were.
         If MaxX < 1 Or MaxX > 255 Then
-            InitPalette()
+            If m_MaxLineStyles = 0 Then InitLineStyles()
             Exit Function
         End If
         ' The count follows the new table and the engine is refreshed, keeping names and segment
@@ -2043,6 +2043,7 @@ L0:
         If Index0 < 0 Or Index0 > m_MaxClr Then Exit Function
 
         ColorPalette(Index0) = clr
+        SetPalColor = True
 
     End Function
 
