@@ -122,7 +122,7 @@ Namespace avDxfIn
             bmaxx1 = BMinx : bminx1 = BMaxx : bmaxy1 = BMiny : bminy1 = BMaxy
             bmaxz1 = BMaxz + Mtrnsz : bminz1 = BMinz + Mtrnsz
             '-------------------------------------------------------
-            t0 = sxdfl : t0 = t0 & Space(8 - Len(t0))
+            t0 = Mid(sxdfl, 1, 8) : t0 = t0 & Space(8 - Len(t0))
             objpoints = objpoints & t0
             Call MakeTransString(t2, sTrans, lTrns)
             objpoints = objpoints & Chr(klenp) & Chr(lTrns)
