@@ -103,15 +103,18 @@ Namespace avDxfIn
 			Dim i, J As Single
 			Dim Q, ff As Single
 			Dim cnti As Single
+			Dim cntx As Single
 			Do
 				ifnew = BLKtrans
 				i = UBound(T, 1)
 				J = UBound(T, 2)
 				trns = Nothing
 				cnti = 0
+				cntx = 0
 				For Q = 1 To i
 					For ff = 1 To J
 						trns = trns & Mks(T(Q, ff))
+						If Q = ff And T(Q, ff) = 1 Or Q <> ff And T(Q, ff) = 0 Then cntx = cntx + 1
 						If Q = ff And Fnzero(T(Q, ff) - 1) = 1 Or Q <> ff And Fnzero(T(Q, ff)) = 1 Then
 							cnti = cnti + 1
 						End If
@@ -125,6 +128,7 @@ Namespace avDxfIn
 				If cnti = i * J Then
 					BLKtrans = 0
 					MATidn(T)
+					If cntx <> cnti Then ifnew = -1
 				End If
 			Loop Until BLKtrans = ifnew
 		End Sub
