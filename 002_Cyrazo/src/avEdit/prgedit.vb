@@ -284,7 +284,7 @@ perip:  '-entry point for a !>> edit command
             Dim ss, se, fse As Single
             Dim ai As Short
             ' Needs more than three rows of nc characters. Otherwise history and topic are cleared
-            ' and the lookup restarts with no topic.
+            ' and the lookup restarts with no topic, or ends with status 1 if it had none.
             If Len(hkeim) > 3 * nc Then
                 '-WE fill the first and third line with blanks.
                 Mid(hkeim, 1, nc) = Space(nc)
@@ -347,6 +347,10 @@ katalipsi:
                 frmemory()
                 GoTo ap0
             Else
+                If p8 = vbNullString Then
+                    nate = 1
+                    GoTo klika
+                End If
                 nnn = 0
                 noxar = 0
                 p8 = vbNullString
@@ -429,7 +433,7 @@ ap0:
         Select Case eid
             Case 0
                 FileOpen(1, tele, OpenMode.Output)
-                PrintLine(1, ritemp)
+                Print(1, ritemp)
                 FileClose(1)
                 ' Status 1 means changed and not blank; 2 means unchanged or blanked.
                 If kako <> ritemp Then
@@ -499,7 +503,7 @@ klika:
                         eid = 7 Then
 
                     '-if there is a selected region other than vbnullstring
-                    If sth(p17) <> vbNullString Then
+                    If p17 >= 0 AndAlso sth(p17) <> vbNullString Then
                         p9 = sth(p17)
                     End If
                     If (eid = 3 Or _
