@@ -379,7 +379,7 @@ Trap:
 		Dim upper As Integer
 		upper = UboundSngX(xV)
 		If UboundSngX(yV) = upper Then
-			FindVertexMinMaxArr(xV, yV, Minx, Miny, Maxx, Maxy)
+			VerticesBorder = FindVertexMinMaxArr(xV, yV, Minx, Miny, Maxx, Maxy)
 		End If
 	End Function
 	
@@ -4384,7 +4384,7 @@ nextj:
         ubx = UboundSngX(x1)
         If ubx = 0 Then Exit Function
         GetArrayLinesBorder = True
-        If ubx > 1 Then
+        If ubx >= 1 Then
             For i = 1 To ubx
                 If i = 1 Then
                     xMin = x1(i)
