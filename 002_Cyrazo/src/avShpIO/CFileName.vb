@@ -51,7 +51,7 @@ Namespace avShpIO
                     If Mid(Value, i, 1) = "\" Then LastSlash = i
                     If Mid(Value, i, 1) = "." Then LastColon = i
                 Next
-                If LastSlash = -1 Or LastColon = -1 Then Err.Raise(C_FileName_ERRORS.invalidFileSpec, "C_FileName::SetFileSpec", "The FileSpec is invalid")
+                If LastSlash = -1 Or LastColon = -1 Or LastColon < LastSlash Then Err.Raise(C_FileName_ERRORS.invalidFileSpec, "C_FileName::SetFileSpec", "The FileSpec is invalid")
                 ' The scan starts at 3 to skip the drive colon. A colon anywhere later is
                 ' rejected.
                 For i = 3 To Length
