@@ -247,6 +247,7 @@ HandleErr:
         Private Function DistanceToPolyLine(ByRef aPolyLine As CPolyLine) As Double
 
             'variable declarations
+            Dim prevPoint As CPoint = Nothing
             Dim startPoint As CPoint
             Dim endPoint As CPoint
             Dim MyPart As CPart
@@ -318,6 +319,13 @@ HandleErr:
 
                         End If
                     End If
+
+                    ' Every segment ending at this vertex is measured as well.
+                    If numCoords > 1 Then
+                        d1 = SegmentDistance(prevPoint, startPoint)
+                        If d1 < Dist Then Dist = d1
+                    End If
+                    prevPoint = startPoint
 
 
                 Next
@@ -426,6 +434,7 @@ HandleErr:
         Private Function DistanceToPolygon(ByRef aPolygon As CPolygon) As Double
 
             'variable declarations
+            Dim prevPoint As CPoint = Nothing
             Dim startPoint As CPoint
             Dim endPoint As CPoint
             Dim MyPart As CPart
@@ -486,6 +495,13 @@ HandleErr:
 
                         End If
                     End If
+
+                    ' Every segment ending at this vertex is measured as well.
+                    If numCoords > 1 Then
+                        d1 = SegmentDistance(prevPoint, startPoint)
+                        If d1 < Dist Then Dist = d1
+                    End If
+                    prevPoint = startPoint
 
 
                 Next
@@ -582,6 +598,21 @@ HandleErr:
         ' Return Values:  none
         '     Arguments:  none
         '    Revisions:
+
+        ' Perpendicular distance to the segment p1-p2 when the foot lies strictly inside it;
+        ' otherwise Double.MaxValue.
+        Private Function SegmentDistance(ByVal p1 As CPoint, ByVal p2 As CPoint) As Double
+            Dim xVector As Double = p2.X - p1.X
+            Dim yVector As Double = p2.Y - p1.Y
+            Dim xTemp As Double = Xcoord - p1.X
+            Dim yTemp As Double = Ycoord - p1.Y
+            Dim segVector As Double = Math.Sqrt(xVector ^ 2 + yVector ^ 2)
+            Dim uStar As Double = (xVector * xTemp + yVector * yTemp) / segVector
+            SegmentDistance = Double.MaxValue
+            If uStar > 0 And uStar < segVector Then
+                SegmentDistance = Math.Sqrt((xTemp - uStar / segVector * xVector) ^ 2 + (yTemp - uStar / segVector * yVector) ^ 2)
+            End If
+        End Function
 
         Public Sub New()
             MyBase.New()
