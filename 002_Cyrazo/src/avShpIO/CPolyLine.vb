@@ -235,7 +235,32 @@ HandleErr:
             ' remove the ith item from the collection
             POLYL.Remove(index)
 
-            ' Removal leaves the extent untouched, so it still spans the removed part.
+            ' The extent is rebuilt from the parts that remain.
+            Dim i As Integer
+            Dim aPart As CPart
+            Extent.MakeEmpty()
+            For i = 1 To POLYL.Count
+                aPart = CType(POLYL.Item(i), CPart)
+                If i = 1 Then
+                    Extent.Left = aPart.Left
+                    Extent.Right = aPart.Right
+                    Extent.Bottom = aPart.Bottom
+                    Extent.Top = aPart.Top
+                Else
+                    If aPart.Left < Extent.Left Then
+                        Extent.Left = aPart.Left
+                    End If
+                    If aPart.Right > Extent.Right Then
+                        Extent.Right = aPart.Right
+                    End If
+                    If aPart.Bottom < Extent.Bottom Then
+                        Extent.Bottom = aPart.Bottom
+                    End If
+                    If aPart.Top > Extent.Top Then
+                        Extent.Top = aPart.Top
+                    End If
+                End If
+            Next i
             Exit Sub
 HandlerErr:
             ' Error Handler
