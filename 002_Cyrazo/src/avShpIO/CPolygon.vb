@@ -234,7 +234,14 @@ HandleErr:
             ' remove the ith item from the collection
             POLYG.Remove(index)
 
-            ' Extent is not recomputed on removal, so it keeps covering the removed part.
+            ' Rebuild the extent from the parts that remain; with none left it stays empty.
+            Dim remaining As Collection = POLYG
+            Dim i As Integer
+            POLYG = New Collection
+            Extent.MakeEmpty()
+            For i = 1 To remaining.Count
+                Add(CType(remaining.Item(i), CPart))
+            Next i
             Exit Sub
 HandlerErr:
             ' Error Handler
