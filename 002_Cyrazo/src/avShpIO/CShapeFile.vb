@@ -95,7 +95,7 @@ Friend Class CShapeFile
         typePolyLineZ = 13
         typePolygonZ = 15
         typeMultiPointZ = 18
-        typePointM = 23
+        typePointM = 21
         typePolyLineM = 23
         typePolygonM = 25
         typeMultiPointM = 28
@@ -114,6 +114,7 @@ Friend Class CShapeFile
     Private ShpIsOpen As Boolean
     Private ShxIsOpen As Boolean
     Private Extent As CRect     'our currently stored extent
+    Private HasExtent As Boolean    'True once a non-null shape's box is in Extent
     ReadOnly Property Left() As Double
         Get
             Left = Extent.Left
@@ -235,6 +236,7 @@ ERR_HANDLER:
                 'Do a minimal check of header validity
                 If .FileCode <> shpFileCode Then
                     LibFileIO.FileClose(ShxFileHandle)
+                    LibFileIO.FileClose(ShpFileHandle)
                     Err.Raise(vbObjectError + 512 + 7, "C_ShapeFile::SetFileSpec", "The shx file has an invalid shape code in the main header.")
                 End If
             End With
@@ -260,6 +262,7 @@ ERR_HANDLER:
                 .u5 = Swap_32(.u5)
                 If .FileCode <> shpFileCode Then
                     LibFileIO.FileClose(ShpFileHandle)
+                    LibFileIO.FileClose(ShxFileHandle)
                     Err.Raise(vbObjectError + 512 + 7, "C_ShapeFile::SetFileSpec", "The shp file has an invalid shape code in the main header.")
                 End If
             End With
@@ -267,6 +270,7 @@ ERR_HANDLER:
             'Assume every recordcount is present. Hard to verify without a lot more
             'file I/O, due to the big endian bit
             RecordCount = (ShxMainFileHeader.FileLength - 50) / 4
+            HasExtent = RecordCount > 0
             'if we have an open file then I think the shapeType from the already
             'existing shapefile should be the canonical value (despite the
             'need for Shapefilex to open mixed shapetype shapefiles.
@@ -274,8 +278,10 @@ ERR_HANDLER:
             ShpIsOpen = True
             ShxIsOpen = True
         Else
-            If IsNothing(aShapeType) Then
+            If aShapeType = SHAPEFILETYPE.typeNullShape Then
                 'Cannot create a file(new) without knowing what type to create
+                LibFileIO.FileClose(ShxFileHandle)
+                LibFileIO.FileClose(ShpFileHandle)
                 Err.Raise(vbObjectError + 512 + 13, "C_ShapeFile::SetFileSpec", "The ShapeType argument is not optional when argument status is CREATEIT")
             End If
             shapeType = aShapeType
@@ -287,6 +293,7 @@ ERR_HANDLER:
             'files for addition of records
             PutMainHeaders()
             RecordCount = 0
+            HasExtent = False
         End If
         Exit Sub
 
@@ -378,14 +385,15 @@ ERR_HANDLER:
 
         'read the correct thing from the file at shx indicated record
         FileGet(ShpFileHandle, nt)
-        ' A null record (type 0) also raises error 14 here, as does any type other than the file's
-        ' own.
-        If (nt <> shapeType) Or (nt = 0) Then
+        ' A null record (type 0) is returned as a null point; any type other than the file's
+        ' own raises error 14.
+        If (nt <> shapeType) And (nt <> 0) Then
             Err.Raise(vbObjectError + 512 + 14, "CShapeFile::ReadPoint", "A shape type does not match main header type.")
         End If
         If nt = 0 Then
             ReadPoint = New CPoint
             ReadPoint.SetNull = True
+            Exit Function
         End If
 
 
@@ -420,13 +428,14 @@ ERR_HANDLER:
 
         'Read the shapetype from the featureFile
         FileGet(ShpFileHandle, ntype)
-        If (ntype <> shapeType) Or (ntype = 0) Then
+        If (ntype <> shapeType) And (ntype <> 0) Then
             Err.Raise(vbObjectError + 512 + 14, "CShapeFile::ReadPolygon", "A shape type does not match main header type.")
         End If
         If ntype = 0 Then
             aPolyLine = New CPolyLine
             aPolyLine.SetNull = True
             ReadPolyLine = aPolyLine
+            Exit Function
         End If
         aPolyLine = New CPolyLine
 
@@ -512,13 +521,14 @@ ERR_HANDLER:
 
         'Read the shapetype from the featureFile
         FileGet(ShpFileHandle, ntype)
-        If (ntype <> shapeType) Or (ntype = 0) Then
+        If (ntype <> shapeType) And (ntype <> 0) Then
             Err.Raise(vbObjectError + 512 + 14, "CShapeFile::ReadPolygon", "A shape type does not match main header type.")
         End If
         If ntype = 0 Then
             aPolygon = New CPolygon
             aPolygon.SetNull = True
             ReadPolygon = aPolygon
+            Exit Function
         End If
         aPolygon = New CPolygon
 
@@ -593,13 +603,14 @@ ERR_HANDLER:
             Err.Raise(vbObjectError + 512 + 5, "CShape_IO::ReadMultiPoint", "Index Record does not match main file Record")
         End If
         FileGet(ShpFileHandle, nt)
-        If (nt <> shapeType) Or (nt = 0) Then
+        If (nt <> shapeType) And (nt <> 0) Then
             Err.Raise(vbObjectError + 512 + 14, "C_ShapeFile::ReadPolys", "A shape type does not match main header type.")
         End If
         If (nt = 0) Then
             mP = New CMultiPoint
             mP.SetNull = True
             ReadMultiPoint = mP
+            Exit Function
         End If
 
         mP = New CMultiPoint
@@ -666,8 +677,8 @@ ERR_HANDLER:
             offset = (FILESIZES.MainHeaderSize) + ((RecordNumber - 1) * (FILESIZES.IndexRecSize)) + 1
         End If
         ' The last full entry starts 8 bytes before the end, which at 1-based positions is
-        ' FileLength * 2 - 7. With FileLength 70 (140 bytes) that is 133, the start of record 5.
-        If offset > ((ShxMainFileHeader.FileLength * 2) - 7) Then
+        ' LOF - 7. With 140 bytes that is 133, the start of record 5.
+        If offset > (LOF(ShxFileHandle) - 7) Then
             Exit Function
         Else
             FileGet(ShxFileHandle, ShxRecordHeader, offset)
@@ -733,6 +744,7 @@ ERR_HANDLER:
             ' The file code is stored big-endian, so it is swapped before writing. version and
             ' shapeType are written as they are.
             .FileCode = Swap_32(shpFileCode)
+            .FileLength = Swap_32(50)
             .version = 1000
             .shapeType = shapeType
             .u1 = 0
@@ -752,6 +764,7 @@ ERR_HANDLER:
         End With
         With ShpMainFileHeader
             .FileCode = Swap_32(shpFileCode)
+            .FileLength = Swap_32(50)
             .version = 1000
             .shapeType = shapeType
             .u1 = 0
@@ -789,6 +802,8 @@ ERR_HANDLER:
         FilePut(ShpFileHandle, Swap_32(RecordCount + 1), LOF(ShpFileHandle) + 1)
         FilePut(ShpFileHandle, Swap_32(2))
         FilePut(ShpFileHandle, 0)
+        FilePut(ShpFileHandle, Swap_32(LOF(ShpFileHandle) / 2), 25) 'write file length
+        FilePut(ShxFileHandle, Swap_32(LOF(ShxFileHandle) / 2), 25) 'write index length
 
         RecordCount = RecordCount + 1
         Exit Sub
@@ -1006,10 +1021,10 @@ ERR_HANDLER:
         Dim aMyShape As _IShape = aShape
         Dim needsUpdate As Boolean
         needsUpdate = False
-        ' This runs after RecordCount is incremented, so 1 means the first record written through
-        ' this object. The first shape's box replaces the zero extent instead of being merged with
-        ' it.
-        If RecordCount = 1 Then     'First Shape being added take it's extent for the fileextent
+        ' HasExtent is False until the first non-null shape is written to an empty file, so that
+        ' shape's box replaces the zero extent instead of being merged with it.
+        If Not HasExtent Then     'First Shape being added take it's extent for the fileextent
+            HasExtent = True
             Extent.Left = aMyShape.Left
             Extent.Right = aMyShape.Right
             Extent.Top = aMyShape.Top
