@@ -182,7 +182,7 @@ ExitSearchA:
             'If array dia not zero change k
             If ja Then
 
-                ReDim Preserve dia(ja - 1) : k = StrConv(dia, Vb6StrConv.vbFromUnicode)
+                ReDim Preserve dia(ja - 1) : k = StrConv(dia, Vb6StrConv.vbUnicode)
 
             Else
 
@@ -260,9 +260,9 @@ NoFile: ' if file not found
     Public Sub DeleteFile(ByRef sFile As String)
         On Error Resume Next
 
-        ' Because IsFile is False for zero-length files, those files are never deleted here.
+        ' IsFile is False for zero-length files, so those are checked by length as well.
         ' Errors raised by Kill are ignored.
-        If IsFile(sFile) Then Kill(sFile)
+        If IsFile(sFile) OrElse FileLen(sFile) = 0 Then Kill(sFile)
 
     End Sub
 
