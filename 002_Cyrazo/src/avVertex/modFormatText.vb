@@ -190,7 +190,7 @@ Module modFormatText
 
         If Num >= 12 Then
             Dim quotient As Integer
-            quotient = Num \ 12
+            quotient = Int(Num / 12)
             Num = Num - quotient * 12
             StringOut = CStr(quotient) & "' "
         End If
@@ -225,7 +225,7 @@ Module modFormatText
 
         If Len(StringOut) > 3 Then
             If Right(StringOut, 3) = "' " & Chr(34) Then
-                StringOut = Mid$(StringOut, 1, Len(StringOut) - 3)
+                StringOut = Mid$(StringOut, 1, Len(StringOut) - 2)
             End If
         End If
 
@@ -246,7 +246,7 @@ Module modFormatText
         End If
 
         If Num >= 12 Then
-            Mikos = Num \ 12
+            Mikos = Int(Num / 12)
             Num = Num - Mikos * 12
             InchesOutput = CStr(Mikos) & "' "
         End If
