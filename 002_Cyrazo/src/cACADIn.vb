@@ -444,7 +444,7 @@ nextVertex:
                                     If p42 < p41 Then p42 = 360 + p42
                                     p43 = p42 - p41
                                     If p43 > 360 Then p43 = p43 - 360
-                                    p44 = 6.28385308 * db1 * (p43 / 360)
+                                    p44 = 6.28318531 * db1 * (p43 / 360)
                                     i22 = Int(p44 / oProp(avIndex).ArcSegmentsLength)
                                     If i22 < oProp(avIndex).MinCircleSectors Then i22 = oProp(avIndex).MinCircleSectors
                                     If i22 > oProp(avIndex).MaxCircleSectors Then i22 = oProp(avIndex).MaxCircleSectors
@@ -556,6 +556,7 @@ nextVertex:
                     If elem(ix).Vert(1).X Then
                         db2 = elem(ix).Vert(1).Y / elem(ix).Vert(1).X
                         StrRot = FnArcTan(db2)
+                        If elem(ix).Vert(1).X < 0 Then StrRot = StrRot + 180
                     Else
                         StrRot = 0
                     End If
@@ -1016,6 +1017,7 @@ zzzEnd:
 
 zzzEND:
 
+        If Not gg Is Nothing Then gg.Dispose()
         If Not fPic Is Nothing Then
             If Not fPic.Picture1.Image Is Nothing Then fPic.Picture1.Image.Dispose()
             fPic.Dispose()
@@ -1030,7 +1032,7 @@ zzzEND:
 
         l = InStr(sText, "\u+")
         If l = 0 Then l = InStr(sText, "\U+")
-        If l <> 0 And l + 7 <= Len(sText) Then
+        If l <> 0 And l + 6 <= Len(sText) Then
 
             Dim tText As String
 
@@ -1135,8 +1137,8 @@ zzzEND:
             fItalic = True
             fStrUsed = True
         End If
-        Call Replacement(sText, "\L", Nothing)
-        Call Replacement(sText, "\l", Nothing)
+        Call Replacement(sText, "\I", Nothing)
+        Call Replacement(sText, "\i", Nothing)
 
         Call Replacement(sText, "\0", Nothing)
         Call Replacement(sText, "\o", Nothing)
@@ -1747,6 +1749,8 @@ zzzEND:
                             End If
                             Call MATmul(mat1, mMat2D, mtr1)
                             Call MATputres(mMat2D, mtr1)
+                            mMat2D(3, 1) = mMat2D(3, 1) - InsX   'translate it back to the insert block coords
+                            mMat2D(3, 2) = mMat2D(3, 2) - InsY   'translate it back to the insert block coords
                             'call CalcBorders with block elem array
                             CalcBorders(memBLK, mMat2D, TextStr, bMirrorStatus)
                             'put it back so the rest translations work ok
@@ -1845,6 +1849,7 @@ zzzContinue:
             Next i1
             memBLK(i).pStartW = pStartW
             memBLK(i).pEndW = pEndW
+            memBLK(i).LineTypeName = sLineTypeName
             memBLK(i).TextInvisible = TextInvisible
             memBLK(i).Extrusion = Extrusion
             memBLK(i).StartAngle = StartAngle
@@ -2538,6 +2543,15 @@ zzzContinue:
         lCyrazoLayers = oProp(avIndex).GetLayers(sLayerNames, Me.iStatus)
         Erase memDXF
         DXFCount = 0
+        Erase memBLK
+        BLKCount = 0
+        Erase Blocks
+        nBlocks = 0
+        Erase Styles
+        nStyles = 0
+        Erase LineTypes
+        nLineTypes = 0
+        fLim = False
 
         ' open file for input
         iFile = CShort(FreeFile())
@@ -2779,7 +2793,7 @@ Label:
                 End If
             End If
             If dxfgroup = 2 And sValue = "ENTITIES" Then
-                Call AddCyrazoLineTypes(sDxfFile)
+                Call AddCyrazoLineTypes(m_sDxfFile)
             End If
 
             If iStatus = 0 Or dxfgroup = 0 Or (dxfgroup > 80 And dxfgroup <> 210 And dxfgroup <> 220 And dxfgroup <> 230) Then GoTo zzzNext
@@ -2810,10 +2824,12 @@ zzzNext:
             Call CalcBorders(memDXF, mat3x3)
 
             'Extend limits
-            Minx = Minx - 0.2 * (Maxx - Minx)
-            Maxx = Maxx + 0.2 * (Maxx - Minx)
-            Miny = Miny - 0.2 * (Maxy - Miny)
-            Maxy = Maxy + 0.2 * (Maxy - Miny)
+            Dim lDX As Single = Maxx - Minx
+            Dim lDY As Single = Maxy - Miny
+            Minx = Minx - 0.2 * lDX
+            Maxx = Maxx + 0.2 * lDX
+            Miny = Miny - 0.2 * lDY
+            Maxy = Maxy + 0.2 * lDY
             fLim = True
         End If
 
@@ -3251,7 +3267,7 @@ m2855:
             bUpdate = oProp(avIndex).AutoRedraw
             oProp(avIndex).AutoRedraw = False
 
-            ImportDXFFile = BeginReadDXF(sDxfFile, pInsX, pInsY, pInsZ)
+            ImportDXFFile = BeginReadDXF(sTmp, pInsX, pInsY, pInsZ)
 
             If sTmp <> sDxfFile Then Call DeleteFile(sTmp)
 
@@ -3377,7 +3393,7 @@ zzzNext:
             If sName <> "0" Then
                 For i = 2 To lCyrazoLayers
                     If Len(sLayerNames(i - 1)) = 0 Then
-                        sLayerNames(i - 1) = sName
+                        sLayerNames(i - 1) = Trim(UCase(sName))
                         iStatus(i - 1) = 0
                         Call oProp(avIndex).SetLayers(sLayerNames, iStatus)
                         GetCyrazoLayerNumber = CShort(i - 1)
@@ -3395,7 +3411,7 @@ zzzExit:
 
         If Len(sLay) = 0 Then Exit Function
 
-        If InStr(m_sLayerNames, "[" & sLay & "]") = 0 Then fBadLayer = True
+        If InStr(m_sLayerNames, "[" & UCase(sLay) & "]") = 0 Then fBadLayer = True
     End Function
 
 End Class
