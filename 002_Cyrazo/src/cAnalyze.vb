@@ -260,6 +260,7 @@ Friend Class cAnalyze
 		Public y As Single
 		Public z As Single
 		Public Height As Single
+		Public TextWidth As Single
 	End Structure
 	
 	''' <summary>
@@ -1292,6 +1293,7 @@ SkylostoixeioCode:
 							itmText.CharSet = aText_t.lCharSet_t
 							itmText.FontNumber = bit32
 							itmText.Height = fnTextHeight
+							itmText.TextWidth = fnTextY
 							
 							If m_Action = 1 Then
 								Call AddText(itmText)
@@ -1429,7 +1431,7 @@ SkylostoixeioCode:
 								' Drawing named after the block. Later inserts of the same block
 								' add only the Block element and jump to EndReading.
 								oXMLNodeDrawing1 = oXMLNodeDrawing
-								If oXMLNodeDrawing.ParentNode.SelectSingleNode("Drawing[@Name='" & GetBlock & "']") IsNot Nothing Then
+								If oXMLNodeDrawing.ParentNode.SelectSingleNode("Drawing[@Name=" & XPathLiteral(GetBlock) & "]") IsNot Nothing Then
 									GoTo EndReading
 								End If
 								
@@ -1480,6 +1482,7 @@ SkylostoixeioCode:
 								openMode = 2
 								openFlag = 1
 								Call Openf(openPos, openMode, mystring, fnfile, a_len, openFlag, False)
+								filesize = VB.FileLen(mystring)
 							Else
 								filesize = lBlen
 								' If the data is cached but no file exists on disk, the block file
@@ -1513,6 +1516,9 @@ SkylostoixeioCode:
 									virup = prgSxd4.sxdVer(LineData)
 									' A version result of 1 stops reading this block.
 									If virup = 1 Then
+										If Not fn_bBlockInMem Then
+											Call Closef(fnfile, a_len)
+										End If
 										GoTo EndReading
 									End If
 									' For cached data, readPos jumps to the header end found by
@@ -2749,7 +2755,7 @@ Error_Renamed:
 			z_Max = gText.z
 		End If
 		Call FindMaxMinXYZ(gText.x, gText.y, gText.z, x_Max, x_Min, y_Max, y_Min, z_Max, z_Min)
-		Call FindMaxMinXYZ(gText.x + gText.Width, gText.y + gText.Height, gText.z, x_Max, x_Min, y_Max, y_Min, z_Max, z_Min)
+		Call FindMaxMinXYZ(gText.x + gText.TextWidth, gText.y + gText.Height, gText.z, x_Max, x_Min, y_Max, y_Min, z_Max, z_Min)
 		GetTextBorder = True
 	End Function
 	
@@ -3379,6 +3385,12 @@ Error_Renamed:
 		End If
 	End Function
 	
+	
+	Private Function XPathLiteral(ByVal sValue As String) As String
+		If Not sValue.Contains("'") Then Return "'" & sValue & "'"
+		If Not sValue.Contains("""") Then Return """" & sValue & """"
+		Return "concat('" & sValue.Replace("'", "', ""'"", '") & "')"
+	End Function
 	
 	Private Sub Class_Terminate_Renamed()
 		
