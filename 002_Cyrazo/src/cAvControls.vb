@@ -200,7 +200,7 @@ Public Class cAvControls
 				'
 				ReturnValue = True
 				'
-				SelectObject(hBmpPrevious, mhDC)
+				SelectObject(mhDC, hBmpPrevious)
 				DeleteObject(CyrazoBitmap)
 				DeleteDC(mhDC)
 			End If
@@ -302,7 +302,12 @@ Public Class cAvControls
 		' fails.
 		If (prgGlobals.oBmpScreen(avIndex).CurrentZoomIsSmall() = False) And prgGlobals.oBmpScreen(avIndex).oZoomBitmap.HasControlsBackBitmap() Then
 			If prgGlobals.oBmpScreen(avIndex).oZoomBitmap.fDrawControls Then
+				theDC = m_hDC
+				If hDC Then
+					m_hDC = hDC
+				End If
 				RefreshControls = DrawControls()
+				m_hDC = theDC
 			Else
 				' m_hDC is swapped for the caller's DC because DrawControls and PaintControl
 				' always paint to m_hDC; it is restored afterwards.
@@ -336,10 +341,13 @@ Public Class cAvControls
 				RefreshControls = DrawControls()
 				Call BitBlt(hdcControl, 0, 0, Width + 1, Heigth + 1, m_hDC, 0, 0, SRCCOPY)
 				'
-				SelectObject(hOldBmp, mhDC)
+				SelectObject(mhDC, hOldBmp)
 				DeleteObject(CyrazoBitmap)
 				DeleteDC(mhDC)
 			Else
+				If mhDC Then
+					DeleteDC(mhDC)
+				End If
 				RefreshControls = DrawControls()
 			End If
 			'
@@ -370,6 +378,10 @@ Public Class cAvControls
 				If mhRegion(lCnt) Then
 					DeleteObject(mhRegion(lCnt))
 					mhRegion(lCnt) = NULL_
+				End If
+				If CyrazoControlsData(lCnt).OpenListRegion Then
+					DeleteObject(CyrazoControlsData(lCnt).OpenListRegion)
+					CyrazoControlsData(lCnt).OpenListRegion = NULL_
 				End If
 			Next lCnt
 		End If
@@ -1377,7 +1389,6 @@ exit_sub:
 		Status = CyrazoControlsData(cnt).Status
 		'
 		If CyrazoControlsData(cnt).eType = CyrazoControlType.PictureBox Then
-			sTmpPic = sPic
 			If (Status = CyrazoControlStatus.Normal) Then
 				sPic = CyrazoControlsData(cnt).sPicture
 			ElseIf (Status = CyrazoControlStatus.Pressed) Then
@@ -1387,6 +1398,7 @@ exit_sub:
 			ElseIf (Status = CyrazoControlStatus.Disabled) Then
 				sPic = CyrazoControlsData(cnt).sDisablePicture
 			End If
+			sTmpPic = sPic
 			' The event handler receives sPic. Whatever sPic holds afterwards is kept only if
 			' the file exists; otherwise the picture for this status is cleared.
 			Call prgGlobals.oModEvents(avIndex).RaiseEventCyrazoControlPictureFile(CyrazoControlsData(cnt).eType, ParentHandle, Index, CyrazoControlsData(cnt).sName, CyrazoControlsData(cnt).sTag, Status, sPic)
@@ -1517,7 +1529,7 @@ exit_sub:
 			End If
 		Next lCnt
 	End Function
-	Public Function CyrazoControlGetAllControls(ByVal ParentHandle() As Integer, ByVal Index() As Integer, ByVal sName() As String, ByVal sTag() As String, ByVal sData() As String) As Integer
+	Public Function CyrazoControlGetAllControls(ByRef ParentHandle() As Integer, ByRef Index() As Integer, ByRef sName() As String, ByRef sTag() As String, ByRef sData() As String) As Integer
 		Dim lCnt As Long
 		'
 		ReDim ParentHandle(mMaxControls)
