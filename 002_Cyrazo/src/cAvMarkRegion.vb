@@ -24,6 +24,10 @@ Friend Class cAvMarkRegion
     Private Sub Class_Terminate_Renamed()
         Call KillRegions()
     End Sub
+    Protected Overrides Sub Finalize()
+        Class_Terminate_Renamed()
+        MyBase.Finalize()
+    End Sub
     ' Temporary routine to save coding errors.
     Private Sub Class_Initialize_Renamed()
         'temp add
