@@ -290,29 +290,29 @@ TileTrap:
                 X1 = X + m_lXOriginOffset
                 Y1 = Y + m_lYOriginOffset
             Case 1       'Center/Top
-                X1 = ((X + m_lXOriginOffset + Width) / 2) - (m_lBitmapW / 2)
+                X1 = X + m_lXOriginOffset + (Width / 2) - (m_lBitmapW / 2)
                 Y1 = Y + m_lYOriginOffset
             Case 2       'Right/Top
-                X1 = Width - m_lBitmapW
+                X1 = X + m_lXOriginOffset + Width - m_lBitmapW
                 Y1 = Y + m_lYOriginOffset
             Case 3       'Left/Center
                 X1 = X + m_lXOriginOffset
-                Y1 = ((Y + m_lYOriginOffset + Height) / 2) - (m_lBitmapH / 2)
+                Y1 = Y + m_lYOriginOffset + (Height / 2) - (m_lBitmapH / 2)
             Case 4       'Center/Center
-                X1 = ((X + m_lXOriginOffset + Width) / 2) - (m_lBitmapW / 2)
-                Y1 = ((Y + m_lYOriginOffset + Height) / 2) - (m_lBitmapH / 2)
+                X1 = X + m_lXOriginOffset + (Width / 2) - (m_lBitmapW / 2)
+                Y1 = Y + m_lYOriginOffset + (Height / 2) - (m_lBitmapH / 2)
             Case 5       'Right/Center
-                X1 = Width - m_lBitmapW
-                Y1 = ((Y + m_lYOriginOffset + Height) / 2) - (m_lBitmapH / 2)
+                X1 = X + m_lXOriginOffset + Width - m_lBitmapW
+                Y1 = Y + m_lYOriginOffset + (Height / 2) - (m_lBitmapH / 2)
             Case 6       'Left/Bottom
                 X1 = X + m_lXOriginOffset
-                Y1 = Height - m_lBitmapH
+                Y1 = Y + m_lYOriginOffset + Height - m_lBitmapH
             Case 7       'Center/Bottom
-                X1 = ((X + m_lXOriginOffset + Width) / 2) - (m_lBitmapW / 2)
-                Y1 = Height - m_lBitmapH
+                X1 = X + m_lXOriginOffset + (Width / 2) - (m_lBitmapW / 2)
+                Y1 = Y + m_lYOriginOffset + Height - m_lBitmapH
             Case 8       'Right/Bottom
-                X1 = Width - m_lBitmapW
-                Y1 = Height - m_lBitmapH
+                X1 = X + m_lXOriginOffset + Width - m_lBitmapW
+                Y1 = Y + m_lYOriginOffset + Height - m_lBitmapH
         End Select
         x2 = m_lBitmapW
         y2 = m_lBitmapH
