@@ -287,13 +287,14 @@ Friend Class cBmpScreen
         SaveToPicture = True
         Exit Function
 L0:
-        Resume Next
+        If g IsNot Nothing Then g.Dispose()
     End Function
     Function LoadScreenFromPictureFile(ByRef sPicFile As String) As Boolean
         On Error Resume Next
         Dim myBitmap As System.Drawing.Bitmap
         Dim myImageHDC As Integer
         Dim myImageHDC_OldBmp As System.IntPtr
+        Dim myHBitmap As System.IntPtr
         Dim lReturn As Integer
         Dim fDoRedraw As Boolean
         ' A missing file returns False without touching the bitmap.
@@ -303,11 +304,13 @@ L0:
         'Load a File into a screen
         myBitmap = New System.Drawing.Bitmap(sPicFile)
         myImageHDC = CreateCompatibleDC(MemDC)
-        myImageHDC_OldBmp = SelectObject(myImageHDC, myBitmap.GetHbitmap)
+        myHBitmap = myBitmap.GetHbitmap
+        myImageHDC_OldBmp = SelectObject(myImageHDC, myHBitmap)
         ' The image is copied at full size to Left, Top in both DCs, and whatever lies beyond the
         ' memory bitmap is clipped.
         lReturn = BitBlt(MemDC, Left, Top, myBitmap.Width, myBitmap.Height, myImageHDC, Left, Top, SRCCOPY)
         SelectObject(myImageHDC, myImageHDC_OldBmp)
+        DeleteObject(myHBitmap)
         DeleteDC(myImageHDC)
         ' Controls are refreshed on this redraw only when no zoom bitmap exists.
         fDoRedraw = Not oZoomBitmap.fHasBitmap
@@ -482,6 +485,7 @@ L0:
         If atr < 0 Then Exit Function
         If Not MemDC = 0 OrElse GetNewMemHandle() Then
             oBMPGraph.mLineTo(x2, y2, atr, fIsSel)
+            If UnLockBMP Then mLineTo = True
         End If
     End Function
     Function mCircle(ByRef x11 As Integer, ByRef y11 As Integer, ByRef aR As Integer, ByRef atr As Short, ByRef fIsSel As Boolean) As Boolean
@@ -865,7 +869,7 @@ L0:
                     If IsFile(PicFile) Then
                         oBackBmp = New cBackBitmap
                         oBackBmp.Filename = PicFile
-                        If Len(prgGlobals.oProp(avIndex).BackgroundPictureFile) <> 0 Then
+                        If Len(prgGlobals.oProp(avIndex).TilePictureFile) = 0 Then
                             ' A background picture is drawn over the back colour; a tile picture
                             ' is tiled straight onto the DC.
                             Call ClearRect(myHdc, BackColor, 0, 0, ScaleWidth + 1, ScaleHeight + 1)
@@ -950,12 +954,13 @@ L0:
         oldMemDC = m_MemDC
         oBuffer_hDC = CreateCompatibleDC(m_MemDC)
         If Not oBuffer_hDC = 0 Then
-            ' The buffer includes both edges: lLeft 10 and lRight 20 give a bitmap 11 pixels wide.
-            oBuffer_hBmp = CreateDIBSectionBitmap(oBuffer_hDC, Abs(lRight - lLeft) + 1, Abs(lBottom - lTop) + 1)
+            ' The buffer reaches from the window origin through both far edges, so it shares the
+            ' window's coordinates: lLeft 10 and lRight 20 give a bitmap 21 pixels wide.
+            oBuffer_hBmp = CreateDIBSectionBitmap(oBuffer_hDC, lLeft + Abs(lRight - lLeft) + 1, lTop + Abs(lBottom - lTop) + 1)
             If Not oBuffer_hBmp = 0 Then
                 oBuffer_hOldBmp = SelectObject(oBuffer_hDC, oBuffer_hBmp)
                 Dim ret As Integer
-                ret = BitBlt(oBuffer_hDC, 0, 0, Abs(lRight - lLeft) + 1, Abs(lBottom - lTop) + 1, m_hDC, lLeft, lTop, SRCCOPY)
+                ret = BitBlt(oBuffer_hDC, lLeft, lTop, Abs(lRight - lLeft) + 1, Abs(lBottom - lTop) + 1, m_hDC, lLeft, lTop, SRCCOPY)
                 ' m_hDC is written directly rather than through the hdc property, because the
                 ' property setter would rebuild the memory DC and bitmap around the buffer. The
                 ' switch also happens when the copy fails, so a False result still leaves the
@@ -971,7 +976,7 @@ L0:
     Sub UnLockGraphics(ByRef lLeft As Integer, ByRef lTop As Integer, ByRef lRight As Integer, ByRef lBottom As Integer)
         'get back to original
         If Not (oBuffer_hDC = 0 Or oBuffer_OldhDC = 0) Then
-            BitBlt(oBuffer_OldhDC, lLeft, lTop, Abs(lRight - lLeft) + 1, Abs(lBottom - lTop) + 1, oBuffer_hDC, 0, 0, SRCCOPY)
+            BitBlt(oBuffer_OldhDC, lLeft, lTop, Abs(lRight - lLeft) + 1, Abs(lBottom - lTop) + 1, oBuffer_hDC, lLeft, lTop, SRCCOPY)
             SelectObject(oBuffer_hDC, oBuffer_hOldBmp)
             DeleteObject(oBuffer_hBmp)
             DeleteDC(oBuffer_hDC)
