@@ -231,8 +231,8 @@ oops:
 		
 		If Not Enabled Then Exit Function
 		
-		' Layout: an Integer count, then for each handle found a Short upper bound, followed by
-		' the bytes when that bound is nonzero. Handles themselves are not written.
+		' Layout: an Integer count, then for each handle a Short upper bound (zero when not
+		' found), followed by the bytes when that bound is nonzero. Handles themselves are not written.
 		mCnt = UboundLngX(lExistHandles)
 		FilePut(iFr, mCnt)
 		
@@ -248,6 +248,9 @@ oops:
 					If sTmp Then
 						FilePut(iFr, v)
 					End If
+				Else
+					sTmp = 0
+					FilePut(iFr, sTmp)
 				End If
 			Next 
 		End If
