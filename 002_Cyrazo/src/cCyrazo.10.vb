@@ -313,7 +313,7 @@ Partial Public Class cCyrazo
         Static lMax_x As Single
         Static lMax_y As Single
         Dim iFixHandles(0) As Integer
-        Dim fRunning As Boolean
+        Static fRunning As Boolean
         Dim fHasHandles As Boolean
         Dim bQueryCommandHandles As Boolean
         Dim xMin As Single
@@ -590,6 +590,15 @@ ErrorTrap:
         Resume Next
     End Function
 
+    Private m_OwnCursor As System.Windows.Forms.Cursor
+
+    Private Sub SetOwnCursor(ByVal oNew As System.Windows.Forms.Cursor)
+        Dim oOld As System.Windows.Forms.Cursor = m_OwnCursor
+        m_OwnCursor = oNew
+        Cursor = oNew
+        If oOld IsNot Nothing Then oOld.Dispose()
+    End Sub
+
     Private Sub SetMousePointer()
         On Error GoTo ErrorTrap
 
@@ -658,9 +667,9 @@ ErrorTrap:
 
         If oDimC.PanOn Then
             ' These names must match the embedded resource names.
-            Cursor = New Cursor(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("Cyrazo.Pan.cur"))
+            SetOwnCursor(New Cursor(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("Cyrazo.Pan.cur")))
         ElseIf oDimC.ZoomDynamicOn Then
-            Cursor = New Cursor(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("Cyrazo.ZoomDyn.cur"))
+            SetOwnCursor(New Cursor(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("Cyrazo.ZoomDyn.cur")))
         ElseIf pt <> -1 Then
             ' Entering a hot region or an active control cancels any current action.
             ExecCommand(CyrazoCommand.Action_CancelCmd_c) 'Quit our of the any current actions
@@ -671,7 +680,7 @@ ErrorTrap:
             Cursor = GetCursorFromMousePointer(oAvControlsC.ControlMousePointer(iControlIndex))
         ElseIf oCyrazoC.OtherHasFocus() Then
             If oPropC.TouchScreenOn Then
-                Cursor = New Cursor(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("Cyrazo.None.cur"))
+                SetOwnCursor(New Cursor(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("Cyrazo.None.cur")))
             Else
                 Cursor = System.Windows.Forms.Cursors.Default
             End If
@@ -680,7 +689,7 @@ ErrorTrap:
             ' -1 uses the embedded blank cursor and 99 uses SelectCursorFile, falling back to
             ' Default when that file is missing.
             If oPropC.SelectCursorMousePointerNum = -1 Then
-                Cursor = New Cursor(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("Cyrazo.None.cur"))
+                SetOwnCursor(New Cursor(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("Cyrazo.None.cur")))
             ElseIf oPropC.SelectCursorMousePointerNum = 99 Then
                 Dim sCursorFile As String = oPropC.SelectCursorFile
                 If LibFileIO.IsFile(sCursorFile) = False Then
@@ -688,12 +697,12 @@ ErrorTrap:
                     Exit Sub
                 End If
                 If fSelectCursor = False Then fSelectCursor = True
-                Cursor = New Cursor(oPropC.SelectCursorFile)
+                SetOwnCursor(New Cursor(oPropC.SelectCursorFile))
             Else
                 Cursor = oPropC.SelectCursorMousePointer
             End If
         Else
-            Cursor = New Cursor(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("Cyrazo.None.cur"))
+            SetOwnCursor(New Cursor(System.Reflection.Assembly.GetExecutingAssembly.GetManifestResourceStream("Cyrazo.None.cur")))
         End If
         Exit Sub
 ErrorTrap:
@@ -912,23 +921,27 @@ ErrorTrap:
                 iconImage = New System.Drawing.Icon(sFile)
 
                 Pic_Temp.Image = iconImage.ToBitmap
+                iconImage.Dispose()
             Else
                 Pic_Temp.Load(sPictureFile)
             End If
+            lWidth = Pic_Temp.Image.Width
+            lHeight = Pic_Temp.Image.Height
 
         End If
 
         oGraph = Pic_Temp.CreateGraphics
-        sWidth = Pic_Temp.Image.Width / oGraph.DpiX * MM_PER_INCH
-        sHeight = Pic_Temp.Image.Height / oGraph.DpiY * MM_PER_INCH
+        sWidth = lWidth / oGraph.DpiX * MM_PER_INCH
+        sHeight = lHeight / oGraph.DpiY * MM_PER_INCH
         oGraph.Dispose()
         ' Releases the image once it has been measured.
-        Pic_Temp.Image.Dispose()
+        If Pic_Temp.Image IsNot Nothing Then Pic_Temp.Image.Dispose()
 
         Pic_Temp.Image = Nothing
         GetPictureSizeMM = True
         Exit Function
 ErrorTrap:
+        If oGraph IsNot Nothing Then oGraph.Dispose()
         Console.WriteLine(Err.Description)
     End Function
 
