@@ -309,6 +309,7 @@ Bye:
 				If iDDHeight > 0 Then CyrazoComboBox.DropDownHeight = iDDHeight
 
 				oAvControlsC.GetComboData(lControl, Visible, ComboLines)
+				sText = oAvControlsC.GetControlText(lControl)
 				oModEventsC.RaiseEventCyrazoControlText(eType, ParentHandle, Index, sName, sTag, Status, iDecimals, sText)
 
 				Dim DropDownList() As String
