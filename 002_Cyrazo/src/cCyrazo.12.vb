@@ -737,7 +737,7 @@ Finish_i:
                     FindOsnapPoint(CInt(x), CInt(y))
                 Else
                     Shape1.Visible = False
-                    oPropC.oAutoOSnap.AutoOSnapVisible = True
+                    oPropC.oAutoOSnap.AutoOSnapVisible = False
                 End If
 
             End If
@@ -771,10 +771,10 @@ Finish_i:
                     Dim Sz As Single
                     oModSxdC.SxdMouseXY(CType(DragStartX, Int16), CType(DragStartY, Int16), Sx, Sy, Sz)
 
-                    oModSxdC.SxdMouseXY(CType(DragEndX, Int16), CType(DragEndY, Int16), Sx, Sy, Sz)
-
                     Dim zx As Single
                     Dim zy As Single
+
+                    oModSxdC.SxdMouseXY(CType(DragEndX, Int16), CType(DragEndY, Int16), zx, zy, Sz)
 
                     SwapSingle(Sx, Sy, zx, zy)
 
