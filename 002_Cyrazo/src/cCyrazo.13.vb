@@ -94,7 +94,7 @@ Partial Public Class cCyrazo
                         oAvControlsC.SetControlTag(ControlCnt, ControlTag)
                     End If
                     If CyrazoControlType = CyrazoControlType.CheckBox Or CyrazoControlType = CyrazoControlType.CheckOption Then
-                        DbControlValue = CDbl(NewControlValue)
+                        DbControlValue = CDbl(OldControlValue)
                         RaiseEvent CyrazoControlValue(CyrazoControlType, ParentHandle, parenthandletag, Data, ControlTag, ControlStatus, DbControlValue) 'raiseevent
                         ' Any nonzero value from the handler counts as checked. For example 0.5 or
                         ' -1 both give 1, and 0 gives 0.
@@ -131,7 +131,7 @@ Partial Public Class cCyrazo
 
         If oPropC.AutoOSnap Then
             Shape1.Visible = False
-            oPropC.oAutoOSnap.AutoOSnapVisible = True
+            oPropC.oAutoOSnap.AutoOSnapVisible = False
         End If
 
         SetMousePointer()
@@ -295,7 +295,7 @@ L0:
 
         UserSerialNumber = CStr(PropBag.ReadProperty("UserSerialNumber", D_DemoMSG))
         UserName = PropBag.ReadProperty("UserName", Nothing)
-        MsgBox("UserControl_ReadProperties:2")
+        System.Diagnostics.Debug.WriteLine("UserControl_ReadProperties:2")
 
     End Sub
 
