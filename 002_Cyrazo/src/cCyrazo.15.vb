@@ -966,6 +966,8 @@ myexit:
         If mShape.iType = CyrazoFillType.imgvPNG Then
             If fDeleteTemp = False Then
                 LibFileIO.DeleteFile(sFile1)
+            Else
+                LibFileIO.DeleteFile(sOutFile)
             End If
             LibFileIO.RemoveDirectory(sTmpDir)
 
