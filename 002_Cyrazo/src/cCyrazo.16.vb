@@ -1004,6 +1004,7 @@ ErrorHandler:
 
             Call CheckColorEtc(iClr, iWidth, iStyle, nVersion, iLayer, avIndex)
 
+        End If
 
             'Ορισμός
             'Vertices
@@ -1042,8 +1043,6 @@ SameVertices:
             Add_Shape = AddThisShape(xVV, yVV, zVV, Fill, sItemElements, iClr, iWidth, iStyle, iLayer, aShapeType, fireNewItemsEvent)
 
             AfterAdd()
-
-        End If
 
     End Function
 
@@ -1099,7 +1098,7 @@ SameVertices:
 
         ' Only -1 or 0 asks for an automatic count; any other value, even negative, is used as
         ' given. nVert is ByRef, so a caller's variable receives the chosen count. Example: aR =
-        ' 30 and bR = 40 give sqrt((900 + 1600) / 2) = 35.355, times 6.28385308 = 222.17. With
+        ' 30 and bR = 40 give sqrt((900 + 1600) / 2) = 35.355, times 6.28318531 = 222.14. With
         ' ArcSegmentsLength 10, Int gives 22 before clamping.
         If nVert = -1 Or nVert = 0 Then
             nVert = oPropC.CircleSectors
@@ -1108,7 +1107,7 @@ SameVertices:
                 'Βήμα: 2ο
                 'Ορισμός
                 'Διαφορά γωνίας.
-                sPropArcSegmentsLength = 6.28385308 * System.Math.Sqrt(((aR ^ 2.0) + (bR ^ 2.0)) / 2.0)
+                sPropArcSegmentsLength = 6.28318531 * System.Math.Sqrt(((aR ^ 2.0) + (bR ^ 2.0)) / 2.0)
 
                 nVert = Int(sPropArcSegmentsLength / oPropC.ArcSegmentsLength)
 
@@ -1236,7 +1235,7 @@ SameVertices:
                 'Βήμα: 2ο
                 'Ορισμός
                 'Διαφορά γωνίας.
-                sPropArcSegmentsLength = 6.28385308 * R
+                sPropArcSegmentsLength = 6.28318531 * R
 
                 nVert = Int(sPropArcSegmentsLength / oPropC.ArcSegmentsLength)
 
@@ -1286,14 +1285,14 @@ SameVertices:
         'Βήμα: 2ο
         'Ορισμός
         'Διαφορά γωνίας.
-        sPropArcSegmentsLength = 6.28385308 * R
+        sPropArcSegmentsLength = 6.28318531 * R
 
         'Ορισμός
         If oPropC.ArcSegmentsLength <> 0.0 Then
 
             ' When ArcSegmentsLength is nonzero this runs for every call, so it overrides any
             ' nVert the caller passed, even a valid one. The earlier calculation only takes effect
-            ' when ArcSegmentsLength is zero. Example: R = 50 gives 6.28385308 * 50 = 314.19; with
+            ' when ArcSegmentsLength is zero. Example: R = 50 gives 6.28318531 * 50 = 314.16; with
             ' ArcSegmentsLength 5, Int gives 62, which is then clamped to the Min/Max sector
             ' limits.
             nVert = Int(sPropArcSegmentsLength / oPropC.ArcSegmentsLength)
