@@ -214,7 +214,7 @@ Partial Public Class cCyrazo
                 ' The arc length is about 2πR times the swept fraction, with one vertex per
                 ' ArcSegmentsLength, truncated by Int. Example: R 10, a 90° sweep and
                 ' ArcSegmentsLength 2 give about 15.71 / 2 = 7.85, so 7 before clamping.
-                arcLength = 6.28385308 * dR * (angularLength / 360.0!)
+                arcLength = 6.28318531 * dR * (angularLength / 360.0!)
                 nVert = Int(arcLength / oPropC.ArcSegmentsLength)
 
                 If nVert < oPropC.MinCircleSectors Then
@@ -621,7 +621,7 @@ Partial Public Class cCyrazo
 
         If OffsetD <= 0 Then OffsetD = 1
         singleH = singleMiny
-        singleX = singleMaxy
+        singleX = singleMaxx
 
         If oModSxdC.GetAllNodes(singleXv, singleYv) = True Then
 
