@@ -375,7 +375,8 @@ Partial Public Class cCyrazo
                 If nPatternNumber = WM_SETREDRAW Then ' document
                     Call GetShapeDocumentData(sShapeData, stext, xText, yText, angText)
                     sShapeData = CreateShapeDocumentData(stext, xText, DocumentWidth, angText)
-                    Call ChangeShapeFill(avHandleDocument, nPatternNumber, iClr, iAngle, iAngle2, sShapeData, zBasePoint, zAlignPoint)
+                    bRet = ChangeShapeFill(avHandleDocument, nPatternNumber, iClr, iAngle, iAngle2, sShapeData, zBasePoint, zAlignPoint)
+                    Call ExecCommand(CyrazoCommand.Redraw_c)
                 End If
             End If
         End If
