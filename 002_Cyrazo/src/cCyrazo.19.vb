@@ -272,9 +272,9 @@ Err_VScroll_Scroll:
             If VScrollLargeChange <= 0 Then VScrollLargeChange = 1
             VScrollSmallChange = CInt(yFactor)
 
-            ' This is the vertical match of the right-edge case: when the view reaches the bottom
-            ' of the drawing, the thumb goes to its last position.
-            If Fnzero(ayMin - ayZoomMin) = 1 Then  'This fixes problem from down to goes down
+            ' This is the vertical match of the right-edge case: with the origin at the bottom, when
+            ' the view reaches the bottom of the drawing, the thumb goes to its last position.
+            If Fnzero(ayMin - ayZoomMin) = 1 And oPropC.OriginTopLeft = False Then  'This fixes problem from down to goes down
 
                 VScrollPos = VScrollMax - VScrollLargeChange
 
@@ -973,7 +973,7 @@ Err_SetScrollPositions:
 
         Dim xFileName As String
 
-        xFileName = strName1 & ".AVX"
+        xFileName = prgSxd4.TrimCyrazoExt(FilePath) & ".AVX"
         If IsFile(xFileName) = True Then
             ' Only a file that isCyrazoFile accepts is deleted. Anything else returns False and
             ' is left in place.
