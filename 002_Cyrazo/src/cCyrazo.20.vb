@@ -321,7 +321,7 @@ Partial Public Class cCyrazo
 
         GetCyrazoStatus = oModSxdC.GetCyrazoStatus(AvSt)
         zoomon = AvSt.zoomon
-        selecton = AvSt.scaleon
+        selecton = AvSt.selecton
         rotateon = AvSt.rotateon
         mirroron = AvSt.mirroron
         scaleon = AvSt.scaleon
@@ -618,8 +618,8 @@ Partial Public Class cCyrazo
         Dim k As Integer
         Dim j As Integer
         
-        ' From here on, any runtime error resumes at the statement after the one that failed, so
-        ' the method keeps going to the end instead of stopping.
+        ' From here on, any runtime error jumps to the cleanup at BREAK, and the method returns
+        ' False.
         On Error GoTo BREAK
         SetIndex()
         If (fStart = False) Then Exit Function
@@ -742,6 +742,7 @@ Partial Public Class cCyrazo
             ' field k holds the hDC of the bitmap to draw into, and every other field is "0".
             For j = 1 To i + 1
                 If j = k Then
+                    If (Not (bitMap Is Nothing)) Then bitMap.Dispose()
                     bitMap = GetGraphicsFromPictureBox(Pic_Temp, BackColor)
                     sText = sText + LibMath.Chr(1) + Trim(Str(bitMap.GetHdc().ToInt32()))
                 Else
@@ -801,7 +802,7 @@ Partial Public Class cCyrazo
         Exit Function
 
 BREAK:
-        Resume Next
+        PrintToPDF = False
         If Not (o Is Nothing) Then o = Nothing
         If Not (oImg Is Nothing) Then oImg = Nothing
         System.Windows.Forms.Cursor.Current = mycursor
