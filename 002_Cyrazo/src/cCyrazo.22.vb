@@ -102,7 +102,11 @@ Partial Public Class cCyrazo
 						prgSxd4.GetTextExt(sNewText2, sStackTextSxdInp, lTextLenSxdInp)
 						' This is the ratio of the new text's measured length to the old one's.
 						' For example, old 10 and new 15 gives 1.5.
-						TxtHeightClr = CSng(lTextLenSxdInp) / CSng(lTextLenClr)
+						If lTextLenClr = 0 Then
+							TxtHeightClr = 1
+						Else
+							TxtHeightClr = CSng(lTextLenSxdInp) / CSng(lTextLenClr)
+						End If
 						' An empty stacked string for the old text falls back to a width ratio of
 						' 1 rather than dividing by zero.
 						If Len(sStackTextClr) = 0 Then
