@@ -550,7 +550,7 @@ PrintToGIF_Error:
 
         ' Transparency is applied to the written file after the temporary picture is cleared. Its
         ' result replaces the export result.
-        If bTransparent Then
+        If bTransparent And fRet Then
             fRet = ConvertToTransparentPNG(sPNGFile, Me.BackColor)
         End If
 
