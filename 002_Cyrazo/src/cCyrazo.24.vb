@@ -255,7 +255,7 @@ ErrorHandler:
         ' The next are the avg1 Interprogram Property Array
         ' The last are the avg2 Intraprogram Property Array
 
-        ReDim avg(0 To lSize1 + lSize2 + lTagLen + 16)
+        ReDim avg(0 To lSize1 + lSize2 + lTagLen + 17)
 
         Const sMagic As String = "CYRAZO Clipboard Data Version 1.1"
         StrConv(sMagic, modUpgradeFunctions.Vb6StrConv.vbUnicode)
@@ -366,19 +366,19 @@ Copy_Cyrazo_Error:
         ' Negative sizes, or sizes that reach past the end of the buffer, end the paste with False
         ' before any array is sized.
         If lSize1 < 0 OrElse lSize2 < 0 OrElse _
-            CLng(lSize1) + CLng(lSize2) + CLng(lTagLen) + 15 > CLng(UboundByteX(CyrazoClipboard)) Then Exit Function
+            CLng(lSize1) + CLng(lSize2) + CLng(lTagLen) + 17 > CLng(UboundByteX(CyrazoClipboard)) Then Exit Function
 
         ' Get Array of properties
         ReDim avg(0 To lSize1)
         iIndex = 0
-        For l = lTagLen + 16 To lSize1 + lTagLen + 16 - 1
+        For l = lTagLen + 16 To lSize1 + lTagLen + 16
             avg(iIndex) = CyrazoClipboard(l)
             iIndex = iIndex + 1
         Next l
 
         ReDim avg2(0 To lSize2)
         iIndex = 0
-        For l = lSize1 + lTagLen + 16 To lSize1 + lTagLen + lSize2 + 16 - 1
+        For l = lSize1 + lTagLen + 17 To lSize1 + lTagLen + lSize2 + 17
             avg2(iIndex) = CyrazoClipboard(l)
             iIndex = iIndex + 1
         Next l
@@ -562,7 +562,7 @@ ErrorHandler:
 
         If fStart AndAlso (oPropC.TouchScreenOn And _
             (isSelected() Or (oModSxd(avIndex).FreehandLineOn <> 0))) Then
-            Return False
+            Return True
         End If
     End Function
 
