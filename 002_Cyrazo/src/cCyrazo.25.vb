@@ -701,12 +701,11 @@ Partial Public Class cCyrazo
     End Function
 
     ''' <summary>
-    ''' The arrays are passed ByVal, so elements written by the callee reach the caller, but a ReDim
-    ''' in the callee does not.
+    ''' The arrays are passed ByRef, so the arrays the callee sizes and fills reach the caller.
     ''' </summary>
-    Public Function CyrazoControlGetAllControls(ByVal ParentHandle() As Integer, ByVal Index() As Integer, _
-                              ByVal sName() As String, ByVal sTag() As String, _
-                              ByVal sData() As String) As Integer
+    Public Function CyrazoControlGetAllControls(ByRef ParentHandle() As Integer, ByRef Index() As Integer, _
+                              ByRef sName() As String, ByRef sTag() As String, _
+                              ByRef sData() As String) As Integer
         SetIndex()
         CyrazoControlGetAllControls = 0
 
@@ -726,13 +725,22 @@ Partial Public Class cCyrazo
 
 
 #Region "DXF/DWG"
+    Private m_KeyParentForm As Form
+
     ''' <summary>
     ''' Only a parent that is itself a Form is hooked, and its key events are forwarded to the
     ''' control's key handlers.
     ''' </summary>
     Private Sub cCyrazo_ParentChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.ParentChanged
         ' handle key events of the parent form
+        If m_KeyParentForm IsNot Nothing Then
+            RemoveHandler m_KeyParentForm.KeyPress, AddressOf cCyrazo_KeyPress
+            RemoveHandler m_KeyParentForm.KeyDown, AddressOf cCyrazo_KeyDown
+            RemoveHandler m_KeyParentForm.KeyUp, AddressOf cCyrazo_KeyUp
+            m_KeyParentForm = Nothing
+        End If
         If TypeOf Me.Parent Is Form Then
+            m_KeyParentForm = CType(Me.Parent, Form)
             AddHandler CType(Me.Parent, Form).KeyPress, AddressOf cCyrazo_KeyPress
             AddHandler CType(Me.Parent, Form).KeyDown, AddressOf cCyrazo_KeyDown
             AddHandler CType(Me.Parent, Form).KeyUp, AddressOf cCyrazo_KeyUp
