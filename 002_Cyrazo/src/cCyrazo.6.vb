@@ -176,7 +176,7 @@ Partial Public Class cCyrazo
         oPropC.CrossHairOff = CBool(xmlNode.SelectSingleNode("CrossHairOff_p").InnerText)
         oPropC.ZoomFactor = CSng(ValFromXML(xmlNode.SelectSingleNode("ZoomFactor_p").InnerText))
         oPropC.PltTextQuality = CShort(xmlNode.SelectSingleNode("PltTextQuality_p").InnerText)
-        oPropC.TextAlignWidth = CSng(xmlNode.SelectSingleNode("TextAlignWidth_p").InnerText)
+        oPropC.TextAlignWidth = CSng(ValFromXML(xmlNode.SelectSingleNode("TextAlignWidth_p").InnerText))
         oPropC.VectorTextExportOn = CBool(xmlNode.SelectSingleNode("VectorTextExportOn_p").InnerText)
         oPropC.PltUnit = CSng(ValFromXML(xmlNode.SelectSingleNode("PltUnit_p").InnerText))
         oPropC.PrintAllBlackOn = CBool(xmlNode.SelectSingleNode("PrintAllBlackOn_p").InnerText)
@@ -229,7 +229,7 @@ Partial Public Class cCyrazo
         'V16900
         oPropC.OpenGL = CBool(xmlNode.SelectSingleNode("OpenGL_p").InnerText)
         'V17600
-        oPropC.ArcSegmentsLength = CSng(xmlNode.SelectSingleNode("ArcSegmentsLength_p").InnerText)
+        oPropC.ArcSegmentsLength = CSng(ValFromXML(xmlNode.SelectSingleNode("ArcSegmentsLength_p").InnerText))
         oPropC.MinCircleSectors = CShort(xmlNode.SelectSingleNode("MinCircleSectors_p").InnerText)
         oPropC.MaxCircleSectors = CShort(xmlNode.SelectSingleNode("MaxCircleSectors_p").InnerText)
         'V18200
