@@ -284,7 +284,7 @@ Partial Public Class cCyrazo
                 oPropC.UndoRedoOn = v
             Case CyrazoProp.RegionDragDisable_p
                 oPropC.RegionDragDisable = v
-                If v = False And fDragStart And fStart Then CancelDrag()
+                If v = True And fDragStart And fStart Then CancelDrag()
             Case CyrazoProp.CrossHairRGBColor_p
                 oPropC.CrossHairRGBColor = v
             Case CyrazoProp.GridRGBColor_p
