@@ -877,9 +877,8 @@ Partial Public Class cCyrazo
         ' "CrossHairStyle", 
         oPropElement = oXML.CreateElement("CrossHairStyle_p")
         ' InnerText is the INPUT text.
-        oPropElement.InnerText = CStr(BoolToXML(oPropC.CrossHairStyle <> 0))
-        ' Only zero versus nonzero survives here. Style 2 is saved exactly like style 1, because
-        ' any nonzero CrossHairStyle becomes the true flag.
+        oPropElement.InnerText = CStr(oPropC.CrossHairStyle)
+        ' The numeric style is written with plain CStr, so every style value is kept as saved.
         oMainElement.InsertBefore(oPropElement, Nothing)
 
         ' "SelectCursorHideOn",
