@@ -271,10 +271,10 @@ Partial Friend Class cCyrazoNav
                     mShape.sPattern = sTrimFileName(sFile)
                 End If
             Else
-                idMem = prgSxd4.sBMPId(sFile)
-                If prgGlobals.oMemBMP(avIndex).ExistData(idMem, iCount) = False Then
-                    idMem = prgSxd4.sBMPId(mShape.sPattern)
-                    If prgGlobals.oMemBMP(avIndex).ExistData(idMem, iCount) = False Then Exit Function
+                idMem = prgSxd4.sWMFId(sFile)
+                If prgGlobals.oMemWMF(avIndex).ExistData(idMem, iCount) = False Then
+                    idMem = prgSxd4.sWMFId(mShape.sPattern)
+                    If prgGlobals.oMemWMF(avIndex).ExistData(idMem, iCount) = False Then Exit Function
                     sFile = mShape.sPattern
                 End If
                 mShape.sPattern = sFile
@@ -594,7 +594,7 @@ ErrFailed:
         ' Returns 0 when disabled or when avIndex is 0.
         If Not Enabled OrElse avIndex = 0 Then Exit Function
         sTxt = VB.RTrim(sText)
-        If VB.Len(sText) = 0 Then Exit Function
+        If VB.Len(sTxt) = 0 Then Exit Function
         sChr = LibMath.Chr(13)
         ' CR-LF pairs become a single CR, the line separator this drawing text uses.
         LibGen.Replacement(sTxt, vbCrLf, sChr)
@@ -656,10 +656,10 @@ ErrFailed:
             yV(1) = y
             zV(1) = z
             xV(2) = x
-            yV(2) = y + yAdv
+            yV(2) = y + (yAdv * Rt)
             zV(2) = z
             xV(3) = x + xAdv
-            yV(3) = y + yAdv
+            yV(3) = y + (yAdv * Rt)
             zV(3) = z
             xV(4) = x + xAdv
             yV(4) = y
