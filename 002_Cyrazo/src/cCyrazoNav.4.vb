@@ -74,10 +74,16 @@ Partial Friend Class cCyrazoNav
                         sAML(i) = sDirOut & "~" & ste & ".TMP"
                         ' IncludePictureFile accepts only AVI and WMF sources, so any other file
                         ' ends the add with 0.
-                        If Not IncludePictureFile(sFiles(i), sAML(i), iBmpMaxCol) Then GoTo errExit
+                        If Not IncludePictureFile(sFiles(i), sAML(i), iBmpMaxCol) Then
+                            DeleteTmpFiles(sAML)
+                            GoTo errExit
+                        End If
                     Next i
                     sDestName = sDirOut & sCreateNameFromManyFiles(sFiles) & ".AAF"
-                    If Not CreateCyrazoAnimateFile(sAML, sDestName) Then GoTo errExit
+                    If Not CreateCyrazoAnimateFile(sAML, sDestName) Then
+                        DeleteTmpFiles(sAML)
+                        GoTo errExit
+                    End If
                     For i = 1 To iLenEle
                         LibFileIO.DeleteFile(sAML(i))
                     Next
@@ -167,6 +173,12 @@ errExit:
         AddThisShape = iRet
 
     End Function
+    Private Sub DeleteTmpFiles(ByRef sTmpFiles() As String)
+        Dim k As Integer
+        For k = 1 To UBound(sTmpFiles)
+            If Len(sTmpFiles(k)) > 0 Then LibFileIO.DeleteFile(sTmpFiles(k))
+        Next k
+    End Sub
     ''' <summary>
     ''' Copies an AVI or WMF source to the temporary path and returns True if the copy exists. Other
     ''' formats, or any runtime error, return False.
@@ -696,6 +708,7 @@ errXit:
         Dim fOut As Boolean
         Dim lGetLoop As Integer
         Dim lHandlesLoop As Integer : lHandlesLoop = 0
+        Dim lDone As Integer : lDone = 0
         While Not fOut
             ' It reads item by item, that's ok because most are graphic
             ' so setting has to be one by one because we have to append data per item.
@@ -722,6 +735,10 @@ errXit:
             If fOut AndAlso lGetLoop = 1 Then Exit While
             ' A failing chunk stops the loop and returns False. Earlier chunks stay applied.
             If Not SetProperties1(avNewHandlesArr, iTypeNewArr, sProperiesArr, vDataArr, fAvSelect) Then GoTo errXit
+            For lGetLoop = 1 To UBound(avNewHandlesArr)
+                lDone = lDone + 1
+                avMyHandles(lDone) = avNewHandlesArr(lGetLoop)
+            Next
         End While
         Return True
 errXit:
@@ -920,8 +937,8 @@ errXit:
         oProp(avIndex).RotateStay = fRotateStay
         Dim iRes As Boolean
         iRes = DoCyrazoAction(avMyHandles, RotateParam, avAction, bHasDataChange, avNewHandles, ShapeFillChange, iUndoRedo)
-        ' With fRotateStay and success, the caller's array is replaced with the new handles.
-        If fRotateStay And iRes Then avMyHandles = VB6.CopyArray(avNewHandles)
+        ' With fRotateStay, success and new handles reported, the caller's array is replaced with them.
+        If fRotateStay And iRes And bHasDataChange Then avMyHandles = VB6.CopyArray(avNewHandles)
         oProp(avIndex).RotateStay = RotateStay : RotateItems = iRes
         SmallCancel()
     End Function
@@ -945,8 +962,8 @@ errXit:
         oProp(avIndex).MirrorStay = fMirrorStay
         Dim iRes As Boolean
         iRes = DoCyrazoAction(avMyHandles, MirrorParam, avAction, bHasDataChange, avNewHandles, ShapeFillChange, iUndoRedo)
-        ' With fMirrorStay and success, the caller's array is replaced with the new handles.
-        If fMirrorStay And iRes Then avMyHandles = VB6.CopyArray(avNewHandles)
+        ' With fMirrorStay, success and new handles reported, the caller's array is replaced with them.
+        If fMirrorStay And iRes And bHasDataChange Then avMyHandles = VB6.CopyArray(avNewHandles)
         oProp(avIndex).MirrorStay = MirrorStay : MirrorItems = iRes
         SmallCancel()
     End Function
@@ -968,8 +985,8 @@ errXit:
         oDim(avIndex).TransformStay = fTransformStay
         Dim iRes As Boolean
         iRes = DoCyrazoAction(avMyHandles, TransArr33, avAction, bHasDataChange, avNewHandles, ShapeFillChange, iUndoRedo)
-        ' With fTransformStay and success, the caller's array is replaced with the new handles.
-        If fTransformStay And iRes Then avMyHandles = VB6.CopyArray(avNewHandles)
+        ' With fTransformStay, success and new handles reported, the caller's array is replaced with them.
+        If fTransformStay And iRes And bHasDataChange Then avMyHandles = VB6.CopyArray(avNewHandles)
         oDim(avIndex).TransformStay = TransformStay : TransformItems = iRes
         SmallCancel()
     End Function
