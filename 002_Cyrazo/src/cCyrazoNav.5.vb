@@ -20,9 +20,9 @@ Partial Friend Class cCyrazoNav
         ScaleStay = oProp(avIndex).ScaleStay
         oProp(avIndex).ScaleStay = fScaleStay
         ScaleItems = DoCyrazoAction(avMyHandles, ScaleParam, Command, fNewHandles, OutHandles, vOut, errCode)
-        ' The caller's handle array is replaced by OutHandles only when both fScaleStay is set and
-        ' the action succeeded.
-        If fScaleStay And ScaleItems Then
+        ' The caller's handle array is replaced by OutHandles only when fScaleStay is set, the
+        ' action succeeded and new handles were reported.
+        If fScaleStay And ScaleItems And fNewHandles Then
             avMyHandles = VB6.CopyArray(OutHandles)
         End If
         oProp(avIndex).ScaleStay = ScaleStay
@@ -141,12 +141,18 @@ Partial Friend Class cCyrazoNav
         ExecNullCommand()
         Exit Function
 Err_DoCyrazoAction:
+        fAction = False
+        oDim(avIndex).StopTimerOn = StopTimerWasOn
+        oDim(avIndex).StopMouseOn = StopMouseWasOn
         Exit Function
 ' Any runtime error, such as vIn not fitting the type the action expects, returns False with
 ' errCode 2.
 ErrDoCyrazoAction:
         DoCyrazoAction = False
         errCode = 2
+        fAction = False
+        oDim(avIndex).StopTimerOn = StopTimerWasOn
+        oDim(avIndex).StopMouseOn = StopMouseWasOn
         '*ErrMessInvalidData*
         Exit Function
     End Function
