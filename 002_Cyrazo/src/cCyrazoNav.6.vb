@@ -327,6 +327,13 @@ Partial Friend Class cCyrazoNav
 		'=== SET NEW PATHSPEC
 		sNewPathSpec = LibFileIO.NormalizePath(sDir) & sNewFile & ".AVX"
 
+		'=== KEEP A COPY OF AN EXISTING FILE SO IT CAN BE PUT BACK IF THE SAVE FAILS
+		Dim sBackup As String = ""
+		If LibFileIO.IsFile(sNewPathSpec) Then
+			sBackup = System.IO.Path.GetTempFileName()
+			System.IO.File.Copy(sNewPathSpec, sBackup, True)
+		End If
+
 		'=== DELETE FILE IF IT EXISTS SO IT DOESN'T WIND UP WITH 2 AVX EXTENSIONS
 		LibFileIO.DeleteFile(sNewPathSpec)
 
@@ -340,7 +347,17 @@ Partial Friend Class cCyrazoNav
 
 		' The old file is deleted first, so success is judged only by a file written by this save.
 		' A file left over from an earlier save cannot make this return True.
-		Return LibFileIO.IsFile(sNewPathSpec)
+		Dim fSaved As Boolean = LibFileIO.IsFile(sNewPathSpec)
+
+		'=== PUT THE PREVIOUS FILE BACK IF NO NEW FILE WAS WRITTEN
+		If Len(sBackup) <> 0 Then
+			If Not fSaved Then
+				System.IO.File.Copy(sBackup, sNewPathSpec, True)
+			End If
+			System.IO.File.Delete(sBackup)
+		End If
+
+		Return fSaved
 
 	End Function
 
