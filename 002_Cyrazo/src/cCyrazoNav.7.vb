@@ -148,7 +148,7 @@ Partial Friend Class cCyrazoNav
 		If fPrinterDialogOn = False Then
 			
 			If OpenMyPrinter(sPrinterName, hPrinter) = False Then
-				GoTo PROC_EXIT2
+				GoTo PROC_EXIT_Not_PrinterOpen
 			End If
 			
 			' Called with no buffers, DocumentProperties returns the DEVMODE size that the second
@@ -209,7 +209,10 @@ Partial Friend Class cCyrazoNav
 			Me.hDCPrinter = GetPrinterDC(Me.hwnd)
 		End If
 		
-		If Me.hDCPrinter = 0 Then GoTo PROC_EXIT
+		If Me.hDCPrinter = 0 Then
+			If hPrinter Then ClosePrinter(hPrinter)
+			GoTo PROC_EXIT_Not_PrinterOpen
+		End If
 		
 		SetMapMode(Me.hDCPrinter, MM_TEXT)
 		
@@ -290,7 +293,13 @@ Partial Friend Class cCyrazoNav
 		LngSW_Frame_Y_mm = 0
 		
 		' No page size means nothing can be laid out.
-		If PrinterPageWidth = 0 Or PrinterPageHeight = 0 Then GoTo PROC_EXIT_Not_PrinterOpen
+		If PrinterPageWidth = 0 Or PrinterPageHeight = 0 Then
+			oDim(avIndex).IsPrinting = False
+			DeleteDC(Me.hDCPrinter)
+			Me.hDCPrinter = 0
+			If hPrinter Then ClosePrinter(hPrinter)
+			GoTo PROC_EXIT_Not_PrinterOpen
+		End If
 		
 		UnitPrinterX_MM = 1
 		
@@ -328,7 +337,10 @@ Partial Friend Class cCyrazoNav
 		End If
 		
 		' An area of zero width or height stops before StartDoc and returns False.
-		If xCyrazoMin = xCyrazoMax Or yCyrazoMin = yCyrazoMax Then GoTo PROC_EXIT2
+		If xCyrazoMin = xCyrazoMax Or yCyrazoMin = yCyrazoMax Then
+			oDim(avIndex).IsPrinting = False
+			GoTo PROC_EXIT
+		End If
 		
 		' Paired with ErasePrintBounds at the exit.
 		oModSxd(avIndex).SetPrintBounds(xCyrazoMin, xCyrazoMax, yCyrazoMin, yCyrazoMax)
@@ -386,7 +398,10 @@ Partial Friend Class cCyrazoNav
 		
 		
 		' Zero pages or more than 1000 abort before any output.
-		If PrinterMaxPages = 0 Or PrinterMaxPages > 1000 Then GoTo PROC_EXIT2
+		If PrinterMaxPages = 0 Or PrinterMaxPages > 1000 Then
+			oDim(avIndex).IsPrinting = False
+			GoTo PROC_EXIT
+		End If
 		oDim(avIndex).PrintingMaxPage = PrinterMaxPages
 		
 		' From here on these hold the span of one page in drawing units, not the whole area, and
@@ -795,6 +810,8 @@ PROC_Exit:
 		If ps Then
 			PrintToWMF = SaveTheMetafile(sMetaFile, hEMF, lWidth, lHeight, mode)
 		End If
+		
+		DeleteMetaFile(hEMF)
 		
 		oDim(avIndex).PauseZoomEvents = False
 		oDim(avIndex).WMFExport = False
