@@ -262,7 +262,7 @@ Partial Friend Class cCyrazoNav
             ElseIf (arrFlags(i) = CyrazoItemType.Curve_i) Then
                 Points = CType(arrValues(i), Single())
                 HandleStr = prgCurves.CreateCurveStr(Points)
-                If (Len(HandleStr) = 0) Then Exit Function
+                If (Len(HandleStr) = 0) Then GoTo Pipistrello
                 ' Only curves that resolve to an arc are offset. Other curves keep nV = 0 from the
                 ' top of the loop and produce nothing.
                 If (prgCurves.IsCurveArc(HandleStr, xA, yA, rA, x1, y1, SingleCoordinate1, x2, y2, SingleCoordinate2, avIndex)) Then
@@ -360,8 +360,8 @@ Partial Friend Class cCyrazoNav
 
         Next i
 
-' Reached both after the loop and when GetProperties fails, so the undo pause and palette are
-' always restored from here.
+' Reached after the loop, when GetProperties fails and when a curve string comes back empty, so
+' the undo pause and palette are always restored from here.
 Pipistrello:
 
         prgGlobals.oDim(avIndex).UndoPause = UndoPauseVal
