@@ -833,7 +833,7 @@ Friend Class cCyrazoProp
 		Set(ByVal Value As Single)
 			If Value <> m_PixelWidth_MM Then
 				If Value < 0 Then
-					PixelWidth_MM = 0
+					Value = 0
 				End If
 				m_PixelWidth_MM = Value
 			End If
@@ -3396,7 +3396,7 @@ gaba:
 	Public Function GetPalColorHdc(ByVal index0 As Short) As Integer
 		' While printing the cache is bypassed, because the paper colour replaces the screen
 		' background in the adjustment.
-		If (Not oDim(avIndex).IsPrinting) And (index0 <= m_MaxClr) Then
+		If (Not oDim(avIndex).IsPrinting) And (index0 >= 0) And (index0 <= UBound(ColorPaletteHdc)) Then
 			GetPalColorHdc = ColorPaletteHdc(index0)
 		Else
 			GetPalColorHdc = GetPalColor(index0)
@@ -3443,7 +3443,7 @@ gaba:
 			' A crosshair colour equal to the background is replaced by its bitwise inverse, made
 			' non-negative, so the crosshair stays visible.
 			If CrossHairRGBColor = BackColor Then
-				RGBColor = Not CrossHairRGBColor
+				RGBColor = (Not CrossHairRGBColor) And &HFFFFFF
 				If RGBColor < 0 Then
 					RGBColor = -RGBColor
 				End If
@@ -3483,7 +3483,7 @@ gaba:
 				ElseIf lClr = System.Drawing.ColorTranslator.ToOle(Color.White) Then ' RGB(255, 255, 255)
 					lClr = System.Drawing.ColorTranslator.ToOle(Color.Black) ' RGB(0, 0, 0)
 				Else
-					lClr = Not lClr
+					lClr = (Not lClr) And &HFFFFFF
 					If lClr < 0 Then
 						lClr = -lClr
 					End If
