@@ -138,6 +138,8 @@ Public Class cGdiPlus
     Private Declare Function CLSIDFromString Lib "ole32" (ByVal ptrStr As Integer, ByVal ptrId As Integer) As Integer
     Private Declare Function lstrlenW Lib "kernel32" (ByVal psString As Integer) As Integer
     Private Declare Function GdipCreateBitmapFromHBITMAP Lib "GdiPlus" (ByVal hbm As Integer, ByVal hpal As Integer, ByRef bitmap As Integer) As Integer
+    Private Declare Function GdipDisposeImage Lib "GdiPlus" (ByVal image As Integer) As Integer
+    Private Declare Function DeleteObject Lib "gdi32" (ByVal hObject As IntPtr) As Integer
     Private Declare Function GdipSaveImageToFile Lib "GdiPlus" (ByVal image As Integer, ByVal filename As Integer, ByRef clsidEncoder As CLSID, ByRef encoderParams As EncoderParameters) As Integer
     ''' <summary>
     ''' This overload passes encoderParams by value, so 0 can be sent as a null pointer for a save
@@ -363,7 +365,8 @@ NotFound:
             Dim bmp As Bitmap = New Bitmap(Pic.Image)
             ' The picture is copied into a new Bitmap first, so the save works from a snapshot of
             ' Pic.Image.
-            lReturn = GdipCreateBitmapFromHBITMAP(CInt(bmp.GetHbitmap()), 0, lGDIpBitmap)
+            Dim hBmp As IntPtr = bmp.GetHbitmap()
+            lReturn = GdipCreateBitmapFromHBITMAP(CInt(hBmp), 0, lGDIpBitmap)
 
             ' /* no error condition? */
             If lReturn = 0 Then
@@ -406,6 +409,8 @@ NotFound:
             Else
                 RaiseEvent [Error](lReturn, GdiErrorString(lReturn))
             End If
+            If Not lGDIpBitmap = 0 Then GdipDisposeImage(lGDIpBitmap)
+            DeleteObject(hBmp)
             bmp.Dispose()
         End If
 
@@ -599,8 +604,8 @@ Error_Renamed:
         ' x1 = -50 with lWidth 30 ends at -20.
         If x1 < 0 And (x1 + lWidth) < 0 Then Exit Function
         If y1 < 0 And (y1 + lHeight) < 0 Then Exit Function
-        If x1 > (x1 + m_Width) And lWidth > (x1 + m_Width) Then Exit Function
-        If y1 > (y1 + m_Height) And lHeight > (y1 + m_Height) Then Exit Function
+        If x1 > m_Width And (x1 + lWidth) > m_Width Then Exit Function
+        If y1 > m_Height And (y1 + lHeight) > m_Height Then Exit Function
 
         GdipCreateFromHDC(hDC, hGraphics)
 
