@@ -218,7 +218,7 @@ Partial Friend Class cGeometry
         Next i
 
         ' -- Faces
-        ReDim MyGeo(GNum).Faces(-1)
+        If MyGeo(GNum).Faces Is Nothing Then ReDim MyGeo(GNum).Faces(-1)
         For i = 0 To UBound(MyGeo(GNum).Faces)
             DrawCadFace(Canvas, MyGeo(GNum).Faces(i), Mode, Color, Width)
         Next i
