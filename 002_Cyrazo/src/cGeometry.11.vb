@@ -303,6 +303,8 @@ Partial Class cGeometry
         ' Dir is 1 when the direction to SidePt lies within 90 degrees of this line, otherwise -1.
         ' For example, a line at 30 with SidePt at 150 gives -120, so Dir = -1.
         ftAngle = cAngle(MyLine) - PtPtAngle(StartPt, SidePt)
+        If ftAngle > 180 Then ftAngle = ftAngle - 360
+        If ftAngle < -180 Then ftAngle = ftAngle + 360
 
         ' FtAng2 is Short, so the focal angle is rounded to a whole degree before the 90 to 270
         ' test.
@@ -329,9 +331,9 @@ Partial Class cGeometry
             sPoints(cnt) = EllipseLenPt(MyEllipse, iAng, Dist, Dir)
             sPoints(cnt).Layer.Color = ColorTranslator.ToOle(Color.Blue)
             sPoints(cnt).Layer.Width = 3
+            iAng = EllipsePtAngle(MyEllipse, sPoints(cnt))
             ReDim Preserve sAngles(cnt)
             sAngles(cnt) = EllipseAngle(iAng, MyEllipse)
-            iAng = EllipsePtAngle(MyEllipse, sPoints(cnt))
         Next
     End Sub
 
@@ -348,6 +350,8 @@ Partial Class cGeometry
         ' ERKENNEN WELCHE SEITE DER PARALLELEN
         MyLine = cAngLine(90 + ArcPtAngle(MyArc, StartPt), StartPt, 1, False)
         ftAngle = cAngle(MyLine) - PtPtAngle(StartPt, SidePt)
+        If ftAngle > 180 Then ftAngle = ftAngle - 360
+        If ftAngle < -180 Then ftAngle = ftAngle + 360
         If ftAngle >= 0 Then
             Dir = IIf(ftAngle > 90, -1, 1)
         Else
@@ -386,6 +390,8 @@ Partial Class cGeometry
         ' ERKENNEN WELCHE SEITE DER PARALLELEN
         MyAngle = cAngle(MyLine)
         ftangle = MyAngle - PtPtAngle(StartPt, SidePt)
+        If ftangle > 180 Then ftangle = ftangle - 360
+        If ftangle < -180 Then ftangle = ftangle + 360
         If ftangle >= 0 Then
             Dir = IIf(ftangle > 90, -1, 1)
         Else
