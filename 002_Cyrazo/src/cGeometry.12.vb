@@ -32,6 +32,8 @@ Partial Friend Class cGeometry
         ' Example: a segment at 30 with SidePt at 100 gives d0 = -70 and Side = 1, while SidePt at
         ' 200 gives d0 = -170 and Side = -1.
         d0 = Ang - PtPtAngle(StartPt, SidePt)
+        If d0 > 180 Then d0 = d0 - 360
+        If d0 < -180 Then d0 = d0 + 360
         If d0 >= 0 Then
             Side = IIf(d0 >= 90, -1, 1)
         Else 'd0<0
@@ -128,8 +130,9 @@ Partial Friend Class cGeometry
                 PPCount = PPCount + 1
             Next i
         Else 'Side=-1
+            Ang = PtPtAngle(MyPoly.Vertex(FoundVertex), MyPoly.Vertex(FoundVertex - 1))
             'Assegnazione di segmenti dal punto di partenza al vertice principale lungo la polilinea
-            While (Fase + Dist < PtLen(StartPt, MyPoly.Vertex(FoundVertex)) And PPCount <= Count - 1)
+            While (Fase + Dist < PtLen(StartPt, MyPoly.Vertex(FoundVertex - 1)) And PPCount <= Count - 1)
                 ReDim Preserve sPoints(PPCount)
                 sPoints(PPCount).Layer.Color = ColorTranslator.ToOle(Color.Blue)
                 sPoints(PPCount).Layer.Width = 3
@@ -142,8 +145,8 @@ Partial Friend Class cGeometry
                 PPCount = PPCount + 1
             End While
             'Assegnazione di segmenti dal vertice principale al penultimo vertice
-            i6 = Dist - PtLen(Q5, MyPoly.Vertex(FoundVertex))
-            For i = FoundVertex To 1 Step -1
+            i6 = Dist - PtLen(Q5, MyPoly.Vertex(FoundVertex - 1))
+            For i = FoundVertex - 1 To 1 Step -1
                 ' The walk goes toward vertex 0, so each direction points from vertex i to vertex
                 ' i - 1.
                 Ang = PtPtAngle(MyPoly.Vertex(i), MyPoly.Vertex(i - 1))
@@ -250,6 +253,7 @@ Partial Friend Class cGeometry
             ' by zero.
             If sPoints(0).X = PivotPt.X And sPoints(0).Y = PivotPt.Y Then
                 key = 1
+                If Contour = True Then RotateSelection(MyGeo, MySel, sAngles(0), PivotPt, False)
             Else
                 key = 0
             End If
@@ -388,7 +392,7 @@ Err1:
     End Sub
     Private Sub DrawCadEllipse(ByRef Canvas As PictureBox, ByRef MyEllipse As CadEllipse, Optional ByVal Mode As Short = 13, Optional ByVal Color As Integer = -1, Optional ByVal Width As Short = 0)
         Dim CadEllipseGamma As Single, CadEllipseTheta1 As Single, CadEllipseTheta2 As Single, CadEllipsePhi As Single
-        Dim CadEllipseTheta As Single, Phi As Single, X1 As Single, Y1 As Single
+        Dim CadEllipseTheta As Single, Phi As Single, X1 As Single, Y1 As Single, Xp As Single, Yp As Single
         Dim PasoAngular As Single
         Dim CadEllipseCenter As CadPoint
         If Width = 0 Then
@@ -431,12 +435,14 @@ Err1:
                 Y1 = Math.Sin(Math.Atan(CadEllipseSemiMinorAxis * Math.Tan(CadEllipseGamma) / CadEllipseSemiMajorAxis) + CadEllipsePhi) * Math.Sqrt((CadEllipseSemiMajorAxis ^ 2 - CadEllipseSemiMinorAxis ^ 2) * Math.Cos(CadEllipseGamma) ^ 2 + CadEllipseSemiMinorAxis ^ 2) * Math.Sign(CadEllipseSemiMajorAxis * Math.Cos(CadEllipseGamma))
                 If Phi = 0 Then
                     ' Y is negated because canvas Y grows downward while drawing Y grows upward.
-                    PictureBox_PSet(Canvas, System.Drawing.Color.FromArgb(Color), CadEllipseCenter.X + X1, -CadEllipseCenter.Y - Y1)
+                    PictureBox_PSet(Canvas, System.Drawing.ColorTranslator.FromOle(Color), CadEllipseCenter.X + X1, -CadEllipseCenter.Y - Y1)
+                    Xp = CadEllipseCenter.X + X1 : Yp = -CadEllipseCenter.Y - Y1
                     Phi = 1
 
                 End If
                 If Phi Then
-                    PictureBox_DrawLine(Canvas, System.Drawing.Color.FromArgb(Color), MyEllipse.Layer.style, Width, 0, 0, CadEllipseCenter.X + X1, -CadEllipseCenter.Y - Y1)
+                    PictureBox_DrawLine(Canvas, System.Drawing.ColorTranslator.FromOle(Color), MyEllipse.Layer.style, Width, Xp, Yp, CadEllipseCenter.X + X1, -CadEllipseCenter.Y - Y1)
+                    Xp = CadEllipseCenter.X + X1 : Yp = -CadEllipseCenter.Y - Y1
                 End If
             Next CadEllipseTheta
             ' After the loop, CadEllipseTheta is one step past the last drawn angle. If float
@@ -445,7 +451,7 @@ Err1:
                 CadEllipseGamma = CadEllipseTheta2 * Pi / 180
                 X1 = Math.Cos(Math.Atan(CadEllipseSemiMinorAxis * Math.Tan(CadEllipseGamma) / CadEllipseSemiMajorAxis) + CadEllipsePhi) * Math.Sqrt((((CadEllipseSemiMajorAxis ^ 2) - (CadEllipseSemiMinorAxis ^ 2)) * (Math.Cos(CadEllipseGamma) ^ 2)) + (CadEllipseSemiMinorAxis ^ 2)) * Math.Sign(CadEllipseSemiMajorAxis * Math.Cos(CadEllipseGamma))
                 Y1 = Math.Sin(Math.Atan(CadEllipseSemiMinorAxis * Math.Tan(CadEllipseGamma) / CadEllipseSemiMajorAxis) + CadEllipsePhi) * Math.Sqrt((CadEllipseSemiMajorAxis ^ 2 - CadEllipseSemiMinorAxis ^ 2) * Math.Cos(CadEllipseGamma) ^ 2 + CadEllipseSemiMinorAxis ^ 2) * Math.Sign(CadEllipseSemiMajorAxis * Math.Cos(CadEllipseGamma))
-                PictureBox_DrawLine(Canvas, System.Drawing.Color.FromArgb(Color), MyEllipse.Layer.style, Width, 0, 0, CadEllipseCenter.X + X1, -CadEllipseCenter.Y - Y1)
+                PictureBox_DrawLine(Canvas, System.Drawing.ColorTranslator.FromOle(Color), MyEllipse.Layer.style, Width, Xp, Yp, CadEllipseCenter.X + X1, -CadEllipseCenter.Y - Y1)
             End If
 
         End If
@@ -459,7 +465,7 @@ Err1:
         If MyText.Layer.FontName = Nothing Then MyText.Layer.FontName = "Arial Black"
         ' Start is the text's lower left corner, so the top edge passed to the canvas is Size
         ' above it.
-        PictureBox_Print(Canvas, MyText.Text, MyText.Layer.FontName, MyText.Size, System.Drawing.Color.FromArgb(MyText.Layer.Color), MyText.Start.X, -MyText.Start.Y - MyText.Size)
+        PictureBox_Print(Canvas, MyText.Text, MyText.Layer.FontName, MyText.Size, System.Drawing.ColorTranslator.FromOle(Color), MyText.Start.X, -MyText.Start.Y - MyText.Size)
 
         ' The measured width is written back to MyText.Length on every draw.
         MyText.Length = PictureBox_TextWidth(Canvas, MyText.Text, MyText.Layer.FontName, MyText.Size)
@@ -468,7 +474,7 @@ Err1:
 
         If Color = -1 Then Color = MyPoint.Layer.Color
         If Width = 0 Then Width = MyPoint.Layer.Width
-        PictureBox_PSet(Canvas, System.Drawing.Color.FromArgb(Color), MyPoint.X, -MyPoint.Y)
+        PictureBox_PSet(Canvas, System.Drawing.ColorTranslator.FromOle(Color), MyPoint.X, -MyPoint.Y)
 
     End Sub
     Private Sub DrawPointArray(ByRef Canvas As PictureBox, ByRef pts() As CadPoint, Optional ByVal Mode As Short = 13, Optional ByVal Color As Integer = -1, Optional ByVal Width As Short = 0)
