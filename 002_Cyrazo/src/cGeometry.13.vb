@@ -440,7 +440,7 @@ ErrSub:
         Next
 
         'check for faces
-        MyGeo(GNum).Faces.Initialize()
+        If MyGeo(GNum).Faces IsNot Nothing Then MyGeo(GNum).Faces.Initialize()
         ITmp2 = UBound(MyGeo(GNum).Faces)
         For I = 0 To ITmp2
             ' A face is tested by its three edges: 0 to 1, 1 to 2, and 2 back to 0.
