@@ -86,6 +86,7 @@ nonew:
     Private Function RotateFace(ByRef MyFace As CadFace, ByRef Pivot As CadPoint, ByRef Angle As Single) As CadFace
         Dim TmpFace As CadFace
         TmpFace = MyFace
+        TmpFace.Vertex = MyFace.Vertex.Clone()
         TmpFace.Vertex(0) = RotatePoint(MyFace.Vertex(0), Pivot, Angle)
         TmpFace.Vertex(1) = RotatePoint(MyFace.Vertex(1), Pivot, Angle)
         TmpFace.Vertex(2) = RotatePoint(MyFace.Vertex(2), Pivot, Angle)
@@ -103,6 +104,7 @@ nonew:
     Private Function RotateSpline(ByRef MySPline As CadSpline, ByRef Pivot As CadPoint, ByRef Angle As Single) As CadSpline
         Dim i As Short, TmpSPl As CadSpline
         TmpSPl = MySPline
+        TmpSPl.Vertex = MySPline.Vertex.Clone()
         For i = 0 To UBound(MySPline.Vertex)
             TmpSPl.Vertex(i) = RotatePoint(MySPline.Vertex(i), Pivot, Angle)
         Next
@@ -111,6 +113,7 @@ nonew:
     Private Function RotatePolyLine(ByRef MyPolyLine As CadPolyLine, ByRef Pivot As CadPoint, ByRef Angle As Single) As CadPolyLine
         Dim i As Short, TmpPoLine As CadPolyLine
         TmpPoLine = MyPolyLine
+        TmpPoLine.Vertex = MyPolyLine.Vertex.Clone()
         For i = 0 To UBound(MyPolyLine.Vertex)
             TmpPoLine.Vertex(i) = RotatePoint(MyPolyLine.Vertex(i), Pivot, Angle)
         Next
@@ -151,8 +154,9 @@ nonew:
     Private Sub SaveGeo(ByRef zLine As CadLine, ByRef MyGeo() As Geometry, ByRef FName As String)
         Dim iFile As Short, c As Short, i As Short
         Dim numV As Short
-        ' Any error, including UBound on a list that is Nothing, jumps to nosav and ends the write
-        ' at that point.
+        Dim saveErr As Exception
+        ' Any error jumps to nosav, which closes the file and passes the error on to the caller.
+        ' Lists that are Nothing are skipped.
         On Error GoTo nosav
         iFile = FreeFile()
         FileOpen(iFile, FName, OpenMode.Output, OpenAccess.Default)
@@ -164,30 +168,39 @@ nonew:
             WriteLine(iFile, "GEO")
             WriteLine(iFile, MyGeo(c).Name)
             WriteLine(iFile, c)
+            If MyGeo(c).Points IsNot Nothing Then
             For numV = 0 To UBound(MyGeo(c).Points)
                 WriteLine(iFile, "Point")
                 With MyGeo(c).Points(numV)
                     WriteLine(iFile, .X, .Y, .Layer.Color, .Layer.style, .Layer.Width)
                 End With
             Next
+            End If
+            If MyGeo(c).Lines IsNot Nothing Then
             For numV = 0 To UBound(MyGeo(c).Lines)
                 WriteLine(iFile, "Line")
                 With MyGeo(c).Lines(numV)
                     WriteLine(iFile, .P1.X, .P1.Y, .P2.X, .P2.Y, .Layer.Color, .Layer.style, .Layer.Width)
                 End With
             Next
+            End If
+            If MyGeo(c).Arcs IsNot Nothing Then
             For numV = 0 To UBound(MyGeo(c).Arcs)
                 WriteLine(iFile, "Arc")
                 With MyGeo(c).Arcs(numV)
                     WriteLine(iFile, .Center.X, .Center.Y, .Radius, .Angle1, .Angle2, .Layer.Color, .Layer.style, .Layer.Width)
                 End With
             Next
+            End If
+            If MyGeo(c).Ellipses IsNot Nothing Then
             For numV = 0 To UBound(MyGeo(c).Ellipses)
                 WriteLine(iFile, "Ellipse")
                 With MyGeo(c).Ellipses(numV)
                     WriteLine(iFile, .F1.X, .F1.Y, .F2.X, .F2.Y, .P1.X, .P1.Y, .Angle1, .Angle2, .NumPoints, .Layer.Color, .Layer.style, .Layer.Width)
                 End With
             Next
+            End If
+            If MyGeo(c).Splines IsNot Nothing Then
             For numV = 0 To UBound(MyGeo(c).Splines)
                 WriteLine(iFile, "Spline")
                 With MyGeo(c).Splines(numV)
@@ -201,6 +214,8 @@ nonew:
                     Next
                 End With
             Next
+            End If
+            If MyGeo(c).PolyLines IsNot Nothing Then
             For numV = 0 To UBound(MyGeo(c).PolyLines)
                 WriteLine(iFile, "PolyLine")
                 With MyGeo(c).PolyLines(numV)
@@ -213,6 +228,8 @@ nonew:
                     Next
                 End With
             Next
+            End If
+            If MyGeo(c).Faces IsNot Nothing Then
             For numV = 0 To UBound(MyGeo(c).Faces)
                 WriteLine(iFile, "Face")
                 With MyGeo(c).Faces(numV)
@@ -225,24 +242,32 @@ nonew:
                     Next
                 End With
             Next
+            End If
+            If MyGeo(c).Text IsNot Nothing Then
             For numV = 0 To UBound(MyGeo(c).Text)
                 WriteLine(iFile, "Text")
                 With MyGeo(c).Text(numV)
                     WriteLine(iFile, .Start.X, .Start.Y, .Angle, .Length, .Size, .Layer.FontName, .Text, .Layer.Color)
                 End With
             Next
+            End If
+            If MyGeo(c).Inserts IsNot Nothing Then
             For numV = 0 To UBound(MyGeo(c).Inserts)
                 WriteLine(iFile, "Insert")
                 With MyGeo(c).Inserts(numV)
                     WriteLine(iFile, .Name, .Base.X, .Base.Y, .ScaleX, .ScaleY, .Angle)
                 End With
             Next
+            End If
 
         Next
 
         LibFileIO.FileClose(iFile)
+        Exit Sub
 nosav:
-        numV = -1 'do nothing
+        saveErr = Err.GetException()
+        LibFileIO.FileClose(iFile)
+        Throw saveErr
 
 
     End Sub
@@ -256,6 +281,7 @@ nosav:
     Private Function ScaleFace(ByRef MyFace As CadFace, ByRef ScaleX As Single, ByRef ScaleY As Single) As CadFace
         Dim TmpFace As CadFace
         TmpFace = MyFace
+        TmpFace.Vertex = MyFace.Vertex.Clone()
         TmpFace.Vertex(0) = ScalePoint(MyFace.Vertex(0), ScaleX, ScaleY)
         TmpFace.Vertex(1) = ScalePoint(MyFace.Vertex(1), ScaleX, ScaleY)
         TmpFace.Vertex(2) = ScalePoint(MyFace.Vertex(2), ScaleX, ScaleY)
@@ -264,6 +290,7 @@ nosav:
     Private Function ScalePolyLine(ByRef MyPolyLine As CadPolyLine, ByRef ScaleX As Single, ByRef ScaleY As Single) As CadPolyLine
         Dim i As Short, TmpPoLine As CadPolyLine
         TmpPoLine = MyPolyLine
+        TmpPoLine.Vertex = MyPolyLine.Vertex.Clone()
         For i = 0 To UBound(MyPolyLine.Vertex)
             TmpPoLine.Vertex(i) = ScalePoint(MyPolyLine.Vertex(i), ScaleX, ScaleY)
         Next
@@ -401,6 +428,7 @@ no1:
     Private Function ScaleSpline(ByRef MySPline As CadSpline, ByRef ScaleX As Single, ByRef ScaleY As Single) As CadSpline
         Dim i As Short, TmpSPl As CadSpline
         TmpSPl = MySPline
+        TmpSPl.Vertex = MySPline.Vertex.Clone()
         For i = 0 To UBound(MySPline.Vertex)
             TmpSPl.Vertex(i) = ScalePoint(MySPline.Vertex(i), ScaleX, ScaleY)
         Next
