@@ -659,8 +659,7 @@ PROC_ERR:
 #Region "Drawing Routines"
 
     ''' <summary>
-    ''' Width 0 and Color -1 mean "use the layer value". Because FromArgb(-1) is opaque white, white
-    ''' cannot be passed explicitly and a -1 always yields the layer color.
+    ''' Width 0 and Color -1 mean "use the layer value".
     ''' </summary>
     Private Sub DrawCadLine(ByRef Canvas As System.Windows.Forms.PictureBox, ByRef MyLine As CadLine, Optional ByVal Mode As Short = 13, Optional ByVal Color As Integer = -1, Optional ByVal Width As Short = 0)
         If Width = 0 Then
@@ -671,7 +670,7 @@ PROC_ERR:
         End If
         ' Y is negated because Windows Forms y grows downward, while drawing coordinates grow
         ' upward.
-        PictureBox_DrawLine(Canvas, System.Drawing.Color.FromArgb(Color), MyLine.Layer.style, Width, MyLine.P1.X, -MyLine.P1.Y, MyLine.P2.X, -MyLine.P2.Y)
+        PictureBox_DrawLine(Canvas, System.Drawing.ColorTranslator.FromOle(Color), MyLine.Layer.style, Width, MyLine.P1.X, -MyLine.P1.Y, MyLine.P2.X, -MyLine.P2.Y)
     End Sub
 
     ''' <summary>
@@ -687,9 +686,9 @@ PROC_ERR:
         End If
         ' All three edges use the same color, style and width, taken from the face's layer unless
         ' overridden.
-        PictureBox_DrawLine(Canvas, System.Drawing.Color.FromArgb(Color), MyFace.Layer.style, Width, MyFace.Vertex(0).X, -MyFace.Vertex(0).Y, MyFace.Vertex(1).X, -MyFace.Vertex(1).Y)
-        PictureBox_DrawLine(Canvas, System.Drawing.Color.FromArgb(Color), MyFace.Layer.style, Width, MyFace.Vertex(1).X, -MyFace.Vertex(1).Y, MyFace.Vertex(2).X, -MyFace.Vertex(2).Y)
-        PictureBox_DrawLine(Canvas, System.Drawing.Color.FromArgb(Color), MyFace.Layer.style, Width, MyFace.Vertex(2).X, -MyFace.Vertex(2).Y, MyFace.Vertex(0).X, -MyFace.Vertex(0).Y)
+        PictureBox_DrawLine(Canvas, System.Drawing.ColorTranslator.FromOle(Color), MyFace.Layer.style, Width, MyFace.Vertex(0).X, -MyFace.Vertex(0).Y, MyFace.Vertex(1).X, -MyFace.Vertex(1).Y)
+        PictureBox_DrawLine(Canvas, System.Drawing.ColorTranslator.FromOle(Color), MyFace.Layer.style, Width, MyFace.Vertex(1).X, -MyFace.Vertex(1).Y, MyFace.Vertex(2).X, -MyFace.Vertex(2).Y)
+        PictureBox_DrawLine(Canvas, System.Drawing.ColorTranslator.FromOle(Color), MyFace.Layer.style, Width, MyFace.Vertex(2).X, -MyFace.Vertex(2).Y, MyFace.Vertex(0).X, -MyFace.Vertex(0).Y)
     End Sub
 
     ''' <summary>
@@ -705,9 +704,9 @@ PROC_ERR:
             Color = MyPolyLine.Layer.Color
         End If
         ' CInt rounds to the nearest whole pixel, with halves going to the even number.
-        PictureBox_PSet(Canvas, System.Drawing.Color.FromArgb(Color), CInt(MyPolyLine.Vertex(0).X), CInt(-MyPolyLine.Vertex(0).Y))
+        PictureBox_PSet(Canvas, System.Drawing.ColorTranslator.FromOle(Color), CInt(MyPolyLine.Vertex(0).X), CInt(-MyPolyLine.Vertex(0).Y))
         For i = 1 To UBound(MyPolyLine.Vertex)
-            PictureBox_DrawLine(Canvas, System.Drawing.Color.FromArgb(Color), MyPolyLine.Layer.style, Width, 0, 0, MyPolyLine.Vertex(i).X, -MyPolyLine.Vertex(i).Y)
+            PictureBox_DrawLine(Canvas, System.Drawing.ColorTranslator.FromOle(Color), MyPolyLine.Layer.style, Width, MyPolyLine.Vertex(i - 1).X, -MyPolyLine.Vertex(i - 1).Y, MyPolyLine.Vertex(i).X, -MyPolyLine.Vertex(i).Y)
         Next
     End Sub
 
