@@ -39,7 +39,7 @@ Partial Friend Class cGeometry
                     DXFLayers(tic).Frozen = True
                     DXFLayers(tic).Locked = False
                 Case Is = 2
-                    DXFLayers(tic).Frozen = True
+                    DXFLayers(tic).Frozen = False
                     DXFLayers(tic).Locked = False
                 Case Is = 3
                     DXFLayers(tic).Frozen = True
@@ -51,7 +51,7 @@ Partial Friend Class cGeometry
                     DXFLayers(tic).Frozen = True
                     DXFLayers(tic).Locked = True
                 Case Is = 6
-                    DXFLayers(tic).Frozen = True
+                    DXFLayers(tic).Frozen = False
                     DXFLayers(tic).Locked = True
             End Select
             ls = SearchSection(sArray, ls, "62")
@@ -378,7 +378,7 @@ ExitSub:
         Dim j, g, i As Short
         g = FindGeo(MyGeo, MyGeo(GNum).Inserts(SelNum).Name)
         j = UBound(MyGeo(g).Inserts)
-        For i = 0 To j
+        For i = j To 0 Step -1
             ' Recurses into the inserts of the referenced block, passing that block's index as
             ' GNum.
             ExplodeInsert(MyGeo, g, i)
@@ -546,6 +546,14 @@ ExitFunction:
         Dim i As Short
         For i = 0 To UBound(MyGeo)
             ZoomGeo(i) = MyGeo(i)
+            ZoomGeo(i).Points = CopyList(MyGeo(i).Points)
+            ZoomGeo(i).Lines = CopyList(MyGeo(i).Lines)
+            ZoomGeo(i).Arcs = CopyList(MyGeo(i).Arcs)
+            ZoomGeo(i).Ellipses = CopyList(MyGeo(i).Ellipses)
+            ZoomGeo(i).Splines = CopyList(MyGeo(i).Splines)
+            ZoomGeo(i).PolyLines = CopyList(MyGeo(i).PolyLines)
+            ZoomGeo(i).Text = CopyList(MyGeo(i).Text)
+            ZoomGeo(i).Inserts = CopyList(MyGeo(i).Inserts)
         Next
 
         Dim j As Short
@@ -609,6 +617,11 @@ ExitFunction:
 ExitFunction:
         j = -1
         Resume Next
+    End Function
+
+    Private Function CopyList(Of T)(ByVal Items As T()) As T()
+        If Items Is Nothing Then Return Nothing
+        Return CType(Items.Clone(), T())
     End Function
 
 End Class
