@@ -24,6 +24,7 @@ Partial Friend Class cGeometry
         ReDim DXFGeo(0)
         DXFHandle = FreeFile()       'GET A HANDLE
         FileOpen(DXFHandle, FileDXF, OpenMode.Input) 'OPEN DXF FILE FOR READING
+        Try
 
         'Now Look for Information
         FindCommand(DXFHandle, "$ACADVER") 'FIND THE VERSION DATA SECTION
@@ -59,7 +60,9 @@ Partial Friend Class cGeometry
 
         'Now Parse the Entities
         Call GetSection(DXFHandle, "ENTITIES", "ENDSEC", "ENDSEC", DXFArray)
+        Finally
         FileClose(DXFHandle) 'We are done with file
+        End Try
         Status.Caption = "Importing PV"
         ' Slot 0 was reserved by the ReDim at the start for the main entities; blocks fill slots 1
         ' and up.
@@ -121,7 +124,7 @@ Partial Friend Class cGeometry
                 End Select
                 If DataArray(dCounter).Type = "POLYLINE" Then
                     'Special Polyline Parse
-                    Do Until UCase(sArray(i)) = "ENDSEC" Or UCase(sArray(i)) = "SEQEND" Or UCase(sArray(i + 1)) = "ENDSEC" Or UCase(sArray(i + 1)) = "SEQEND" Or (i + 1) > UBound(sArray)
+                    Do Until (i + 1) > UBound(sArray) OrElse UCase(sArray(i)) = "ENDSEC" OrElse UCase(sArray(i)) = "SEQEND" OrElse UCase(sArray(i + 1)) = "ENDSEC" OrElse UCase(sArray(i + 1)) = "SEQEND"
                         ReDim Preserve DataArray(dCounter).Data(DataSetCounter)
                         DataArray(dCounter).Data(DataSetCounter).Key = sArray(i)
                         DataArray(dCounter).Data(DataSetCounter).Value = sArray(i + 1)
