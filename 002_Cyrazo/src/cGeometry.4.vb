@@ -5,8 +5,7 @@ Imports VB = Microsoft.VisualBasic
 Partial Friend Class cGeometry
 
     Private Sub PrepareDXFEntity(ByRef MyKey As DataSet, ByRef MyGeo As Geometry, ByRef MyLayers() As CADLayer)
-        ' A failing statement sets PointCount to 0 and execution resumes at the statement after
-        ' it.
+        ' A failing statement is skipped and execution resumes at the statement after it.
         On Error GoTo Corrupted
 
         Dim PointCount As Integer
@@ -171,8 +170,10 @@ Partial Friend Class cGeometry
                 EndProcess = 0
                 PointCount = UBound(MyGeo.Splines) + 1
                 ReDim Preserve MyGeo.Splines(PointCount)
-                ' Only the group 11 points collected in CurveV become the stored spline vertices.
+                ' The group 11 points collected in CurveV become the stored spline vertices, or the
+                ' group 10 points when there are none.
                 ' EndProcess is reused here as the output index.
+                If CurveV Is Nothing Then CurveV = ContourV
                 For PolyVerts = 0 To UBound(CurveV)
                     ReDim Preserve MyGeo.Splines(PointCount).Vertex(EndProcess)
                     MyGeo.Splines(PointCount).Vertex(EndProcess) = CurveV(PolyVerts)
@@ -191,7 +192,7 @@ Partial Friend Class cGeometry
                 MyGeo.Text(PointCount).Text = kVal(MyKey.Data, 1)
                 If MyKey.Type = "MTEXT" Then
                     ' MTEXT drops the first four characters of the group 1 string.
-                    MyGeo.Text(PointCount).Text = Right(MyGeo.Text(PointCount).Text, Len(MyGeo.Text(PointCount).Text) - 4)
+                    MyGeo.Text(PointCount).Text = Mid(MyGeo.Text(PointCount).Text, 5)
                 End If
                 MyGeo.Text(PointCount).Length = 1
                 MyGeo.Text(PointCount).Layer = MyLayer
@@ -221,7 +222,6 @@ Partial Friend Class cGeometry
         Exit Sub
 
 Corrupted:
-        PointCount = 0
         Resume Next
     End Sub
 
@@ -365,7 +365,7 @@ Corrupted:
                 sPoints(sCount).Y = ((((y3 * t) + y2) * t + y1) * t) + y0
                 If sCount = 0 Then
                     sCount = sCount + 1
-                ElseIf sPoints(sCount).X <> sPoints(sCount - 1).X And sPoints(sCount).Y <> sPoints(sCount - 1).Y Then
+                ElseIf sPoints(sCount).X <> sPoints(sCount - 1).X Or sPoints(sCount).Y <> sPoints(sCount - 1).Y Then
                     sCount = sCount + 1
                 End If
             Next i
