@@ -477,7 +477,7 @@ err_Renamed:
         ' AngA.
         If AngB < AngA Then AngB += 360
         If MyAngle < AngA Then
-            If AngB > AngA Then
+            If AngB > AngA And MyAngle + 360 > AngB Then
                 ArcPt.Layer.Color = System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red)
             Else
                 If MyAngle > AngB Then ArcPt.Layer.Color = System.Drawing.ColorTranslator.ToOle(System.Drawing.Color.Red)
