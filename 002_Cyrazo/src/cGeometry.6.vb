@@ -208,7 +208,7 @@ BreakSplineErr:
         Dim EllipseSt As Single
 
         If MyEllipse.Angle2 - MyEllipse.Angle1 = 360 Or MyEllipse.Angle2 - MyEllipse.Angle1 = 0 Then
-            EllipseSt = PtPtAngle(EllipseCenter(MyEllipse), MPt)
+            EllipseSt = EllipseAngle(PtPtAngle(EllipseCenter(MyEllipse), MPt), MyEllipse)
             MyEllipse.Angle1 = EllipseSt
             MyEllipse.Angle2 = EllipseSt + 360
             Return True
@@ -344,7 +344,7 @@ BreakSplineErr:
         MyArc.Angle2 = dAngle(MyArc.Angle2)
         If Width = 0 Then Width = MyArc.Layer.Width
         If Color = -1 Then Color = MyArc.Layer.Color
-        Dim XColor As System.Drawing.Color = System.Drawing.Color.FromArgb(Color)
+        Dim XColor As System.Drawing.Color = System.Drawing.ColorTranslator.FromOle(Color)
         ' A start above the end wraps through 0. It is drawn as the start to 2π and then 0 to the
         ' end.
         If MyArc.Angle1 > MyArc.Angle2 Then
