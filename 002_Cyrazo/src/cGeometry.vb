@@ -122,18 +122,21 @@ L0:
             Case Is = "Spline" : B = SplineToPolyLine(MyGeo.Splines(SelB.Index))
             Case Is = "PolyLine" : B = MyGeo.PolyLines(SelB.Index)
         End Select
+        If A.Vertex Is Nothing OrElse B.Vertex Is Nothing Then Exit Sub
         ' i is the next free vertex slot in A.
         i = UBound(A.Vertex) + 1
         'Check for double point (set the same as end-point)
         For j = 0 To UBound(B.Vertex)
-            If A.Vertex(i - 1).X <> B.Vertex(j).X And A.Vertex(i - 1).Y <> B.Vertex(j).Y Then
+            If A.Vertex(i - 1).X <> B.Vertex(j).X Or A.Vertex(i - 1).Y <> B.Vertex(j).Y Then
                 ReDim Preserve A.Vertex(i)
                 A.Vertex(i) = B.Vertex(j)
                 i = i + 1
             End If
         Next
         RemoveGeo(MyGeo, SelA.Type, SelA.Index)
-        RemoveGeo(MyGeo, SelB.Type, SelB.Index)
+        j = SelB.Index
+        If SelB.Type = SelA.Type And j > SelA.Index Then j = j - 1
+        RemoveGeo(MyGeo, SelB.Type, j)
         ' The merged polyline always goes at the end of the list, after both removals.
         i = UBound(MyGeo.PolyLines) + 1
         ReDim Preserve MyGeo.PolyLines(i)
@@ -185,6 +188,7 @@ L12:    i = 0
         AddInserts(Source(0).Inserts, Dest(0).Inserts)
         For i = 1 To UBound(Source)
             j = UBound(Dest) + 1
+            ReDim Preserve Dest(j)
             AddPoints(Source(i).Points, Dest(j).Points)
             AddLines(Source(i).Lines, Dest(j).Lines)
             AddEllipses(Source(i).Ellipses, Dest(j).Ellipses)
