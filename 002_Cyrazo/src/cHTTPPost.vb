@@ -87,6 +87,8 @@ Public Class cHTTPPost
             HTTPPost = sResponse
 
         Catch err As WebException
+            If err.Status = WebExceptionStatus.Timeout Then vTimeout = True
+            If Not err.Response Is Nothing Then err.Response.Close()
             vErrorOut = "Connection error: " & err.Message
             GoTo reporterror
         End Try
