@@ -256,9 +256,12 @@ Friend Class cImageX
         PCXNumber = FreeFile()
 		FileOpen(PCXNumber, PcxFilename, OpenMode.Binary, OpenAccess.Read, OpenShare.Shared)
         PcxH.Initialize()
-		FileGet(PCXNumber, PcxH.PCXFlag)
-		FileGet(PCXNumber, PcxH.PCXVersion)
-		LibFileIO.FileClose(PCXNumber)
+		Try
+			FileGet(PCXNumber, PcxH.PCXFlag)
+			FileGet(PCXNumber, PcxH.PCXVersion)
+		Finally
+			LibFileIO.FileClose(PCXNumber)
+		End Try
 		
 		' It's not a PCX file so return false
 		If PcxH.PCXFlag <> 10 Then
@@ -359,6 +362,7 @@ Friend Class cImageX
         End If
 
         LibFileIO.FileClose(wmPCXNumber)
+        wmPCXNumber = 0
 		
 		RowBytes = PcxH.NumPlanes * PcxH.BytesPerLine
 		If PcxFile1.ImageBPP = 8 Then
@@ -370,15 +374,15 @@ Friend Class cImageX
                     If (mData(Idx) And &HC0) = &HC0 Then
                         i_Repeat = (mData(Idx) And &H3F)
                         If (i_Repeat + j > RowBytes) Then
-                            i_Repeat = (PcxFile1.ImageWidth - j)
+                            i_Repeat = (RowBytes - j)
                         End If
                         For counter = 0 To (i_Repeat - 1)
-                            PcxFile1.ImageData(i * PcxFile1.ImageWidth + (j + counter) + 1) = mData(Idx + 1)
+                            If (j + counter) < PcxFile1.ImageWidth Then PcxFile1.ImageData(i * DibStride + (j + counter) + 1) = mData(Idx + 1)
                         Next counter
                         j += counter
                         Idx += 2
                     Else
-                        PcxFile1.ImageData(i * PcxFile1.ImageWidth + j + 1) = mData(Idx)
+                        If j < PcxFile1.ImageWidth Then PcxFile1.ImageData(i * DibStride + j + 1) = mData(Idx)
                         j = j + 1
                         Idx = Idx + 1
                     End If
@@ -388,7 +392,7 @@ Friend Class cImageX
         Else
             OutIdx = 0
             ReDim PcxFile1.ImageData(CInt(DibStride * PcxFile1.ImageHeight))
-            ReDim mPal(PcxFile1.ImageWidth * PcxFile1.ImageHeight * 3)
+            ReDim mPal(RowBytes * PcxFile1.ImageHeight)
             For counter = 0 To UBound(mData)
                 If (mData(counter) And &HC0) = &HC0 Then
                     i_Repeat = (mData(counter) And &H3F)
@@ -404,6 +408,7 @@ Friend Class cImageX
             Next counter
             PixIdx = 1
             For i = 0 To PcxFile1.ImageHeight - 1
+                PixIdx = i * DibStride + 1
                 For counter = 0 To PcxFile1.ImageWidth - 1
                     Idx = i * PcxH.BytesPerLine * 3 + counter
                     PcxFile1.ImageData(PixIdx) = mPal(Idx + PcxH.BytesPerLine * 2)
@@ -422,7 +427,8 @@ Friend Class cImageX
 		PCX2BMP = True
 		Exit Function
 PCXError: 
-		Resume Next
+		If wmPCXNumber <> 0 Then LibFileIO.FileClose(wmPCXNumber)
+		PCX2BMP = False
 		
 	End Function
 	
