@@ -406,7 +406,7 @@ ExitErr:
                 If IsEquId(sId, m_Fields(lIndex).msId) And m_Fields(lIndex).mEnabled Then
                     m_StreamData(lIndex) = vTmp
                     m_Fields(lIndex).mEnabled = False
-                    m_Fields(lIndex).msId = Trim$(sId)
+                    m_Fields(lIndex).msId = Trim$(m_Fields(lIndex).msId)
                     m_Fields(lIndex).mType = VarType(vTmp)
                     m_Fields(lIndex).mLen = 0
                     m_Indexes(lIndex) = 0
@@ -599,7 +599,7 @@ ExitErr:
             lIndex = GetExistingIDNextIndex(lLastIdx, lExistXpolylineIDs(i))
             If lIndex = 0 Then
                 ' Ok, exclude it....
-            Else
+            ElseIf Not fIncl(lIndex) Then
                 lMaxCnt = lMaxCnt + 1
                 fIncl(lIndex) = True
             End If
