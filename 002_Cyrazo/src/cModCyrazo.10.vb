@@ -149,19 +149,24 @@ Partial Friend Class cModCyrazo
         If AVISize(sPictureFile, sWidthPix, sHeightPix) Then
             FrmImgX.Picture1.Width = sWidthPix
             FrmImgX.Picture1.Height = sHeightPix
+            sWidth = sWidthPix
+            sHeight = sHeightPix
         Else
             FrmImgX.Picture1.SizeMode = PictureBoxSizeMode.AutoSize
             If System.IO.Path.GetExtension(sPictureFile).ToUpper = ".ICO" Then
                 Dim icFrm As New System.Drawing.Icon(sPictureFile)
                 FrmImgX.Picture1.Image = icFrm.ToBitmap
+                icFrm.Dispose()
             Else
                 FrmImgX.Picture1.Load(sPictureFile)
             End If
 
         End If
         Dim imgG As Drawing.Graphics = FrmImgX.Picture1.CreateGraphics
-        sWidth = FrmImgX.Picture1.Image.Width
-        sHeight = FrmImgX.Picture1.Image.Height
+        If FrmImgX.Picture1.Image IsNot Nothing Then
+            sWidth = FrmImgX.Picture1.Image.Width
+            sHeight = FrmImgX.Picture1.Image.Height
+        End If
         imgG.Dispose()
         GetPictureSizePixels = True
 ' Both the success path and the error path reach this label. The image and the form are disposed
