@@ -395,6 +395,9 @@ dofinsolid:
                 ' outline. Otherwise a shape with more than three vertices gets no fill, only the
                 ' outline below.
                 If Polyz Then
+                    For i = 1 To iShapeCnt
+                        zc = zc + zVert(i) / iShapeCnt
+                    Next i
                     For i = 1 To iShapeCnt - 1
                         x4(1) = xVert(i) : y4(1) = yVert(i)
                         x4(2) = xVert(i + 1) : y4(2) = yVert(i + 1)
@@ -528,14 +531,14 @@ Label1:
 
                 If ShapeT.iType = 4 Then
                     If oMemBMP(avIndex).PopData(sBMPId(ShapeT.sPattern), xByte) Then
-                        If CreateDXFJPGLink(DXFName, xVert, yVert, ShapeT, xByte) Then Exit Function
+                        If CreateDXFJPGLink(ShapeT.sPattern, xVert, yVert, ShapeT, xByte) Then Exit Function
                     End If
                     GoTo Label2
                 End If
 
                 If ShapeT.iType = 5 Then
                     If oMemWMF(avIndex).PopData(sWMFId(ShapeT.sPattern), xByte) Then
-                        If CreateDXFJPGLink(DXFName, xVert, yVert, ShapeT, xByte) Then Exit Function
+                        If CreateDXFJPGLink(ShapeT.sPattern, xVert, yVert, ShapeT, xByte) Then Exit Function
                     End If
                 End If
             End If
