@@ -11,7 +11,7 @@ Partial Friend Class cModCyrazo
     End Sub
 
     Private Function CreateDXFJPGLink(ByVal sIdFile As String, ByRef ShapeX() As Single, ByRef ShapeY() As Single, ByRef ShapeT As CyrazoFill_t, ByRef vData() As Byte) As Boolean
-        On Error Resume Next
+        On Error GoTo ErrHandler
         Dim sFBMP As String
         Dim sFJPG As String
         Dim sFWMF As String
@@ -108,6 +108,7 @@ Partial Friend Class cModCyrazo
 
         ' Re-set this environment.
         tt = Nothing
+        If Not CreateDXFJPGLink Then Exit Function
 
         ' Clip the path off.
         If modUpgradeFunctions.InStr(sFJPG, "\") Then
@@ -119,6 +120,9 @@ Partial Friend Class cModCyrazo
         ' The link is relative, made of the drawing's name, "_images" and the JPEG file name.
         sFBMP = sFuv & "_images" & "\" & sFJPG
         AddDXFImage(X1, Y1, ImageW, ImageH, sFBMP)
+        Exit Function
+ErrHandler:
+        CreateDXFJPGLink = False
     End Function
 
 #Region "DTI fileIO constants & type definitions"
