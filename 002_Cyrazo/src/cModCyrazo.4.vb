@@ -125,8 +125,8 @@ efiasd1:
 		Dim i As Integer
 		If CurPolyLine = 0 Then Exit Function
 		fok = True
-		' One or two segments count as continuous without any check.
-		If CurPolyLine > 2 Then
+		' One segment counts as continuous without any check.
+		If CurPolyLine > 1 Then
 			For i = 1 To CurPolyLine
 				If i > 1 Then
 					' Reorients segments in place so each starts where the previous one ends,
@@ -163,6 +163,7 @@ efiasd1:
 		Dim dWidth As Integer
 		Dim dHeight As Integer
 		Dim Bitmap1 As System.Drawing.Bitmap = Nothing
+		Dim srcImage As System.Drawing.Image = Nothing
 
 		If Not IsFile(WMFFilename) Or Len(BMPFilename) = 0 Or mWidth = 0 Or mHeight = 0 Then Exit Function
 
@@ -176,7 +177,8 @@ efiasd1:
 		MdiForm1.Picture1.Width = dWidth
 		MdiForm1.Picture1.Height = dHeight
 
-		MdiForm1.Picture1.Image = New Bitmap(Image.FromFile(WMFFilename), MdiForm1.Picture1.Width, MdiForm1.Picture1.Height)
+		srcImage = Image.FromFile(WMFFilename)
+		MdiForm1.Picture1.Image = New Bitmap(srcImage, MdiForm1.Picture1.Width, MdiForm1.Picture1.Height)
 
 		' The result is True only if the bitmap exists after saving.
 		DeleteFile(BMPFilename)
@@ -192,6 +194,8 @@ err1:
 
 		Console.WriteLine(Err.Description)
 
+		If Not Bitmap1 Is Nothing Then Bitmap1.Dispose()
+		If Not srcImage Is Nothing Then srcImage.Dispose()
 		If Not MdiForm1.Picture1.Image Is Nothing Then MdiForm1.Picture1.Image.Dispose()
 		MdiForm1.Dispose()
 
