@@ -313,6 +313,7 @@ Partial Friend Class cModCyrazo
                         End If
                     Next i
 
+                    LibFileIO.DeleteFile(savefile)
                     iFile = FreeFile()
                     FileOpen(iFile, savefile, OpenMode.Binary, OpenAccess.Default, OpenShare.Default, -1)
                     FilePut(iFile, bOutData)
@@ -507,7 +508,7 @@ Partial Friend Class cModCyrazo
                             Next j
                             ' Moves the scan past the section so payload bytes are not taken for
                             ' tags.
-                            lPos = Seek(iFile) - 1
+                            lPos = Seek(iFile) - 2
                         End If
                         'wmf
                         sId = "\WMF" & Chr(1)
@@ -527,7 +528,7 @@ Partial Friend Class cModCyrazo
                                     prgGlobals.oMemWMF(avIndex).AddData(toDelId(j).msId, bItem)
                                 End If
                             Next j
-                            lPos = Seek(iFile) - 1
+                            lPos = Seek(iFile) - 2
                         End If
                         'SKARA.
                         sId = "\COORDINATES" & Chr(1)
@@ -547,7 +548,7 @@ Partial Friend Class cModCyrazo
                                     prgGlobals.oMemCoordinate(avIndex).AddData(toDelId(j).msId, bItem)
                                 End If
                             Next j
-                            lPos = Seek(iFile) - 1
+                            lPos = Seek(iFile) - 2
                         End If
                         'keys. add to handle only, don't add any other info(coordinate stream. bock stream).
                         sId = "\KEYS" & Chr(1)
@@ -586,7 +587,7 @@ Partial Friend Class cModCyrazo
                                 If fIsBlock And sKeys <> vbNullString Then
                                     prgGlobals.oHandle(avIndex).oKeys.PushData(lLastHandle + 1, sKeys)
                                 End If
-                                lPos = Seek(iFile) - 1
+                                lPos = Seek(iFile) - 2
                             End If
                         End If
                         'BLOCKS. add to handle only, don't add any other info(coordinate stream. keys stream).
@@ -607,7 +608,7 @@ Partial Friend Class cModCyrazo
                                     prgGlobals.oMemBLK(avIndex).AddData(toDelId(j).msId, bItem)
                                 End If
                             Next j
-                            lPos = Seek(iFile) - 1
+                            lPos = Seek(iFile) - 2
                         End If
                         'now, check if it is the end of file.
                         sId = "\ENDHEADER" & Chr(0)
