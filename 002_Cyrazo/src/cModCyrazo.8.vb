@@ -456,7 +456,7 @@ gtofin:
         Write_Renamed = Mki(PolyOn) & FnMks6(x1, y1, z1, x2, y2, z2) & Mks(Sz1) & Mks(Sz2) & Chr(NowPlane) & Mki(Lxrv) & Mki(Paxos) & Mki(DrawSt)
         lenW = Len(Write_Renamed)
         ' Write on 3D file
-        asmreadfToString(dhandle, Write_Renamed, lenW)
+        asmwritefFromString(dhandle, Write_Renamed, lenW)
         Write_Renamed = vbNullString
         Select Case lok
             Case 1
