@@ -313,7 +313,7 @@ Partial Class cModCyrazo
                             ' released by now skips the drag loop and is delivered as a click
                             ' through testoutmv.
                             If Not oMouse(avIndex).ButtonDownLeft() AndAlso (oProp(avIndex).TouchScreenOn And oModSxd(avIndex).fActionInProgress) Then
-                                oProp(avIndex).MovingMouseButton = button
+                                oProp(avIndex).MovingMouseButton = myButton
                                 oProp(avIndex).MouseIsBlocked = False
                                 GoTo testoutmv
                             End If
@@ -572,8 +572,9 @@ testout:
         If Len(oDim(avIndex).sDirOpt) = 0 Or Not isDirectory(oDim(avIndex).sDirOpt) Then
             Dim sOptCyrazoRoot As String = NormalizePath(oDim(avIndex).sWorkDir) & "~OPTAVAX\"
             oDim(avIndex).sDirOpt = sOptCyrazoRoot
-            ' The option files are created only when the fallback folder already exists. This code
-            ' does not create it.
+            ' The fallback folder is created first. The option files are created only when it
+            ' exists.
+            MakeDirectory(sOptCyrazoRoot)
             If isDirectory(sOptCyrazoRoot) Then
                 PrgRest.CreateAllOptFiles(sOptCyrazoRoot)
             End If
