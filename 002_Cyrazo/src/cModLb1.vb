@@ -91,7 +91,7 @@ Friend Class cModLb1
         Dim ax As Single
         Dim ay As Short
         Dim zz As Integer
-        scrparametr(screenmode, (ay), ax, zz)
+        scrparametr(screenmode, ay, ax, zz)
         ' Cells are 1-based: AvMouseX 8 with cells 8 wide gives column Int(8/8)+1 = 2.
         tx = Int(oDim(avIndex).AvMouseX / ax) + 1
         ty = Int(oDim(avIndex).AvMouseY / ay) + 1
@@ -591,10 +591,10 @@ LNoAvDxfIn:
         Dim oBox As avDialog.cDialog
         oBox = New avDialog.cDialog
         ok = oBox.Dialog((file1))
-        ' When Dialog returns True, or the reply file is missing, the check below returns before
+        ' When Dialog returns False, or the reply file is missing, the check below returns before
         ' deleting the file and before AfterExec. The reply is still read into the shared settings
         ' first.
-        If ok = False Then menfakelou = 0 Else menfakelou = 1
+        If ok = True Then menfakelou = 0 Else menfakelou = 1
         oBox = Nothing
         
         If IsFile((file1)) Then
