@@ -52,6 +52,7 @@ Partial Friend Class cModSxd
                     Next ndx
                 Else
                     ' With no pattern segments, the plain line is tested instead.
+                    mselect = 1
                     SxdSelectLine(xx1, yy1, xx2, yy2, mDrawClr)
                     If mselect = 0 Then
                         SxdSelectComplexLine = True
