@@ -285,6 +285,7 @@ Partial Friend Class cModSxd
                     End Select
 
                 Next l
+                i = Seek(filhdl) - 1
 
             ElseIf Not (StartHdEnd = "\STARTHEADER" & LibMath.Chr(0) Or _
               StartHdEnd = "\" & "BLOCKS" & LibMath.Chr(0) Or _
@@ -476,9 +477,9 @@ Partial Friend Class cModSxd
                 ' use sector length instead of sectors number.
 
                 Dim circ As Single
-                ' For example, a radius of 10 and a segment length of 0.5 give circ ≈ 62.84 and
+                ' For example, a radius of 10 and a segment length of 0.5 give circ ≈ 62.83 and
                 ' 125 sectors, before clamping to the minimum and maximum.
-                circ = 6.28385308# * adjustedR
+                circ = 6.28318531# * adjustedR
 
                 ' 3.2.5 check if sectors number reached maximum or minimum.
                 ArcPoints = Int(circ / prgGlobals.oProp(avIndex).ArcSegmentsLength)
@@ -645,8 +646,8 @@ Partial Friend Class cModSxd
             If xmem <> UBound(y1) Or xmem <> UBound(z1) Or xmem = 0 Then Exit Function
 
             If xmem = 1 Then
-                Direct_SxdBlockLines = Direct_SxdLine(x1(1), y1(1), z1(1), x1(1), _
-                                                      y1(1), z1(1), iClr, iWidth, _
+                Direct_SxdBlockLines = Direct_SxdLine(x1(1), y1(1), z1(1), x2(1), _
+                                                      y2(1), z2(1), iClr, iWidth, _
                                                       iStyle, iLayer, sProperties, False)
             Else
                 ' Each segment is six Singles of 4 bytes, so 24 bytes; 10 segments take 240.
