@@ -90,6 +90,7 @@ Partial Class cModSxd1
         ReDim tx4(lDimBded)        'column of the input text
         ReDim irowl(lDimBded)        'row in box 
         ReDim lenrl(lDimBded)        'string lenght
+        Dim txtRow(lDimBded) As Short 'item index of each text box
 
         Dim ixposll(2, 2) As Object
         Dim iyposll(2, 2) As Object
@@ -249,6 +250,7 @@ Partial Class cModSxd1
                 ilMaxl = frm.LAB_dialog(ctrlIndexl).Left + frm.LAB_dialog(ctrlIndexl).Width
                 '----------------------------------------------------
                 ctrlIndext = ctrlIndext + 1
+                txtRow(ctrlIndext) = mB
                 frm.TXT_dialog.Load(ctrlIndext)
                 grpLSt = sign
                 wingreek(grpLSt)
@@ -316,7 +318,7 @@ Partial Class cModSxd1
             ans = 1
             For iCtrl = 1 To ctrlIndext
                 sign = frm.rText(iCtrl)
-                If iposll(iCtrl) = 1 Then
+                If iposll(txtRow(iCtrl)) = 1 Then
                     xx1 = "+-"
                     CheckIfStrIsNumber(sign, numOk, xx1)
                     ' The first failure aborts the whole dialog. ans becomes 0 and bded is
@@ -327,8 +329,8 @@ Partial Class cModSxd1
                         GoTo kath
                     End If
                 End If
-                ' Values go back in text-box order, starting at bded(1).
-                bded(iCtrl) = sign
+                ' Each value goes back to the item its text box was made for.
+                bded(txtRow(iCtrl)) = sign
             Next
         Else
             ans = 0
@@ -346,6 +348,7 @@ kath:
         charXY0 = Nothing
 
 
+        frm.Dispose()
         frm = Nothing
 
     End Sub
@@ -796,7 +799,7 @@ SetLetterLine_Ret23:
             ' This draws the same four edges as 176–178, but the side lines start Yh (a quarter
             ' cell) below 0.
             vx = 0 : vy = -Yh
-            vx1 = Xw : vy1 = 0
+            vx1 = Xw : vy1 = -Yh
             ps1 = 25 : GoTo SetLetterLine
 SetLetterLine_Ret25:
             vx = 0 : vy = -Yh
