@@ -159,10 +159,9 @@ Partial Friend Class cModSxd1
             ScaleX = LibMath.cvs(VB.Mid(affstr, 1, 4))
             ScaleY = LibMath.cvs(VB.Mid(affstr, 5, 4))
             affstr = vbNullString
-            ' The selection is taken as the last i*3 characters, so the record only round-trips
-            ' when the selection text is three times as long as UndofsStr; with i = 4 the last 12
-            ' characters are read.
-            SelectStr = VB.Right(undostr, CInt(i * 3))
+            ' The selection is everything after the 8 offset characters; with i = 4 it starts at
+            ' character 17.
+            SelectStr = VB.Mid(undostr, CInt(i + 13))
             StretchOn = 2
             noselected = 1
             moveon = 1
