@@ -42,6 +42,8 @@ Partial Friend Class cModSxd1
         Dim oldStarty As Single
         Dim yess As Short
         cAdd.BeginAdd()
+        oldStartx = Startx
+        oldStarty = Starty
         If ArcPoints = 0 Then
             ArcPoints = 72
         End If
