@@ -9,6 +9,7 @@ Partial Friend Class cModSxd1
         Dim found As String
         Dim e, outf As String
         Dim li As Short
+        Dim usePreset As Boolean
         ' Keeps the data folder as it was before outf can replace it.
         found = prgGlobals.oDim(avIndex).sDataDir
         li = 0
@@ -20,10 +21,8 @@ Partial Friend Class cModSxd1
                 If Not LibFileIO.isDirectory(outf) Then
 GoTo CancelSaveAsFile
                 End If
-                ' The new folder is stored before the save, so SAVEsxdFile writes into it.
-                prgGlobals.oDim(avIndex).sDataDir = outf
             End If
-            nowfile = e
+            usePreset = True
             boxans = 1
         Else
             Call prgGlobals.oModCyrazo(avIndex).GetFileDialogBox(viewcl, boxans, li, e)
@@ -45,6 +44,11 @@ GoTo CancelSaveAsFile
                 Call LibApi.Beep()
                 e = Nothing
                 Exit Sub
+            End If
+            If usePreset Then
+                ' The new folder is stored before the save, so SAVEsxdFile writes into it.
+                If Len(outf) <> 0 Then prgGlobals.oDim(avIndex).sDataDir = outf
+                nowfile = e
             End If
             Select Case (UCase(e) = UCase(nowfile)) And (UCase(found) = UCase(prgGlobals.oDim(avIndex).sDataDir))
             End Select
