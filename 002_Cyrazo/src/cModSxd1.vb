@@ -180,6 +180,7 @@ Partial Friend Class cModSxd1
         Dim bm As Int32
         Dim bi As Int32
         Dim bu As Single
+        Dim bx As Single
         Dim intf4 As cAddString
 
         intf4 = New cAddString
@@ -190,10 +191,12 @@ Partial Friend Class cModSxd1
 
             intf4.BeginAdd()
             bu = 0
+            bx = 0
             For x = 1 To bm
                 For i = 1 To bi
                     intf4.AddString(LibMath.Mks(t(x, i)))
                     If (x = i And LibMath.Fnzero(t(x, i) - 1) = 1) Or (x <> i And LibMath.Fnzero(t(x, i)) = 1) Then bu = bu + 1
+                    If (x = i And t(x, i) = 1) Or (x <> i And t(x, i) = 0) Then bx = bx + 1
                 Next i
             Next x
             ' Only a 3x3 matrix (9 entries) gets 28 Chr(0) characters appended.
@@ -204,6 +207,7 @@ Partial Friend Class cModSxd1
             If bu = bm * bi Then
                 BLKtrans = 0
                 LibMath.MATidn(t)
+                If bx <> bu Then btrans = -1
             End If
         Loop While (BLKtrans <> btrans)
         intf4 = Nothing
@@ -474,9 +478,11 @@ Cont18:
 Close11_Done:
         LibFileIO.DeleteFile(UndoFile)
 UndoEnd:
-        BufStr = Nothing
-        UndoHead = Nothing
-        UndoFile = Nothing
+        If NoPath = 2 Then
+            BufStr = Nothing
+            UndoHead = Nothing
+            UndoFile = Nothing
+        End If
         Select Case NoPath
             Case 1
                 GoTo RecorderOff
@@ -544,8 +550,9 @@ GetUndoStr_Ret:
 
 DoStream:
         prgGlobals.oXmem(avIndex).Stream(UndoFile, seglen, BufStr, savecor, 0, savearr)
-        ' During energ 2, every stream call other than the read (savecor 0) empties undostr.
-        If Not (savecor = 0) And energ = 2 Then undostr = Nothing
+        ' During energ 2, every stream call other than the read (savecor 0) and the close after
+        ' the last read empties undostr.
+        If Not (savecor = 0) And energ = 2 And Not (savecor = 4 And CloseRet = 10) Then undostr = Nothing
 
         Select Case StreamRet
             Case 6
