@@ -81,9 +81,11 @@ Partial Friend Class cModSxd2
             wax = prgGlobals.oBmpScreen(avIndex).oZoomBitmap.GetX(sx2)
             way = prgGlobals.oBmpScreen(avIndex).oZoomBitmap.GetY(sy2)
             idx = 1
+            prgGlobals.oMath(avIndex).Distance(SSx1, SSy1, SSx2, SSy2, distli)
 
         Else
             PrgRest.psalidisilineW(Minx, Miny, Maxx, Maxy, SSx1, SSy1, SSx2, SSy2, idx)
+            prgGlobals.oMath(avIndex).Distance(SSx1, SSy1, SSx2, SSy2, distli)
             ' idx = 2 means nothing of the segment is left to draw on screen.
             If idx <> 2 Then
                 If Not fNewZoom Then
@@ -787,9 +789,9 @@ Gcjump2:
             prgGlobals.oCyrazo(avIndex).pWidth = oldWidth
 
         End If
-        ' distre is measured on the unclipped world segment, and distli on the clipped copy.
+        ' distre is measured on the unclipped world segment, and distli was measured on the
+        ' clipped copy before screen mapping.
         prgGlobals.oMath(avIndex).Distance(sx1, sy1, sx2, sy2, distre)
-        prgGlobals.oMath(avIndex).Distance(SSx1, SSy1, SSx2, SSy2, distli)
 
         ' Drawn solid when the line is shorter than one pattern, when the pattern length is 0
         ' (this also avoids dividing by zero), or when it is longer than 10,000,000 units.
@@ -821,7 +823,7 @@ Gcjump2:
         ' Sets to1 = sx1, to2 = sy1, yo1 = sx2, yo2 = sy2. The walk starts at the first endpoint.
         Equal4Single(to1, to2, yo1, yo2, sx1, sy1, sx2, sy2)
 
-        prgGlobals.oModSxd3(avIndex).CyrazoLine(vax, vay, wax, way, BakRnd, False)
+        If Not prgGlobals.oDim(avIndex).IsFillPolygon Then prgGlobals.oModSxd3(avIndex).CyrazoLine(vax, vay, wax, way, BakRnd, False)
 
         ' Caps the walk at 10,000 passes, so extremely dense patterns stop early.
         If distmal > 10000 Then distmal = 10000
