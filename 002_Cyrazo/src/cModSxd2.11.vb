@@ -282,6 +282,8 @@ FreeFileNow:
                 End If
             End If
         Else
+            tAvFast.FastLen = Fnr(nori)
+            tAvFast.FastCount = Fnr(nowlns)
             tAvFast.FastMemHandle = 0
             tAvFast.FastMemType = 0
             IsStored = 1
@@ -593,7 +595,7 @@ ReFastSorry:
                 Else
                     mylin = mylin - Miny1
                     ly = CInt(mylin * Xhorind + minscry)
-                    lylin = lylin - Miny
+                    lylin = lylin - Miny1
                     loy = CInt(lylin * Xhorind + minscry)
                 End If
             Else
