@@ -294,7 +294,7 @@ Partial Friend Class cModSxd2
                             PrintLine(dxffl, "  75")
                             nIndex = InStr(1, SpecLine, "]")
                             ' The font name is the first '|' field inside the bracket.
-                            Font = Trim(Split(Mid(SpecLine, 2, nIndex - 1), "|")(0))
+                            Font = Trim(Split(Mid(SpecLine, 2, nIndex - 2), "|")(0))
                             ' Font numbers are counted only within this call and shared by all
                             ' styles in it. A new name gets the next number from 1; a name AScan
                             ' finds reuses the number it returns.
@@ -447,8 +447,8 @@ Partial Friend Class cModSxd2
 
         If oProp.Item(avIndex).ArcSegmentsLength Then
             ' The sector count comes from roughly the circumference over the wanted segment
-            ' length, then is clamped. With r = 10 and length 5: Int(62.84 / 5) = 12.
-            Nt = Int(CSng(6.28385308 * r) / oProp.Item(avIndex).ArcSegmentsLength)
+            ' length, then is clamped. With r = 10 and length 5: Int(62.83 / 5) = 12.
+            Nt = Int(CSng(6.28318531 * r) / oProp.Item(avIndex).ArcSegmentsLength)
             If Nt < oProp.Item(avIndex).MinCircleSectors Then Nt = oProp.Item(avIndex).MinCircleSectors
             If Nt > oProp.Item(avIndex).MaxCircleSectors Then Nt = oProp.Item(avIndex).MaxCircleSectors
         End If
