@@ -633,7 +633,13 @@ ComeHere:
         ' With too many dashes, the polyline is drawn solid instead.
         If kFores1 > CtrlUnitsX(perim, avIndex) + 20 Then
             For kk = 2 To nVert
-                oModSxd(avIndex).SxdLineEx(xt(kk - 1), yt(kk - 1), xt(kk), yt(kk), atr, pax, 0)
+                xx2 = xt(kk - 1) : yy2 = yt(kk - 1)
+                xx1 = xt(kk) : yy1 = yt(kk)
+                If iTrans <> 0 Then
+                    oMath(avIndex).Transform2xy(xx2, yy2, mat2d)
+                    oMath(avIndex).Transform2xy(xx1, yy1, mat2d)
+                End If
+                oModSxd(avIndex).SxdLineEx(xx2, yy2, xx1, yy1, atr, pax, 0)
             Next kk
         Else
             For ikflores = 1 To kFores1
