@@ -124,7 +124,7 @@ Friend Class cXmem
 		eins = xhandle
 		' eins comes back as the result of GlobalFree, which is 0 when the block was freed.
 		DeallocXmem(eins)
-		If (eins = - 1) Or (eins = 255) Then
+		If eins <> 0 Then
 			erk = 1
 		Else
 			erk = 0
