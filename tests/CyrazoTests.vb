@@ -392,3 +392,26 @@ Public Class CyrazoTextTests
         Assert.Equal(texts.Take(2), texts.Skip(2))
     End Sub
 End Class
+
+Public Class ComplexLineTypeTests
+    ' A line of 95 units in the style DASHED at a style scale of 20 (dash 10, gap 5), drawn away
+    ' from the origin: the six dashes that fit are centred on it, with an end piece of 5 at each end.
+    <Fact>
+    Public Sub DashesAreCentredWithEndPiecesOnALineAwayFromTheOrigin()
+        Using f As New Form()
+            Dim c As New cCyrazo With {.Size = New System.Drawing.Size(400, 300)}
+            f.Controls.Add(c)
+            f.Show()
+            Assert.True(c.StartCyrazo())
+            Assert.True(c.SetCyrazoProperty(CyrazoProp.ComplexLineTypesSupport_p, True))
+            Dim xs(), ys(), zs(), xe(), ye(), ze() As Single
+            Dim n As Integer = ModComplexLineTypes.DrawComplexLineTypes(100, 50, 195, 50, 20, prgGlobals.oProp(prgGlobals.o_index).GetLineStyle(1), xs, ys, zs, xe, ye, ze, prgGlobals.o_index)
+            Dim segs As New List(Of String)
+            For i As Integer = 1 To n
+                If xe(i) - xs(i) > 0.01 Or xs(i) - xe(i) > 0.01 Then segs.Add(String.Format("{0:0.#}-{1:0.#}", Math.Min(xs(i), xe(i)), Math.Max(xs(i), xe(i))))
+            Next
+            segs.Sort(Function(a, b) Single.Parse(a.Split("-"c)(0)).CompareTo(Single.Parse(b.Split("-"c)(0))))
+            Assert.Equal("100-105 105-115 120-130 135-145 150-160 165-175 180-190 190-195", String.Join(" ", segs))
+        End Using
+    End Sub
+End Class
