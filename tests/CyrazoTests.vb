@@ -414,4 +414,25 @@ Public Class ComplexLineTypeTests
             Assert.Equal("100-105 105-115 120-130 135-145 150-160 165-175 180-190 190-195", String.Join(" ", segs))
         End Using
     End Sub
+
+    ' A shape in the style, every 20 units of a 50-unit line: pen down, code 9 with the moves 10
+    ' east and 10 north ended by (0,0), then one unit east. Each shape draws its three strokes.
+    <Fact>
+    Public Sub AShapeOfSeveralMovesDrawsEachStroke()
+        Using f As New Form()
+            Dim c As New cCyrazo With {.Size = New System.Drawing.Size(400, 300)}
+            f.Controls.Add(c)
+            f.Show()
+            Assert.True(c.StartCyrazo())
+            Assert.True(c.SetCyrazoProperty(CyrazoProp.ComplexLineTypesSupport_p, True))
+            Dim xs(), ys(), zs(), xe(), ye(), ze() As Single
+            Dim n As Integer = ModComplexLineTypes.DrawComplexLineTypes(100, 50, 150, 50, 1, "SHP,[S| 1 9 10 0 0 10 0 0 16 0],-20", xs, ys, zs, xe, ye, ze, prgGlobals.o_index)
+            Dim segs As New List(Of String)
+            For i As Integer = 1 To n
+                If xs(i) <> xe(i) Or ys(i) <> ye(i) Then segs.Add(String.Format("{0:0.#},{1:0.#}-{2:0.#},{3:0.#}", xs(i), ys(i), xe(i), ye(i)))
+            Next
+            segs.Sort()
+            Assert.Equal("100,50-109.5,50 109.5,50-119.5,50 119.5,50-119.5,60 119.5,60-120.5,60 129.5,50-139.5,50 139.5,50-139.5,60 139.5,60-140.5,60 140.5,50-150,50", String.Join(" ", segs))
+        End Using
+    End Sub
 End Class
