@@ -244,7 +244,7 @@ Partial Class Shape
                             ' the circle horizontally.
                             rRectangle = New Rectangle(ClientRectangle.X + ClientRectangle.Width / 2 - ClientRectangle.Height / 2, _
                                                        ClientRectangle.Y, _
-                                                       ClientRectangle.Height, _
+                                                       ClientRectangle.Height - 1, _
                                                        ClientRectangle.Height - 1)
                         Else
                             rRectangle = New Rectangle(ClientRectangle.X, _
