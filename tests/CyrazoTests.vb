@@ -355,6 +355,24 @@ Public Class StoreTests
         SaveThenLoad(Sub(n) Assert.True(a.SaveData(n, New Integer() {0})), Function(n) b.LoadData(n))
         Assert.False(b.ExistStream())
     End Sub
+
+    ' The coordinates of the polylines a list names, one of them twice and one left out, saved
+    ' and then the blocks, as a drawing saves them: each listed polyline is written once, under a
+    ' count that matches, so both load back.
+    <Fact>
+    Public Sub PolylineCoordinatesNamedTwiceSaveOnceAndTheBlocksAfterThemReload()
+        Dim a As New cMemStream(), b As New cMemStream(), blk As New cMemStream(), blk2 As New cMemStream()
+        a.PushData("P1", "0,0,10,0") : a.PushData("P2", "5,5,20,5") : a.PushData("P3", "1,1,2,2")
+        blk.PushData("B1", "block")
+        SaveThenLoad(Sub(n)
+                         Assert.True(a.SaveExistXPolylineData(n, New String() {"", "P1", "P2", "P1"}))
+                         Assert.True(blk.SaveData(n))
+                     End Sub, Function(n) b.LoadData(n) AndAlso blk2.LoadData(n))
+        Dim v As Object = Nothing
+        Assert.True(b.PopData("P1", v)) : Assert.Equal("0,0,10,0", v)
+        Assert.True(b.PopData("P2", v)) : Assert.Equal("5,5,20,5", v)
+        Assert.True(blk2.PopData("B1", v)) : Assert.Equal("block", v)
+    End Sub
 End Class
 
 <Collection("Engine globals")>
