@@ -454,3 +454,31 @@ Public Class ComplexLineTypeTests
         End Using
     End Sub
 End Class
+
+<Collection("Engine globals")>
+Public Class CyrazoOptionsTests
+    ' The options XML as a drawing of the program writes it and the next drawing reads it back
+    ' (frmCyrazo's start), for a user whose numbers take a decimal comma.
+    <Fact>
+    Public Sub OptionsXmlReadsBackTheAlignWidthAndCrossHairStyleUnderADecimalComma()
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Dim got As New List(Of String)
+        Using f As New Form()
+            Dim c As New cCyrazo, opened As New cCyrazo
+            f.Controls.Add(c) : f.Controls.Add(opened)
+            f.Show()
+            Assert.True(c.StartCyrazo()) : Assert.True(opened.StartCyrazo())
+            Try
+                Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+                c.SetCyrazoProperty(CyrazoProp.TextAlignWidth_p, 0.5F)
+                c.SetCyrazoProperty(CyrazoProp.CrossHairStyle_p, 2)
+                got.Add(CStr(opened.LoadCyrazoPropertiesFromXML(c.SaveCyrazoPropertiesToXML())))
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = culture
+            End Try
+            got.Add(CStr(opened.GetCyrazoProperty(CyrazoProp.TextAlignWidth_p)))
+            got.Add(CStr(opened.GetCyrazoProperty(CyrazoProp.CrossHairStyle_p)))
+        End Using
+        Assert.Equal({"True", "0.5", "2"}, got.ToArray())
+    End Sub
+End Class
