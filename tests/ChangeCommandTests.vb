@@ -252,6 +252,34 @@ Public Class ChangeCommandTests
     End Sub
 
     <Fact>
+    Public Sub ChangeShapeKeepsAShapeWithNoFill()
+        Dim kinds() As Cyrazo.CyrazoItemType = Nothing
+        Dim fill As Byte = 255
+        RunApp(Sub(main, child)
+                   Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                   ' Fill type 2 is what the fill dialog's No fill gives.
+                   Dim h() As Integer = {0, c.Add_ShapeRectangle(0, 0, 20, 10, Nothing, 2, 0, 0, 0, "", 0, 0, -1, -1, -1, -1)}
+                   Pump(5000, Function() c.SelectItems(h) AndAlso c.GetSelectedHandlesArr(Nothing) = 1)
+                   ' The dialog's list of shapes, in the user's copy of Opt: a triangle.
+                   IO.File.WriteAllText(g_sOptDir.Replace("\"c, "/"c) & "CyrazoShapes.ash", "CYRAZO-SHAPES" & vbCrLf & "1" & vbCrLf & "Triangle,s,0|0,10|0,10|10,0|0,e" & vbCrLf)
+                   Answer = Function(f)
+                                Dim fs As FrmChangeShape = TryCast(f, FrmChangeShape)
+                                If fs Is Nothing Then Return False
+                                If Not Ready(f) Then Return True
+                                fs.cmdOK.PerformClick()
+                                Return True
+                            End Function
+                   ClickMenu(main, "CHANGE_SHAPE")
+                   Pump(300)
+                   Dim it = Items(c)
+                   kinds = it.Select(Function(x) x.Item1).ToArray()
+                   If it.Count = 1 Then c.GetShapeFill(it(0).Item3, fill, 0, 0, 0, Nothing, 0, 0)
+               End Sub)
+        Assert.Equal({Cyrazo.CyrazoItemType.Shape_i}, kinds)
+        Assert.Equal(2, fill)
+    End Sub
+
+    <Fact>
     Public Sub BlockMadeWithBlockIsListedAndInsertedAtThePickedPoint()
         Dim listed As New List(Of String)
         Dim it As List(Of Tuple(Of Cyrazo.CyrazoItemType, Object, Integer)) = Nothing
