@@ -332,6 +332,12 @@ L0:
                         FilePut(iFr, m_StreamData(i, lIndex), , False)
                     End If
                 Next i
+            Else
+                ' A handle without data still takes its place, as empty strings.
+                lLen = 0
+                For i = 0 To m_StrDim
+                    FilePut(iFr, lLen)
+                Next i
             End If
         Next j
 
