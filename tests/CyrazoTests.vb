@@ -373,6 +373,23 @@ Public Class StoreTests
         Assert.True(b.PopData("P2", v)) : Assert.Equal("5,5,20,5", v)
         Assert.True(blk2.PopData("B1", v)) : Assert.Equal("block", v)
     End Sub
+
+    ' A drawing's handle that has no block or key saved still takes its place, so the next
+    ' handle's data reloads under its own new number.
+    <Fact>
+    Public Sub AHandleWithoutDataKeepsItsPlaceOnReload()
+        Dim a As New cByteStream(), b As New cByteStream()
+        Assert.True(a.PushData(7, New Byte() {4, 5, 6, 7}))
+        SaveThenLoad(Sub(n) Assert.True(a.SaveData(n, New Integer() {0, 3, 7})), Function(n) b.LoadData(n))
+        Dim v() As Byte = Nothing
+        Assert.False(b.PopData(1, v))
+        Assert.True(b.PopData(2, v)) : Assert.Equal(New Byte() {4, 5, 6, 7}, v)
+        Dim k As New cStrStream(), l As New cStrStream()
+        k.PushData(7, "Seven")
+        SaveThenLoad(Sub(n) Assert.True(k.SaveData(n, New Integer() {0, 3, 7})), Function(n) l.LoadData(n))
+        Dim s As String = Nothing
+        Assert.True(l.PopData(2, s)) : Assert.Equal("Seven", s)
+    End Sub
 End Class
 
 <Collection("Engine globals")>
