@@ -32,23 +32,27 @@ Public Class ImportExportTests
         Answer = Nothing
     End Sub
 
-    ' A polyline shapefile (.shp and its .shx index) of one record: (0,0) (10,0) (10,5).
-    Private Shared Sub WriteShp(ByVal sBase As String)
+    ' A polyline shapefile (.shp and its .shx index) of one record: (0,0) (10,0) (10,5); with
+    ' fNullFirst, a null shape is record 1 and the polyline record 2.
+    Private Shared Sub WriteShp(ByVal sBase As String, Optional ByVal fNullFirst As Boolean = False)
         Dim pts(,) As Double = {{0, 0}, {10, 0}, {10, 5}}
         Dim rec As New IO.MemoryStream, w As New IO.BinaryWriter(rec)
         w.Write(3) : w.Write(0.0) : w.Write(0.0) : w.Write(10.0) : w.Write(5.0) : w.Write(1) : w.Write(3) : w.Write(0)
         For i As Integer = 0 To 2 : w.Write(pts(i, 0)) : w.Write(pts(i, 1)) : Next
         Dim content() As Byte = rec.ToArray()
         Dim be As Func(Of Integer, Byte()) = Function(v) BitConverter.GetBytes(Net.IPAddress.HostToNetworkOrder(v))
+        Dim nNull As Integer = If(fNullFirst, 12, 0)
         For Each sExt As String In {".shp", ".shx"}
             Using o As New IO.BinaryWriter(IO.File.Create(sBase & sExt))
-                Dim nLen As Integer = If(sExt = ".shp", 100 + 8 + content.Length, 108)
+                Dim nLen As Integer = If(sExt = ".shp", 100 + nNull + 8 + content.Length, 108 + If(fNullFirst, 8, 0))
                 o.Write(be(9994)) : o.Write(New Byte(19) {}) : o.Write(be(nLen \ 2)) : o.Write(1000) : o.Write(3)
                 o.Write(0.0) : o.Write(0.0) : o.Write(10.0) : o.Write(5.0) : o.Write(New Byte(31) {})
                 If sExt = ".shp" Then
-                    o.Write(be(1)) : o.Write(be(content.Length \ 2)) : o.Write(content)
+                    If fNullFirst Then o.Write(be(1)) : o.Write(be(2)) : o.Write(0)
+                    o.Write(be(1 + nNull \ 12)) : o.Write(be(content.Length \ 2)) : o.Write(content)
                 Else
-                    o.Write(be(50)) : o.Write(be(content.Length \ 2))
+                    If fNullFirst Then o.Write(be(50)) : o.Write(be(2))
+                    o.Write(be(50 + nNull \ 2)) : o.Write(be(content.Length \ 2))
                 End If
             End Using
         Next
@@ -127,6 +131,19 @@ Public Class ImportExportTests
         Assert.Equal("in.DXF 2 in.SVG 2 in.shp 1 in.PLT 2 in.TXT 1 in.BMP 1 in.WMF 1 in.AVI 1", String.Join(" ", From k In added.Keys Where k.StartsWith("in.") Select k & " " & added(k)))
         Assert.Equal(added("all"), added("all.XML"))
         Assert.Equal(1, added("all.AVX"))
+    End Sub
+
+    ' File > Import of a shapefile whose first record is a null shape adds the polyline after it.
+    <Fact>
+    Public Sub ImportOfAShapefileWithANullRecordAddsTheOtherRecord()
+        WriteInputs()
+        WriteShp(IO.Path.Combine(Dir, "null"), True)
+        Dim n As Integer = -1
+        RunApp(Sub(main, child)
+                   Menu(main, "IMPORT", IO.Path.Combine(Dir, "null.shp"))
+                   n = Items(child.cCyrazo1).Count
+               End Sub)
+        Assert.Equal(1, n)
     End Sub
 
     ' File > Import of a video, a PCX picture or a text, each in a new drawing, reports the item it
