@@ -146,6 +146,22 @@ Public Class ImportExportTests
         Assert.Equal(1, n)
     End Sub
 
+    ' File > Import of a DXF whose MTEXT runs leftward (direction -1,0) adds the text turned 180
+    ' degrees.
+    <Fact>
+    Public Sub ImportOfALeftwardDXFTextTurnsIt180Degrees()
+        WriteInputs()
+        IO.File.WriteAllText(IO.Path.Combine(Dir, "left.DXF"), Join({"0", "SECTION", "2", "ENTITIES", "0", "MTEXT", "8", "0", "10", "5", "20", "5", "40", "2.5",
+                                                                   "1", "Left", "11", "-1", "21", "0", "0", "ENDSEC", "0", "EOF", ""}, vbCrLf))
+        Dim a As Single = -1
+        RunApp(Sub(main, child)
+                   Menu(main, "IMPORT", IO.Path.Combine(Dir, "left.DXF"))
+                   Dim x, y, w, h As Single, n As Integer
+                   Assert.True(child.cCyrazo1.GetTextGeometry(Items(child.cCyrazo1).Single().Item3, x, y, w, h, a, n))
+               End Sub)
+        Assert.Equal(180, a, 1)
+    End Sub
+
     ' File > Import of a video, a PCX picture or a text, each in a new drawing, reports the item it
     ' added: the view is zoomed in to it.
     <Fact>
