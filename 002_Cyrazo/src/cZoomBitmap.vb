@@ -458,9 +458,10 @@ Err_:
 
 			cBkBitmap.Filename = sWMFFile
 
-			' With a background picture set, the area is cleared first and the picture is placed
-			' by its alignment. Otherwise the file is tiled over the whole area.
-			If Len(prgGlobals.oProp(avIndex).BackgroundPictureFile) Then
+			' With no tile picture set, the file is the background picture: the area is cleared
+			' first and the picture is placed by its alignment. Otherwise the file is tiled over the
+			' whole area.
+			If Len(prgGlobals.oProp(avIndex).TilePictureFile) = 0 Then
 
 				ColorCls(hDC, lWidth, lHeight, crColor)
 
