@@ -296,7 +296,7 @@ Friend Class cGraphics
         If Len(sWMFFile) = 0 OrElse Not LibFileIO.IsFile(sWMFFile) Then Exit Function
         oBack = New cBackBitmap
         oBack.Filename = sWMFFile
-        If avIndex <> 0 AndAlso Len(prgGlobals.oProp(avIndex).BackgroundPictureFile) <> 0 Then
+        If avIndex <> 0 AndAlso Len(prgGlobals.oProp(avIndex).TilePictureFile) = 0 Then
             Cls = oBack.DisplayBackground(m_hDC, m_Left, m_Top, m_ScaleWidth + 1, m_ScaleHeight + 1, prgGlobals.oProp(avIndex).BackgroundPictureAlignment)
         Else
             Cls = oBack.TileArea(m_hDC, m_Left, m_Top, m_ScaleWidth + 1, m_ScaleHeight + 1)
