@@ -331,6 +331,18 @@ Public Class ControlImportTests
         End Using
     End Sub
 
+    ' Add_BlockLines of a single segment adds the line from its first end to its second.
+    <Fact>
+    Public Sub AddBlockLinesOfOneSegmentAddsThatLine()
+        Dim p() As Single = Nothing
+        Using f As New Form()
+            Dim c As Cyrazo.cCyrazo = NewCyrazo(f)
+            Assert.NotEqual(0, c.Add_BlockLines({0, 10}, {0, 20}, {0, 0}, {0, 110}, {0, 70}, {0, 0}))
+            p = Items(c).Single().Item2
+        End Using
+        Assert.Equal({10.0F, 20.0F, 110.0F, 70.0F}, {p(1), p(2), p(4), p(5)})
+    End Sub
+
     ' CreateBlock of two lines writes NAME.BLK in the library folder and returns the handle of the
     ' block left in their place, which has their bounds.
     <Fact>
