@@ -84,7 +84,7 @@ Public Function GetCurveXYZ(ByVal sCurveData As String, ByRef ux1() As Single, _
                 oMath(mIndex).VertFromPointToLine(x3, y3, xm, ym, xp, yp, xa, ya)
                 If (oProp(mIndex).ArcSegmentsLength <> 0) Then
                     '2 * m_PI * r
-                    CircleSectors = Int(6.28385308 * rad / oProp(mIndex).ArcSegmentsLength)
+                    CircleSectors = Int(6.28318531 * rad / oProp(mIndex).ArcSegmentsLength)
                     If (CircleSectors < oProp(mIndex).MinCircleSectors) Then
                         CircleSectors = oProp(mIndex).MinCircleSectors
                     End If
@@ -168,7 +168,7 @@ Public Function GetCurveXYZ(ByVal sCurveData As String, ByRef ux1() As Single, _
             If Not oProp(mIndex).ArcSegmentsLength = 0 Then
                 oMath(mIndex).Distance(x1, y1, xc, yc, rad)
                 '2 * m_PI * r
-                CircleSectors = Int(6.28385308 * rad / oProp(mIndex).ArcSegmentsLength)
+                CircleSectors = Int(6.28318531 * rad / oProp(mIndex).ArcSegmentsLength)
                 If (CircleSectors < oProp(mIndex).MinCircleSectors) Then
                     CircleSectors = oProp(mIndex).MinCircleSectors
                 End If
