@@ -697,7 +697,7 @@ Err_:
                 ' For semi-axes 5 and 2 and a segment length of 2, sqrt(14.5) is about 3.81.
                 ' Multiplied by the constant that gives 23.9, and divided by 2 it gives 11, before
                 ' the clamp.
-                iSegments = Int(CSng(6.28385308 * Math.Sqrt((ejdwsi ^ 2 + ry ^ 2) / 2)) / prgGlobals.oProp(avIndex).ArcSegmentsLength)
+                iSegments = Int(CSng(6.28318531 * Math.Sqrt((ejdwsi ^ 2 + ry ^ 2) / 2)) / prgGlobals.oProp(avIndex).ArcSegmentsLength)
                 If iSegments < prgGlobals.oProp(avIndex).MinCircleSectors Then iSegments = prgGlobals.oProp(avIndex).MinCircleSectors
                 If iSegments > prgGlobals.oProp(avIndex).MaxCircleSectors Then iSegments = prgGlobals.oProp(avIndex).MaxCircleSectors
             End If
