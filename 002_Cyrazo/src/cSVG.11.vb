@@ -104,7 +104,7 @@ Partial Friend Class cSVG
         ' unfilled ones stay circles unless conversion to a shape is on.
         If FillRGB <> -1 Then
             If oProp(avIndex).ArcSegmentsLength <> 0 Then
-                Circumference = 6.28385308 * r1
+                Circumference = 6.28318531 * r1
                 ' The sector count follows the arc segment length, is truncated, then clamped. For
                 ' r1 = 10 and segment length 2, about 62.8 / 2 gives 31.
                 iCircleSectors = CInt(Int(Circumference / oProp(avIndex).ArcSegmentsLength))
@@ -117,7 +117,7 @@ Partial Friend Class cSVG
         Else
             If oProp(avIndex).SVGImportConvertToShapeOn Then
                 If oProp(avIndex).ArcSegmentsLength <> 0 Then
-                    Circumference = 6.28385308 * r1
+                    Circumference = 6.28318531 * r1
                     iCircleSectors = CInt(Int(Circumference / oProp(avIndex).ArcSegmentsLength))
                     If iCircleSectors < oProp(avIndex).MinCircleSectors Then iCircleSectors = oProp(avIndex).MinCircleSectors
                     If iCircleSectors > oProp(avIndex).MaxCircleSectors Then iCircleSectors = oProp(avIndex).MaxCircleSectors
@@ -164,7 +164,7 @@ Partial Friend Class cSVG
             If oProp(avIndex).ArcSegmentsLength <> 0 Then
                 ' The ellipse is measured by its root-mean-square radius. For r1 = 3 and r2 = 4
                 ' this is sqrt(12.5), about 3.54.
-                Circumference = 6.28385308 * System.Math.Sqrt((r1 ^ 2 + r2 ^ 2) / 2)
+                Circumference = 6.28318531 * System.Math.Sqrt((r1 ^ 2 + r2 ^ 2) / 2)
                 iCircleSectors = CInt(Int(Circumference / oProp(avIndex).ArcSegmentsLength))
                 If iCircleSectors < oProp(avIndex).MinCircleSectors Then iCircleSectors = oProp(avIndex).MinCircleSectors
                 If iCircleSectors > oProp(avIndex).MaxCircleSectors Then iCircleSectors = oProp(avIndex).MaxCircleSectors
@@ -175,7 +175,7 @@ Partial Friend Class cSVG
         Else
             If oProp(avIndex).SVGImportConvertToShapeOn Then
                 If oProp(avIndex).ArcSegmentsLength <> 0 Then
-                    Circumference = 6.28385308 * System.Math.Sqrt((r1 ^ 2 + r2 ^ 2) / 2)
+                    Circumference = 6.28318531 * System.Math.Sqrt((r1 ^ 2 + r2 ^ 2) / 2)
                     iCircleSectors = CInt(Int(Circumference / oProp(avIndex).ArcSegmentsLength))
                     If iCircleSectors < oProp(avIndex).MinCircleSectors Then iCircleSectors = oProp(avIndex).MinCircleSectors
                     If iCircleSectors > oProp(avIndex).MaxCircleSectors Then iCircleSectors = oProp(avIndex).MaxCircleSectors
