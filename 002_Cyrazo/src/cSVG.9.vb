@@ -162,7 +162,7 @@ VertexArc:
                     ' before clamping. Once set here, iSector stays in effect for later arcs in
                     ' the same path.
                     If prgGlobals.oProp(avIndex).ArcSegmentsLength <> 0 Then
-                        r = 6.28385308 * dRadius
+                        r = 6.28318531 * dRadius
                         iSector = Int(r / prgGlobals.oProp(avIndex).ArcSegmentsLength)
                         If iSector < prgGlobals.oProp(avIndex).MinCircleSectors Then iSector = prgGlobals.oProp(avIndex).MinCircleSectors
                         If iSector > prgGlobals.oProp(avIndex).MaxCircleSectors Then iSector = prgGlobals.oProp(avIndex).MaxCircleSectors
