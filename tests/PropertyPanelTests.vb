@@ -165,6 +165,29 @@ Public Class PropertyPanelTests
                                             End Sub))
     End Sub
 
+    ' The line panel's elevation box shows the line's elevation, and its up arrow, clicked three
+    ' times, raises the line in tenths, which the box shows.
+    <Fact>
+    Public Sub LineElevationUpArrowStepsTheLineUpInTenths()
+        Dim boxes As New List(Of String)
+        Dim elevation() As Single = Nothing
+        RunApp(Sub(main, child)
+                   Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                   Shown(c, c.Add_Line(0, 0, 0, 20, 10, 0), main.LineProperties1.txtX2, "20")
+                   Dim box As DomainUpDown = main.LineProperties1.UDElevation.UpDown1
+                   boxes.Add(box.Text)
+                   For i As Integer = 1 To 3
+                       box.UpButton()
+                       Pump(500)
+                   Next
+                   boxes.Add(box.Text)
+                   Dim t() As Cyrazo.CyrazoItemType = Nothing, n() As Short = Nothing, w() As Short = Nothing, st() As Short = Nothing, l() As Short = Nothing, ht() As Single = Nothing
+                   c.GetAttributes({0, Items(c).Single().Item3}, t, n, w, st, l, elevation, ht)
+               End Sub)
+        Assert.Equal({"0", CStr(0.3)}, boxes.ToArray())
+        Assert.Equal(0.3F, elevation(1), 3)
+    End Sub
+
     <Fact>
     Public Sub PolylineVertexTypedInItsPanelMovesTheVertex()
         Assert.Equal("5-20 -5-10", Saved(Sub(main, c)
