@@ -162,6 +162,28 @@ Public Class ImportExportTests
         Assert.Equal(180, a, 1)
     End Sub
 
+    ' The keywords typed at the command line that export or import one format open the file dialog
+    ' of that format: PLT_OUT writes the plot, DXF_IN adds the DXF's items.
+    <Fact>
+    Public Sub TypedPltOutAndDxfInGoThroughTheirFileDialogs()
+        WriteInputs()
+        Dim sPLT As String = IO.Path.Combine(Dir, "typed.PLT")
+        IO.File.Delete(sPLT)
+        Dim added As Integer = -1
+        RunApp(Sub(main, child)
+                   child.cCyrazo1.Add_Line(0, 0, 0, 20, 10, 0)
+                   Answer = GiveFile(sPLT)
+                   TypeLine(main, "PLT_OUT")
+                   Dim n0 As Integer = Items(child.cCyrazo1).Count
+                   Answer = GiveFile(IO.Path.Combine(Dir, "in.DXF"))
+                   TypeLine(main, "DXF_IN")
+                   Answer = Nothing
+                   added = Items(child.cCyrazo1).Count - n0
+               End Sub)
+        Assert.True(IO.File.Exists(sPLT))
+        Assert.Equal(2, added)
+    End Sub
+
     ' File > Import of a video, a PCX picture or a text, each in a new drawing, reports the item it
     ' added: the view is zoomed in to it.
     <Fact>
