@@ -50,6 +50,29 @@ Public Class ToolsDialogTests
         IO.Directory.Delete(saveDir, True)
     End Sub
 
+    ' With the touch screen on, File > New leaves the options file as Program Options saved it.
+    <Fact>
+    Public Sub NewDrawingWithTouchScreenOnKeepsTheSavedOptions()
+        Dim sSaved As String = Nothing, sAfterNew As String = Nothing
+        RunApp(Sub(main, child)
+                   ClickMenu(main, "PROGRAM_OPTIONS")
+                   sSaved = IO.File.ReadAllText(g_sCyrazoXMLOptions)
+                   ClickMenu(main, "NEW")
+                   sAfterNew = IO.File.ReadAllText(g_sCyrazoXMLOptions)
+               End Sub,
+               Function(f)
+                   Dim o As FrmGeneralOptions = TryCast(f, FrmGeneralOptions)
+                   If o Is Nothing Then Return False
+                   o.chkTouchScreenOn.CheckState = CheckState.Checked
+                   o.txtArrowSize.Text = "0.5"
+                   o.ValidateChildren()
+                   o.CMD_APPLY.PerformClick()
+                   Return True
+               End Function)
+        ' The properties, after the header with the time of writing.
+        Assert.Equal(sSaved.Substring(sSaved.IndexOf("<Properties>")), sAfterNew.Substring(sAfterNew.IndexOf("<Properties>")))
+    End Sub
+
     <Fact>
     Public Sub ProgramOptionsPenTabShowsThePenWhenItIsChosen()
         Dim shown(), pen() As Integer
@@ -87,6 +110,35 @@ Public Class ToolsDialogTests
                End Function)
         Assert.Equal(1, finds)
         Assert.Equal({hPoint}, selected.Skip(1).ToArray())
+    End Sub
+
+    <Fact>
+    Public Sub FindInAndModeWithoutObjectTypeSelectsTheItemsOfTheLayer()
+        Dim hLine, hPoint As Integer, selected() As Integer = Nothing
+        Dim finds As Integer
+        RunApp(Sub(main, child)
+                   hLine = child.cCyrazo1.Add_Line(0, 0, 0, 10, 10, 0)
+                   hPoint = child.cCyrazo1.Add_Point(5, 5, 0)
+                   ClickMenu(main, "FIND")
+                   child.cCyrazo1.GetSelectedHandlesArr(selected)
+               End Sub,
+               Function(f)
+                   Dim o As FRMFind = TryCast(f, FRMFind)
+                   If o Is Nothing Then Return False
+                   finds += 1
+                   ' Operator AND, Layer = the layer both items were drawn on; a Find that selects
+                   ' nothing leaves the dialog open.
+                   If finds = 1 Then
+                       o.CMB_OP.SelectedIndex = 1
+                       o.CMB_Layers.SelectedIndex = o.m_Cyrazo.PenLayer
+                       o.CMD_Find.PerformClick()
+                   Else
+                       o.Close()
+                   End If
+                   Return True
+               End Function)
+        Assert.Equal(1, finds)
+        Assert.Equal({Math.Min(hLine, hPoint), Math.Max(hLine, hPoint)}, selected.Skip(1).OrderBy(Function(h) h).ToArray())
     End Sub
 
     <Fact>
