@@ -319,6 +319,48 @@ Public Class ChangeCommandTests
         Assert.Equal({45.0F, 35.0F, 65.0F, 45.0F}, {x1, y1, x2, y2})
     End Sub
 
+    ' Insert Block's folder button: a block file picked in another folder makes that folder the
+    ' dialog's, its blocks listed; the one chosen is inserted at the picked point.
+    <Fact>
+    Public Sub InsertBlockListsTheFolderOfAFilePickedWithItsFolderButton()
+        Dim listed As New List(Of String)
+        Dim it As List(Of Tuple(Of Cyrazo.CyrazoItemType, Object, Integer)) = Nothing
+        Dim x1, y1, z1, x2, y2, z2 As Single
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "Blocks-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(dir)
+        Try
+            RunApp(Sub(main, child)
+                       Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                       c.CreateBlock({0, c.Add_Line(0, 0, 0, 20, 10, 0)}, "WINDOW", 0, 0)
+                       IO.File.Move(g_BlocksDir.Replace("\"c, "/"c) & "WINDOW.BLK", IO.Path.Combine(dir, "WINDOW.BLK"))
+                       Dim asked As Boolean
+                       Answer = Function(f)
+                                    If GiveFile(f, IO.Path.Combine(dir, "WINDOW.BLK")) Then Return True
+                                    Dim fb As FrmInsertBlock = TryCast(f, FrmInsertBlock)
+                                    If fb Is Nothing Then Return False
+                                    If Not Ready(f) OrElse asked Then Return True
+                                    asked = True
+                                    fb.BeginInvoke(New MethodInvoker(Sub()
+                                                                         fb.CMD_GetDIR.PerformClick()
+                                                                         listed.AddRange(fb.CMB_Blocks.Items.Cast(Of String))
+                                                                         fb.CMB_Blocks.SelectedItem = "WINDOW"
+                                                                         fb.cmdOK.PerformClick()
+                                                                     End Sub))
+                                    Return True
+                                End Function
+                       ClickMenu(main, "INSERT_BLOCK")
+                       TypeLine(main, "45,35")
+                       it = Items(c)
+                       c.GetBorder({0, it.Last().Item3}, x1, y1, z1, x2, y2, z2)
+                   End Sub)
+        Finally
+            IO.Directory.Delete(dir, True)
+        End Try
+        Assert.Equal({"WINDOW"}, listed.ToArray())
+        Assert.Equal(2, it.Count)
+        Assert.Equal({45.0F, 35.0F, 65.0F, 45.0F}, {x1, y1, x2, y2})
+    End Sub
+
     <Fact>
     Public Sub PointStyleAndLayerOfTheSelectedItemsChange()
         Dim layers As Integer
