@@ -1,7 +1,8 @@
 ' Stand-in for Outlook's automation object, a mail program reached over COM: CreateObject("Outlook.Application")
 ' makes this class (its ProgId). It holds only what File > Send Mail (FrmEmail.EMailNotification) calls:
-' CreateItem(0) gives a mail item; Display shows nothing; Send does the mail program's part on this machine,
-' writing the message as one text file into the folder Outbox under the temp folder.
+' CreateItem(0) gives a mail item; Display shows nothing but notes the message it shows as one text file in
+' the folder Displayed under the temp folder; Send does the mail program's part on this machine, writing the
+' message as one text file into the folder Outbox under the temp folder.
 Imports System.Runtime.InteropServices
 
 <ProgId("Outlook.Application")>
@@ -18,12 +19,18 @@ Public Class MailItem
     Public Subject As String = ""
     Public Body As String = ""
 
+    ' Notes the message it shows in Displayed, one new file each Display.
     Public Sub Display()
+        Write("Displayed")
     End Sub
 
     ' Writes the message into Outbox, one new file each Send.
     Public Sub Send()
-        Dim sDir As String = IO.Path.Combine(IO.Path.GetTempPath(), "Outbox")
+        Write("Outbox")
+    End Sub
+
+    Private Sub Write(ByVal sFolder As String)
+        Dim sDir As String = IO.Path.Combine(IO.Path.GetTempPath(), sFolder)
         IO.Directory.CreateDirectory(sDir)
         Dim sFile As String = IO.Path.Combine(sDir, Guid.NewGuid().ToString("N") & ".txt")
         Dim lines As New List(Of String)
