@@ -170,13 +170,16 @@ Public Class ViewFileTests
     End Sub
 
     ' File > Send Mail of a drawing saved as m1 goes through the mail program's automation object
-    ' (stubs/Outlook): the box titled Email says OK, and the one message sent holds the window's
-    ' caption as subject and the drawing's .AVX as attachment.
+    ' (stubs/Outlook): the box titled Email says OK, and the one message shown holds the window's
+    ' caption as subject and the drawing's .AVX as attachment; with no recipient it is not sent,
+    ' the user addresses and sends it in the mail program's window.
     <Fact>
-    Public Sub SendMailOfASavedDrawingSendsItsCaptionAndFile()
+    Public Sub SendMailOfASavedDrawingShowsItsCaptionAndFile()
         Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "ViewFile-" & Guid.NewGuid().ToString("N"))
         IO.Directory.CreateDirectory(dir)
-        Dim sFile As String = IO.Path.Combine(dir, "m1.AVX"), sOutbox As String = IO.Path.Combine(IO.Path.GetTempPath(), "Outbox")
+        Dim sFile As String = IO.Path.Combine(dir, "m1.AVX"), sShown As String = IO.Path.Combine(IO.Path.GetTempPath(), "Displayed")
+        Dim sOutbox As String = IO.Path.Combine(IO.Path.GetTempPath(), "Outbox")
+        Dim shown() As String = If(IO.Directory.Exists(sShown), IO.Directory.GetFiles(sShown), {})
         Dim sent() As String = If(IO.Directory.Exists(sOutbox), IO.Directory.GetFiles(sOutbox), {})
         Dim sTitle As String = Nothing, boxes As New List(Of String)
         Try
@@ -192,7 +195,8 @@ Public Class ViewFileTests
                        boxes.Add(f.Text) : Return False
                    End Function)
             Assert.Equal({"Email"}, boxes)
-            Dim mails() As String = IO.Directory.GetFiles(sOutbox).Except(sent).ToArray()
+            Assert.Empty(If(IO.Directory.Exists(sOutbox), IO.Directory.GetFiles(sOutbox), {}).Except(sent))
+            Dim mails() As String = IO.Directory.GetFiles(sShown).Except(shown).ToArray()
             Assert.Single(mails)
             Dim lines() As String = IO.File.ReadAllLines(mails(0))
             Assert.Equal(sFile, sTitle)
