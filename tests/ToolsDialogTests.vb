@@ -73,6 +73,62 @@ Public Class ToolsDialogTests
         Assert.Equal(sSaved.Substring(sSaved.IndexOf("<Properties>")), sAfterNew.Substring(sAfterNew.IndexOf("<Properties>")))
     End Sub
 
+    ' A whole number too large for its box (a Short) is put back as text that is not a number is,
+    ' and the setting keeps its value.
+    <Fact>
+    Public Sub ProgramOptionsPutBackANumberTooLargeForItsBox()
+        Dim before, after As Short
+        Dim shown As New List(Of String)
+        RunApp(Sub(main, child) ClickMenu(main, "PROGRAM_OPTIONS"),
+               Function(f)
+                   Dim o As FrmGeneralOptions = TryCast(f, FrmGeneralOptions)
+                   If o Is Nothing Then Return False
+                   Try
+                       before = g_SelectCursorSize
+                       o.txtSelectCursorSize.Text = "40000"
+                       o.txtDecimals.Text = "40000"
+                       o.ValidateChildren()
+                       shown.AddRange({o.txtSelectCursorSize.Text, o.txtDecimals.Text})
+                       after = g_SelectCursorSize
+                   Finally
+                       ' Emptied, as text that is not a number, so the window closes whatever the check did.
+                       o.txtSelectCursorSize.Text = "" : o.txtDecimals.Text = ""
+                       o.Close()
+                   End Try
+                   Return True
+               End Function)
+        Assert.DoesNotContain("40000", shown)
+        Assert.Equal(before, after)
+    End Sub
+
+    ' Draw > Hatch offers the hatch angle set in Program Options, and its OK hatches at that angle.
+    <Fact>
+    Public Sub HatchOffersTheAngleOfTheOptionsAndHatchesAtIt()
+        Dim shown As String = Nothing
+        Dim angle As Single
+        RunApp(Sub(main, child)
+                   ClickMenu(main, "PROGRAM_OPTIONS")
+                   ClickMenu(main, "HATCH")
+                   angle = child.cCyrazo1.GetCyrazoProperty(Cyrazo.CyrazoProp.HatchAngle)
+               End Sub,
+               Function(f)
+                   Dim o As FrmGeneralOptions = TryCast(f, FrmGeneralOptions)
+                   If o IsNot Nothing Then
+                       o.txtHatchAngle.Text = "45"
+                       o.ValidateChildren()
+                       o.CMD_APPLY.PerformClick()
+                       Return True
+                   End If
+                   Dim h As FrmHatch = TryCast(f, FrmHatch)
+                   If h Is Nothing Then Return False
+                   shown = Trim(h.Combo_Angle.Text)
+                   h.CMD_OK.PerformClick()
+                   Return True
+               End Function)
+        Assert.Equal("45", shown)
+        Assert.Equal(45.0F, angle)
+    End Sub
+
     <Fact>
     Public Sub ProgramOptionsPenTabShowsThePenWhenItIsChosen()
         Dim shown(), pen() As Integer
