@@ -197,6 +197,18 @@ Public Class PropertyPanelTests
                                           End Sub))
     End Sub
 
+    ' The first vertex of a closed polyline picked with its panel's Pick Point button moves there,
+    ' and the polyline stays closed: its last vertex, the same point, moves with it.
+    <Fact>
+    Public Sub ClosedPolylineFirstVertexPickedFromItsPanelMovesItsLastToo()
+        Assert.Equal("5-10 -5-10", Saved(Sub(main, c)
+                                              Dim panel As PolylineProperties = main.PolylineProperties1
+                                              Shown(c, c.Add_PolyLine({0, 0, 10, 10, 0}, {0, 0, 0, 10, 0}, {0, 0, 0, 0, 0}), panel.txtX1, "0")
+                                              panel.cmdPickPoint.PerformClick()
+                                              TypeLine(main, "5,-5")
+                                          End Sub))
+    End Sub
+
     <Fact>
     Public Sub BlockZAndXTypedInItsPanelMoveTheBlockAndItKeepsItsKey()
         Dim p() As Single = Nothing, sKey As String = Nothing
