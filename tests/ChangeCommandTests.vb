@@ -390,4 +390,38 @@ Public Class ChangeCommandTests
         Assert.Equal(3S, style(2))
         Assert.Equal({CShort(layers - 1), 0S}, {layer(1), layer(2)})
     End Sub
+
+    ' Change Layer: the layer chosen in the Set dialog stays chosen after its Layers button has
+    ' opened the layers dialog and it has closed, and OK puts the line on it.
+    <Fact>
+    Public Sub LayerChosenForTheLineStaysChosenAfterTheLayersDialogOfItsSetDialog()
+        Dim layers As Integer
+        Dim layer() As Short
+        Dim h() As Integer = Nothing
+        RunApp(Sub(main, child)
+                   Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                   PreviewFolders(c)
+                   h = {0, TypedLine(main, c)}
+                   Dim asked As Boolean
+                   Answer = Function(f)
+                                Dim fs As FrmSet = TryCast(f, FrmSet)
+                                If fs Is Nothing Then Return False
+                                If Not Ready(f) OrElse asked Then Return True
+                                asked = True
+                                layers = fs.CMB_Layers.Items.Count
+                                fs.CMB_Layers.SelectedIndex = layers - 1
+                                fs.BeginInvoke(New MethodInvoker(Sub()
+                                                                     fs.CMD_Layers.PerformClick()
+                                                                     fs.CMD_OK.PerformClick()
+                                                                 End Sub))
+                                Return True
+                            End Function
+                   c.SelectItems(h)
+                   ClickMenu(main, "CHANGE_LAYER")
+                   c.GetAttributes(h, Nothing, Nothing, Nothing, Nothing, layer, Nothing, Nothing)
+               End Sub)
+        Assert.True(layers > 1, "layers listed: " & layers)
+        Assert.Contains("frmLayers+drawing", Closed)
+        Assert.Equal(CShort(layers - 1), layer(1))
+    End Sub
 End Class
