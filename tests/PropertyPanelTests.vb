@@ -119,6 +119,26 @@ Public Class PropertyPanelTests
         Assert.Equal({40.0F, 20.0F, 30.0F, 5.0F}, {p(7), p(8), p(10), p(15)}.Select(Function(v) CSng(Math.Round(v, 3))))
     End Sub
 
+    ' A layer chosen in the text panel's list puts the text on it.
+    <Fact>
+    Public Sub LayerChosenInTheTextPanelPutsTheTextOnIt()
+        Dim layer() As Short = Nothing
+        Dim n As Integer
+        RunApp(Sub(main, child)
+                   Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                   Dim h As Integer = c.Add_Text("Hello", 10, 20, 0)
+                   Dim panel As TextProperties = main.TextProperties1
+                   c.SelectItems({0, h})
+                   Pump(10000, Function() panel.Visible AndAlso panel.LayersCombo.Items.Count > 1)
+                   n = panel.LayersCombo.Items.Count
+                   panel.LayersCombo.SelectedIndex = n - 1
+                   Pump(500)
+                   c.GetAttributes({0, Items(c).Single().Item3}, Nothing, Nothing, Nothing, Nothing, layer, Nothing, Nothing)
+               End Sub)
+        Assert.True(n > 1, "layers listed: " & n)
+        Assert.Equal(CShort(n - 1), layer(1))
+    End Sub
+
     <Fact>
     Public Sub PointZTypedInThePanelSetsThePoint()
         Dim p() As Single = Nothing
