@@ -228,8 +228,9 @@ bye:
                 sLanguage = "Files"
             End If
             .Filter = sExt & " " & sLanguage & " (*." & sExt & ")|*." & sExt
-            .ShowDialog()
-            RetVal = .FileName
+            If .ShowDialog() = System.Windows.Forms.DialogResult.OK Then
+                RetVal = .FileName
+            End If
         End With
 
         If (RetVal <> "") Then
