@@ -204,9 +204,9 @@ Partial Friend Class FrmGeneralOptions
 		' IIf yields 1 or 0, which cast to CheckState.Checked or CheckState.Unchecked.
 		chkTextAbove.CheckState = CType(IIf(g_DimTextAbove, 1, 0), System.Windows.Forms.CheckState)
 		' Runs only when both the default flag is set and the list is non-empty. g_DimTextFont
-		' counts from 1, so font 1 selects index 0. It must not exceed the item count. A value of
-		' 0 gives index -1, which clears the selection.
-		If bSetDefault Then If CMB_Font1.Items.Count > 0 Then CMB_Font1.SelectedIndex = g_DimTextFont - 1
+		' is a font slot and selects the item showing that number; a slot not listed clears the
+		' selection.
+		If bSetDefault Then If CMB_Font1.Items.Count > 0 Then CMB_Font1.SelectedIndex = CMB_Font1.FindString(Trim(Str(g_DimTextFont)) & " (")
 		chkTextHorizontal.CheckState = CType(IIf(g_DimTextHorizontal, 1, 0), System.Windows.Forms.CheckState)
 		txtTextScale.Text = Trim(Str(g_DimTextScale))
 		chkTextVerticalToLine.CheckState = CType(IIf(g_DimTextVerticalToLine, 1, 0), System.Windows.Forms.CheckState)
