@@ -139,6 +139,30 @@ Public Class PropertyPanelTests
         Assert.Equal(CShort(n - 1), layer(1))
     End Sub
 
+    ' A drawing whose font list has an empty middle slot (2): the last font chosen in the text
+    ' panel gives the text that font's slot number, not its place in the list.
+    <Fact>
+    Public Sub LastFontChosenInTheTextPanelAfterAnEmptySlotGivesTheTextThatSlot()
+        Dim n, k As Integer
+        Dim iFont As Short
+        RunApp(Sub(main, child)
+                   Dim c As Cyrazo.cCyrazo = child.cCyrazo1
+                   Dim sFonts() As String = Nothing, lSets() As Integer = Nothing
+                   c.SetFontName(2, "")
+                   k = c.GetFonts(sFonts, lSets)
+                   Dim h As Integer = c.Add_Text("Hello", 10, 20, 0)
+                   Dim panel As TextProperties = main.TextProperties1
+                   c.SelectItems({0, h})
+                   Pump(10000, Function() panel.Visible AndAlso panel.FontsCombo.Items.Count > 1)
+                   n = panel.FontsCombo.Items.Count
+                   panel.FontsCombo.SelectedIndex = n - 1
+                   Pump(500)
+                   iFont = c.GetTextFontNumber(Items(c).Single().Item3)
+               End Sub)
+        Assert.Equal(k - 1, n)
+        Assert.Equal(CShort(k), iFont)
+    End Sub
+
     <Fact>
     Public Sub PointZTypedInThePanelSetsThePoint()
         Dim p() As Single = Nothing
