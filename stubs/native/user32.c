@@ -97,20 +97,19 @@ API I2 GetAsyncKeyState(I4 k)
 API I4 GetKeyboardState(U1 *k) { memset(k, 0, 256); return 1; }
 API I4 GetCapture(void) { return 0; }
 /* The window under a screen point, and screen to client points, from the X display: the
-   engine's window handles are this toolkit's X windows. A bad handle fails without an X error. */
+   engine's window handles are this toolkit's X windows. A bad handle fails without an X error:
+   the request waits for its reply, so its error reaches the quiet handler before it returns. */
 static int x_quiet(void *d, void *e) { (void)d; (void)e; return 0; }
 static int x_translate(unsigned long w, I4 x, I4 y, I4 *cx, I4 *cy, unsigned long *child)
 {
     unsigned long (*root)(void *) = X("XDefaultRootWindow");
     int (*tr)(void *, unsigned long, unsigned long, int, int, int *, int *, unsigned long *) = X("XTranslateCoordinates");
     void *(*seh)(void *) = X("XSetErrorHandler");
-    int (*sync)(void *, int) = X("XSync");
     void *d = xdpy(), *old;
     int ok;
-    if (!d || !root || !tr || !seh || !sync) return 0;
+    if (!d || !root || !tr || !seh) return 0;
     old = seh((void *)x_quiet);
     ok = tr(d, root(d), w ? w : root(d), x, y, cx, cy, child);
-    sync(d, 0);
     seh(old);
     return ok;
 }
