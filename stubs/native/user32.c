@@ -6,6 +6,7 @@
 #include <string.h>
 #include <stdlib.h>
 #include <dlfcn.h>
+#include <time.h>
 
 /* This machine's X display (its own connection), opened once; NULL without one. */
 static void *X(const char *sym)
@@ -65,15 +66,29 @@ API I4 SetSysColors(I4 n, I4 a, I4 b) { (void)n; (void)a; (void)b; return 1; }
 static void screen_rect(I4 *r) { r[0] = r[1] = 0; r[2] = screen_size(0); r[3] = screen_size(1); }
 API I4 GetClientRect(I4 hwnd, I4 *r) { (void)hwnd; screen_rect(r); return 1; }
 API I4 GetWindowRect(I4 hwnd, I4 *r) { (void)hwnd; screen_rect(r); return 1; }
+/* Each answer from the X server costs a round trip, where Windows answers within the process.
+   An answer got in the last 2 ms is given again, so the engine's many calls in one tick of its
+   10 ms timer cost one round trip each, and the tick stays shorter than the timer's interval. */
+#define FRESH_MS 2.0
+static double ms_now(void)
+{
+    struct timespec t;
+    clock_gettime(CLOCK_MONOTONIC, &t);
+    return t.tv_sec * 1e3 + t.tv_nsec / 1e6;
+}
 API I4 GetCursorPos(I4 *p)
 {
+    static double at = -1e9;
+    static I4 last[2];
     unsigned long (*root)(void *) = X("XDefaultRootWindow"), r, c;
     int (*q)(void *, unsigned long, unsigned long *, unsigned long *, int *, int *, int *, int *, unsigned *) = X("XQueryPointer");
     int wx, wy;
     unsigned m;
     void *d = xdpy();
+    if (ms_now() - at < FRESH_MS) { p[0] = last[0]; p[1] = last[1]; return 1; }
     p[0] = p[1] = 0;
     if (d && root && q) q(d, root(d), &r, &c, &p[0], &p[1], &wx, &wy, &m);
+    last[0] = p[0]; last[1] = p[1]; at = ms_now();
     return 1;
 }
 /* Shift, Ctrl and Alt (VK_SHIFT, VK_CONTROL, VK_MENU, either side) held now on the X display
@@ -100,7 +115,7 @@ API I4 GetCapture(void) { return 0; }
    engine's window handles are this toolkit's X windows. A bad handle fails without an X error:
    the request waits for its reply, so its error reaches the quiet handler before it returns. */
 static int x_quiet(void *d, void *e) { (void)d; (void)e; return 0; }
-static int x_translate(unsigned long w, I4 x, I4 y, I4 *cx, I4 *cy, unsigned long *child)
+static int x_translate_now(unsigned long w, I4 x, I4 y, I4 *cx, I4 *cy, unsigned long *child)
 {
     unsigned long (*root)(void *) = X("XDefaultRootWindow");
     int (*tr)(void *, unsigned long, unsigned long, int, int, int *, int *, unsigned long *) = X("XTranslateCoordinates");
@@ -112,6 +127,23 @@ static int x_translate(unsigned long w, I4 x, I4 y, I4 *cx, I4 *cy, unsigned lon
     ok = tr(d, root(d), w ? w : root(d), x, y, cx, cy, child);
     seh(old);
     return ok;
+}
+/* The last eight answers, each given again for FRESH_MS to the same window and point. */
+static int x_translate(unsigned long w, I4 x, I4 y, I4 *cx, I4 *cy, unsigned long *child)
+{
+    static struct { double at; unsigned long w, child; I4 x, y, cx, cy; int ok; } c[8];
+    static int next;
+    double t = ms_now();
+    int i;
+    for (i = 0; i < 8; i++)
+        if (t - c[i].at < FRESH_MS && c[i].w == w && c[i].x == x && c[i].y == y) {
+            *cx = c[i].cx; *cy = c[i].cy; *child = c[i].child;
+            return c[i].ok;
+        }
+    i = next++ % 8;
+    c[i].ok = x_translate_now(w, x, y, cx, cy, child);
+    c[i].at = ms_now(); c[i].w = w; c[i].x = x; c[i].y = y; c[i].cx = *cx; c[i].cy = *cy; c[i].child = *child;
+    return c[i].ok;
 }
 API I4 ScreenToClient(I4 hwnd, I4 *p)
 {
