@@ -138,11 +138,11 @@ Partial Friend Class cModSxd2
                 oDim(avIndex).StartVectorTextRecorder(nowi, vCount)
                 SxdText(DxfOutOn, sText, x1, y1, x2, y2, txt1, tyt1, mScX, mScy, mXw, myW, atr, ClrIndex, TStyle, Ttransf, mat2, TRange, FastTextOn, FromBlock, TextDrawStyle, sKey)
                 oDim(avIndex).FinishVectorTextRecorder(nowi, vCount)
-            End If
-            ' If playback fails here, SxdText draws the text directly, so a failed playback still
-            ' shows it.
-            If Not oDim(avIndex).PlayVectorText(nowi, vCount, Minx, Maxx, Miny, Maxy, atr = BakRnd, atr = SelPoi) Then
-                SxdText(DxfOutOn, sText, x1, y1, x2, y2, txt1, tyt1, mScX, mScy, mXw, myW, atr, ClrIndex, TStyle, Ttransf, mat2, TRange, FastTextOn, FromBlock, TextDrawStyle, sKey)
+                ' If playback fails here, SxdText draws the text directly, so a failed playback still
+                ' shows it.
+                If Not oDim(avIndex).PlayVectorText(nowi, vCount, Minx, Maxx, Miny, Maxy, atr = BakRnd, atr = SelPoi) Then
+                    SxdText(DxfOutOn, sText, x1, y1, x2, y2, txt1, tyt1, mScX, mScy, mXw, myW, atr, ClrIndex, TStyle, Ttransf, mat2, TRange, FastTextOn, FromBlock, TextDrawStyle, sKey)
+                End If
             End If
         End If
     End Sub
