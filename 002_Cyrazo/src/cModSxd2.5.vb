@@ -199,7 +199,7 @@ Partial Friend Class cModSxd2
                             fOkText = prgGlobals.oCyrazo(avIndex).mVectorText(sText, sFontName, sngTxtHeight, xt2v, fBold, fItalic, fUnderline, fStrikeOut, lCharSet, Lxrv, fIsSel, wFormat, param)
 
                             If prgGlobals.oBmpScreen(avIndex).oZoomBitmap.fHasBitmap Then
-                                Call prgGlobals.oBmpScreen(avIndex).oZoomBitmap.mVectorText(sText, sFontName, sngTxtHeight, xt2, fBold, fItalic, fUnderline, fStrikeOut, lCharSet, atr, fIsSel, wFormat, param)
+                                Call prgGlobals.oBmpScreen(avIndex).oZoomBitmap.mVectorText(sText, sFontName, sngTxtHeight, xt2v, fBold, fItalic, fUnderline, fStrikeOut, lCharSet, Lxrv, fIsSel, wFormat, param)
                             End If
                             xtInc1 = LibMath.FnCos(TxtAngle + 90) * kYW1
                             ytInc1 = LibMath.FnSin(TxtAngle + 90) * kYW1
