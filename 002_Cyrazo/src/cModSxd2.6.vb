@@ -73,8 +73,8 @@ Partial Friend Class cModSxd2
                         If tWidth < Math.Abs(tMinXFont - ssx1) * 0.6 Then
                             tWidth = Math.Abs(tMinXFont - ssx1) * 0.6
                         End If
-                        InString = fstl + 1
                     End If
+                    InString = fstl + 1
                 End If
             Loop
             oProp(avIndex).PltTextQuality = tQuality
@@ -338,7 +338,7 @@ Partial Friend Class cModSxd2
                 If Bstr = True Then
                     oCyrazo(avIndex).oSVG.EndTransform()
                 End If
-                Exit Sub
+                GoTo LetRestoreOsnap
             End If
 LetItDrawPolyline:
             ' Looping i = 2 to nber+1 gives exactly nber segments, and the last one ends back
