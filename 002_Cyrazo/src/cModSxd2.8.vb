@@ -1015,8 +1015,7 @@ L14:    If cclrb = -1 Then
                     jt22(1) = jt21(4)
                     jt22(2) = jt21(5)
                     jt22(3) = jt21(6)
-                    mselect = 0
-                    Exit For
+                    If mselect = 0 Then Exit For
                 Next
             ElseIf bpoly = 1 Then
                 For ic = 1 To h1Temp
@@ -1028,8 +1027,7 @@ L14:    If cclrb = -1 Then
                     jt22(1) = jt21(4)
                     jt22(2) = jt21(5)
                     jt22(3) = jt21(6)
-                    mselect = 0
-                    Exit For
+                    If mselect = 0 Then Exit For
                 Next
             ElseIf extlines = 1 Then
                 If SelectExternalLines(eselx1m, eselx2m, esely1m, esely2m, osy1, scx, scy, scz, srx, sry, srz, extsel, avIndex) Then
@@ -1182,7 +1180,7 @@ L18:    If slinnr = 1 And Not oDim(avIndex).RePaintOn And Not oDim(avIndex).fHan
             ElseIf extpoly = 1 Then
                 Call oCyrazo(avIndex).oSVG.AddPolyLine(kokox, scp2, scp3, palclr, aColorc, sstyle)
             ElseIf bpoly = 1 Then
-                Call oCyrazo(avIndex).oSVG.AddExternalLines(kokox, acp, acp2, bcp, bcp2, palclr, DrawPax, DrawStyle)
+                Call oCyrazo(avIndex).oSVG.AddExternalLines(kokox, acp, acp2, bcp, bcp2, palclr, aColorc, sstyle)
             ElseIf chprof = 1 Then
                 Call oCyrazo(avIndex).oSVG.AddCyrazoShape(kokox, shpx, shpy, shfill, palclr, aColorc, sstyle, avIndex)
             ElseIf flagnurbs = 1 Then
@@ -1418,6 +1416,7 @@ L30:    If Not ShapeInZoom(shfill, shapetyp, Minx, Miny, Maxx, Maxy, lenofthesha
         oldtype = shfill.iType
         oldfore = shfill.iInForeColor
         fSetSelectedColor = False
+        fSelectedFilledHatch = False
         If shcolor = pt77 Then
             forecolor = shfill.iInForeColor
             fillclr = pt77
