@@ -178,7 +178,7 @@ Public Sub NearSxdCircle(ByRef sx1 As Single, ByRef sy1 As Single, ByRef r As Si
         zx1 = (sx1 - Minx) * Xhorind : zx1 = zx1 + minscrx
         ' Y grows downward only with a top-left origin. Otherwise it is flipped from minscry.
         If oProp(avIndex).OriginTopLeft Then
-            zy1 = (sy1 - Miny) * Xhorind + minscry
+            zy1 = (sy1 - Miny) * synt + minscry
         Else
             zy1 = (sy1 - Miny) * synt : zy1 = minscry - zy1
         End If
