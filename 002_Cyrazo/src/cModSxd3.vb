@@ -30,9 +30,9 @@ Friend Class cModSxd3
 		
 		FontFileDialogBox(viewcl, boxans, FontFile)
 		If boxans = 1 And Len(FontFile) Then
-			' Only the first backslash is looked for, so for "a\b\c" drk is "a\". Without a
+			' The last backslash is looked for, so for "a\b\c" drk is "a\b\". Without a
 			' backslash drk is empty.
-			typw = InStr(FontFile, "\")
+			typw = InStrRev(FontFile, "\")
 			If typw = 0 Then
 				drk = vbNullString
 			Else
