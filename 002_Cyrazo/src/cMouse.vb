@@ -119,7 +119,7 @@
 			'reset the counter in the API system
 			ShowCursor(0)
 			
-			Visible = (lngReturn <> 0)
+			Visible = (lngReturn > 0)
 		End Get
 		Set(ByVal Value As Boolean)
 			
