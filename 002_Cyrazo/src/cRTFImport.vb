@@ -155,6 +155,7 @@ Partial Friend Class cRTFImport
                 ' \row and \page move to a new line.
                 LibGen.Replacement(sRTFcode, vbCrLf, vbNullString)
                 LibGen.Replacement(sRTFcode, LibMath.Chr(13), vbNullString)
+                LibGen.Replacement(sRTFcode, LibMath.Chr(10), vbNullString)
                 ' "{\*...}" groups are removed while the text is still a string, before the byte
                 ' copy is taken.
                 ReplacementUnknown(sRTFcode)
@@ -360,7 +361,7 @@ Partial Friend Class cRTFImport
                                                     ' stops on the matching close brace. That brace is
                                                     ' then skipped as an ordinary brace at NextChar.
                                                     lGrpCount = 1
-                                                    Do While i <= Len(sRTFcode)
+                                                    Do While i < Len(sRTFcode)
                                                         i = i + 1
                                                         If bRtfCode(i - 1) = 125 Then
                                                             lGrpCount = lGrpCount - 1
@@ -498,6 +499,8 @@ NextChar:
                         ImportRTF = True
                         oCyrazo.SetCyrazoProperty(CyrazoProp.TextScale_p, sngTextScale)
                         oCyrazo.UndoRecorderOn = fOldUndo
+                    Else
+                        oCyrazo.SetCyrazoProperty(CyrazoProp.TextScale_p, sngTextScale)
                     End If
                 End If
             End If
