@@ -310,7 +310,7 @@ PolylineExit:
                 ResP(Points).X = Pt.X
                 ResP(Points).Y = Pt.Y
                 ResP(Points).z = Pt.z
-                C1 = C1 + 1
+                If Knot(I + 1).X - Knot(I).X <= 1 Then C1 = C1 + (Knot(I + 1).X - Knot(I).X) / 10 Else C1 = C1 + 1
             Loop
         Next I
 
