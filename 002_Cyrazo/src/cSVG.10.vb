@@ -103,8 +103,11 @@ ErrorHandler:
     Private Function ImportPolylineToCyrazo(ByRef xp() As Single, ByRef yp() As Single, ByVal FillRGB As Integer, ByVal StrokeRGB As Integer, ByVal StrokeWidth As Single, ByVal iStyle As Short) As Integer
         Dim nID As Integer
         Dim iColor, iWidth, iLayer As Short
-        ' zp is sized to xp and left at 0, so polylines are placed at z 0, not at m_z.
+        ' zp is sized to xp and filled with m_z, so polylines are placed at the import z.
         Dim zp(LibGen.UboundSngX(xp)) As Single
+        For iZ As Integer = 0 To UBound(zp)
+            zp(iZ) = m_z
+        Next
         iLayer = m_iLayer
         If m_InitUnit = "px" Then
             iWidth = CShort(StrokeWidth)
@@ -138,6 +141,9 @@ ErrorHandler:
         Dim fill As CyrazoFill_t
         Dim iLayer As Short
         Dim zp(LibGen.UboundSngX(xp)) As Single
+        For iZ As Integer = 0 To UBound(zp)
+            zp(iZ) = m_z
+        Next
         Dim fNoOutline, fNoFill As Boolean
         ' -1 means no fill. A partly transparent fill maps its colour with this class's
         ' NearestPaletteIndexColor; an opaque fill uses the one on oProp.
@@ -384,7 +390,7 @@ ErrorHandler:
             sDoc = sDoc & "<st>"
         End If
         Dim sBaselineShift As String
-        sMinX = AVXx(CSng(SVGValX(Str(x))))
+        sMinX = x
         sMinY = 0
         fHasX = True
         fHasY = True
@@ -563,12 +569,12 @@ ErrorHandler:
                             sRestore = sRestore & "<f" & TextFontNumber & ">"
                         End If
                         ' The first span whose height differs from the element's sets sBaseHeight
-                        ' to the ratio and is tagged <s1>. Later spans are scaled against that
-                        ' ratio. For example, font 10 and first span 20 give base 2 and <s1>; a
-                        ' later span of 30 gives <s15>.
+                        ' to its height and is tagged <s1>. Later spans are scaled against that
+                        ' height. For example, font 10 and first span 20 give base 20 and <s1>; a
+                        ' later span of 30 gives <s1.5>.
                         If sSpanHeight > 0 AndAlso sFontHeight <> sSpanHeight Then
                             If sBaseHeight = 0 Then
-                                sBaseHeight = sSpanHeight / sFontHeight
+                                sBaseHeight = sSpanHeight
                                 sScaleText = "1"
                             Else
                                 sScaleText = Trim(Str(sSpanHeight / sBaseHeight))
