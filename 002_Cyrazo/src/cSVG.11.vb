@@ -342,7 +342,7 @@ Partial Friend Class cSVG
             ' gives the single-byte Greek code, so U+03B1 (177 + 48 = 225) becomes 0xE1. lCharSet
             ' is set only when a character is mapped, and only when the font charset is not
             ' already Greek.
-            If sb(i * 2 - 1) = 3 And lFontCharSet <> m_CharSets.GREEK_CHARSET Then
+            If sb(i * 2 - 1) = 3 And sb(i * 2 - 2) <= 207 And lFontCharSet <> m_CharSets.GREEK_CHARSET Then
                 '            It will be the only case
                 lCharSet = m_CharSets.GREEK_CHARSET
                 sb(i * 2 - 1) = 0
