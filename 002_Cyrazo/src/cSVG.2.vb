@@ -84,7 +84,7 @@ Partial Friend Class cSVG
 
         ' Closes the ring by appending the first point when the last point differs. For example,
         ' the points (0,0) (1,0) (1,1) become four points ending at (0,0).
-        If X(uX) <> X(1) Or Y(uX) <> Y(1) Then
+        If uX > 0 AndAlso (X(uX) <> X(1) Or Y(uX) <> Y(1)) Then
             uX = uX + 1
             ReDim Preserve X(uX)
             ReDim Preserve Y(uX)
@@ -131,9 +131,7 @@ Partial Friend Class cSVG
                                          iPatRGBFill, _
                                          sPatDashes) Then
 
-                ' The id is lowercased before lookup and storage, so ids that differ only in case
-                ' share one definition.
-                sPatId = sPatId.ToLower
+                ' The id is used as written for lookup and storage, since SVG ids are case-sensitive.
 
                 Dim PatIdExist As Integer
                 PatIdExist = PatternExist(sPatId)
@@ -410,26 +408,30 @@ Partial Friend Class cSVG
         If IsFile(WMFFilename) = False Or Len(BMPFilename) = 0 Then Exit Function
 
         frmx = New FrmImageX
-        With frmx
-            .Picture1.SizeMode = PictureBoxSizeMode.Normal
-            ' Width and height are multiplied by 100 before being applied to the picture box.
-            .Picture1.Width = mWidth * 100
-            .Picture1.Height = mHeight * 100
-            .Picture1.Image = Drawing.Image.FromFile(WMFFilename)
-        End With
+        Try
+            With frmx
+                .Picture1.SizeMode = PictureBoxSizeMode.Normal
+                ' Width and height are multiplied by 100 before being applied to the picture box.
+                .Picture1.Width = mWidth * 100
+                .Picture1.Height = mHeight * 100
+                .Picture1.Image = Drawing.Image.FromFile(WMFFilename)
+            End With
 
-        ' The old file is removed first, so the existence check below reflects only this save.
-        DeleteFile(BMPFilename)
+            ' The old file is removed first, so the existence check below reflects only this save.
+            DeleteFile(BMPFilename)
 
-        frmx.Picture1.Image.Save(BMPFilename)
+            Using bmp As New Drawing.Bitmap(frmx.Picture1.Image, frmx.Picture1.Size)
+                bmp.Save(BMPFilename, Drawing.Imaging.ImageFormat.Bmp)
+            End Using
 
-        ' Success means only that the output file exists after the save.
-        WMF2BMP = IsFile(BMPFilename)
+            ' Success means only that the output file exists after the save.
+            WMF2BMP = IsFile(BMPFilename)
+        Finally
+            ' Releases the loaded image and then the form, which frees the metafile handle.
+            If frmx.Picture1.Image IsNot Nothing Then frmx.Picture1.Image.Dispose()
 
-        ' Releases the loaded image and then the form, which frees the metafile handle.
-        frmx.Picture1.Image.Dispose()
-
-        frmx.Dispose()
+            frmx.Dispose()
+        End Try
 
     End Function
 
