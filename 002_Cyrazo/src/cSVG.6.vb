@@ -741,6 +741,10 @@ Partial Friend Class cSVG
         modSVG.pRemoveDoctype(sFile)
 
         Me.m_xmlDoc.Load(sFile)
+        If Me.m_xmlDoc.DocumentElement Is Nothing Then
+            Me.m_xmlDoc = Nothing
+            Exit Function
+        End If
         'Collect infos from SVG DocumentElement
         Me.m_DefUnit = "px"
         Me.m_WidthCM = SVGValX(Me.m_xmlDoc.DocumentElement.GetAttribute("width"))
@@ -780,7 +784,7 @@ Partial Friend Class cSVG
         End If
 
         If UCase(Me.m_xmlDoc.DocumentElement.ChildNodes.Item(0).Name) = "STYLE" Then
-            Me.m_sGenStyle = Me.m_xmlDoc.DocumentElement.ChildNodes.Item(0).Value
+            Me.m_sGenStyle = Me.m_xmlDoc.DocumentElement.ChildNodes.Item(0).InnerText
         End If
 
         If sTmp2 = vbNullString Then
@@ -903,7 +907,8 @@ Partial Friend Class cSVG
         Exit Function
 
 ' Any failing statement is written to the console and skipped, and execution resumes at the next
-' one. Later steps then run on whatever state remains, and the function still reaches True.
+' one. Later steps then run on whatever state remains, and the function still reaches True
+' unless the document failed to load.
 ImportSVGFile_Err:
         Console.WriteLine(Err.Description)
         Resume Next
