@@ -108,6 +108,8 @@ Partial Friend Class cSVG
 
                 'CLEAR LOCAL VARIABLES STYLE
                 ReDim dIn(1)
+                AFP_Bold = False : AFP_Italic = False : AFP_Underline = False : AFP_StrikeThrough = False
+                AFP_FontNumber = 0 : dHexLab = 0
 
                 tmpFillRGB = FillRGB
                 tmpStrokeRGB = StrokeRGB
@@ -483,6 +485,7 @@ Partial Friend Class cSVG
                                 'delle shape la @SVGKEY 
                                 oCyrazo(avIndex).GetProperties(hHandleArr, dArr, fld1, fld2)
                                 For I = 1 To nDim2 - nDim
+                                    ReDim sKeyProp(1)
                                     sKeyProp(1) = "@SVGKEY=" & nSvgKeys(I)
                                     fld1(I) = sKeyProp
                                 Next
@@ -510,7 +513,7 @@ Partial Friend Class cSVG
 
                                 If UCase(xmlE.ChildNodes.Item(nCnt).Name) = "STYLE" Then
 
-                                    m_Def = xmlE.ChildNodes.Item(nCnt).Value
+                                    m_Def = xmlE.ChildNodes.Item(nCnt).InnerText
 
                                     Replacement(m_Def, vbCrLf, vbNullString)
                                     Replacement(m_Def, vbTab, vbNullString)
