@@ -146,7 +146,7 @@ Partial Friend Class cSVG
         m_Fr = CShort(FreeFile())
         m_SvgFile = sSVGFile
         FileOpen(m_Fr, sSVGFile, OpenMode.Output)
-        PrintLine(m_Fr, "<?xml version=" & frIn("1.0") & " encoding=" & frIn("UTF-8") & " standalone=" & frIn("no") & "?>")
+        PrintLine(m_Fr, "<?xml version=" & frIn("1.0") & " encoding=" & frIn(System.Text.Encoding.Default.WebName) & " standalone=" & frIn("no") & "?>")
 
         'Standartheader
         PrintLine(m_Fr, "<!DOCTYPE svg PUBLIC " & frIn("-//W3C//DTD SVG 20001102 Stylable//EN"))
@@ -314,7 +314,7 @@ Partial Friend Class cSVG
 
     Public Function AddDescription(ByRef sDescription As String) As Boolean
         If m_Fr = 0 Then Exit Function
-        PrintLine(m_Fr, m_Tab & "<desc>" & sDescription & "</desc>")
+        PrintLine(m_Fr, m_Tab & "<desc>" & System.Security.SecurityElement.Escape(sDescription) & "</desc>")
         AddDescription = True
     End Function
 
