@@ -218,6 +218,8 @@ L0:
     Public Function DeleteData(ByRef lHandle As Integer) As Boolean
         Dim lIndex As Integer
         Dim sTmp As Short
+        Dim i As Short
+        Dim j As Integer
     
         On Error GoTo L0
 
@@ -236,10 +238,19 @@ L0:
         If Not prgSxd4.FindLongInLongArr(lHandle, m_Handles, lIndex, m_maxStream) Then
             Exit Function
         End If
-        ' The entry and its handle stay in place. Slot 0 becomes "0" because sTmp is never
-        ' assigned, and slot 1 is kept, so ExistData still returns True for this handle.
-        m_StreamData(0, lIndex) = CStr(sTmp)
-        m_Handles(lIndex) = lHandle
+        ' Later entries move down one place so the order is kept, the freed last place is
+        ' cleared and the count is lowered.
+        For j = lIndex To m_maxStream - 1
+            For i = 0 To m_StrDim
+                m_StreamData(i, j) = m_StreamData(i, j + 1)
+            Next i
+            m_Handles(j) = m_Handles(j + 1)
+        Next j
+        For i = 0 To m_StrDim
+            m_StreamData(i, m_maxStream) = Nothing
+        Next i
+        m_Handles(m_maxStream) = 0
+        m_maxStream = m_maxStream - 1
         DeleteData = True
     
         Exit Function
@@ -289,7 +300,7 @@ L0:
     End Function
 
     Public Function ExistStream() As Boolean
-        ' DeleteData does not lower m_maxStream, so this stays True after entries are deleted.
+        ' True while at least one entry is stored.
         If m_maxStream <> 0 Then ExistStream = True
     End Function
 
