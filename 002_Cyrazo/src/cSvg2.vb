@@ -435,13 +435,13 @@ NextPoint:
    End Function
    Public Function BeginTransformSkewX(ByRef sAngle As Single) As Boolean
       If m_Fr = 0 Then Exit Function
-      PrintLine(m_Fr, m_Tab & "<g transform=" & frIn("skewx(" & Trim$(Str(sAngle)) & ")") & ">")
+      PrintLine(m_Fr, m_Tab & "<g transform=" & frIn("skewX(" & Trim$(Str(sAngle)) & ")") & ">")
       m_Tab = m_Tab & C_Tab
       BeginTransformSkewX = True
    End Function
    Public Function BeginTransformSkewY(ByRef sAngle As Single) As Boolean
       If m_Fr = 0 Then Exit Function
-      PrintLine(m_Fr, m_Tab & "<g transform=" & frIn("skewy(" & Trim$(Str(sAngle)) & ")") & ">")
+      PrintLine(m_Fr, m_Tab & "<g transform=" & frIn("skewY(" & Trim$(Str(sAngle)) & ")") & ">")
       m_Tab = m_Tab & C_Tab
       BeginTransformSkewY = True
    End Function
