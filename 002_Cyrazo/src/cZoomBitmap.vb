@@ -211,13 +211,18 @@ Go_On_:
             End If
 
 
-            If hBmp_2 = 0 Then
-                hBmp_2 = CreateDIBSectionBitmap(hDC_2, lSize + 1, lSize + 1)
+            If hBmp_2 <> 0 And hBmpSize_2 <> lSize Then
+                SelectObject(hDC_2, hOldBmp_2)
+                DeleteObject(hBmp_2)
+                hBmp_2 = 0
             End If
 
-
-            If hBmp_2 Then
-                hOldBmp_2 = SelectObject(hDC_2, hBmp_2)
+            If hBmp_2 = 0 Then
+                hBmp_2 = CreateDIBSectionBitmap(hDC_2, lSize + 1, lSize + 1)
+                hBmpSize_2 = lSize
+                If hBmp_2 Then
+                    hOldBmp_2 = SelectObject(hDC_2, hBmp_2)
+                End If
             End If
 
             ' If allocation failed, the size drops by 1000 and the loop returns to Go_On_ (6000,
@@ -256,9 +261,9 @@ Go_On_:
             z_xMax = CyrazoRight
             z_yMax = CyrazoBottom
             ' The bitmap is lSize x lSize, so the world rectangle is made square to keep xFactor
-            ' equal to yFactor. Example: x -100..1100 and y -50..550 with lw > lh give y
-            ' -50..1150.
-            If lw > lh Then
+            ' equal to yFactor. The shorter span is extended. Example: x -100..1100 and y
+            ' -50..550 give y -50..1150.
+            If (z_xMax - z_xMin) > (z_yMax - z_yMin) Then
                 z_yMax = z_yMin + (z_xMax - z_xMin)
             Else
                 z_xMax = z_xMin + (z_yMax - z_yMin)
@@ -314,6 +319,10 @@ Go_On_:
 
             Exit Function
 Err_:
+            If fIsCreatingBitmap Then
+                prgGlobals.oDim(avIndex).fDemoMode = fOldDemoMode
+            End If
+            fIsCreatingBitmap = False
             DeleteZoomBitmap()
 
         End If
@@ -346,6 +355,7 @@ Err_:
             Dim fOldAutoRedraw As Boolean
 
             lSize = MemoryBitmapRectSize
+            fOldAutoRedraw = prgGlobals.oProp(avIndex).AutoRedraw
             fIsCreatingBitmap = True
 
             fOldDemoMode = prgGlobals.oDim(avIndex).fDemoMode
@@ -392,6 +402,12 @@ Err_:
 
 Err_:
             ClearControlsZoomBitmap()
+            If fIsCreatingBitmap Then
+                prgGlobals.oProp(avIndex).AutoRedraw = fOldAutoRedraw
+                prgGlobals.oDim(avIndex).fDemoMode = fOldDemoMode
+            End If
+            fDrawControls = False
+            fIsCreatingBitmap = False
         End If
     End Function
 
@@ -728,6 +744,7 @@ Err_:
 	Private hDC_2 As Integer
 	Private hBmp_2 As Integer
 	Private hOldBmp_2 As Integer
+	Private hBmpSize_2 As Integer
 
 	Private hDC_3 As Integer
 	Private hBmp_3 As Integer
@@ -946,20 +963,20 @@ Err_:
                         hBmp_3 = CreateDIBSectionBitmap(hDC_3, lWidth + 1, lHeight + 1)
                         hOldBmp_3 = SelectObject(hDC_3, hBmp_3)
 
-                        lOldScaleWidth3 = lScaleWidth
-                        lOldScaleHeight3 = lScaleHeight
+                        lOldScaleWidth3 = lWidth
+                        lOldScaleHeight3 = lHeight
 
 
                     Else
                         If hBmp_3 Then
-                            If lOldScaleWidth3 <> lScaleWidth Or lOldScaleHeight3 <> lScaleHeight Then
+                            If lOldScaleWidth3 <> lWidth Or lOldScaleHeight3 <> lHeight Then
                                 SelectObject(hDC_3, hOldBmp_3)
                                 DeleteObject(hBmp_3)
                                 hBmp_3 = CreateDIBSectionBitmap(hDC_3, lWidth + 1, lHeight + 1)
                                 hOldBmp_3 = SelectObject(hDC_3, hBmp_3)
 
-                                lOldScaleWidth3 = lScaleWidth
-                                lOldScaleHeight3 = lScaleHeight
+                                lOldScaleWidth3 = lWidth
+                                lOldScaleHeight3 = lHeight
                             End If
                         End If
                     End If
