@@ -69,15 +69,14 @@ Friend Class clsImage
         Dim w3 As Integer
         Dim w4 As Integer
 
-        ' A missing file returns before the fields are reset, so the values from the previous call
-        ' remain.
-        If LibFileIO.IsFile(sFileName) = False Then Exit Sub
-
         m_Width = 0
         m_Height = 0
         m_Depth = 0
         m_FileSize = 0
         m_ImageType = eImageType.itUNKNOWN
+
+        ' A missing file returns after the fields are reset, so it reads as unknown.
+        If LibFileIO.IsFile(sFileName) = False Then Exit Sub
         Dim nFile As Short = CShort(FreeFile())
         FileOpen(nFile, sFileName, OpenMode.Binary)
         m_FileSize = CInt(LOF(nFile))
@@ -201,7 +200,11 @@ Friend Class clsImage
                         Case TIFF_BYTE
                             m_Depth = CByte(bBuf(w2 + 8))
                         Case TIFF_WORD
-                            m_Depth = CByte(LEWord(w2 + 8))
+                            If LEDWord(w2 + 4) > 2 Then
+                                m_Depth = CByte(LEWord(LEDWord(w2 + 8)) * LEDWord(w2 + 4))
+                            Else
+                                m_Depth = CByte(LEWord(w2 + 8))
+                            End If
                         Case TIFF_DWORD
                             m_Depth = CByte(LEDWord(w2 + 8))
                         Case Else
@@ -262,7 +265,11 @@ Friend Class clsImage
                         Case TIFF_BYTE
                             m_Depth = CByte(bBuf(w2 + 8))
                         Case TIFF_WORD
-                            m_Depth = CByte(BEWord(w2 + 8))
+                            If BEDWord(w2 + 4) > 2 Then
+                                m_Depth = CByte(BEWord(BEDWord(w2 + 8)) * BEDWord(w2 + 4))
+                            Else
+                                m_Depth = CByte(BEWord(w2 + 8))
+                            End If
                         Case TIFF_DWORD
                             m_Depth = CByte(BEDWord(w2 + 8))
                         Case Else
@@ -550,7 +557,7 @@ Public Class cLineGS
                     ' Near full strength the pixel is set outright, which skips reading the old
                     ' pixel.
                     If Colork > 252 Then
-                        SetPixelV(m_hDC, X, Y, System.Drawing.ColorTranslator.ToOle(Color))
+                        SetPixelV(m_hDC, X, Y, m_Color)
                     Else
                         OldColor = GetPixel(m_hDC, X, Y)
                         If OldColor <> 0 Then
@@ -687,7 +694,7 @@ Public Class cLineGS
                 X = xa(A)
                 Y = ya(A)
                 If Colork > 252 Then
-                    SetPixelV(m_hDC, X, Y, System.Drawing.ColorTranslator.ToOle(Color))
+                    SetPixelV(m_hDC, X, Y, m_Color)
                 Else
                     OldColor = GetPixel(m_hDC, X, Y)
                     If OldColor <> 0 Then
