@@ -113,7 +113,7 @@ Partial Friend Class cModSxd2
 					' Except for FromBlock = 1 with where = 3, the whole draw is handed to
 					' SxdText_PlayText and the method returns after the first line.
 					If Not (FromBlock = 1 And where = 3) Then
-						Call GetShapeTextDxDy(sText, sFontName, Hgt, TxtAngle, fBold, fItalic, fUnderline, fStrikeOut, lCharSet, txtdx, txtdy, x1, y1, x2, y2, avIndex)
+						Call GetShapeTextDxDy(sText, sFontName, Hgt, TxtAngle, fItalic, fUnderline, fStrikeOut, fBold, lCharSet, txtdx, txtdy, x1, y1, x2, y2, avIndex)
 						oModSxd(avIndex).SxdLngPoint(x1, y1, bx1, by1)
 						oModSxd(avIndex).SxdLngPoint(x2, y2, bx2, by2)
 						SxdText_PlayText(mScX, mScY, ScX, ScY, txt, tyt, tmpx, tmpy, txt0, tyt0, t2, Ttransf, mat2, dne, TxtAngle, xt2, nt2, txt10, tyt10, tzt10, kYW1, YW1, xInc, yInc, xInc1, yInc1, TRange, atr, ClrIndex, where, FromBlock, DxfOutOn, Proto, tap, tap1, Text, TextDel, Tkeim, sText, mtxt0, mtyt0, xPos, yPos, fOkText, sFontName, lTxtHeight, lTxtWidth, lTxtEscapement, lTxtWeight, fItalic, fUnderline, fStrikeOut, lCharSet, Lxrv, fIsSel, wFormat, bx1, by1, by2, bx2, lmMax, lmCnt, txt1, tyt1, fBold, mx1, my1, mx2, my2, x1, y1, z1, x2, y2, z2, sKey, sTextRecStr, TextDrawStyle, Hgt, Wgt, xt2v, xtInc1, ytInc1, param, sngTxtHeight, oldp, zxPos, zyPos, zlTxtHeight, zlTxtWidth, sTextH)
@@ -441,6 +441,9 @@ Show_Gramma:
 						' The DXF insertion point is pushed 0.2 of the height along the text's
 						' normal. With dxfYW1 = 10, that is 2 units. mat2 is shifted only for this
 						' one transform and then shifted back.
+						dxfYW1 = GetTxtHeight(t2, YW1 * 0.6666666666666666, avIndex)
+						txt10 = txt0 + DxAlign
+						tyt10 = tyt0
 						PolarPoint(0, 0, dxfYW1 * 0.2, txtTheta + 90, xInc1, yInc1)
 						mat2(3, 1) = mat2(3, 1) + xInc1
 						mat2(3, 2) = mat2(3, 2) + yInc1
