@@ -46,6 +46,8 @@ Friend Module mdlToolTip
                                     ByVal wParam As Integer, ByRef lPARAM As TOOLINFO) As Integer
     Private Declare Function SendMessage Lib "user32" Alias "SendMessageA" (ByVal hwnd As Integer, ByVal wMsg As Integer, _
                                     ByVal wParam As Integer, ByRef lPARAM As Integer) As Integer
+    Private Declare Function SendMessageLong Lib "user32" Alias "SendMessageA" (ByVal hwnd As Integer, ByVal wMsg As Integer, _
+                                    ByVal wParam As Integer, ByVal lPARAM As Integer) As Integer
     Private Declare Function DestroyWindow Lib "user32" (ByVal hwnd As Integer) As Integer
     Private Declare Function GetClientRect Lib "user32" (ByVal hwnd As Integer, ByRef lpRect As RECT) As Integer
     Private Declare Function SetWindowPos Lib "user32.dll" (ByVal hwnd As Integer, _
@@ -156,13 +158,13 @@ Friend Module mdlToolTip
         End With
 
         SendMessage(m_ToolTipHwnd, TTM_ADDTOOLW, 0, m_ToolTipInfo)
-        SendMessage(m_ToolTipHwnd, TTM_SETMAXTIPWIDTH, 0, MaxWidth)
+        SendMessageLong(m_ToolTipHwnd, TTM_SETMAXTIPWIDTH, 0, MaxWidth)
 
         ' -1 keeps the control's default colour; any other value is sent as is as the colour.
         If mTextColor <> -1 Then SendMessage(m_ToolTipHwnd, TTM_SETTIPTEXTCOLOR, mTextColor, 0)
         If mBackColor <> -1 Then SendMessage(m_ToolTipHwnd, TTM_SETTIPBKCOLOR, mBackColor, 0)
         ' The icon type travels with the title, so no icon is shown without a heading.
-        If mToolTipHead <> vbNullString Then SendMessage(m_ToolTipHwnd, TTM_SETTITLEW, CInt(mToolTipType), StrPtr(mToolTipHead))
+        If mToolTipHead <> vbNullString Then SendMessageLong(m_ToolTipHwnd, TTM_SETTITLEW, CInt(mToolTipType), StrPtr(mToolTipHead))
 
         ' Blocks the caller until the pointer moves. DoEvents keeps the UI responsive, which also
         ' lets this method be entered again from an event handler. m_MousePos keeps the last still
@@ -181,7 +183,7 @@ Friend Module mdlToolTip
         ' Zero means no tooltip exists; it is reset after DestroyWindow so repeated calls do
         ' nothing.
         If m_ToolTipHwnd = 0 Then Exit Sub
-        SendMessage(m_ToolTipInfo.lHwnd, TTM_DELTOOLW, 0, m_ToolTipInfo)
+        SendMessage(m_ToolTipHwnd, TTM_DELTOOLW, 0, m_ToolTipInfo)
         DestroyWindow(m_ToolTipHwnd)
         m_ToolTipHwnd = 0
     End Sub
