@@ -568,7 +568,7 @@ Module modControls
                 ' TextOut places text relative to that point.
                 If iAlignment = AlignCenter Then
                     LibApi.SetTextAlign(hDC, 6)
-                    lFlags = 22
+                    lFlags = 17
                     lTextX = CInt(lTextX + (lXMax - lXOrg) / 2)
                 ElseIf iAlignment = AlignRight Then
                     LibApi.SetTextAlign(hDC, 2)
@@ -582,8 +582,7 @@ Module modControls
                 ' bottom-right corner. Single-line text clears the flags, so ApiText uses TextOut
                 ' at the anchor instead.
                 If iMutliLines > 1 Then
-                    lBoxX1 = lTextX
-                    lBoxY1 = lTextY
+                    oModSxd(mIndex).SxdLngPoint(TextX1, TextY1, lBoxX1, lBoxY1)
                     lBoxX2 = lXMax
                     lBoxY2 = lYMax
                 Else
@@ -621,7 +620,7 @@ Module modControls
                 lOldTextAlign = LibApi.GetTextAlign(hDC)
                 If iAlignment = AlignCenter Then
                     LibApi.SetTextAlign(hDC, 6)
-                    lFlags = 22
+                    lFlags = 17
                     lTextX = CInt(lTextX + (lXMax - lXOrg) / 2)
                 ElseIf iAlignment = AlignRight Then
                     LibApi.SetTextAlign(hDC, 2)
@@ -632,8 +631,7 @@ Module modControls
                     lFlags = 16
                 End If
                 If iMutliLines > 1 Then
-                    lBoxX1 = lTextX
-                    lBoxY1 = lTextY
+                    oModSxd(mIndex).SxdLngPoint(TextX1, TextY1, lBoxX1, lBoxY1)
                     lBoxX2 = lXMax
                     lBoxY2 = lYMax
                 Else
@@ -855,6 +853,7 @@ Module modControls
                         ListCurrentLine = -1
                         lMouseX = oAvControls(mIndex).ClientX
                         lMouseY = oAvControls(mIndex).ClientY
+                        lFlags = 0
 
                         For lI = 1 To lMaxLength
                             lHitLine = 0
@@ -936,7 +935,7 @@ Module modControls
                     lOldTextAlign = LibApi.GetTextAlign(hDC)
                     If iAlignment = AlignCenter Then
                         LibApi.SetTextAlign(hDC, 6)
-                        lFlags = 22
+                        lFlags = 17
                         lTextX = CInt(lTextX + (lXMax - lXOrg) / 2)
                     ElseIf iAlignment = AlignRight Then
                         LibApi.SetTextAlign(hDC, 2)
@@ -947,8 +946,7 @@ Module modControls
                         lFlags = 16
                     End If
                     If iMutliLines > 1 Then
-                        lBoxX1 = lTextX
-                        lBoxY1 = lTextY
+                        oModSxd(mIndex).SxdLngPoint(TextX1, TextY1, lBoxX1, lBoxY1)
                         lBoxX2 = lXMax
                         lBoxY2 = lYMax
                     Else
@@ -1187,12 +1185,14 @@ Module modControls
         If AVISize(sPictureFile, lAviWidth, lAviHeight) Then
             frm.Picture1.Width = lAviWidth
             frm.Picture1.Height = lAviHeight
+            frm.Picture1.Image = New Bitmap(lAviWidth, lAviHeight)
         Else
             frm.Picture1.SizeMode = PictureBoxSizeMode.AutoSize
             ' .ico files are read through Icon and converted to a bitmap.
             If IO.Path.GetExtension(sPictureFile).ToUpper() = ".ICO" Then
                 Dim oIcon As New Icon(sPictureFile)
                 frm.Picture1.Image = oIcon.ToBitmap()
+                oIcon.Dispose()
             Else
                 frm.Picture1.Load(sPictureFile)
             End If
@@ -2279,6 +2279,7 @@ LCleanExit:
                 Else
                     sPattern = sPattern & "<" & c_locked & CStr(0) & ">"
                 End If
+                sPattern = sPattern & "<" & c_HighlightedPicture & "|" & sHighlightedPicture & ">"
                 sPattern = sPattern & "</" & c_button & ">"
 
 
