@@ -30,7 +30,7 @@ Module modRegistry
     ''' The "A" aliases take ANSI strings, so names and values outside the system code page do not
     ''' survive the round trip.
     ''' </summary>
-    Private Declare Function RegCreateKeyEx Lib "advapi32.dll"  Alias "RegCreateKeyExA" (ByVal hKey As Integer, ByVal lpSubKey As String, ByVal Reserved As Integer, ByVal lpClass As String, ByVal dwOptions As Integer, ByVal samDesired As Integer, ByRef lpSecurityAttributes As Integer, ByRef phkResult As Integer, ByRef lpdwDisposition As Integer) As Integer
+    Private Declare Function RegCreateKeyEx Lib "advapi32.dll"  Alias "RegCreateKeyExA" (ByVal hKey As Integer, ByVal lpSubKey As String, ByVal Reserved As Integer, ByVal lpClass As String, ByVal dwOptions As Integer, ByVal samDesired As Integer, ByVal lpSecurityAttributes As Integer, ByRef phkResult As Integer, ByRef lpdwDisposition As Integer) As Integer
     Private Declare Function RegDeleteKey Lib "advapi32.dll"  Alias "RegDeleteKeyA" (ByVal hKey As Integer, ByVal lpSubKey As String) As Integer
     Private Declare Function RegOpenKeyEx Lib "advapi32.dll"  Alias "RegOpenKeyExA" (ByVal hKey As Integer, ByVal lpSubKey As String, ByVal ulOptions As Integer, ByVal samDesired As Integer, ByRef phkResult As Integer) As Integer
     Private Declare Function RegFlushKey Lib "advapi32.dll" (ByVal hKey As Integer) As Integer
@@ -38,7 +38,7 @@ Module modRegistry
 
     Private Declare Function RegQueryValueEx Lib "advapi32.dll"  Alias "RegQueryValueExA" (ByVal hKey As Integer, ByVal lpValueName As String, ByVal lpReserved As Integer, ByRef lpType As Integer, <Runtime.InteropServices.MarshalAs(Runtime.InteropServices.UnmanagedType.VBByRefStr)> ByRef lpData As String, ByRef lpcbData As Integer) As Integer
     Private Declare Function RegDeleteValue Lib "advapi32.dll"  Alias "RegDeleteValueA" (ByVal hKey As Integer, ByVal lpValueName As String) As Integer
-    Private Declare Function RegEnumValue Lib "advapi32.dll"  Alias "RegEnumValueA" (ByVal hKey As Integer, ByVal dwIndex As Integer, ByVal lpValueName As String, ByRef lpcbValueName As Integer, ByVal lpReserved As Integer, ByRef lpType As Integer, ByRef lpData As Byte, ByRef lpcbData As Integer) As Integer
+    Private Declare Function RegEnumValue Lib "advapi32.dll"  Alias "RegEnumValueA" (ByVal hKey As Integer, ByVal dwIndex As Integer, ByVal lpValueName As String, ByRef lpcbValueName As Integer, ByVal lpReserved As Integer, ByRef lpType As Integer, ByVal lpData As Integer, ByRef lpcbData As Integer) As Integer
     Private Declare Function RegEnumKey Lib "advapi32.dll"  Alias "RegEnumKeyA" (ByVal hKey As Integer, ByVal dwIndex As Integer, ByVal lpName As String, ByVal cbName As Integer) As Integer
     Public cEnumValues As Collection
     Public cEnumKeys As Collection
@@ -130,6 +130,8 @@ Module modRegistry
             End If
         Catch
             RGGetKeyValue = defaultValue
+        Finally
+            If Not Registry Is Nothing Then Registry.Close()
         End Try
     End Function
 
@@ -138,6 +140,7 @@ Module modRegistry
         Dim hKeyG As Integer
         RegOpenKeyEx(hKey, SubKey, 0, KEY_ALL_ACCESS, hKeyG)
         RegDeleteValue(hKeyG, ValueName)
+        RegCloseKey(hKeyG)
     End Function
 
     ''' <summary>
@@ -149,7 +152,7 @@ Module modRegistry
         Dim hKeyG As Integer
         Dim ValueName As String
         Dim Ind As Short
-        ret = RegOpenKeyEx(hKey, SubKey, 0, KEY_ALL_ACCESS, hKeyG)
+        ret = RegOpenKeyEx(hKey, SubKey, 0, KEY_QUERY_VALUE, hKeyG)
         If ret <> 0 Then
             Exit Function
         End If
@@ -180,7 +183,7 @@ Module modRegistry
         Dim ValueName As String
         Dim Ind As Short
 
-        ret = RegOpenKeyEx(hKey, SubKey, 0, KEY_ALL_ACCESS, hKeyG)
+        ret = RegOpenKeyEx(hKey, SubKey, 0, KEY_ENUMERATE_SUB_KEYS, hKeyG)
         If ret Then
             Exit Function
         End If
