@@ -392,15 +392,17 @@ Public Module modUpgradeFunctions
         If Path.GetExtension(imageFile).ToUpper = ".ICO" Then
             iconImage = New Icon(imageFile)
             img = iconImage.ToBitmap
+            iconImage.Dispose()
         Else
             data = pGetData(imageFile)
             ' Reading all the bytes first means the file is closed before decoding. The True
             ' arguments turn on embedded colour management and image data validation. The copy
             ' into a new Bitmap that follows detaches the result from the MemoryStream, which GDI+
             ' otherwise needs to keep open for the life of the image.
-            img = Image.FromStream(New MemoryStream(data), True, True)
+            Dim decoded As Image = Image.FromStream(New MemoryStream(data), True, True)
             'Esto es para hacer el código más lento, pero mejor:
-            img = New Bitmap(img)
+            img = New Bitmap(decoded)
+            decoded.Dispose()
         End If
     End Sub
 
