@@ -293,6 +293,7 @@ Public Function PushCurveForCopy(ByRef sObjStr As cAddString, ByRef ObjIdent As 
     ' Element 0 of the results is the border box of the moved curve. That box is what FnMks6
     ' writes ahead of the record.
     GetCurveXYZ(sCurveData, arr, arr2, arr3, arr4, arr5, arr6, mIndex)
+    If arr Is Nothing Then Exit Function
     x1 = arr(0)
     y1 = arr2(0)
     z1 = arr3(0)
@@ -310,7 +311,7 @@ Public Function PushCurveForCopy(ByRef sObjStr As cAddString, ByRef ObjIdent As 
     
     sObjStr.AddString(FnMks6(x1, y1, z1, x2, y2, z2))
     sObjStr.Add2Strings(Mki(Len(sCurveData)), sCurveData)
-    ' Always returns True.
+    ' Returns True once the record is added.
     PushCurveForCopy = True
     
 End Function
@@ -586,6 +587,7 @@ Public Function GetCurveVertices(ByRef xyz() As Single, ByRef xV() As Single, _
     
     nc = GetCurveXYZ(sCurveData, x1, y1, z1, x2, y2, z2, mIndex)
     
+    If nc = 0 Then Exit Function
     ' nc segments give nc + 1 vertices, stored at 1..nc+1. Element 0 stays zero.
     ReDim xV(nc + 1), yV(nc + 1), zV(nc + 1)
     
@@ -617,6 +619,7 @@ Public Function GetCurveBorder(ByRef xyz() As Single, _
     If Len(sCurveData) = 0 Then Exit Function
     
     Call GetCurveXYZ(sCurveData, xV, yV, zV, x, y, z, mIndex)
+    If xV Is Nothing Then Exit Function
     ' Index 0 of the GetCurveXYZ output carries the border, read here as the minimum in the first
     ' three arrays and the maximum in the last three.
     xMin = xV(0)
@@ -711,8 +714,7 @@ Public Function SetCurveDXF(ByRef sCurveData As String, ByRef DrawLay As Short, 
                             isBlock, cclr, DrawClr, iLineStyle, mIndex)
     End Select
     
-    ' Returns True whatever the writers above returned.
-    SetCurveDXF = True
+    ' Returns what the writer above returned.
 End Function
 
 End Module
