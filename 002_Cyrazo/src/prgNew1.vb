@@ -76,7 +76,8 @@ Module prgNew1
 
 		apo = 0
 		Do
-			If pos > npoint Then
+			If pos + 2 > npoint Then
+				pos = 0
 				apo = 0
 				Exit Do
 			End If
@@ -227,8 +228,8 @@ Module prgNew1
 		For ap = 1 To maxre
 			If bytework((ap - 1) * 3) = nowi Then
 				' Entry bytes 2 and 3 hold a little-endian position. For example, bytes 16 and 2
-				' give 16 + 2 * 256 = 528. CShort raises OverflowException above 32767.
-				s1s = CShort(bytework((ap - 1) * 3 + 1) + bytework((ap - 1) * 3 + 2) * 256)
+				' give 16 + 2 * 256 = 528. Fni stores positions above 32767 in the Short.
+				s1s = Fni(bytework((ap - 1) * 3 + 1) + bytework((ap - 1) * 3 + 2) * 256)
                 If Fnr(s1s) > sEnd Then sEnd = Fnr(s1s)
                 If Fnr(s1s) < s1start Then s1start = Fnr(s1s)
                 ' Writes "[" (91) two bytes after each matching position.
