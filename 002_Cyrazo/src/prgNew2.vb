@@ -42,6 +42,7 @@ Module prgNew2
 		' under 0.05, then A = B = 0 and distances divide by zero.
 		If System.Math.Abs(A) < 0.05 Then A = 0
 		If System.Math.Abs(B) < 0.05 Then B = 0
+		C = -(A * x1 + B * y1)
 		If System.Math.Abs(C) < 0.05 Then C = 0
 	End Sub
 
