@@ -242,6 +242,7 @@ Module prgPrint
                 LibApi.lclose(fr)
                 LibApi.GlobalUnlock(hGlobal)
                 LibApi.GlobalFree(hGlobal)
+                LibApi.DeleteMetaFile(hFileRead)
                 '--------------------
                 ' Convert metafile to rtf format
                 LibFileIO.DeleteFile(sExpFile)
@@ -264,6 +265,10 @@ Module prgPrint
         End Select
 ' Any error lands here and returns False. The conversion has no partial success.
 ErrHandler:
+        If hFileRead = 0 Then
+            LibFileIO.FileClose(fIn)
+            If MFH <> 0 Then LibApi.DeleteMetaFile(LibApi.CloseMetaFile(MFH))
+        End If
         Exit Function   '   do nothing
     End Function
     '===================================================================
@@ -280,7 +285,7 @@ ErrHandler:
         Dim rc, nWidthToInch, nHeightToInch, hMetaFile, hMetaFileScaled As Integer
         Dim PointWidth As Single, PointHeight As Single  'Width and height in twips
         Dim nBytes As Integer, MetaFileBits() As Byte, TempFile As String, TempFile2 As String
-        Dim FNbytes As Short, FN2 As Short
+        Dim FNbytes As Short, FN2 As Short, fFailed As Boolean
         Dim strRTFPre As String, strRTFPre2 As String, strRTFPost As String
         Dim TempString As String, TempString2 As String
         Dim ASCIIMinute As String, ASCIIHour As String
@@ -379,21 +384,22 @@ ErrHandler:
             FilePut(FN2, TempString2 & vbCrLf)
             '
         End If
-        ' The return value is not checked. Success is judged only by whether the RTF file
-        ' exists.
-        RtfMetafileBytes(FN2, TempFile, PointWidth, PointHeight)
+        ' A failed conversion counts as a failed step.
+        If Not RtfMetafileBytes(FN2, TempFile, PointWidth, PointHeight) Then fFailed = True
         ' The closing brace is written only when the header opened the document group.
         If fRTFHeader Then FilePut(FN2, "\par}")
         LibFileIO.FileClose(FN2)
         '
         'Delete temp files if any
+        If fFailed Then LibFileIO.DeleteFile(sRTFFile)
         SavePictureToRTF = LibFileIO.IsFile(sRTFFile)
         LibFileIO.DeleteFile(TempFile)
         '
         Exit Function
 ' Resume Next carries on past any failing step, so later steps can run on missing temp files. The
-' result is then decided by whether the file exists.
+' result is then False, and the partial RTF file is removed.
 ErrHandler:
+        fFailed = True
         Resume Next     'Do nothing
     End Function
     '==============================================================================
@@ -415,8 +421,8 @@ ErrHandler:
         If Not LibFileIO.IsFile(tmpMetaf) Then Exit Function
 
         'Metafiles are required Or PrinterDc w/ Win95/98
-        yTwips = CInt(PrYTwips) : If xTwips = 0 Then xTwips = 1
-        xTwips = CInt(PrXTwips) : If yTwips = 0 Then yTwips = 1
+        yTwips = CInt(PrYTwips) : If yTwips = 0 Then yTwips = 1
+        xTwips = CInt(PrXTwips) : If xTwips = 0 Then xTwips = 1
 
         'Create RTF bytes code of metafile
         'RTF codes
@@ -490,6 +496,8 @@ ErrorRtfMetafileBytes:
         Dim iBufferSize As Short
         Dim sBuffer As String
 
+        On Error GoTo ErrHandler
+
         'First get the file length
         iFH1 = FreeFile()
         FileOpen(iFH1, strFileName, OpenMode.Binary)
@@ -504,8 +512,8 @@ ErrorRtfMetafileBytes:
         iBufferSize = 10000
         For i = 1 To 5
             If i = 1 Then
-                ' iBlockCount is a Short, so files over about 327 MB overflow here. No error
-                ' handler is set, so the error reaches the caller.
+                ' iBlockCount is a Short, so files over about 327 MB overflow here. The error
+                ' handler closes the files and passes the error to the caller.
                 iBlockCount = FileSize \ iBufferSize
                 iRemainder = FileSize Mod iBufferSize
             Else
@@ -534,7 +542,12 @@ ErrorRtfMetafileBytes:
         'Close the files
         LibFileIO.FileClose(iFH1)
         LibFileIO.FileClose(iFH2)
+        Exit Sub
 
+ErrHandler:
+        If iFH1 <> 0 Then LibFileIO.FileClose(iFH1)
+        If iFH2 <> 0 Then LibFileIO.FileClose(iFH2)
+        Throw Err.GetException()
     End Sub
     '------------------------------------------------------------------------------
     '   GetCyrazoPaperSize
