@@ -255,8 +255,8 @@ EndPen:
     ''' </summary>
     Public Sub SaveExtraFileData(ByRef thandle As Short, ByRef tposit As Integer, ByRef lExistHandles() As Integer, ByRef lExistXpolylineIDs() As String, ByRef BlockOn As Short, ByRef fHasPic As Boolean, ByRef sBlockPic As String, ByRef mIndex As Integer)
         Dim iEntry As Integer
-        ' Any error skips only the failing statement, so the later sections and \ENDHEADER are
-        ' still written.
+        ' Any error stops the save and is raised again to the caller, so no later section or
+        ' \ENDHEADER is written.
         On Error GoTo errmsg
         PrintStreamX(thandle, tposit, "\STARTHEADER" & Chr(0))
 
@@ -325,7 +325,7 @@ EndPen:
         PrintStreamX(thandle, tposit, "\ENDHEADER" & Chr(0))
         Exit Sub
 errmsg:
-        Resume Next
+        Err.Raise(Err.Number, Err.Source, Err.Description)
     End Sub
 
 
