@@ -426,12 +426,13 @@ DrawApiTextDxDyErr:
 						
 						For VertIdx = 1 To indx
 							Call SixRcvs(VertexTMP4, VectorY, xTMP1, yTMP1, StartWidth, Bulge, EndWidth, FlgsTMP1)
-							If vRange > 1 Then
-								If FnzeroK(xTMP1 - xV(vRange - 1)) = 1 And FnzeroK(yTMP1 - yV(vRange - 1)) = 1 Then GoTo SkipIndx
+							If vRange > 0 Then
+								If FnzeroK(xTMP1 - xV(vRange)) = 1 And FnzeroK(yTMP1 - yV(vRange)) = 1 Then GoTo SkipIndx
 							End If
 							vRange = vRange + 1
 							xV(vRange) = xTMP1
 							yV(vRange) = yTMP1
+SkipIndx: 
 							' After the final vertex, its Bulge and EndWidth are appended as one
 							' extra xV/yV pair. The arrays therefore hold the vertex count plus
 							' one entry, starting at index 1.
@@ -440,7 +441,6 @@ DrawApiTextDxDyErr:
 								xV(vRange) = Bulge
 								yV(vRange) = EndWidth
 							End If
-SkipIndx: 
 						Next VertIdx
 						
 						ReDim Preserve xV(vRange)
@@ -460,6 +460,7 @@ SkipIndx:
 		Exit Function
 		
 ErrorFileItWasErr: 
+		FileClose(ErrorFile)
 		Exit Function
 	End Function
 	
