@@ -18,6 +18,7 @@ Partial Module prgSxd4
         Dim SavedDC As Integer
         Dim hBrush As Integer
         Dim hPolyRgn As Integer
+        Dim hTempRgn As Integer
         Dim X1 As Integer
         Dim X2 As Integer
         Dim Y1 As Integer
@@ -72,6 +73,8 @@ Partial Module prgSxd4
         Dim lX2 As Integer
         Dim lY1 As Integer
         Dim lY2 As Integer
+        Dim lSX As Integer
+        Dim lSY As Integer
 
         lX1 = X1
         lX2 = X2
@@ -98,6 +101,8 @@ Partial Module prgSxd4
 
         hOldBmp = SelectObject(hTempDC, hTempBmp)
 
+        lSX = If(lX1 < hX1, hX1 - lX1, 0)
+        lSY = If(lY1 < hY1, hY1 - lY1, 0)
         lX1 = If(lX1 < hX1, hX1, lX1)
         lX2 = If(lX2 > hX2, hX2, lX2)
         lY1 = If(lY1 < hY1, hY1, lY1)
@@ -113,7 +118,9 @@ Partial Module prgSxd4
             ' Saving and restoring drops the clip region from the temporary DC again.
             SavedDC = SaveDC(hTempDC)
 
-            SelectClipRgn(hTempDC, hPolyRgn)
+            hTempRgn = CreatePolygonRgn(pPoint(0), lMax, 2)
+            SelectClipRgn(hTempDC, hTempRgn)
+            DeleteObject(hTempRgn)
 
             R.Top = Y1
             R.Left = X1
@@ -134,7 +141,7 @@ Partial Module prgSxd4
         ' The integer packs a GDI BLENDFUNCTION. The constant source alpha sits in the third byte,
         ' hence the multiply by &H10000, and the blend operation, flags and alpha format stay
         ' zero. At 50 percent, CInt(127.5) gives 128, so &H800000 is passed.
-        If AlphaBlend(hDC, lX1, lY1, X2, Y2, hTempDC, X1, Y1, X2 + 1, Y2 + 1, CInt(OpacityPercent / 100 * 255) * &H10000) Then
+        If AlphaBlend(hDC, lX1, lY1, X2 + 1 - lSX, Y2 + 1 - lSY, hTempDC, X1 + lSX, Y1 + lSY, X2 + 1 - lSX, Y2 + 1 - lSY, CInt(OpacityPercent / 100 * 255) * &H10000) Then
             TransparentPolygon = True
         End If
 
