@@ -354,7 +354,7 @@ Partial Module prgSxd4
         End If
     End Function
 
-    Public Function GetApiTextParam(ByRef sParam As String, ByRef iFontIndex As Short, ByRef sFontName As String, ByRef fItalic As Boolean, ByRef fUnderline As Boolean, ByRef fStrikeOut As Boolean, ByRef fBold As Boolean, ByRef lCharSet As Integer, ByVal lFixedSizeText As Integer, ByRef myIndex As Integer) As Boolean
+    Public Function GetApiTextParam(ByRef sParam As String, ByRef iFontIndex As Short, ByRef sFontName As String, ByRef fItalic As Boolean, ByRef fUnderline As Boolean, ByRef fStrikeOut As Boolean, ByRef fBold As Boolean, ByRef lCharSet As Integer, ByRef lFixedSizeText As Integer, ByRef myIndex As Integer) As Boolean
         Dim ntoken As Integer
         Dim ctoken As String
         Dim ind As Integer
