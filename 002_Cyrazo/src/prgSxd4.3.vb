@@ -124,7 +124,7 @@ Partial Module prgSxd4
         If iStart = 0 Then Exit Function
         ChrPos = modUpgradeFunctions.InStr(iStart + Len(sBlock), vav, " ")
         If ChrPos = 0 Then Exit Function
-        sVer = Mid(vav, iStart + Len(sBlock), ChrPos - Len(sBlock))
+        sVer = Mid(vav, iStart + Len(sBlock), ChrPos - iStart - Len(sBlock))
         sxdVer = Val(sVer)
     End Function
     ''' <summary>
