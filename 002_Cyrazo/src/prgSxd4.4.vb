@@ -64,6 +64,7 @@ Partial Module prgSxd4
         adr = adr + Len(axyz1)
         axyz1 = LibMath.Mki(TStyle)
         LibMemory.StoArrString(SxdMem, adr, Len(axyz1), axyz1)
+        ChangeDocumentData = True
 
 
     End Function
@@ -175,7 +176,7 @@ EndDimText:
 
         ' Dividing twice by 0.9 enlarges the height: 1 becomes about 1.2346.
         GetShapeTextDxDy(sText, sFontName, lScaledHgt / 0.9! / 0.9!, dAngle,
-                        bSameScale, fItalic, fBold, fUnderline, iFontIndx, d_dx, d_dy, d_X, d_Y, d_X2, d_Y2, mIndex)
+                        fItalic, fUnderline, False, fBold, lCharset, d_dx, d_dy, d_X, d_Y, d_X2, d_Y2, mIndex)
         ' Points 4 and 3 are rebuilt from 1 and 2 at distance d_dx along the text angle, so the
         ' outline's length follows the measured text.
         prgGlobals.oMath(mIndex).PolarPoint(ShapeX(1), ShapeY(1), d_dx, dAngle, ShapeX(4), ShapeY(4))
