@@ -144,7 +144,7 @@ Partial Module prgSxd4
             LibApi.DeleteObject(hRge)
             LibApi.DeleteObject(hRge2)
             LibApi.DeleteObject(iDest)
-            If iRes Then
+            If iRes > 1 Then
                 ShapeInZoom = True
             Else
                 ' The zoom window may lie wholly inside the shape: no edge crosses it and no
@@ -621,11 +621,11 @@ Partial Module prgSxd4
                 Exit Function
             End If
             If xStep <> Int(xStep / xSnap) * xSnap Then
-                xStep = Int(xStep / xSnap) + xSnap
+                xStep = Int(xStep / xSnap) * xSnap + xSnap
                 StepSnapStrogXY = True
             End If
             If yStep <> Int(yStep / ySnap) * ySnap Then
-                yStep = Int(yStep / ySnap) + ySnap
+                yStep = Int(yStep / ySnap) * ySnap + ySnap
                 StepSnapStrogXY = True
             End If
         End If
