@@ -634,7 +634,7 @@ Partial Module prgSxd4
                             ' points are folded in through FindMaxMinXY.
                             If Not pageNameTextBoxMaxSet Then
                                 xMinPage(CurrentPage) = xyz(1) : yMinPage(CurrentPage) = xyz(2) : xMaxPage(CurrentPage) = xyz(1) : yMaxPage(CurrentPage) = xyz(2)
-                                PageObjectsCount(CurrentPage) = 1 : pageNameTextBoxMaxSet = True
+                                PageObjectsCount(CurrentPage) = 0 : pageNameTextBoxMaxSet = True
                             End If
                             FindMaxMinXY(xyz(1), xyz(2), xMaxPage(CurrentPage), xMinPage(CurrentPage), yMaxPage(CurrentPage), yMinPage(CurrentPage))
                             FindMaxMinXY(xyz(4), xyz(5), xMaxPage(CurrentPage), xMinPage(CurrentPage), yMaxPage(CurrentPage), yMinPage(CurrentPage))
