@@ -537,6 +537,7 @@ ReturnCrapp:
 
         Ffile = FreeFile()
 
+        On Error GoTo Fract_Error
         FileOpen(Ffile, FractF, OpenMode.Input)
         Dim Maxa As Integer
         Maxa = 1000
@@ -561,6 +562,7 @@ ReturnCrapp:
         End While
         UnOfTot = cur
         LibFileIO.FileClose(Ffile)
+        On Error GoTo 0
 
         ppx = 0
 
@@ -610,6 +612,10 @@ OK:
         DrawFractal = True
 Quit_This_Step:
         Erase a, b, c, d, e, f, cumulative
+        Exit Function
+Fract_Error:
+        LibFileIO.FileClose(Ffile)
+        Resume Quit_This_Step
     End Function
 
 
@@ -621,12 +627,11 @@ Quit_This_Step:
         Dim lx As Integer
         Dim lPal() As Integer
         Dim r, b, g, a As Byte
-        ' Resume Next skips over any failing write, so the result depends only on whether the file
-        ' exists afterwards.
+        Dim lx2 As Short
+        ' Any failing step closes the file and makes the result False.
         On Error GoTo Cvab_Error
         lPallen = oProp(mIndex).GetPalette(lPal)
         If lPallen Then
-            Dim lx2 As Short
             lx2 = FreeFile()
             FileOpen(lx2, sPalFile, OpenMode.Output)
             ' Format: tag line, "0100", the count, one "r b g" line per entry (0-based), then a
@@ -646,7 +651,8 @@ Quit_This_Step:
         Exit Function
 
 Cvab_Error:
-        Resume Next
+        If lx2 Then LibFileIO.FileClose(lx2)
+        SaveCurrentPalette = False
 
     End Function
 
@@ -678,7 +684,8 @@ Cvab_Error:
         Exit Function
 
 Cvab_Error:
-        Resume Next
+        If fh Then LibFileIO.FileClose(fh)
+        SaveCurrentLineStyles = False
     End Function
 
     '
@@ -710,7 +717,8 @@ Cvab_Error:
         Exit Function
 
 Cvab_Error:
-        Resume Next
+        If fh Then LibFileIO.FileClose(fh)
+        SaveCurrentFonts = False
     End Function
 
     '
