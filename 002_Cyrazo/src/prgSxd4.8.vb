@@ -195,7 +195,7 @@ Exit_Sub:
                     Name = Mid(Name, 2)
                     ' The name is matched ignoring case. Only a plain "A" line is used, and if
                     ' that line mentions shx the result is an empty string.
-                    If UCase(sStyleName) = UCase(Name) Then bFound = True
+                    bFound = (UCase(sStyleName) = UCase(Name))
                 End If
             ElseIf Left(Data, 1) = "A" And bFound And Len(Name) <> 0 And InStr(Data, "[") = 0 And InStr(Data, "]") = 0 Then
                 If InStr(1, Data, "shx", CompareMethod.Text) <> 0 Then
