@@ -65,6 +65,8 @@ Partial Module prgSxd4
 
             'Cerca la distanza
             vDimPtMin = Single.MaxValue
+            xLnCent = xClCent
+            yLnCent = yClCent
             For Lin = 1 To lineCount
                 'Trova i limiti del sistema di coordinate locale
                 Cyrazo.prgNew2.FindLocalCoorSystemBounds(xLnCent, yLnCent, vAngle(Lin), vP1, vP2, vClDx1, vClDx2, vClDy1, vClDy2)
@@ -164,7 +166,7 @@ Partial Module prgSxd4
                 'Calcola y massima e minima del disegno e del primo e sec. punto
                 yLMin = -(vClDy1 / (vDy(Lin) * MagnCoef))
                 yLMax = vClDy2 / (vDy(Lin) * MagnCoef)
-                For AbsDy = yLMin To yLMax
+                For AbsDy = yLMin To yLMax Step If(yLMax < yLMin, -1, 1)
                     'Cerca xMin e xMax a partire dalla x=0 locale locale
                     'Trova il punto 1 e 2 della prima linea da tracciare
                     Cyrazo.prgNew2.Local2Global(xLnCent, yLnCent, -vClDx1, AbsDy * (vDy(Lin) * MagnCoef), vAngle(Lin), xGlCent, yGlCent)
