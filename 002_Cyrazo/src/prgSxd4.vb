@@ -445,27 +445,23 @@ Partial Module prgSxd4
             ' The saved bounds are put back after the pass.
             prgGlobals.oModSxd(myIndex).SetSelectBoxBounds(xminValPass, yminValPass, xmaxValPass, ymaxValPass)
 
-            ' Handles are collected only when Fnzero reports equal width and height. Otherwise the
-            ' result stays 0 and avMyHandles is not filled.
-            If Fnzero(Math.Abs(xmaxValPass - xminValPass) - Math.Abs(ymaxValPass - yminValPass)) = 1 Then
-                prgGlobals.oDim(myIndex).GetClipHandles = True
+            prgGlobals.oDim(myIndex).GetClipHandles = True
 
-                shtCommand = 0
-                prgGlobals.oModSxd(myIndex).ShowObjects(shtCommand)
+            shtCommand = 0
+            prgGlobals.oModSxd(myIndex).ShowObjects(shtCommand)
 
-                prgGlobals.oModSxd(myIndex).SetSelectBoxBounds(xminVal, yminVal, xmaxVal, ymaxVal)
+            prgGlobals.oModSxd(myIndex).SetSelectBoxBounds(xminVal, yminVal, xmaxVal, ymaxVal)
 
-                prgGlobals.oDim(myIndex).GetClipHandles = False
-                prgGlobals.oModSxd(myIndex).GetClipHandlesArr(avMyHandles, MyOrderSel)
+            prgGlobals.oDim(myIndex).GetClipHandles = False
+            prgGlobals.oModSxd(myIndex).GetClipHandlesArr(avMyHandles, MyOrderSel)
 
-                HandleCount = UboundLngX(avMyHandles)
+            HandleCount = UboundLngX(avMyHandles)
 
-                'use order selection to sort the handle
-                If fzSort And HandleCount > 1 Then ShortLongArray(avMyHandles, MyOrderSel)
+            'use order selection to sort the handle
+            If fzSort And HandleCount > 1 Then ShortLongArray(avMyHandles, MyOrderSel)
 
-                CyrazoHandlesUnderSelect = HandleCount
+            CyrazoHandlesUnderSelect = HandleCount
 
-            End If
             prgGlobals.oDim(myIndex).fExitAction = False
         Else
             ' -1 means fMouseIsOver reported False, which is distinct from 0 handles found.
@@ -756,6 +752,7 @@ CreateTempDirectory_Error:
 
         Exit Function
 No_file:
+        LibFileIO.FileClose(nFN)
     End Function
 
 End Module
