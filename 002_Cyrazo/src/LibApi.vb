@@ -527,7 +527,9 @@ Public Module LibApi
         ' StringFromGUID2 writes the braced form, 38 characters plus a terminating null, and
         ' returns a count that includes the null. So lLen is 39 for a normal result, and 0 if the
         ' buffer were too small.
-        lLen = StringFromGUID2_Alt(abyte(0), modUpgradeFunctions.StrPtr(sID), 128)
+        Dim aguid(0 To 3) As Integer
+        Buffer.BlockCopy(abyte, 0, aguid, 0, 16)
+        lLen = StringFromGUID2_Alt(aguid(0), modUpgradeFunctions.StrPtr(sID), 128)
         If (Not bTrimBrackets) Then
             ' Dropping the last counted character removes the null: 39 - 1 = 38 characters, braces
             ' included.
@@ -1332,7 +1334,7 @@ Public Module LibApi
                 ' of the image.
                 .biHeight = -lHeigth
                 .biCompression = BI_RGB
-                .biSizeImage = lWidth * lHeigth * 3
+                .biSizeImage = lWidth * lHeigth * 4
                 .biClrUsed = 0
                 .biClrImportant = 0
                 .biXPelsPerMeter = 0
