@@ -167,8 +167,8 @@ ExitSub:
             Else
 
                 Dim oD As New PrintDocument
-                m_lng_PaperWidth = oD.DefaultPageSettings.PaperSize.Width
-                m_lng_PaperHeight = oD.DefaultPageSettings.PaperSize.Height
+                m_lng_PaperWidth = pConvertPrinterUnitsToTwips(oD.DefaultPageSettings.PaperSize.Width)
+                m_lng_PaperHeight = pConvertPrinterUnitsToTwips(oD.DefaultPageSettings.PaperSize.Height)
                 ' The PrintDocument is only needed for reading its default paper size.
                 oD.Dispose()
 
@@ -238,8 +238,7 @@ ExitSub:
     End Property
 
     ''' <summary>
-    ''' A kind counts as supported when assigning its raw value to a throwaway document raises no
-    ''' error.
+    ''' A kind counts as supported when the default printer lists it among its paper sizes.
     ''' </summary>
     Private ReadOnly Property IsPaperSize(ByVal x As PaperSizeConstants) As Boolean
 
@@ -254,7 +253,10 @@ ExitSub:
             'Now set the new page setup values
 
             'Set paper size
-            oPD.DefaultPageSettings.PaperSize.RawKind = CInt(x)
+            Dim bFound As Boolean = False
+            For Each oSize As PaperSize In oPD.PrinterSettings.PaperSizes
+                If oSize.RawKind = CInt(x) Then bFound = True
+            Next
 
             'Test for an error
             If Err.Number <> 0 Then
@@ -262,7 +264,7 @@ ExitSub:
                 Err.Clear()
                 bOk = False
             Else
-                bOk = True
+                bOk = bFound
             End If
 
             'Clean up
@@ -274,7 +276,7 @@ ExitSub:
     End Property
 
     ''' <summary>
-    ''' A bin counts as supported when assigning its raw value raises no error.
+    ''' A bin counts as supported when the default printer lists it among its paper sources.
     ''' </summary>
     Private ReadOnly Property IsPaperBin(ByVal x As PaperBinConstants) As Boolean
         Get
@@ -287,14 +289,17 @@ ExitSub:
             'Now set the new page setup values
 
             'Set paper bin
-            oPD.DefaultPageSettings.PaperSource.RawKind = CInt(x)
+            Dim bFound As Boolean = False
+            For Each oSource As PaperSource In oPD.PrinterSettings.PaperSources
+                If oSource.RawKind = CInt(x) Then bFound = True
+            Next
 
             'Test for an error
             If Err.Number <> 0 Then
                 Err.Clear()
                 bOk = False
             Else
-                bOk = True
+                bOk = bFound
             End If
 
             'Clean up
@@ -325,7 +330,7 @@ ExitSub:
         Get
 
             ' Major 3 and minor 5 give the text "3.5", returned as 3.5.
-            Return CSng((My.Application.Info.Version.Major) & "." & (My.Application.Info.Version.Minor))
+            Return Single.Parse((My.Application.Info.Version.Major) & "." & (My.Application.Info.Version.Minor), System.Globalization.CultureInfo.InvariantCulture)
 
         End Get
     End Property
