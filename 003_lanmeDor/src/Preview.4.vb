@@ -323,9 +323,9 @@ Partial Public Class Preview
             ' Nothing clears the cursor; assigning Nothing keeps the current cursor and raises no
             ' event.
             If Me.m_mouseIcon IsNot Nothing Then
-                Dim g As Graphics = Graphics.FromImage(Me.m_mouseIcon)
-                Me.Cursor = New Cursor(g.GetHdc)
-                g.ReleaseHdc()
+                Using bmp As New Bitmap(Me.m_mouseIcon)
+                    Me.Cursor = New Cursor(bmp.GetHicon())
+                End Using
                 RaiseEvent MouseIconChange()
             End If
         End Set
@@ -580,9 +580,9 @@ Partial Public Class Preview
                 ' PaperKind has no A0 or A1 member, so these two are built as named sizes;
                 ' PaperSize width and height are in hundredths of an inch.
                 Case PaperSizeConstants.psA0
-                    Me.m_pageSettings.PaperSize = New PaperSize("A0", 3504, 4954)
+                    Me.m_pageSettings.PaperSize = New PaperSize("A0", 3311, 4681)
                 Case PaperSizeConstants.psA1
-                    Me.m_pageSettings.PaperSize = New PaperSize("A1", 2475, 3504)
+                    Me.m_pageSettings.PaperSize = New PaperSize("A1", 2339, 3311)
                 Case PaperSizeConstants.psA2
                     Me.m_pageSettings.PaperSize.RawKind = PaperKind.A2
                 ' psUser with no custom width or height leaves m_pageSettings untouched, but
@@ -643,10 +643,13 @@ Partial Public Class Preview
                 ' Layout is redone before painting so that the paint uses the new page's size and
                 ' position.
                 picWorkspace_Resize(picWorkspace, New System.EventArgs())
-                picPage_Paint(picPage, New System.Windows.Forms.PaintEventArgs(picPage.CreateGraphics(), picPage.ClientRectangle))
+                Using g As Graphics = picPage.CreateGraphics()
+                    picPage_Paint(picPage, New System.Windows.Forms.PaintEventArgs(g, picPage.ClientRectangle))
+                End Using
 
                 RaiseEvent PreviewPageChange()
             Else
+                On Error GoTo 0
                 Err.Raise(vbObjectError, My.Application.Info.Title, "Invalid Page assignment.")
             End If
         End Set
