@@ -62,6 +62,7 @@ Partial Public Class Preview
                     If IsFile(oPages.Item(m_int_CurrentPage).Picture) Then
                         If Not picPrint.Image Is Nothing Then
                             picPrint.Image.Dispose()
+                            picPrint.Image = Nothing
                         End If
 
                         ' Image.FromFile keeps the file locked until that image is disposed, so a
@@ -139,13 +140,13 @@ Dim lngNewWidth As Int32
                 ' At 100% the page is centred on each axis it fits. An axis that overflows is
                 ' pinned to 0 so scrolling starts at the page edge.
                 If picPage.Width <= picWorkspace.ClientRectangle.Width And picPage.Height <= picWorkspace.ClientRectangle.Height Then                              'Do Not Resize, But Center
-                    Me.pMovePage(((picWorkspace.ClientRectangle.Width - m_lng_PaperWidth) / 2), ((picWorkspace.ClientRectangle.Height - m_lng_PaperHeight) / 2), m_lng_PaperWidth, m_lng_PaperHeight)
+                    Me.pMovePage(((picWorkspace.ClientRectangle.Width - CInt(VB6.TwipsToPixelsX(m_lng_PaperWidth))) / 2), ((picWorkspace.ClientRectangle.Height - CInt(VB6.TwipsToPixelsY(m_lng_PaperHeight))) / 2), CInt(VB6.TwipsToPixelsX(m_lng_PaperWidth)), CInt(VB6.TwipsToPixelsY(m_lng_PaperHeight)))
                 ElseIf picPage.Width > picWorkspace.ClientRectangle.Width And picPage.Height <= picWorkspace.ClientRectangle.Height Then                              '' create Horizontal scrollbar only
-                    Me.pMovePage(0, ((picWorkspace.ClientRectangle.Height - m_lng_PaperHeight) / 2), m_lng_PaperWidth, m_lng_PaperHeight)
+                    Me.pMovePage(0, ((picWorkspace.ClientRectangle.Height - CInt(VB6.TwipsToPixelsY(m_lng_PaperHeight))) / 2), CInt(VB6.TwipsToPixelsX(m_lng_PaperWidth)), CInt(VB6.TwipsToPixelsY(m_lng_PaperHeight)))
                 ElseIf picPage.Width <= picWorkspace.ClientRectangle.Width And picPage.Height > picWorkspace.ClientRectangle.Height Then                              '' create Vertical scrollbar only
-                    Me.pMovePage(((picWorkspace.ClientRectangle.Width - m_lng_PaperWidth) / 2), 0, m_lng_PaperWidth, m_lng_PaperHeight)
+                    Me.pMovePage(((picWorkspace.ClientRectangle.Width - CInt(VB6.TwipsToPixelsX(m_lng_PaperWidth))) / 2), 0, CInt(VB6.TwipsToPixelsX(m_lng_PaperWidth)), CInt(VB6.TwipsToPixelsY(m_lng_PaperHeight)))
                 ElseIf picPage.Width > picWorkspace.ClientRectangle.Width And picPage.Height > picWorkspace.ClientRectangle.Height Then                              ''create both scrollbars
-                    Me.pMovePage(0, 0, m_lng_PaperWidth, m_lng_PaperHeight)
+                    Me.pMovePage(0, 0, CInt(VB6.TwipsToPixelsX(m_lng_PaperWidth)), CInt(VB6.TwipsToPixelsY(m_lng_PaperHeight)))
                 End If
         End Select
 
@@ -210,19 +211,19 @@ End Sub
             m_lng_DeviceResolutionX = m_pageSettings.PrinterResolution.X
             m_lng_DeviceResolutionY = m_pageSettings.PrinterResolution.Y
 
-            m_lng_MarginLeft = (m_pageSettings.Margins.Left / Me.m_lng_DeviceResolutionY) * 1440
-            m_lng_MarginTop = (m_pageSettings.Margins.Top / Me.m_lng_DeviceResolutionY) * 1440
+            m_lng_MarginLeft = pConvertPrinterUnitsToTwips(m_pageSettings.Margins.Left)
+            m_lng_MarginTop = pConvertPrinterUnitsToTwips(m_pageSettings.Margins.Top)
 
-            m_lng_PageWidth = m_pageSettings.PaperSize.Width / m_lng_DeviceResolutionX * 1440
-            m_lng_PageHeight = (m_pageSettings.PaperSize.Height / Me.m_lng_DeviceResolutionY) * 1440
-
-
-            m_lng_PaperWidth = (m_pageSettings.PaperSize.Width / Me.m_lng_DeviceResolutionX) * 1440
-            m_lng_MarginRight = ((m_lng_PaperWidth - m_lng_PageWidth - m_lng_MarginLeft) / Me.m_lng_DeviceResolutionX) * 1440
+            m_lng_PageWidth = pConvertPrinterUnitsToTwips(m_pageSettings.PaperSize.Width - m_pageSettings.Margins.Left - m_pageSettings.Margins.Right)
+            m_lng_PageHeight = pConvertPrinterUnitsToTwips(m_pageSettings.PaperSize.Height - m_pageSettings.Margins.Top - m_pageSettings.Margins.Bottom)
 
 
-            m_lng_PaperHeight = (m_pageSettings.PaperSize.Height / m_lng_DeviceResolutionY) * 1440
-            m_lng_MarginBottom = ((m_lng_PaperHeight - m_lng_PageHeight - m_lng_MarginTop) / Me.m_lng_DeviceResolutionY) * 1440
+            m_lng_PaperWidth = pConvertPrinterUnitsToTwips(m_pageSettings.PaperSize.Width)
+            m_lng_MarginRight = m_lng_PaperWidth - m_lng_PageWidth - m_lng_MarginLeft
+
+
+            m_lng_PaperHeight = pConvertPrinterUnitsToTwips(m_pageSettings.PaperSize.Height)
+            m_lng_MarginBottom = m_lng_PaperHeight - m_lng_PageHeight - m_lng_MarginTop
 
 
             ' The custom size replaces the paper size only after the margins have been worked out
@@ -292,7 +293,7 @@ End Sub
                 Me.picPageShadow.SetBounds(Left + m_int_PaperShadowOffset, Top + m_int_PaperShadowOffset, Width, Height)
                 m_int_Height = Height
                 m_int_Width = Width
-            ElseIf Me.picPage.Left <> Left Or Me.picPage.Left <> Top Then                                  'MOVE Left, Top
+            ElseIf Me.picPage.Left <> Left Or Me.picPage.Top <> Top Then                                  'MOVE Left, Top
                 Me.picPage.SetBounds(Left, Top, 0, 0, System.Windows.Forms.BoundsSpecified.X Or
                     System.Windows.Forms.BoundsSpecified.Y)
 
@@ -318,7 +319,7 @@ End Sub
                 Me.picPageShadow.SetBounds(Left + m_int_PaperShadowOffset, Top + m_int_PaperShadowOffset, 0, Height)
 
                 m_int_Height = Height
-            ElseIf Me.picPage.Left <> Left Or Me.picPage.Left <> Top Then                              'MOVE Left, Top
+            ElseIf Me.picPage.Left <> Left Or Me.picPage.Top <> Top Then                              'MOVE Left, Top
                 Me.picPage.SetBounds(Left, Top, 0, 0, System.Windows.Forms.BoundsSpecified.X Or
                     System.Windows.Forms.BoundsSpecified.Y)
 
@@ -394,11 +395,11 @@ End Sub
     End Function
 
     Private Function pConvertTwipsToPrinterUnits(ByVal in_Twips As Integer) As Integer
-        pConvertTwipsToPrinterUnits = (in_Twips / 1440) * 1000
+        pConvertTwipsToPrinterUnits = (in_Twips / 1440) * 100
     End Function
 
     Private Function pConvertInchesToPrinterUnits(ByVal in_Inches As Single) As Integer
-        pConvertInchesToPrinterUnits = in_Inches * 1000
+        pConvertInchesToPrinterUnits = in_Inches * 100
     End Function
 
     Private Function pConvertMillimetersToInches(ByVal in_mm As Single) As Single
@@ -416,9 +417,9 @@ End Sub
     End Function
 
     Private Function pConvertPrinterUnitsToTwips(ByVal in_Units As Integer) As Integer
-        ' Printer units are taken here as thousandths of an inch: 1000 units make 1440 twips, so
-        ' 500 gives 720.
-        pConvertPrinterUnitsToTwips = (in_Units / 1000) * 1440
+        ' Printer units are taken here as hundredths of an inch: 100 units make 1440 twips, so
+        ' 50 gives 720.
+        pConvertPrinterUnitsToTwips = (in_Units / 100) * 1440
     End Function
 
     Public Overloads Function VB6_(ByRef oCyrazo As Cyrazo.cCyrazo) As Boolean
