@@ -96,7 +96,7 @@ SysInfoErr:
         Dim KeyValSize As Integer
 
         ' Open RegKey Under KeyRoot {HKEY_LOCAL_MACHINE...}
-        RC = RegOpenKeyEx(KeyRoot, KeyName, 0, KEY_ALL_ACCESS, hKey)
+        RC = RegOpenKeyEx(KeyRoot, KeyName, 0, KEY_QUERY_VALUE, hKey)
 
         If RC <> ERROR_SUCCESS Then GoTo GetKeyError      ' Handle Error...
 
@@ -112,7 +112,7 @@ SysInfoErr:
 
         ' A four-character value stored with its terminator reports size 5, and character 5 is
         ' Chr(0), so four characters are kept.
-        If Asc(Mid(TmpVal, KeyValSize, 1)) = 0 Then         ' Win95 Adds Null Terminated String...
+        If KeyValSize > 0 AndAlso Asc(Mid(TmpVal, KeyValSize, 1)) = 0 Then         ' Win95 Adds Null Terminated String...
             TmpVal = Microsoft.VisualBasic.Left(TmpVal, KeyValSize - 1)         ' Null Found, Extract From String
         Else                                                 ' WinNT Does NOT Null Terminate String...
             TmpVal = Microsoft.VisualBasic.Left(TmpVal, KeyValSize)             ' Null Not Found, Extract String Only
@@ -124,7 +124,7 @@ SysInfoErr:
                 KeyVal = TmpVal                              ' Copy String Value
             Case REG_DWORD                                ' Double Word Registry Key Data Type
                 For i = Len(TmpVal) To 1 Step -1            ' Convert Each Bit
-                    KeyVal = KeyVal + Hex(Asc(Mid(TmpVal, i, 1)))      ' Build Value Char. By Char.
+                    KeyVal = KeyVal + Microsoft.VisualBasic.Right("0" & Hex(Asc(Mid(TmpVal, i, 1))), 2)      ' Build Value Char. By Char.
                 Next
                 KeyVal = VB6.Format("&h" + KeyVal, "")           ' Convert Double Word To String
         End Select
