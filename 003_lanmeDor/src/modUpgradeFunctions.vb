@@ -283,24 +283,29 @@ Module modUpgradeFunctions
         If Path.GetExtension(imageFile).ToUpper = ".ICO" Then
             Dim img1 As Icon = New Icon(imageFile)
             img = img1.ToBitmap
+            img1.Dispose()
             Return
         End If
         ' The whole file is read into memory. Copying the decoded image into a new Bitmap gives an
         ' image that no longer depends on the MemoryStream, which Image.FromStream otherwise needs
         ' to keep open.
         Dim imageData() As Byte = pGetData(imageFile)
-        img = Image.FromStream(New MemoryStream(imageData), True, True)
-        img = New Bitmap(img)
+        Dim img2 As System.Drawing.Image = Image.FromStream(New MemoryStream(imageData), True, True)
+        img = New Bitmap(img2)
+        img2.Dispose()
     End Sub
 
     Private Function pGetData(ByVal filePath As String) As Byte()
         Dim fs As New FileStream(filePath, FileMode.Open, FileAccess.Read)
-        Dim br As New BinaryReader(fs)
-        ' CInt(fs.Length) throws OverflowException for files larger than Integer.MaxValue bytes.
-        Dim data() As Byte = br.ReadBytes(CInt(fs.Length))
-        br.Close()
-        fs.Close()
-        Return data
+        Try
+            Dim br As New BinaryReader(fs)
+            ' CInt(fs.Length) throws OverflowException for files larger than Integer.MaxValue bytes.
+            Dim data() As Byte = br.ReadBytes(CInt(fs.Length))
+            br.Close()
+            Return data
+        Finally
+            fs.Close()
+        End Try
     End Function
 
     ''' <summary>
