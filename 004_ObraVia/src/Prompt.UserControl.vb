@@ -398,7 +398,7 @@ Partial Public Class Prompt
 
     Public Enum BStyle
         None = System.Windows.Forms.BorderStyle.None
-        FixedSingle = 2
+        FixedSingle = System.Windows.Forms.BorderStyle.FixedSingle
     End Enum
 
     <System.Runtime.InteropServices.ProgId("ReturnLineEventArgs_NET.ReturnLineEventArgs")> _
