@@ -143,7 +143,9 @@ Imports Microsoft.VisualBasic.Compatibility
         Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
         If Not fStart Or Not Enabled Then
         Else
-            RaiseEvent OnKeyPress(Me, New KeyPressEventArgs(KeyAscii))
+            Dim e As New KeyPressEventArgs(KeyAscii)
+            RaiseEvent OnKeyPress(Me, e)
+            KeyAscii = e.KeyAscii
         End If
         ' The character is written back from KeyAscii. A zero code marks the key handled, so the
         ' control does no further processing of it.
@@ -243,6 +245,10 @@ Imports Microsoft.VisualBasic.Compatibility
 
         nRetValue = LibApi.SelectObject(CType(m_BmpDC, System.IntPtr), CType(m_BmpMemory, System.IntPtr)).ToInt32
         ColorCls(m_BmpDC, BackColor)
+        If 0 <> m_BmpDC Then
+            Dim lPenColor As System.Drawing.Color = MyBase.ForeColor
+            SetCurrentPen(m_DrawStyle, m_DrawWidth, lPenColor)
+        End If
 
     End Sub
  	
@@ -589,6 +595,7 @@ Imports Microsoft.VisualBasic.Compatibility
         End If
 		If 0 <> m_BmpDC Then
             LibApi.DeleteObject(LibApi.SelectObject(CType(m_BmpDC, System.IntPtr), CType(m_OldPen, System.IntPtr)))
+            m_LastPen = 0
             LibApi.DeleteObject(LibApi.SelectObject(CType(m_BmpDC, System.IntPtr), CType(m_OldBrush, System.IntPtr)))
             LibApi.DeleteObject(LibApi.SelectObject(CType(m_BmpDC, System.IntPtr), CType(m_OldBitmap, System.IntPtr)))
 
@@ -988,12 +995,11 @@ Imports Microsoft.VisualBasic.Compatibility
         lHeight = Height
         oZoom.SetZoomFactor(lWidth, lHeight, m_xMin, m_yMin, m_xMax, m_yMax)
         Dim lw1 As Single, lw2 As Single
-        ' The first increment comes from the y span. For example, 0 to 1000 gives Int(5) + 1 = 6,
-        ' and the first pass tries a step of 6. Both values are computed the same way, so either
-        ' branch yields the same result.
-        lw1 = CSng((m_yMax - m_yMin) / 200)
+        ' The first increment comes from the span along the ruler's axis. For example, 0 to 1000
+        ' gives Int(5) + 1 = 6, and the first pass tries a step of 6.
+        lw1 = CSng((m_xMax - m_xMin) / 200)
         lw2 = CSng((m_yMax - m_yMin) / 200)
-        If lw1 > lw2 Then
+        If Orientation = MibeMexOrientation.Orientation_X_Up Or Orientation = MibeMexOrientation.Orientation_X_Down Then
             lXStep = Int(lw1) + 1
         Else
             lXStep = Int(lw2) + 1
@@ -1010,8 +1016,8 @@ Imports Microsoft.VisualBasic.Compatibility
         lCharSet = FontCharset
 
         lTxtEscapement = 0
-        ' The outer loop ends only when one of the two orientation branches sets fIsChanged.
-        ' AutoStep must therefore be entered with an X or Y orientation.
+        ' The outer loop ends when a branch sets fIsChanged. With Orientation_None no step is
+        ' computed.
         Do While Not fIsChanged
             lxMin = m_xMin
             lyMin = m_yMin
@@ -1206,6 +1212,8 @@ Imports Microsoft.VisualBasic.Compatibility
                     ' next tick at y <= 164.
                     LastEndX = ixLeft - 3 * lTxtHeightReal
                 Next
+                fIsChanged = True
+            Else
                 fIsChanged = True
             End If
         Loop
