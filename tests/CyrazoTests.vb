@@ -470,6 +470,22 @@ Public Class ComplexLineTypeTests
             Assert.Equal("100,50-109.5,50 109.5,50-119.5,50 119.5,50-119.5,60 119.5,60-120.5,60 129.5,50-139.5,50 139.5,50-139.5,60 139.5,60-140.5,60 140.5,50-150,50", String.Join(" ", segs))
         End Using
     End Sub
+
+    ' An AutoCAD .lin file whose first style is defined only with a text element, followed by a
+    ' plain style: the first has no plain definition, so nothing is returned for it.
+    <Fact>
+    Public Sub ACADStyleWithOnlyAComplexDefinitionGivesNothingEvenWhenAPlainStyleFollows()
+        Dim sFile As String = IO.Path.Combine(IO.Path.GetTempPath(), "Lin" & Guid.NewGuid().ToString("N").Substring(0, 6) & ".lin")
+        IO.File.WriteAllText(sFile, "*GAS_LINE,Gas line ----GAS----" & vbCrLf & "A,.5,-.2,[""GAS"",STANDARD,S=.1,R=0.0,X=-0.1,Y=-.05],-.25" & vbCrLf &
+                                    "*DASHED,Dashed __ __ __" & vbCrLf & "A,.5,-.25" & vbCrLf)
+        Dim got As New List(Of String)
+        Using c As New cCyrazo()
+            got.Add(c.CreateACADLineStyleString(sFile, "GAS_LINE"))
+            got.Add(c.CreateACADLineStyleString(sFile, "dashed"))
+        End Using
+        IO.File.Delete(sFile)
+        Assert.Equal({Nothing, "DASHED,.5,-.25"}, got.ToArray())
+    End Sub
 End Class
 
 <Collection("Engine globals")>
