@@ -11,7 +11,7 @@ Partial Friend Class cSVG
     Public Function ImportPathToCyrazo(ByVal sPath As String, ByRef FillRGB As Integer, ByRef StrokeRGB As Integer, ByRef StrokeWidth As Single, ByVal iStyle As Short) As Integer()
         Dim iSector As Integer
         Dim sToken As String, sToken2() As String
-        Dim Cmd(,) As Short, tmp As String
+        Dim Cmd(,) As Integer, tmp As String
         Dim I_, J_ As Single
         Dim iCmd, iToken, nCmd As Integer
         Dim iPoint As Short
@@ -132,16 +132,16 @@ VertexArc:
             For iv = 1 To iToken Step 7
                 ' Only arcs with equal nonzero radii and zero rotation are traced. Any other arc
                 ' adds the current point once.
-                If Val(sToken2(1)) = Val(sToken2(2)) And Val(sToken2(1)) <> 0 And Val(sToken2(3)) = 0 Then          'This parameter will be dealt
+                If Val(sToken2(iv)) = Val(sToken2(iv + 1)) And Val(sToken2(iv)) <> 0 And Val(sToken2(iv + 2)) = 0 Then          'This parameter will be dealt
                     'as a circle arc instead of an elliptic arc
                     Startx = I_
                     Starty = J_
                     If Cmd(1, iCmd) = 65 Then                       'Point coordinate is absolute
-                        EndXArc = SVGValX(sToken2(6))  'Get end point of arcsweep
-                        EndYArc = SVGValY(sToken2(7))
+                        EndXArc = SVGValX(sToken2(iv + 5))  'Get end point of arcsweep
+                        EndYArc = SVGValY(sToken2(iv + 6))
                     Else
-                        EndXArc = I_ + SVGValX(sToken2(6))  'Get end point of arcsweep
-                        EndYArc = J_ + SVGValY(sToken2(7))
+                        EndXArc = I_ + SVGValX(sToken2(iv + 5))  'Get end point of arcsweep
+                        EndYArc = J_ + SVGValY(sToken2(iv + 6))
                     End If
                     I_ = EndXArc
                     J_ = EndYArc
@@ -149,7 +149,7 @@ VertexArc:
                     ' The arc is drawn around a corner of the box spanned by start and end, chosen
                     ' by the large-arc flag. Its radius is the distance from the end point to that
                     ' corner; the rx value itself is not used.
-                    If sToken2(4) = 1 Then                               'Large-arc obtained
+                    If sToken2(iv + 3) = 1 Then                               'Large-arc obtained
                         Startv2x = EndXArc
                         Startv2y = Starty
                     Else
@@ -199,6 +199,8 @@ VertexLine:
             ' An "M" after existing points closes the current polyline as its own shape. Points
             ' stay in SVG units until this flush, where AVXx/AVXy convert them.
             If Cmd(1, iCmd) = 77 And iPoint > 0 Then 'Start of new Polyline is marked with 'M'
+                ReDim Preserve tx(iPoint)
+                ReDim Preserve tY(iPoint)
                 For ivl = 1 To iPoint
                     tx(ivl) = AVXx(tx(ivl))
                     tY(ivl) = AVXy(tY(ivl))
@@ -273,12 +275,26 @@ VertexBezier:
             ReDim tmpPx(CInt(iToken / 2))
             ReDim tmpPy(CInt(iToken / 2))
             vl = 0
+            Startx = I_
+            Starty = J_
             For iv = 1 To iToken Step 2
                 vl = vl + 1
                 ' These values reach CulbeVertices through plain Val, not through SVGValX/SVGValY.
                 tmpPx(vl) = Val(sToken2(iv))
                 tmpPy(vl) = Val(sToken2(iv + 1))
+                If Cmd(1, iCmd) = 99 Then
+                    tmpPx(vl) = tmpPx(vl) + Startx
+                    tmpPy(vl) = tmpPy(vl) + Starty
+                    If vl Mod 3 = 0 Then
+                        Startx = tmpPx(vl)
+                        Starty = tmpPy(vl)
+                    End If
+                End If
             Next iv
+            If vl >= 3 Then
+                I_ = tmpPx(vl - vl Mod 3)
+                J_ = tmpPy(vl - vl Mod 3)
+            End If
             If prgSxd4.CulbeVertices(CyrazoPolylineType.Bezier_pt, tmpPx, tmpPy, VX, vy, VZ, avIndex) Then
                 iToken = UBound(VX)
                 ' When the curve ends on its first vertex, that closing duplicate is dropped.
@@ -551,9 +567,9 @@ NoValidPath:
                 sPattern = sNumber(i)
                 sPattern = Left$(sPattern, modUpgradeFunctions.InStr(sPattern, ",") - 1)
                 If Left$(sPattern, 3) = "SVG" Then
-                    ' Only the fourth character is read as the number in an "SVG" name.
-                    If Val(Mid$(sPattern, 4, 1)) > iMax Then
-                        iMax = Val(Mid$(sPattern, 4, 1))
+                    ' The characters after "SVG" are read as the number in an "SVG" name.
+                    If Val(Mid$(sPattern, 4)) > iMax Then
+                        iMax = Val(Mid$(sPattern, 4))
                     End If
                 End If
             Next i
