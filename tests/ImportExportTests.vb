@@ -353,6 +353,49 @@ Public Class ControlImportTests
         End Using
     End Sub
 
+    ' Add_SVG at z 5 places a polyline and a polygon at z 5, as it does a line.
+    <Fact>
+    Public Sub AddSVGPlacesPolylinesAndPolygonsAtTheGivenZ()
+        If IO.Directory.Exists(Dir) Then IO.Directory.Delete(Dir, True)
+        IO.Directory.CreateDirectory(Dir)
+        IO.File.WriteAllText(Dir & "z.SVG", "<svg width=""100"" height=""100""><line x1=""0"" y1=""0"" x2=""50"" y2=""20""/>" &
+                             "<polyline points=""0,0 10,0 10,10""/><polygon points=""0,0 10,0 10,10"" fill=""red""/></svg>")
+        Dim svgHandles() As Integer = Nothing
+        Using f As New Form()
+            Dim c As Cyrazo.cCyrazo = NewCyrazo(f)
+            Assert.True(c.Add_SVG(Dir & "z.SVG", 0, 0, 5, Nothing, svgHandles))
+            Dim it = Items(c)
+            Assert.Equal(3, it.Count)
+            For Each x In it
+                Dim p() As Single = x.Item2
+                For k = 3 To UBound(p) Step 3
+                    Assert.Equal(5.0F, p(k))
+                Next
+            Next
+        End Using
+    End Sub
+
+    ' Add_RTF places the text of a file whose lines end in line feeds only, and of one whose
+    ' picture group is cut off at the end; a file without \pard places nothing. Each leaves the
+    ' text scale as it was.
+    <Fact>
+    Public Sub AddRTFOfLineFeedOrCutFilePlacesTextAndKeepsTheTextScale()
+        If IO.Directory.Exists(Dir) Then IO.Directory.Delete(Dir, True)
+        IO.Directory.CreateDirectory(Dir)
+        IO.File.WriteAllText(Dir & "lf.RTF", "{\rtf1\ansi{\fonttbl{\f0\fswiss Arial;}}" & vbLf & "\pard Hello\par" & vbLf & "}")
+        IO.File.WriteAllText(Dir & "cut.RTF", "{\rtf1\ansi{\fonttbl{\f0\fswiss Arial;}}\pard Hello\par{\pict\wmetafile8 0102")
+        IO.File.WriteAllText(Dir & "nopard.RTF", "{\rtf1\ansi Hello\par}")
+        Using f As New Form()
+            Dim c As Cyrazo.cCyrazo = NewCyrazo(f)
+            c.SetCyrazoProperty(Cyrazo.CyrazoProp.TextScale_p, 2.0F)
+            For Each sFile In {"lf", "cut", "nopard"}
+                Assert.Equal(sFile <> "nopard", c.Add_RTF(Dir & sFile & ".RTF", 0, 0, 0))
+                Assert.Equal(2.0F, CSng(c.GetCyrazoProperty(Cyrazo.CyrazoProp.TextScale_p)))
+            Next
+            Assert.Equal({Cyrazo.CyrazoItemType.Text_i, Cyrazo.CyrazoItemType.Text_i}, Items(c).Select(Function(x) x.Item1).ToArray())
+        End Using
+    End Sub
+
     ' Add_BlockLines of a single segment adds the line from its first end to its second.
     <Fact>
     Public Sub AddBlockLinesOfOneSegmentAddsThatLine()
