@@ -25,6 +25,8 @@ Friend Class cXmem
 		End Set
 	End Property
 	Dim initXmem As Short
+	' Number of the newest push file, shared by the push and pop routines.
+	Dim hx As Single
 	''' <summary>
 	''' Table of every open handle, each packed into 4 characters by Mkl. Its length stays a
 	''' multiple of 4, so every scan steps by 4.
@@ -370,7 +372,7 @@ Friend Class cXmem
 		' Push byte into  expanded memory in addressable
 		' segments
 
-        Dim hx, bb, pxkb As Single
+        Dim bb, pxkb As Single
         Dim segm, offs, Erk, ym As Short
         Dim hstr As String
         Dim kx, kamen As Integer
@@ -445,7 +447,7 @@ L_0:
         ' Push byte into  expanded memory in addressable
         ' segments
 
-        Dim hx, bb, pxkb As Single
+        Dim bb, pxkb As Single
         Dim segm, offs, Erk, ym As Short
         Dim hstr As String
         Dim kx, kamen As Integer
@@ -514,7 +516,7 @@ L_0:
 		' Pop byte into  expanded memory in addressable
 		' segments
 		
-		Dim bb, hx As Single
+		Dim bb As Single
 		Dim Erk As Short
 		Dim hstr As String
 		Dim kamen, ym, ana As Short
@@ -548,7 +550,7 @@ L_0:
 		' Pop byte into  expanded memory in addressable
 		' segments
 		
-		Dim bb, hx As Single
+		Dim bb As Single
 		Dim Erk As Short
 		Dim hstr As String
 		Dim kamen, ym, ana As Short
