@@ -428,6 +428,27 @@ Public Class CyrazoTextTests
     End Sub
 End Class
 
+Public Class CyrazoControlTests
+    ' A button drawn from a shape of fill type 9: its data, read back through the control, keeps
+    ' the picture of each state, the highlighted one too.
+    <Fact>
+    Public Sub ButtonDataReadsBackWithThePictureOfEachState()
+        Dim p As String = "<button><name|b1><caption|Go><picture|n.bmp><DownPicture|d.bmp><HighlightedPicture|h.bmp></button>"
+        Dim sData As String
+        Using f As New Form()
+            Dim c As New cCyrazo With {.Size = New System.Drawing.Size(400, 300)}
+            f.Controls.Add(c)
+            f.Show()
+            Assert.True(c.StartCyrazo())
+            Dim h As Integer = c.Add_ShapeRectangle(0, 0, 40, 20, Nothing, 9, 1, 0, 0, p, 0, 0, -1, -1, -1, -1)
+            sData = c.CyrazoControlGetData(h, 1)
+        End Using
+        Assert.Contains("<picture|n.bmp>", sData)
+        Assert.Contains("<DownPicture|d.bmp>", sData)
+        Assert.Contains("<HighlightedPicture|h.bmp>", sData)
+    End Sub
+End Class
+
 Public Class ComplexLineTypeTests
     ' A line of 95 units in the style DASHED at a style scale of 20 (dash 10, gap 5), drawn away
     ' from the origin: the six dashes that fit are centred on it, with an end piece of 5 at each end.
