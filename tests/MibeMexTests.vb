@@ -7,9 +7,10 @@ Public Class MibeMexTests
             r.Size = New System.Drawing.Size(491, 25)
             r.Orientation = MibeMex.cMibeMex.MibeMexOrientation.HORIZONTAL
             Dim autoStep As Single = r.GetAutoStep(0, 0, 1000, 50)
-            ' The step grows from the first increment, 1 for a y span of 50.
-            Assert.True(autoStep >= 1)
-            Assert.Equal(CSng(Int(autoStep)), autoStep)
+            ' The step grows in whole multiples of the first increment, Int(1000 / 200) + 1 = 6 for an
+            ' x span of 1000.
+            Assert.True(autoStep >= 6)
+            Assert.Equal(0.0!, autoStep Mod 6)
 
             r.SetRulerDimensions(0, 0, 1000, 50)
             Dim xmin, ymin, xmax, ymax, xyStep As Single
@@ -37,6 +38,19 @@ Public Class MibeMexTests
             Assert.Equal(New Single() {0, 0, 50, 1000}, New Single() {xmin, ymin, xmax, ymax})
             Assert.True(xyStep >= 6)
             Assert.Equal(0.0!, xyStep Mod 6)
+        End Using
+    End Sub
+
+    ' A new ruler has no orientation until a later resize picks one, so GetAutoStep has no axis
+    ' to step along and gives 0.
+    <Fact>
+    Public Sub RulerWithoutOrientationGivesNoAutoStep()
+        Using r As New MibeMex.cMibeMex()
+            r.Size = New System.Drawing.Size(491, 25)
+            Assert.Equal(MibeMex.cMibeMex.MibeMexOrientation.Orientation_None, r.Orientation)
+            Dim t As Threading.Tasks.Task(Of Single) = Threading.Tasks.Task.Run(Function() r.GetAutoStep(0, 0, 1000, 50))
+            Assert.True(t.Wait(5000))
+            Assert.Equal(0.0!, t.Result)
         End Using
     End Sub
 End Class
