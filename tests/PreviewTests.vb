@@ -32,6 +32,29 @@ Public Class PreviewTests
         End Using
     End Sub
 
+    ' A left click on the page shows it at 100%: as large on screen as the paper, A4 being 8.27
+    ' x 11.69 inches.
+    <Fact>
+    Public Sub LeftClickShowsThePageAtPaperSize()
+        Using f As New Form()
+            Dim p As New lanmeDor.Preview()
+            p.Size = New System.Drawing.Size(400, 333)
+            f.Controls.Add(p)
+            f.Show()
+            p.PaperSize = lanmeDor.Preview.PaperSizeConstants.vbPRPSA4
+            Dim pic As Control = p.Controls.Find("picPage", True)(0)
+            GetType(Control).GetMethod("OnMouseUp", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(pic, New Object() {New MouseEventArgs(MouseButtons.Left, 1, 10, 10, 0)})
+            Dim oPaper As System.Drawing.Printing.PaperSize = New System.Drawing.Printing.PrinterSettings().DefaultPageSettings.PaperSize
+            Dim dpi As Single
+            Using g As System.Drawing.Graphics = f.CreateGraphics()
+                dpi = g.DpiX
+            End Using
+            Assert.InRange(pic.Width, oPaper.Width / 100 * dpi - 2, oPaper.Width / 100 * dpi + 2)
+            Assert.InRange(pic.Height, oPaper.Height / 100 * dpi - 2, oPaper.Height / 100 * dpi + 2)
+            p.Terminate()
+        End Using
+    End Sub
+
     <Fact>
     Public Sub PrintToPDFWritesHeaderPagesAndPageSize()
         Using f As New Form()
