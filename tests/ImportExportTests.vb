@@ -295,8 +295,9 @@ Public Class ImportExportTests
                    TypedLine(main, "200,100")
                    ClickMenu(main, "PRINT_PREVIEW")
                End Sub, answer)
-        ' At 2 mm a unit the line takes two landscape pages.
-        Assert.Equal({"open 1/1", "setup 1/1 landscape", "scale 1/2 landscape", "next 2/2 landscape", "prev 1/2 landscape", "print MessageBoxForm"}, seen.ToArray())
+        ' At 2 mm a unit the 400 x 200 mm line takes four landscape pages inside the printer's 1 inch
+        ' margins.
+        Assert.Equal({"open 1/1", "setup 1/1 landscape", "scale 1/4 landscape", "next 2/4 landscape", "prev 1/4 landscape", "print MessageBoxForm"}, seen.ToArray())
         Assert.StartsWith("%PDF", IO.File.ReadAllText(sPDF))
     End Sub
 
