@@ -176,6 +176,7 @@ Partial Public Class Preview
         ' The previous preview image is released before new images are rendered.
         If Not Me.picPrint.Image Is Nothing Then
             Me.picPrint.Image.Dispose()
+            Me.picPrint.Image = Nothing
         End If
         If m_Cyrazo.PrintToPrinter(sCmd, avPaperSize, UnitMM, xMin, yMin, xMax, yMax, fSelected, fLandscape, TestUnitMM, False, sImages) Then
 
@@ -457,6 +458,7 @@ err_:
             End If
             If Not Me.picPrint.Image Is Nothing Then
                 Me.picPrint.Image.Dispose()
+                Me.picPrint.Image = Nothing
             End If
             If m_Cyrazo.PrintToPrinter(sCmd, avPaperSize, UnitMM, xMin, yMin, xMax, yMax, fSelected, fLandscape, TestUnitMM, False, sImages) Then
                 For i = 1 To CType(lCount, Integer)
