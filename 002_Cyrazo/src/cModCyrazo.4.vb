@@ -243,7 +243,7 @@ err1:
 
 	End Sub
 
-	Public Function GiveMeTextAsciiFile(ByRef Text As String, ByRef asciifl As String, Optional ByRef TStyle As Short = 0, Optional ByRef sFontName As String = Nothing, Optional ByRef fItalic As Boolean = False, Optional ByRef fUnderline As Boolean = False, Optional ByRef fStrikeOut As Boolean = False, Optional ByRef fBold As Boolean = False, Optional ByRef lCharSet As Integer = 0, Optional ByRef lStart As Integer = 0, Optional ByVal lFixedSizeText As Integer = 0) As Boolean
+	Public Function GiveMeTextAsciiFile(ByRef Text As String, ByRef asciifl As String, Optional ByRef TStyle As Short = 0, Optional ByRef sFontName As String = Nothing, Optional ByRef fItalic As Boolean = False, Optional ByRef fUnderline As Boolean = False, Optional ByRef fStrikeOut As Boolean = False, Optional ByRef fBold As Boolean = False, Optional ByRef lCharSet As Integer = 0, Optional ByRef lStart As Integer = 0, Optional ByRef lFixedSizeText As Integer = 0) As Boolean
 		Dim ChrTxt As Short
 		Dim lpos As Integer = 0
 
