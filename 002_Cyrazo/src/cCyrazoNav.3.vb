@@ -647,7 +647,7 @@ ErrFailed:
         sPt.sPattern = sPtrn
         sPt.lFlags = CreatePatternFlags(False, False, False, Not fBorder, False)
         iShpType = CyrazoShapeType.Text_s
-        Call prgSxd4.GetShapeTextDxDy(sChr, sFontName, Height / 0.9F / 0.9F, iAng, fBold, fItalic, fUnderline, fStrikeOut, lCharSet, xAdv, yAdv, hx, wx, hxSpcShp, wxSpcShp, avIndex)
+        Call prgSxd4.GetShapeTextDxDy(sChr, sFontName, Height / 0.9F / 0.9F, iAng, fItalic, fUnderline, fStrikeOut, fBold, lCharSet, xAdv, yAdv, hx, wx, hxSpcShp, wxSpcShp, avIndex)
         ReDim xV(4)
         ReDim yV(4)
         ReDim zV(4)
