@@ -577,7 +577,7 @@ Partial Friend Class cModSxd2
                     ' point.
                     If (yhgt > 0 And xwdh > 0 And TxtHeight <> 0 And (TextRec.xx1 <> TextRec.xx2 Or TextRec.yy1 <> TextRec.yy2)) Then
                         Dim tdx As Single, tdy As Single
-                        GetShapeTextDxDy(mtext, sFaceName, TxtHeight, TxtEscape, mBold, fItalic, fUnderline, f_StrikeOut, l_CharSet, tdx, tdy, TextRec.xx1, TextRec.yy1, TextRec.xx2, TextRec.yy2, avIndex)
+                        GetShapeTextDxDy(mtext, sFaceName, TxtHeight, TxtEscape, fItalic, fUnderline, f_StrikeOut, mBold, l_CharSet, tdx, tdy, TextRec.xx1, TextRec.yy1, TextRec.xx2, TextRec.yy2, avIndex)
                         oModSxd(avIndex).SxdLngPoint(TextRec.xx1, TextRec.yy1, x1j, y1j)
                         oModSxd(avIndex).SxdLngPoint(TextRec.xx2, TextRec.yy2, xwdhj, yhgtj)
                         ' bDrawDocument is raised only around rotated text and always reset after
