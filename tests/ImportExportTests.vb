@@ -427,4 +427,17 @@ Public Class ControlImportTests
         Assert.True(IO.File.Exists(Dir & "BLK1.BLK"))
         Assert.Equal({0.0F, 0.0F, 100.0F, 50.0F}, {b(0), b(1), b(3), b(4)})
     End Sub
+
+    ' PrintToSVG of an ellipse writes the file and leaves the automatic object snap as it was.
+    <Fact>
+    Public Sub PrintToSVGOfAnEllipseKeepsTheAutomaticObjectSnap()
+        IO.Directory.CreateDirectory(Dir)
+        Using f As New Form()
+            Dim c As Cyrazo.cCyrazo = NewCyrazo(f)
+            Assert.True(c.SetCyrazoProperty(Cyrazo.CyrazoProp.AutoOSnap_p, 1))
+            Assert.NotEqual(0, c.Add_Ellipse(5, 8, 0, 8, 4))
+            Assert.True(c.PrintToSVG(Dir & "ellipse.SVG", 10, 5))
+            Assert.Equal(1, CInt(c.GetCyrazoProperty(Cyrazo.CyrazoProp.AutoOSnap_p)))
+        End Using
+    End Sub
 End Class
