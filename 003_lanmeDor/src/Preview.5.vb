@@ -139,14 +139,16 @@ Dim lngNewWidth As Int32
             Case ZoomScaleConstants.zs100
                 ' At 100% the page is centred on each axis it fits. An axis that overflows is
                 ' pinned to 0 so scrolling starts at the page edge.
+                lngNewWidth = CInt(VB6.TwipsToPixelsX(m_lng_PaperWidth))
+                lngNewHeight = CInt(VB6.TwipsToPixelsY(m_lng_PaperHeight))
                 If picPage.Width <= picWorkspace.ClientRectangle.Width And picPage.Height <= picWorkspace.ClientRectangle.Height Then                              'Do Not Resize, But Center
-                    Me.pMovePage(((picWorkspace.ClientRectangle.Width - CInt(VB6.TwipsToPixelsX(m_lng_PaperWidth))) / 2), ((picWorkspace.ClientRectangle.Height - CInt(VB6.TwipsToPixelsY(m_lng_PaperHeight))) / 2), CInt(VB6.TwipsToPixelsX(m_lng_PaperWidth)), CInt(VB6.TwipsToPixelsY(m_lng_PaperHeight)))
+                    Me.pMovePage(((picWorkspace.ClientRectangle.Width - lngNewWidth) / 2), ((picWorkspace.ClientRectangle.Height - lngNewHeight) / 2), lngNewWidth, lngNewHeight)
                 ElseIf picPage.Width > picWorkspace.ClientRectangle.Width And picPage.Height <= picWorkspace.ClientRectangle.Height Then                              '' create Horizontal scrollbar only
-                    Me.pMovePage(0, ((picWorkspace.ClientRectangle.Height - CInt(VB6.TwipsToPixelsY(m_lng_PaperHeight))) / 2), CInt(VB6.TwipsToPixelsX(m_lng_PaperWidth)), CInt(VB6.TwipsToPixelsY(m_lng_PaperHeight)))
+                    Me.pMovePage(0, ((picWorkspace.ClientRectangle.Height - lngNewHeight) / 2), lngNewWidth, lngNewHeight)
                 ElseIf picPage.Width <= picWorkspace.ClientRectangle.Width And picPage.Height > picWorkspace.ClientRectangle.Height Then                              '' create Vertical scrollbar only
-                    Me.pMovePage(((picWorkspace.ClientRectangle.Width - CInt(VB6.TwipsToPixelsX(m_lng_PaperWidth))) / 2), 0, CInt(VB6.TwipsToPixelsX(m_lng_PaperWidth)), CInt(VB6.TwipsToPixelsY(m_lng_PaperHeight)))
+                    Me.pMovePage(((picWorkspace.ClientRectangle.Width - lngNewWidth) / 2), 0, lngNewWidth, lngNewHeight)
                 ElseIf picPage.Width > picWorkspace.ClientRectangle.Width And picPage.Height > picWorkspace.ClientRectangle.Height Then                              ''create both scrollbars
-                    Me.pMovePage(0, 0, CInt(VB6.TwipsToPixelsX(m_lng_PaperWidth)), CInt(VB6.TwipsToPixelsY(m_lng_PaperHeight)))
+                    Me.pMovePage(0, 0, lngNewWidth, lngNewHeight)
                 End If
         End Select
 
