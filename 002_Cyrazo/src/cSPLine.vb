@@ -287,6 +287,7 @@ PolylineExit:
         As Integer
 
         Dim C1 As Single
+        Dim sStep As Single
         Dim I As Integer
         Dim Pt As CadPoint
         Dim Points As Integer
@@ -303,6 +304,7 @@ PolylineExit:
 
         For I = 3 To Count - 1
             C1 = Knot(I).X
+            If Knot(I + 1).X - Knot(I).X <= 1 Then sStep = (Knot(I + 1).X - Knot(I).X) / 10 Else sStep = 1
             Do While C1 < Knot(I + 1).X
                 Pt = NURBS_3(DP, Knot, I, C1)
                 Points = Points + 1
@@ -310,7 +312,7 @@ PolylineExit:
                 ResP(Points).X = Pt.X
                 ResP(Points).Y = Pt.Y
                 ResP(Points).z = Pt.z
-                If Knot(I + 1).X - Knot(I).X <= 1 Then C1 = C1 + (Knot(I + 1).X - Knot(I).X) / 10 Else C1 = C1 + 1
+                C1 = C1 + sStep
             Loop
         Next I
 
