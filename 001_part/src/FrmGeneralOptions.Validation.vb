@@ -162,7 +162,7 @@ Partial Friend Class FrmGeneralOptions
       ' g_DimDist, so a change to the dimension distance shows up here.
       cCyrazo2.Add_Line(-1, -1, 0, 1, 1, 0)
       cCyrazo2.Add_Dim(1, 1, -1, -1, g_DimDist, -1, 1)
-      cCyrazo2.Command = 50
+      cCyrazo2.Command = CyrazoCommand.AutoLimits_c
       ' Zooming to the extent after the items are added fits the new preview into view before the
       ' redraw.
       cCyrazo2.Command = CyrazoCommand.ZOOM_EXTENT
