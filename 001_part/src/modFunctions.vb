@@ -235,11 +235,11 @@ L0:
     End Function
 
     ''' <summary>
-    ''' Escape sets Command 1 and leaves KeyAscii as it is. Other keys go to the prompt and come
+    ''' Escape sets Command Cancel_c and leaves KeyAscii as it is. Other keys go to the prompt and come
     ''' back as 0, meaning consumed.
     ''' </summary>
     Public Sub KeyPressToPrompt(ByRef cCyrazo1 As Cyrazo.cCyrazo, ByRef oPrompt As Prompt, ByRef KeyAscii As Short)
-        If KeyAscii = System.Windows.Forms.Keys.Escape Then cCyrazo1.Command = 1 : Exit Sub
+        If KeyAscii = System.Windows.Forms.Keys.Escape Then cCyrazo1.Command = CyrazoCommand.Cancel_c : Exit Sub
 
         If oPrompt IsNot Nothing Then
 
