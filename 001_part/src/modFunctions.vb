@@ -418,9 +418,9 @@ L0:
         Dim WidthLS As Single
         Dim i As Integer
         Dim sFile As String
-        Dim HolT As Object
-        Dim k As Short
-        Dim MuFirm As Short
+        Dim vItemProperties As Object
+        Dim iColor As Short
+        Dim iWidth As Short
         Dim VarLayer As Short
         Dim xVect(2) As Integer
         On Error GoTo L0
@@ -439,7 +439,7 @@ L0:
             With g_TempCyrazo
                 If Not IsFile(sFile) Then
                     xVect(1) = .Add_Rectangle(-0.6, -0.3, 1.2, 0.6)
-                    xVect(2) = .Add_Point(0, 0, 0, HolT, k, MuFirm, CShort(iDef), VarLayer)
+                    xVect(2) = .Add_Point(0, 0, 0, vItemProperties, iColor, iWidth, CShort(iDef), VarLayer)
                     ' The bitmap is 28 by 14 pixels, covering ±0.4 by ±0.2 around the point at the
                     ' origin.
                     .PrintToBMP(sFile, 28, 14, False, -0.4, -0.2, 0.4, 0.2, WidthLS)
