@@ -328,7 +328,7 @@ L0:
         Dim xVect(2) As Integer
         Dim iLine As Integer
         Dim aText As String
-        Dim lUK As Boolean
+        Dim bLoaded As Boolean
         Dim sLine As String
         Dim sFile As String
         Dim aPoint(2) As Integer
@@ -349,11 +349,11 @@ L0:
             lst = oCyrazo.GetLineStyles(aToken)
             g_TempCyrazo.SetLineStyles(aToken)
         Else
-            lUK = g_TempCyrazo.LoadACADLineStyles(g_sLineStyles)
-            If Not lUK Then
-                lUK = g_TempCyrazo.LoadLineStyles(g_sLineStyles)
+            bLoaded = g_TempCyrazo.LoadACADLineStyles(g_sLineStyles)
+            If Not bLoaded Then
+                bLoaded = g_TempCyrazo.LoadLineStyles(g_sLineStyles)
             End If
-            If lUK Then lst = g_TempCyrazo.GetLineStyles(aToken)
+            If bLoaded Then lst = g_TempCyrazo.GetLineStyles(aToken)
         End If
         LastWidth = 0
         If lst > 255 Then lst = 255
