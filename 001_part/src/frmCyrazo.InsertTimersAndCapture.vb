@@ -415,12 +415,12 @@ ErrorHandler:
     ''' Resets all capture state to idle whether or not a window was open.
     ''' </summary>
     Private Sub CancelCapture()
-        Dim oReta As Integer
+        Dim lRet As Integer
 
-        oReta = SendMessage(mCapHwnd, WM_CAP_GRAB_FRAME_NOSTOP, 0&, 0&)
-        oReta = SendMessage(mCapHwnd, WM_CAP_EDIT_COPY, 0&, 0&)
+        lRet = SendMessage(mCapHwnd, WM_CAP_GRAB_FRAME_NOSTOP, 0&, 0&)
+        lRet = SendMessage(mCapHwnd, WM_CAP_EDIT_COPY, 0&, 0&)
         'disconnect from driver
-        oReta = SendMessage(mCapHwnd, WM_CAP_DRIVER_DISCONNECT, 0&, 0&)
+        lRet = SendMessage(mCapHwnd, WM_CAP_DRIVER_DISCONNECT, 0&, 0&)
         DestroyWindow(mCapHwnd)
         StartCap = False
         mCapHwnd = 0
