@@ -369,7 +369,7 @@ _AddFile:
         MyKey.Close()
         MyHwnd = Val(ALTRA)
         ' The file path or "<<NEW>>" travels as the message's string argument.
-        SendMessage(MyHwnd, 12, 0, mfile)
+        SendMessage(MyHwnd, WM_SETTEXT, 0, mfile)
     End Sub
 
     Sub InitTranslation()
