@@ -359,15 +359,15 @@ _AddFile:
     End Function
 
     Private Sub LoadinPrevInst(ByRef mfile As String)
-        Dim ALTRA As String
+        Dim sActiveWindow As String
         Dim MyHwnd As Integer
         Dim MyKey As Microsoft.Win32.RegistryKey
         MyKey = Registry.LocalMachine.OpenSubKey("SOFTWARE\CYRAZO-Software\CYRAZO-CAD R2")
         ' The running copy's window handle is read as text from HKLM and turned into a number by
         ' Val.
-        ALTRA = MyKey.GetValue("ActiveWindow")
+        sActiveWindow = MyKey.GetValue("ActiveWindow")
         MyKey.Close()
-        MyHwnd = Val(ALTRA)
+        MyHwnd = Val(sActiveWindow)
         ' The file path or "<<NEW>>" travels as the message's string argument.
         SendMessage(MyHwnd, WM_SETTEXT, 0, mfile)
     End Sub
