@@ -280,25 +280,25 @@ _AddFile:
                                     'Now we should check if the PlatformUpdate is installed.
                                     Dim TestUpdate As Microsoft.Win32.RegistryKey =
                                        Registry.LocalMachine.OpenSubKey("SOFTWARE\CYRAZO-Software\CYRAZO-CAD R2", True)
-                                    Dim IfDateExtists As Boolean
+                                    Dim bCheckPlatformUpdate As Boolean
                                     ' The key is opened writable because the check result is
                                     ' stored in it. This needs write access to HKLM.
                                     If TestUpdate Is Nothing Then
                                         TestUpdate = Registry.LocalMachine.CreateSubKey("SOFTWARE\CYRAZO-Software\CYRAZO-CAD R2")
-                                        IfDateExtists = True
+                                        bCheckPlatformUpdate = True
                                     Else
                                         ' GetValue gives Nothing for a missing value, and Nothing
                                         ' = 0 is True, so a missing value also triggers the check.
                                         ' 1 means the update was found, 2 means it was not.
                                         If TestUpdate.GetValue("WinVistaPUChecked") = 0 Then ' If it not yet checked, perform a check
-                                            IfDateExtists = True
+                                            bCheckPlatformUpdate = True
                                         ElseIf TestUpdate.GetValue("WinVistaPUChecked") = 1 Then
                                             VersionString = osDescription.Vista_WinServer2008_SP2_PlatformUpdate
                                         ElseIf TestUpdate.GetValue("WinVistaPUChecked") = 2 Then
                                             VersionString = osDescription.Vista_WinServer2008_SP2
                                         End If
                                     End If
-                                    If IfDateExtists Then
+                                    If bCheckPlatformUpdate Then
                                         Dim PlatformUpdate As System.Management.ManagementObjectSearcher
                                         PlatformUpdate = New  _
                                            System.Management.ManagementObjectSearcher(
