@@ -318,10 +318,10 @@ Partial Public Class cIni
             ' Chr(0) & "B" & Chr(0) fills sTable with "A", "B" and returns 2.
             Do While Asc(sSections)
                 ReDim Preserve sTable(Ctr)
-                Dim Gst As Short
-                Gst = InStr(sSections, Chr(0))
-                sTable(Ctr) = Left(sSections, Gst - 1)
-                sSections = Mid(sSections, Gst + 1)
+                Dim iNullPos As Short
+                iNullPos = InStr(sSections, Chr(0))
+                sTable(Ctr) = Left(sSections, iNullPos - 1)
+                sSections = Mid(sSections, iNullPos + 1)
                 Ctr += 1
                 ' Stops when only the final terminator, or nothing, remains after the last name.
                 If sSections = Chr(0) Or Len(sSections) = 0 Then Exit Do
@@ -727,10 +727,10 @@ Partial Public Class cIni
         If Len(sSections) Then
             Do While Asc(sSections)
                 ReDim Preserve sTable(Ctr)
-                Dim Gst As Short
-                Gst = InStr(sSections, Chr(0))
-                sTable(Ctr) = Left(sSections, Gst - 1)
-                sSections = Mid(sSections, Gst + 1)
+                Dim iNullPos As Short
+                iNullPos = InStr(sSections, Chr(0))
+                sTable(Ctr) = Left(sSections, iNullPos - 1)
+                sSections = Mid(sSections, iNullPos + 1)
                 Ctr += 1
                 If sSections = Chr(0) Or Len(sSections) = 0 Then Exit Do
             Loop
@@ -869,16 +869,16 @@ Partial Public Class cIni
     Public Function GetSectEntriesEx(ByRef sTable(,) As String) As Short
         Dim sEntries As String
         Dim Ctr As Short
-        Dim Gst As Integer
+        Dim iNullPos As Integer
         sEntries = GetSectEntries()
         Do While Len(sEntries) > 0
             If Asc(sEntries) = 0 Then Exit Do
-            Gst = InStr(sEntries, Chr(0))
-            If Gst = 0 Then Gst = Len(sEntries) + 1
+            iNullPos = InStr(sEntries, Chr(0))
+            If iNullPos = 0 Then iNullPos = Len(sEntries) + 1
             ReDim Preserve sTable(1, Ctr)
-            sTable(0, Ctr) = Left(sEntries, Gst - 1)
+            sTable(0, Ctr) = Left(sEntries, iNullPos - 1)
             sTable(1, Ctr) = GetString(sTable(0, Ctr), "")
-            sEntries = Mid(sEntries, Gst + 1)
+            sEntries = Mid(sEntries, iNullPos + 1)
             Ctr += 1
         Loop
         GetSectEntriesEx = Ctr
