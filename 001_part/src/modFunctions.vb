@@ -1289,7 +1289,7 @@ L0:
     Public Function LoadAAddOns(ByRef sAddOnNames() As String, ByRef sAddOnDescriptions() As String, ByRef sAddOnKeys() As String, ByRef sCommands() As String, ByRef AddOnsStatus() As String) As Integer
         'ERRHND
         On Error GoTo L0
-        Dim fRK As Boolean
+        Dim bAddOnFailed As Boolean
         Dim i As Integer
         Dim VarAddon As Object
         Dim FirstPartOfClass As String
@@ -1309,7 +1309,7 @@ L0:
         ReDim sAddOnKeys(nF)
         ReDim sCommands(nF)
         For i = 1 To nF
-            fRK = False
+            bAddOnFailed = False
             FirstPartOfClass = Mid(sFiles(i), 1, Len(sFiles(i)) - 4)
             sFiles(i) = FirstPartOfClass
             s4 = GetAddOnStatus(FirstPartOfClass)
@@ -1323,7 +1323,7 @@ L0:
             sCommands(i) = VarAddon.DLL_Command
             s1 = VarAddon.DLL_Type
             s7 = VarAddon.DLL_Copyright
-            If fRK = True Then
+            If bAddOnFailed = True Then
                 AddOnsStatus(i) = "2"
             Else
                 AddOnsStatus(i) = s4
@@ -1336,7 +1336,7 @@ L0:
 ' Any error while loading or querying an add-on marks it with status "2" and continues with the
 ' next statement. Missing properties are then left empty instead of aborting the whole list.
 L0:
-        fRK = True
+        bAddOnFailed = True
         Resume Next
     End Function
 
