@@ -1528,9 +1528,9 @@ L0:
     ''' label stays empty.
     ''' </summary>
     Public Sub GetFileLabel(ByRef Bfl As String, ByRef Label As String)
-        Dim UU As Integer
+        Dim lFileLength As Integer
         Dim lbuff As Integer
-        Dim Dta As String
+        Dim sHead As String
         Dim N As Short
         Dim arr() As String
         Dim bot As Single
@@ -1538,23 +1538,23 @@ L0:
         Label = ""
         If Not IsFile(Bfl) Then Exit Sub
         lbuff = 12000
-        UU = FileLen(Bfl)
-        If UU < lbuff Then lbuff = UU
+        lFileLength = FileLen(Bfl)
+        If lFileLength < lbuff Then lbuff = lFileLength
 
 
         N = FreeFile()
-        Dta = Space(lbuff)
+        sHead = Space(lbuff)
         FileOpen(N, Bfl, OpenMode.Binary)
-        FileGet(N, Dta)
+        FileGet(N, sHead)
 
-        bot = InStr(3, Dta, "]" & Chr(0))
+        bot = InStr(3, sHead, "]" & Chr(0))
 
         bot = bot + 1
         A = bot
-        GiveMeLabel(Dta, A, Label)
+        GiveMeLabel(sHead, A, Label)
         bot = A
         FileClose(N)
-        Dta = ""
+        sHead = ""
     End Sub
     ''' <summary>
     ''' Writes a new label into an existing label slot of a drawing file. FnExist returns 1 (true)
@@ -1566,7 +1566,7 @@ L0:
 
         Dim N As Short
         Dim lbuff As Integer
-        Dim UU As Integer
+        Dim lFileLength As Integer
         Dim vav As String
         Dim p0 As Single
         Dim p1 As Single
@@ -1574,9 +1574,9 @@ L0:
         Dim sLabel As String
         Dim l1 As Single
         lbuff = 12000
-        UU = FileLen(Bfl)
+        lFileLength = FileLen(Bfl)
 
-        If UU < lbuff Then lbuff = UU
+        If lFileLength < lbuff Then lbuff = lFileLength
         N = FreeFile()
         FileOpen(N, Bfl, OpenMode.Binary)
         Dim BitType As String
