@@ -76,9 +76,9 @@ Friend Class FrmHatch
 		'get vertices from a shape
 		Dim sCX As Single
 		Dim sCY As Single
-		Dim sA As Single
+		Dim sRy As Single
 		Dim sRx As Single
-		Dim sPLanG As Single
+		Dim sAngle As Single
 		Dim bGetVertices As Boolean
 		
 		'get angle of arc
@@ -130,8 +130,8 @@ Friend Class FrmHatch
 				If lItemType(i) = CyrazoItemType.CyrazoItemEllipse Then
 					'vres ta vertices tis elipsis
 					
-					cCyrazo1.GetEllipseGeometry(h(i), sCX, sCY, sRx, sA, sPLanG)
-					bGetVertices = cFunc.GetEllipseVertices(sCX, sCY, sRx, sA, lOptions, coord_x, coord_y, coord_bx)
+					cCyrazo1.GetEllipseGeometry(h(i), sCX, sCY, sRx, sRy, sAngle)
+					bGetVertices = cFunc.GetEllipseVertices(sCX, sCY, sRx, sRy, lOptions, coord_x, coord_y, coord_bx)
 					
 				ElseIf lItemType(i) = CyrazoItemType.CyrazoItemLWPolyline Then 
 					GetPolylineCoordinates(tData, coord_x, coord_y, coord_bx, bGetVertices)
