@@ -597,18 +597,18 @@ exitellipse:
 			cCyrazo1.DeleteItems(hs)
 			cCyrazo1.ContinueUndo = True
 			Dim hh(1) As Integer
-			Dim E3 As Single
-			Dim H3 As Single
-			E3 = cCyrazo1.Pen3DElevetion
-			H3 = cCyrazo1.Pen3DHeight
+			Dim nPenElevation As Single
+			Dim nPenHeight As Single
+			nPenElevation = cCyrazo1.Pen3DElevetion
+			nPenHeight = cCyrazo1.Pen3DHeight
 			' The old item's 3D elevation and height are applied to the pen only around the
 			' Add_Shape call and restored right after it, so the pen settings are unchanged
 			' afterwards.
 			cCyrazo1.Pen3DElevetion = nElevation3D(1)
 			cCyrazo1.Pen3DHeight = n3DHeigth(1)
 			hh(1) = cCyrazo1.Add_Shape(xV, yV, zV, sExtData, nFillStyle, nFillColor, nColor1, nColor2, sFillPattern, nPatternColor, nPatternFlags, nColor(1), nWidth(1), nStyle(1), nLayer(1), nPolyType, True)
-			cCyrazo1.Pen3DElevetion = E3
-			cCyrazo1.Pen3DHeight = H3
+			cCyrazo1.Pen3DElevetion = nPenElevation
+			cCyrazo1.Pen3DHeight = nPenHeight
 			cCyrazo1.ContinueUndo = True
 
 			'Call borders
