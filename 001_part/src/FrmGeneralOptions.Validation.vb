@@ -215,7 +215,7 @@ Partial Friend Class FrmGeneralOptions
          ' The Double is narrowed to Short implicitly under Option Strict Off. Halves round to
          ' even, so "2.5" gives 2 and "3.5" gives 4. Values outside -32768..32767 are reverted
          ' above like non-numeric input.
-         iGlobalValue = CDbl(Val(sNewValue))
+         iGlobalValue = Val(sNewValue)
          cCyrazo2.SetCyrazoProperty(prop, iGlobalValue)
          pRedrawCyrazo2()
          CMD_APPLY.Enabled = True
@@ -231,7 +231,7 @@ Partial Friend Class FrmGeneralOptions
       Else
          ' Same narrowing as pSetInteger: "7.5" stores 8; anything outside the Short range is
          ' reverted above like non-numeric input.
-         iGlobalValue = CDbl(Val(sNewValue))
+         iGlobalValue = Val(sNewValue)
       End If
    End Sub
 
@@ -244,7 +244,7 @@ Partial Friend Class FrmGeneralOptions
       Else
          ' The narrowing here is to Integer, so values outside -2147483648..2147483647 throw
          ' OverflowException, and halves round to even.
-         lGlobalValue = CDbl(Val(sNewValue))
+         lGlobalValue = Val(sNewValue)
       End If
    End Sub
 
