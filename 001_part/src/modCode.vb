@@ -990,170 +990,170 @@ ErrorHandler:
         If id <= 1000 Then Exit Function
 
         ' Ids up to 1000 have already returned Nothing. Ids with no case below, such as 1052 and
-        ' above, also return Nothing because sTogName is never set. 1019 and 1023 return an
+        ' above, also return Nothing because sCommandName is never set. 1019 and 1023 return an
         ' explicit empty string, which VB string comparison treats as equal to Nothing.
-        Dim sTogName As String
+        Dim sCommandName As String
 
         '-----------------------------------
         Select Case id
 
             Case 1001 'File->New
-                sTogName = "NEW"
+                sCommandName = "NEW"
 
             Case 1002 'File->Open
-                sTogName = "OPEN"
+                sCommandName = "OPEN"
 
             Case 1003 'File->Close
-                sTogName = "CLOSE_FILE"
+                sCommandName = "CLOSE_FILE"
 
             Case 1004
-                sTogName = "PRINT_PREVIEW"
+                sCommandName = "PRINT_PREVIEW"
 
             Case 1005 'File->Import
-                sTogName = "IMPORT"
+                sCommandName = "IMPORT"
 
             Case 1006 'File->Export
-                sTogName = "EXPORT"
+                sCommandName = "EXPORT"
 
             Case 1007 'File->Send Mail
-                sTogName = "SEND_MAIL"
+                sCommandName = "SEND_MAIL"
 
             Case 1008 'File->Properties
-                sTogName = "FILE_PROPERTIES"
+                sCommandName = "FILE_PROPERTIES"
 
             Case 1009 'File->Recent Files
-                sTogName = "RECENT_FILES"
+                sCommandName = "RECENT_FILES"
                 '---------------------------------------------
             Case 1010
-                sTogName = "CUT_CYRAZO"
+                sCommandName = "CUT_CYRAZO"
 
             Case 1011
-                sTogName = "COPY_CYRAZO"
+                sCommandName = "COPY_CYRAZO"
 
             Case 1012
-                sTogName = "PASTE_CYRAZO"
+                sCommandName = "PASTE_CYRAZO"
                 '---------------------------------------------
             Case 1013
-                sTogName = "TEXT_BOLD"
+                sCommandName = "TEXT_BOLD"
 
             Case 1014
-                sTogName = "TEXT_ITALIC"
+                sCommandName = "TEXT_ITALIC"
 
             Case 1015
-                sTogName = "TEXT_UNDERLINE"
+                sCommandName = "TEXT_UNDERLINE"
 
             Case 1016
-                sTogName = "TEXT_STRIKE"
+                sCommandName = "TEXT_STRIKE"
                 '---------------------------------------------
             Case 1017
-                sTogName = "ZOOM_IN"
+                sCommandName = "ZOOM_IN"
 
             Case 1018
-                sTogName = "ZOOM_OUT"
+                sCommandName = "ZOOM_OUT"
                 '---------------------------------------------
             Case 1019
-                sTogName = ""
+                sCommandName = ""
             Case 1020
-                sTogName = "POINTCOOR"
+                sCommandName = "POINTCOOR"
 
             Case 1021
-                sTogName = "SHAPE"
+                sCommandName = "SHAPE"
 
             Case 1022
-                sTogName = "SELECT_LIBRARY"
+                sCommandName = "SELECT_LIBRARY"
 
             Case 1023
-                sTogName = ""
+                sCommandName = ""
 
             Case 1024
-                sTogName = "AUTOOSNAP"
+                sCommandName = "AUTOOSNAP"
 
             Case 1025
-                sTogName = "CHANGE_3DELEVATION"
+                sCommandName = "CHANGE_3DELEVATION"
 
             Case 1026
-                sTogName = "CHANGE_3DHEIGHT"
+                sCommandName = "CHANGE_3DHEIGHT"
 
             Case 1027
-                sTogName = "CHANGE_TEXTHEIGHT"
+                sCommandName = "CHANGE_TEXTHEIGHT"
 
             Case 1028
-                sTogName = "CHANGE_FILL"
+                sCommandName = "CHANGE_FILL"
 
             Case 1029
-                sTogName = "CHANGE_SHAPE"
+                sCommandName = "CHANGE_SHAPE"
 
             Case 1030
-                sTogName = "TOP_MIDDLE"
+                sCommandName = "TOP_MIDDLE"
 
             Case 1031
-                sTogName = "TOP_RIGHT"
+                sCommandName = "TOP_RIGHT"
 
             Case 1032
-                sTogName = "RIGHT_MIDDLE"
+                sCommandName = "RIGHT_MIDDLE"
 
             Case 1033
-                sTogName = "BOTTOM_RIGHT"
+                sCommandName = "BOTTOM_RIGHT"
 
             Case 1034
-                sTogName = "BOTTOM_MIDDLE"
+                sCommandName = "BOTTOM_MIDDLE"
 
             Case 1035
-                sTogName = "BOTTOM_LEFT"
+                sCommandName = "BOTTOM_LEFT"
 
             Case 1036
-                sTogName = "LEFT_MIDDLE"
+                sCommandName = "LEFT_MIDDLE"
 
             Case 1037
-                sTogName = "TOP_LEFT"
+                sCommandName = "TOP_LEFT"
 
             Case 1038
-                sTogName = "CENTER"
+                sCommandName = "CENTER"
 
             Case 1039
-                sTogName = "FIND"
+                sCommandName = "FIND"
 
             Case 1040
-                sTogName = "MATCH_PROPERTIES"
+                sCommandName = "MATCH_PROPERTIES"
 
             Case 1041
-                sTogName = "ADD-ONS_MANAGER"
+                sCommandName = "ADD-ONS_MANAGER"
 
                 '-----------------------------
             Case 1042 'ToolMenu->Color Palette
-                sTogName = "COLOR_PALETTE"
+                sCommandName = "COLOR_PALETTE"
 
             Case 1043 'ToolMenu->Font List
-                sTogName = "FONT_LIST"
+                sCommandName = "FONT_LIST"
 
             Case 1044 'ToolMenu->LineType List
-                sTogName = "LINETYPE_LIST"
+                sCommandName = "LINETYPE_LIST"
 
             Case 1045
-                sTogName = "PROGRAM_OPTIONS"
+                sCommandName = "PROGRAM_OPTIONS"
 
             Case 1046 'Help->Web Site
-                sTogName = "WEB_SITE"
+                sCommandName = "WEB_SITE"
 
             Case 1047 'Help->UpdateCheck
-                sTogName = "CHECK_FOR_UPDATES"
+                sCommandName = "CHECK_FOR_UPDATES"
 
             Case 1048
-                sTogName = "ABOUT"
+                sCommandName = "ABOUT"
 
             Case 1049 'Tools List
-                sTogName = "LIST"
+                sCommandName = "LIST"
 
             Case 1050
-                sTogName = "LAYERS_MANAGER"
+                sCommandName = "LAYERS_MANAGER"
 
             Case 1051
-                sTogName = "TAKE_PHOTO"
+                sCommandName = "TAKE_PHOTO"
 
         End Select
 
         '-----------------------------------
-        Return sTogName
+        Return sCommandName
 
     End Function
 #End Region
