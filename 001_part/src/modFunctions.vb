@@ -324,7 +324,6 @@ L0:
         Dim lst As Integer
         Dim aToken() As String
         Dim j As Single
-        Dim cnot As Single
         Dim xVect(2) As Integer
         Dim iLine As Integer
         Dim aText As String
@@ -1252,8 +1251,6 @@ L0:
     Public Sub Associate()
         Dim NewKey As String
         Dim RG As RegistryKey
-        Dim un As UInt32
-        Dim TLen As Long
         RG = Registry.ClassesRoot.CreateSubKey("CYRAZO-CAD\DefaultIcon")
         NewKey = My.Application.Info.DirectoryPath + "\" + My.Application.Info.AssemblyName + ".exe,0"
         RG.SetValue("", NewKey)
