@@ -607,7 +607,7 @@ Friend Class ArcProperties
         Dim KeyCode As Short = eventArgs.KeyCode
         Dim Shift As Short = eventArgs.KeyData \ &H10000
         ' Leave runs again when focus moves, but the unchanged-value test stops a second SetArc.
-        If KeyCode = 13 Then txtKey_Leave(txtKey, New System.EventArgs)
+        If KeyCode = System.Windows.Forms.Keys.Return Then txtKey_Leave(txtKey, New System.EventArgs)
     End Sub
     Private Sub txtKey_Leave(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtKey.Leave
         If m_bPauseEvents Then Exit Sub
@@ -669,7 +669,7 @@ Friend Class ArcProperties
     Private Sub txtXc_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles txtXc.KeyDown
         Dim KeyCode As Short = eventArgs.KeyCode
         Dim Shift As Short = eventArgs.KeyData \ &H10000
-        If KeyCode = 13 Then txtXc_Leave(txtXc, New System.EventArgs)
+        If KeyCode = System.Windows.Forms.Keys.Return Then txtXc_Leave(txtXc, New System.EventArgs)
     End Sub
     ''' <summary>
     ''' Moving the center along X shifts both endpoints by the same dx, so radius and angles stay
@@ -708,7 +708,7 @@ Friend Class ArcProperties
     Private Sub txtYc_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles txtYc.KeyDown
         Dim KeyCode As Short = eventArgs.KeyCode
         Dim Shift As Short = eventArgs.KeyData \ &H10000
-        If KeyCode = 13 Then txtYc_Leave(txtYc, New System.EventArgs)
+        If KeyCode = System.Windows.Forms.Keys.Return Then txtYc_Leave(txtYc, New System.EventArgs)
     End Sub
     Private Sub txtYc_Leave(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtYc.Leave
         If Not m_bPauseEvents Then
@@ -738,7 +738,7 @@ Friend Class ArcProperties
     Private Sub txtZc_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles txtZc.KeyDown
         Dim KeyCode As Short = eventArgs.KeyCode
         Dim Shift As Short = eventArgs.KeyData \ &H10000
-        If KeyCode = 13 Then txtZc_Leave(txtZc, New System.EventArgs)
+        If KeyCode = System.Windows.Forms.Keys.Return Then txtZc_Leave(txtZc, New System.EventArgs)
     End Sub
     ''' <summary>
     ''' Only the center's Z changes; the endpoint Z values stay as they are.
@@ -768,7 +768,7 @@ Friend Class ArcProperties
     Private Sub txtRadius_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles txtRadius.KeyDown
         Dim KeyCode As Short = eventArgs.KeyCode
         Dim Shift As Short = eventArgs.KeyData \ &H10000
-        If KeyCode = 13 Then txtRadius_Leave(txtRadius, New System.EventArgs)
+        If KeyCode = System.Windows.Forms.Keys.Return Then txtRadius_Leave(txtRadius, New System.EventArgs)
     End Sub
     ''' <summary>
     ''' Keeps both endpoints fixed and moves the center to fit the new radius.
@@ -807,7 +807,7 @@ Friend Class ArcProperties
     Private Sub txtStartAngle_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles txtStartAngle.KeyDown
         Dim KeyCode As Short = eventArgs.KeyCode
         Dim Shift As Short = eventArgs.KeyData \ &H10000
-        If KeyCode = 13 Then txtStartAngle_Leave(txtStartAngle, New System.EventArgs)
+        If KeyCode = System.Windows.Forms.Keys.Return Then txtStartAngle_Leave(txtStartAngle, New System.EventArgs)
     End Sub
     ''' <summary>
     ''' Moves only the start point along the circle. Center, radius and end point stay as they are.
@@ -840,7 +840,7 @@ Friend Class ArcProperties
     Private Sub txtEndAngle_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles txtEndAngle.KeyDown
         Dim KeyCode As Short = eventArgs.KeyCode
         Dim Shift As Short = eventArgs.KeyData \ &H10000
-        If KeyCode = 13 Then txtEndAngle_Leave(txtEndAngle, New System.EventArgs)
+        If KeyCode = System.Windows.Forms.Keys.Return Then txtEndAngle_Leave(txtEndAngle, New System.EventArgs)
     End Sub
     ''' <summary>
     ''' Moves only the end point along the circle, at the same radius as the start point.
