@@ -491,7 +491,7 @@ Partial Friend Class EllipseProperties
         Dim KeyCode As Short = eventArgs.KeyCode
         Dim Shift As Short = eventArgs.KeyData \ &H10000
 		' Enter (key code 13) commits the key text just as leaving the box does.
-		If KeyCode = 13 Then Call txtKey_Leave(txtKey, New System.EventArgs())
+		If KeyCode = System.Windows.Forms.Keys.Return Then Call txtKey_Leave(txtKey, New System.EventArgs())
 	End Sub
 
 	Private Sub txtKey_Leave(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtKey.Leave
@@ -547,7 +547,7 @@ Partial Friend Class EllipseProperties
         Dim Shift As Short = eventArgs.KeyData \ &H10000
 		' Enter commits the value without moving focus; the Leave that follows finds the value
 		' unchanged and raises nothing.
-		If KeyCode = 13 Then Call txtXc_Leave(txtXc, New System.EventArgs())
+		If KeyCode = System.Windows.Forms.Keys.Return Then Call txtXc_Leave(txtXc, New System.EventArgs())
 	End Sub
 
 	Private Sub txtXc_Leave(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtXc.Leave
@@ -585,7 +585,7 @@ Partial Friend Class EllipseProperties
 	Private Sub txtYc_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles txtYc.KeyDown
         Dim KeyCode As Short = eventArgs.KeyCode
         Dim Shift As Short = eventArgs.KeyData \ &H10000
-		If KeyCode = 13 Then Call txtYc_Leave(txtYc, New System.EventArgs())
+		If KeyCode = System.Windows.Forms.Keys.Return Then Call txtYc_Leave(txtYc, New System.EventArgs())
 	End Sub
 
 	Private Sub txtYc_Leave(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtYc.Leave
@@ -608,7 +608,7 @@ Partial Friend Class EllipseProperties
 	Private Sub txta_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles txta.KeyDown
         Dim KeyCode As Short = eventArgs.KeyCode
         Dim Shift As Short = eventArgs.KeyData \ &H10000
-		If KeyCode = 13 Then Call txta_Leave(txta, New System.EventArgs())
+		If KeyCode = System.Windows.Forms.Keys.Return Then Call txta_Leave(txta, New System.EventArgs())
 	End Sub
 
 	Private Sub txta_Leave(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txta.Leave
@@ -632,7 +632,7 @@ Partial Friend Class EllipseProperties
 	Private Sub txtb_KeyDown(ByVal eventSender As Object, ByVal eventArgs As KeyEventArgs) Handles txtb.KeyDown
 		Dim KeyCode As Short = eventArgs.KeyCode
 		Dim Shift As Short = eventArgs.KeyData \ &H10000
-		If KeyCode = 13 Then Call txtb_Leave(txtb, New EventArgs())
+		If KeyCode = System.Windows.Forms.Keys.Return Then Call txtb_Leave(txtb, New EventArgs())
 	End Sub
 
 	Private Sub txtb_Leave(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles txtb.Leave
@@ -657,7 +657,7 @@ Partial Friend Class EllipseProperties
 	Private Sub txtAngle_KeyDown(ByVal eventSender As Object, ByVal eventArgs As KeyEventArgs) Handles txtAngle.KeyDown
 		Dim KeyCode As Short = eventArgs.KeyCode
 		Dim Shift As Short = eventArgs.KeyData \ &H10000
-		If KeyCode = 13 Then Call txtAngle_Leave(txtAngle, New EventArgs())
+		If KeyCode = System.Windows.Forms.Keys.Return Then Call txtAngle_Leave(txtAngle, New EventArgs())
 	End Sub
 
 	Private Sub txtAngle_Leave(ByVal eventSender As Object, ByVal eventArgs As EventArgs) Handles txtAngle.Leave
@@ -690,7 +690,7 @@ Partial Friend Class EllipseProperties
 	Private Sub txtZc_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles txtZc.KeyDown
         Dim KeyCode As Short = eventArgs.KeyCode
         Dim Shift As Short = eventArgs.KeyData \ &H10000
-		If KeyCode = 13 Then Call txtZc_Leave(txtZc, New System.EventArgs())
+		If KeyCode = System.Windows.Forms.Keys.Return Then Call txtZc_Leave(txtZc, New System.EventArgs())
 	End Sub
 
 	Private Sub txtZc_Leave(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles txtZc.Leave
