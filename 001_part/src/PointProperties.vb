@@ -424,7 +424,7 @@ Friend Class PointProperties
         Dim Shift As Short = eventArgs.KeyData \ &H10000
         ' Enter commits the field the same way leaving it does. When focus later leaves, the
         ' equality check stops a second event.
-        If KeyCode = 13 Then
+        If KeyCode = System.Windows.Forms.Keys.Return Then
             txtKey_Leave(txtKey, New System.EventArgs())
         End If
     End Sub
@@ -451,7 +451,7 @@ Friend Class PointProperties
     Private Sub txtX_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles txtX.KeyDown
         Dim KeyCode As Short = CShort(eventArgs.KeyCode)
         Dim Shift As Short = eventArgs.KeyData \ &H10000
-        If KeyCode = 13 Then
+        If KeyCode = System.Windows.Forms.Keys.Return Then
             txtX_Leave(txtX, New System.EventArgs())
         End If
     End Sub
@@ -491,7 +491,7 @@ Friend Class PointProperties
     Private Sub txtY_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles txtY.KeyDown
         Dim KeyCode As Short = CShort(eventArgs.KeyCode)
         Dim Shift As Short = eventArgs.KeyData \ &H10000
-        If KeyCode = 13 Then
+        If KeyCode = System.Windows.Forms.Keys.Return Then
             txtY_Leave(txtY, New System.EventArgs())
         End If
     End Sub
@@ -529,7 +529,7 @@ Friend Class PointProperties
     Private Sub txtZ_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles txtZ.KeyDown
         Dim KeyCode As Short = CShort(eventArgs.KeyCode)
         Dim Shift As Short = eventArgs.KeyData \ &H10000
-        If KeyCode = 13 Then
+        If KeyCode = System.Windows.Forms.Keys.Return Then
             txtZ_Leave(txtZ, New System.EventArgs())
         End If
     End Sub
