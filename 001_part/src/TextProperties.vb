@@ -583,7 +583,7 @@ Friend Class TextProperties
         Dim KeyCode As Short = CShort(eventArgs.KeyCode)
         Dim Shift As Short = CShort(eventArgs.KeyData \ &H10000)
         ' Key code 13 is Enter, which commits the value just as leaving the box does.
-        If KeyCode = 13 Then txtKey_Leave(txtKey, New System.EventArgs())
+        If KeyCode = System.Windows.Forms.Keys.Return Then txtKey_Leave(txtKey, New System.EventArgs())
     End Sub
 
 
@@ -618,7 +618,7 @@ Friend Class TextProperties
     Private Sub txtX_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles txtX.KeyDown
         Dim KeyCode As Short = CShort(eventArgs.KeyCode)
         Dim Shift As Short = CShort(eventArgs.KeyData \ &H10000)
-        If KeyCode = 13 Then txtX_Leave(txtX, New System.EventArgs())
+        If KeyCode = System.Windows.Forms.Keys.Return Then txtX_Leave(txtX, New System.EventArgs())
     End Sub
 
 
@@ -657,7 +657,7 @@ Friend Class TextProperties
     Private Sub txtY_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles txtY.KeyDown
         Dim KeyCode As Short = CShort(eventArgs.KeyCode)
         Dim Shift As Short = CShort(eventArgs.KeyData \ &H10000)
-        If KeyCode = 13 Then txtY_Leave(txtY, New System.EventArgs())
+        If KeyCode = System.Windows.Forms.Keys.Return Then txtY_Leave(txtY, New System.EventArgs())
     End Sub
 
 
@@ -691,7 +691,7 @@ Friend Class TextProperties
     Private Sub txtZ_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles txtZ.KeyDown
         Dim KeyCode As Short = CShort(eventArgs.KeyCode)
         Dim Shift As Short = CShort(eventArgs.KeyData \ &H10000)
-        If KeyCode = 13 Then txtZ_Leave(txtZ, New System.EventArgs())
+        If KeyCode = System.Windows.Forms.Keys.Return Then txtZ_Leave(txtZ, New System.EventArgs())
     End Sub
 
 
@@ -725,7 +725,7 @@ Friend Class TextProperties
     Private Sub txtAngle_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles txtAngle.KeyDown
         Dim KeyCode As Short = CShort(eventArgs.KeyCode)
         Dim Shift As Short = CShort(eventArgs.KeyData \ &H10000)
-        If KeyCode = 13 Then txtAngle_Leave(txtAngle, New System.EventArgs())
+        If KeyCode = System.Windows.Forms.Keys.Return Then txtAngle_Leave(txtAngle, New System.EventArgs())
     End Sub
 
 
@@ -764,7 +764,7 @@ Friend Class TextProperties
     Private Sub txtFontScale_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles txtFontScale.KeyDown
         Dim KeyCode As Short = CShort(eventArgs.KeyCode)
         Dim Shift As Short = CShort(eventArgs.KeyData \ &H10000)
-        If KeyCode = 13 Then txtFontScale_Leave(txtFontScale, New System.EventArgs())
+        If KeyCode = System.Windows.Forms.Keys.Return Then txtFontScale_Leave(txtFontScale, New System.EventArgs())
     End Sub
 
 
