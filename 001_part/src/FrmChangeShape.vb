@@ -36,7 +36,7 @@ Friend Class FrmChangeShape
         Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
         ' KeyPreview set in Load lets Esc close the form from any control. Clearing KeyChar
         ' swallows the key.
-        If KeyAscii = 27 Then
+        If KeyAscii = System.Windows.Forms.Keys.Escape Then
             KeyAscii = 0
             m_fOk = False
             Me.Close()

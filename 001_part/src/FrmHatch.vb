@@ -226,7 +226,7 @@ Friend Class FrmHatch
 		
 		
 		' Only a bare Escape cancels; Shift+Escape and similar combinations are ignored.
-		If KeyCode = 27 And Shift = 0 Then
+		If KeyCode = System.Windows.Forms.Keys.Escape And Shift = 0 Then
 			CMD_OK.Enabled = False
 			m_fOk = False
 			KeyCode = 0
