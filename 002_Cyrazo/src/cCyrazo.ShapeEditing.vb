@@ -750,7 +750,7 @@ errExit:
         For n = 1 To 1
 
             Dim zOrder As Integer
-            Dim pp(), qq(), rr() As Single
+            Dim xV(), yV(), zV() As Single
             Dim sHandleKey As String
 
             zOrder = GetShapezOrder(h(n))
@@ -764,19 +764,19 @@ errExit:
 
                     Dim xyz() As Single = Properties_xyz(n)
 
-                    ReDim pp(1)
-                    ReDim qq(1)
-                    ReDim rr(1)
+                    ReDim xV(1)
+                    ReDim yV(1)
+                    ReDim zV(1)
 
-                    pp(1) = xyz(1)
-                    qq(1) = xyz(2)
-                    rr(1) = xyz(3)
+                    xV(1) = xyz(1)
+                    yV(1) = xyz(2)
+                    zV(1) = xyz(3)
 
                     hDelete(n) = h(n)
 
                     h(n) = _
                     Add_Shape _
-                    (pp, qq, rr, Properties_sz, _
+                    (xV, yV, zV, Properties_sz, _
                     Fill_iType, Fill_lHatchIndex, _
                     Fill_iInForeColor, _
                     Fill_iInBackColor, _
@@ -795,22 +795,22 @@ errExit:
 
                     Dim xyz() As Single = Properties_xyz(n)
 
-                    ReDim pp(2)
-                    ReDim qq(2)
-                    ReDim rr(2)
+                    ReDim xV(2)
+                    ReDim yV(2)
+                    ReDim zV(2)
 
-                    pp(1) = xyz(1)
-                    qq(1) = xyz(2)
-                    rr(1) = xyz(3)
+                    xV(1) = xyz(1)
+                    yV(1) = xyz(2)
+                    zV(1) = xyz(3)
 
-                    pp(2) = xyz(4)
-                    qq(2) = xyz(5)
-                    rr(2) = xyz(6)
+                    xV(2) = xyz(4)
+                    yV(2) = xyz(5)
+                    zV(2) = xyz(6)
 
                     hDelete(n) = h(n)
 
                     h(n) = _
-                      Add_Shape(pp, qq, rr, Properties_sz, _
+                      Add_Shape(xV, yV, zV, Properties_sz, _
                       Fill_iType, Fill_lHatchIndex, _
                       Fill_iInForeColor, _
                       Fill_iInBackColor, _
@@ -826,15 +826,15 @@ errExit:
                 Case CyrazoItemType.Polyline_i
 
                     Dim xyz() As Single = Properties_xyz(n)
-                    Dim yes As Boolean
+                    Dim bIsClosed As Boolean
 
-                    GetPolylineCoordinates(xyz, pp, qq, rr, yes)
+                    GetPolylineCoordinates(xyz, xV, yV, zV, bIsClosed)
 
                     hDelete(n) = h(n)
 
                     h(n) = _
                     Add_Shape _
-                       (pp, qq, rr, Properties_sz, _
+                       (xV, yV, zV, Properties_sz, _
                                 Fill_iType, Fill_lHatchIndex, _
                                 Fill_iInForeColor, _
                                 Fill_iInBackColor, _
@@ -850,12 +850,12 @@ errExit:
 
                     Dim xyz() As Single = Properties_xyz(n)
 
-                    GetShapeCoordinates(xyz, pp, qq, rr)
+                    GetShapeCoordinates(xyz, xV, yV, zV)
 
                     hDelete(n) = h(n)
 
                     h(n) = _
-                    Add_Shape(pp, qq, rr, Properties_sz, _
+                    Add_Shape(xV, yV, zV, Properties_sz, _
                               Fill_iType, Fill_lHatchIndex, _
                               Fill_iInForeColor, _
                               Fill_iInBackColor, _
@@ -870,19 +870,19 @@ errExit:
 
                 Case CyrazoItemType.Ellipse_i
 
-                    Dim ax As Single
-                    Dim ay As Single
-                    Dim ae As Single
-                    Dim ad As Single
-                    Dim aa As Single
+                    Dim cx As Single
+                    Dim cy As Single
+                    Dim aR As Single
+                    Dim bR As Single
+                    Dim dAngle As Single
 
-                    GetEllipseGeometry(h(n), ax, ay, ae, ad, aa)
+                    GetEllipseGeometry(h(n), cx, cy, aR, bR, dAngle)
 
                     Properties_sz(n) = CyrazoItemType.Ellipse_i
                     hDelete(n) = h(n)
 
                     hShape(1) = Add_ShapeEllipse _
-                       (ax, ay, ae, ad, Properties_sz, _
+                       (cx, cy, aR, bR, Properties_sz, _
                         Fill_iType, Fill_lHatchIndex, _
                         Fill_iInForeColor, _
                         Fill_iInBackColor, _
@@ -892,11 +892,11 @@ errExit:
 
                     h(n) = hShape(1)
 
-                    ' The ellipse is added unrotated and then turned by aa about (ax, ay), only
-                    ' when aa is not zero.
-                    If aa Then
+                    ' The ellipse is added unrotated and then turned by dAngle about (cx, cy), only
+                    ' when dAngle is not zero.
+                    If dAngle Then
 
-                        RotateItems(hShape, ax, ay, aa)
+                        RotateItems(hShape, cx, cy, dAngle)
 
                     End If
 
