@@ -402,7 +402,6 @@ Partial Public Class cCyrazo
             oBmpScreenC.oZoomBitmap.ClearControlsZoomBitmap()
 
             'clear out bitmap files
-            'bug 119
             EraseZoomFiles()
 
             If oPropC.BackBitmapDrawingOn = True Then
@@ -432,7 +431,6 @@ Partial Public Class cCyrazo
             oBmpScreenC.oZoomBitmap.ClearControlsZoomBitmap()
 
             'clear out bitmap files
-            'bug 119
             EraseZoomFiles()
 
             If oPropC.BackBitmapDrawingOn = True Then
