@@ -281,7 +281,7 @@ Bye:
 				End If
 
 				If Touchable Then
-					RaiseEvent CyrazoControlClick(eType, ParentHandle, Index, CType(0, Integer), sName, sTag, Status)
+					RaiseEvent CyrazoControlClick(eType, ParentHandle, Index, 0, sName, sTag, Status)
 				End If
 
 				' The Current* values record which control the overlay belongs to.
@@ -434,7 +434,7 @@ Bye:
 		CyrazoTextBoxMultiline.SelectionStart = 0
 		CyrazoTextBoxMultiline.SelectionLength = 0
 		' The box is parked off-screen at 1x1 as well as hidden.
-		CyrazoTextBoxMultiline.SetBounds(CInt(-100), CInt(-100), CInt(1), CInt(1))
+		CyrazoTextBoxMultiline.SetBounds(-100, -100, 1, 1)
 
 		CyrazoTextBoxSimple.Visible = False
 		If CyrazoTextBoxSimple.Focused Then
@@ -442,7 +442,7 @@ Bye:
 		End If
 		CyrazoTextBoxSimple.SelectionStart = 0
 		CyrazoTextBoxSimple.SelectionLength = 0
-		CyrazoTextBoxSimple.SetBounds(CInt(-100), CInt(-100), CInt(1), CInt(1))
+		CyrazoTextBoxSimple.SetBounds(-100, -100, 1, 1)
 
 		CyrazoTextBoxMultiline.ReadOnly = False
 
@@ -453,10 +453,10 @@ Bye:
 		End If
 		' A 1-point font shrinks the combo, whose height follows its font.
 		CyrazoComboBox.Font = GetFont(CyrazoComboBox.Font.Name, 1, CyrazoComboBox.Font.Bold, CyrazoComboBox.Font.Italic, CyrazoComboBox.Font.Underline, CyrazoComboBox.Font.Strikeout, CyrazoComboBox.Font.GdiCharSet)
-		CyrazoComboBox.Left = CType(-100, System.Int32)
-		CyrazoComboBox.Top = CType(-100, System.Int32)
-		CyrazoComboBox.Width = CType(1, System.Int32)
-		CyrazoComboBox.Height = CType(1, System.Int32)
+		CyrazoComboBox.Left = -100
+		CyrazoComboBox.Top = -100
+		CyrazoComboBox.Width = 1
+		CyrazoComboBox.Height = 1
 		CyrazoComboBox.Enabled = True
 
 		' LostFocus is raised before the Current* values are cleared, so the handler still sees
