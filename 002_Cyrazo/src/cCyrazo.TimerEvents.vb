@@ -121,8 +121,7 @@ Partial Public Class cCyrazo
         If oCyrazoC.Command = CyrazoCommand.None_c Then
             If oCyrazoC.OtherHasFocus = False Then
                 'clear current input
-                Dim b As Boolean = False
-                Action(b)
+                Action(False)
                 PlayAnimationCyrazo()
             End If
             SetMousePointer()
