@@ -283,8 +283,8 @@ errExit:
         Dim x2 As Single = xBase + dx
         Dim y2 As Single = yBase + dy
 
-        Dim xPao As Single
-        Dim yPao As Single
+        Dim xPictureMM As Single
+        Dim yPictureMM As Single
 
         'Paste Metafile
         If My.Computer.Clipboard.ContainsData(DataFormats.MetafilePict) OrElse _
@@ -352,7 +352,7 @@ errExit:
                 ' offset is zero, the given offsets are used as they are.
                 If (dx = 0 And dy = 0) Then
 
-                    If GetPictureSizeMM(sClipBoardFile, xPao, yPao) _
+                    If GetPictureSizeMM(sClipBoardFile, xPictureMM, yPictureMM) _
                     Then
 
                         Dim unit As Single = oPropC.PrintUnit_MM
@@ -360,8 +360,8 @@ errExit:
                         If unit <= 0 Then _
                         unit = 10
 
-                        dx = xPao / unit
-                        dy = yPao / unit
+                        dx = xPictureMM / unit
+                        dy = yPictureMM / unit
 
                         x2 = xBase + dx
                         y2 = yBase + dy
