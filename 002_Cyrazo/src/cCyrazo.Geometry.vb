@@ -335,7 +335,7 @@ Copy_Cyrazo_Error:
 
         Dim j1 As Integer
         Dim j As Integer
-        Dim avagx(0 To 1) As Integer
+        Dim avOneHandle(0 To 1) As Integer
         Dim avString(0 To lTagLen - 1) As Byte
         Dim sg As String
         Dim avg() As Byte
@@ -344,7 +344,7 @@ Copy_Cyrazo_Error:
         Dim sg1 As Single
         Dim sg2 As Single
         j = oHandleC.Handle
-        avagx(1) = 0
+        avOneHandle(1) = 0
         ' Any mismatch in the tag bytes returns False without touching the drawing.
         For l = 1 To lTagLen
             sg = Mid$("CYRAZO Clipboard Data Version 1.1", l, 1)
@@ -394,7 +394,7 @@ Copy_Cyrazo_Error:
         sg1 = x - oDimC.CopyBx
         sg2 = y - oDimC.CopyBy
 
-        If CopyItems(avagx, sg1, sg2) Then
+        If CopyItems(avOneHandle, sg1, sg2) Then
             j1 = oHandleC.Handle
             ' New items are detected only by the handle counter growing. If CopyItems adds
             ' nothing, the paste returns False and vRetHandles is left as passed.
@@ -946,7 +946,7 @@ ErrorHandler:
 
         Dim avMax As Integer
         Dim avHandles() As Integer
-        Dim avagx(0 To 1) As Integer
+        Dim avOneHandle(0 To 1) As Integer
 
         ' set legal default Index
         Call SetIndex()
@@ -1035,8 +1035,8 @@ ErrorHandler:
                         Dim yt As Single
                         xt = xNew - xOld
                         yt = yNew - yOld
-                        avagx(1) = avHandles(l)
-                        MoveNode = MoveItems(avagx, xt, yt)
+                        avOneHandle(1) = avHandles(l)
+                        MoveNode = MoveItems(avOneHandle, xt, yt)
                         If avWasChanged = 0 Then
                             ContinueUndo = True
                             avWasChanged = 1
@@ -1049,7 +1049,7 @@ ErrorHandler:
                     Dim dHeight As Single
                     Dim dAngle As Single
                     Dim lTextLines As Integer
-                    avagx(1) = avHandles(l)
+                    avOneHandle(1) = avHandles(l)
                     If GetTextGeometry(avHandles(l), xTxt, yTxt, _
                         dWidth, dHeight, dAngle, lTextLines) Then
                         ' Text matches on x and y only; z is not compared.
@@ -1059,8 +1059,8 @@ ErrorHandler:
                             Dim yt As Single
                             xt = xNew - xOld
                             yt = yNew - yOld
-                            avagx(1) = avHandles(l)
-                            MoveNode = MoveItems(avagx, xt, yt)
+                            avOneHandle(1) = avHandles(l)
+                            MoveNode = MoveItems(avOneHandle, xt, yt)
                             If avWasChanged = 0 Then
                                 ContinueUndo = True
                                 avWasChanged = 1
@@ -1077,8 +1077,8 @@ ErrorHandler:
                         Dim yt As Single
                         xt = xNew - xOld
                         yt = yNew - yOld
-                        avagx(1) = avHandles(l)
-                        MoveNode = MoveItems(avagx, xt, yt)
+                        avOneHandle(1) = avHandles(l)
+                        MoveNode = MoveItems(avOneHandle, xt, yt)
                         If avWasChanged = 0 Then
                             ContinueUndo = True
                             avWasChanged = 1
@@ -1111,8 +1111,8 @@ ErrorHandler:
                             Dim yt As Single
                             xt = xNew - xOld
                             yt = yNew - yOld
-                            avagx(1) = avHandles(l)
-                            MoveNode = MoveItems(avagx, xt, yt)
+                            avOneHandle(1) = avHandles(l)
+                            MoveNode = MoveItems(avOneHandle, xt, yt)
                             If avWasChanged = 0 Then
                                 ContinueUndo = True
                                 avWasChanged = 1
