@@ -990,10 +990,10 @@ Private Sub cCyrazo_DragDrop(ByVal sender As Object, ByVal e As System.Windows.F
 	Dim lcnt As Integer
 	Dim sFileName As String
 	
-	Dim Small As Single
-	Dim big As Single
-	Dim bigX As Single
-	Dim BigY As Single
+	Dim yDraw As Single
+	Dim xDraw As Single
+	Dim xPicture As Single
+	Dim yPicture As Single
 	
 	Dim lcntItemHandle() As Integer
 	Dim lastItem As Integer
@@ -1002,7 +1002,7 @@ Private Sub cCyrazo_DragDrop(ByVal sender As Object, ByVal e As System.Windows.F
 	Dim ydrop As Single
 	Dim zdrop As Single
 	
-	Dim texdrop As Single
+	Dim sAngle As Single
 	Dim tblOldMousePointer As Windows.Forms.Cursor
 	
 	Dim vtStr(0 To 0) As String
@@ -1021,7 +1021,7 @@ Private Sub cCyrazo_DragDrop(ByVal sender As Object, ByVal e As System.Windows.F
 	Dim lunit2 As Integer
 	
 	Dim tempScale As Single
-	Dim templineStyle As Short
+	Dim tempFontNumber As Short
 	
 	SetIndex()
 	
@@ -1059,13 +1059,13 @@ Private Sub cCyrazo_DragDrop(ByVal sender As Object, ByVal e As System.Windows.F
                         xdrop = e.X
                         ydrop = e.Y
 
-                        ' big and Small become the drop position for every file in this drop. If
+                        ' xDraw and yDraw become the drop position for every file in this drop. If
                         ' LongToSingle fails, the whole drop is abandoned before any file is read.
-                        If LongToSingle(xdrop, ydrop, big, Small) = False Then
+                        If LongToSingle(xdrop, ydrop, xDraw, yDraw) = False Then
                             Exit Sub
                         End If
-                        bigX = big
-                        BigY = Small
+                        xPicture = xDraw
+                        yPicture = yDraw
 
                         For lcnt = 0 To fileCnt - 1
                             sFileName = vtFiles(lcnt)
@@ -1089,15 +1089,15 @@ Private Sub cCyrazo_DragDrop(ByVal sender As Object, ByVal e As System.Windows.F
                                         ' The far corner is the drop point plus the picture size.
                                         ' For example, a drop at 2,3 with a 4 by 5 picture gives
                                         ' 6,8.
-                                        pictTempWidth = bigX + pictWidth
-                                        pictTempHeight = BigY + pictHeight
+                                        pictTempWidth = xPicture + pictWidth
+                                        pictTempHeight = yPicture + pictHeight
                                     End If
                                 End If
                             ElseIf InStr(UCase$(sFileName), ".AVX") Then
                                 'Add Cyrazo file
                                 Cursor.Current = Cursors.WaitCursor
 
-                                lastItem = Add_AVX(sFileName, big, Small, zdrop)
+                                lastItem = Add_AVX(sFileName, xDraw, yDraw, zdrop)
 
                                 ' Restore mouse pointer to previous state
                                 Cursor.Current = tblOldMousePointer
@@ -1116,7 +1116,7 @@ Private Sub cCyrazo_DragDrop(ByVal sender As Object, ByVal e As System.Windows.F
 
                                 Const NULL_STR As String = vbNullString
 
-                                Call Add_DXF(sFileName, NULL_STR, big, Small, zdrop, vObject, False, False, False, lcntItemHandle)
+                                Call Add_DXF(sFileName, NULL_STR, xDraw, yDraw, zdrop, vObject, False, False, False, lcntItemHandle)
 
                                 Cursor.Current = tblOldMousePointer
                             ElseIf InStr(UCase$(sFileName), ".PLT") Or InStr(UCase$(sFileName), ".HPG") Then
@@ -1124,9 +1124,9 @@ Private Sub cCyrazo_DragDrop(ByVal sender As Object, ByVal e As System.Windows.F
                                 Cursor.Current = Cursors.WaitCursor
 
                                 tempScale = 1
-                                texdrop = 0
+                                sAngle = 0
 
-                                Call Add_PLT(sFileName, big, Small, zdrop, tempScale, texdrop, Nothing, -1, lcntItemHandle)
+                                Call Add_PLT(sFileName, xDraw, yDraw, zdrop, tempScale, sAngle, Nothing, -1, lcntItemHandle)
 
                                 Cursor.Current = tblOldMousePointer
                             ElseIf InStr(UCase$(sFileName), ".SHP") Then
@@ -1135,14 +1135,14 @@ Private Sub cCyrazo_DragDrop(ByVal sender As Object, ByVal e As System.Windows.F
 
                                 oPropC.GetFillType(fillType2, ForeColor2, BackColor2, PatternNumber2, sPatternFileOrText2, iTextWeight2, lunit2)
 
-                                Call Add_SHP(sFileName, big, Small, zdrop, Nothing, CByte(fillType2), PatternNumber2, ForeColor2, BackColor2, sPatternFileOrText2, iTextWeight2, lunit2, -1, -1, -1, -1, lcntItemHandle)
+                                Call Add_SHP(sFileName, xDraw, yDraw, zdrop, Nothing, CByte(fillType2), PatternNumber2, ForeColor2, BackColor2, sPatternFileOrText2, iTextWeight2, lunit2, -1, -1, -1, -1, lcntItemHandle)
 
                                 Cursor.Current = tblOldMousePointer
                             ElseIf InStr(UCase$(sFileName), ".PCX") Then
                                 'Add image file
                                 Cursor.Current = Cursors.WaitCursor
 
-                                lastItem = Add_PCX(sFileName, big, Small)
+                                lastItem = Add_PCX(sFileName, xDraw, yDraw)
 
                                 Cursor.Current = tblOldMousePointer
 
@@ -1154,7 +1154,7 @@ Private Sub cCyrazo_DragDrop(ByVal sender As Object, ByVal e As System.Windows.F
                                 'Add svg file
                                 Cursor.Current = Cursors.WaitCursor
 
-                                Call Add_SVG(sFileName, big, Small, zdrop, Nothing, lcntItemHandle)
+                                Call Add_SVG(sFileName, xDraw, yDraw, zdrop, Nothing, lcntItemHandle)
 
                                 Cursor.Current = tblOldMousePointer
                             ElseIf InStr(UCase$(sFileName), ".TXT") Then
@@ -1165,13 +1165,13 @@ Private Sub cCyrazo_DragDrop(ByVal sender As Object, ByVal e As System.Windows.F
                                 ' The pen font scale and number go in ByRef and are written back
                                 ' afterwards, so any change Add_TextFile makes to them persists.
                                 tempScale = PenFontScale
-                                templineStyle = PenFontNumber
-                                texdrop = 0
+                                tempFontNumber = PenFontNumber
+                                sAngle = 0
 
                                 Dim lastHandle As Integer
 
-                                lastHandle = Add_TextFile(sFileName, big, Small, zdrop, tempScale, templineStyle, texdrop, Nothing, -1, -1, -1, -1)
-                                PenFontNumber = templineStyle
+                                lastHandle = Add_TextFile(sFileName, xDraw, yDraw, zdrop, tempScale, tempFontNumber, sAngle, Nothing, -1, -1, -1, -1)
+                                PenFontNumber = tempFontNumber
                                 PenFontScale = tempScale
 
                                 lastItem = lastHandle
@@ -1185,14 +1185,14 @@ Private Sub cCyrazo_DragDrop(ByVal sender As Object, ByVal e As System.Windows.F
                                 'Add rich text file
                                 Cursor.Current = Cursors.WaitCursor
 
-                                Call Add_RTF(sFileName, big, Small, zdrop, Nothing, -1, lcntItemHandle)
+                                Call Add_RTF(sFileName, xDraw, yDraw, zdrop, Nothing, -1, lcntItemHandle)
 
                                 Cursor.Current = tblOldMousePointer
                             ElseIf InStr(UCase$(sFileName), ".XML") Then
                                 'Add xml(*.xml) file
                                 Cursor.Current = Cursors.WaitCursor
 
-                                Call Add_XML(sFileName, big, Small, zdrop, lcntItemHandle)
+                                Call Add_XML(sFileName, xDraw, yDraw, zdrop, lcntItemHandle)
 
                                 Cursor.Current = tblOldMousePointer
                             End If
@@ -1203,7 +1203,7 @@ Private Sub cCyrazo_DragDrop(ByVal sender As Object, ByVal e As System.Windows.F
                             ' add more than 1 picture
                             Cursor.Current = Cursors.WaitCursor
 
-                            lastItem = Add_Picture(vtStr, bigX, BigY, pictTempWidth, pictTempHeight)
+                            lastItem = Add_Picture(vtStr, xPicture, yPicture, pictTempWidth, pictTempHeight)
 
                             Cursor.Current = tblOldMousePointer
 
