@@ -279,16 +279,16 @@ Partial Public Class cCyrazo
 
         ' Create the device context
         Dim newGraphics As System.Drawing.Graphics = GetGraphicsFromPictureBox(Me.Pic_Temp, BackColor)
-        Dim hdc_Renamed As Integer = newGraphics.GetHdc.ToInt32
+        Dim hdcTemp As Integer = newGraphics.GetHdc.ToInt32
 
         Dim lBackColor As Integer
         lBackColor = prgSxd4.GethDCNearestColor(hdc, System.Drawing.ColorTranslator.ToOle(BackColor))
-        PrgRest.ColorCls(hdc_Renamed, Pic_Temp.Width, Pic_Temp.Height, lBackColor)
+        PrgRest.ColorCls(hdcTemp, Pic_Temp.Width, Pic_Temp.Height, lBackColor)
 
         ' BLOCK IMAGE CURSOR
         oDimC.NoCursorOn = True
 
-        If PrintTohDC(hdc_Renamed, lWidth, lHeight, fSelected, xOffset, yOffset, xMin, yMin, xMax, yMax, sScale) Then
+        If PrintTohDC(hdcTemp, lWidth, lHeight, fSelected, xOffset, yOffset, xMin, yMin, xMax, yMax, sScale) Then
 
             ' Create tif file
             LibFileIO.DeleteFile(sTIFFile)
@@ -380,17 +380,17 @@ PrintToTIF_Error:
 
         ' Create the device context
         Dim newGraphics As System.Drawing.Graphics = GetGraphicsFromPictureBox(Me.Pic_Temp, Me.BackColor)
-        Dim hdc_Renamed As Integer = newGraphics.GetHdc.ToInt32
+        Dim hdcTemp As Integer = newGraphics.GetHdc.ToInt32
 
         Dim lBackColor As Integer
         lBackColor = prgSxd4.GethDCNearestColor(hdc, System.Drawing.ColorTranslator.ToOle(Me.BackColor))
-        PrgRest.ColorCls(hdc_Renamed, Pic_Temp.Width, Pic_Temp.Height, lBackColor)
+        PrgRest.ColorCls(hdcTemp, Pic_Temp.Width, Pic_Temp.Height, lBackColor)
 
         ' BLOCK IMAGE CURSOR
         oDimC.NoCursorOn = True
 
 
-        If PrintTohDC(hdc_Renamed, lWidth, lHeight, fSelected, xOffset, yOffset, _
+        If PrintTohDC(hdcTemp, lWidth, lHeight, fSelected, xOffset, yOffset, _
            xMin, yMin, xMax, yMax, sScale) Then
 
             LibFileIO.DeleteFile(sGIFFile)
@@ -509,17 +509,17 @@ PrintToGIF_Error:
 
         ' Create the device context
         Dim newGraphics As System.Drawing.Graphics = GetGraphicsFromPictureBox(Me.Pic_Temp, BackColor)
-        Dim hdc_Renamed As Integer = newGraphics.GetHdc.ToInt32
+        Dim hdcTemp As Integer = newGraphics.GetHdc.ToInt32
 
         Dim lBackColor As Integer
         lBackColor = prgSxd4.GethDCNearestColor(hdc, System.Drawing.ColorTranslator.ToOle(BackColor))
-        PrgRest.ColorCls(hdc_Renamed, Pic_Temp.Width, Pic_Temp.Height, lBackColor)
+        PrgRest.ColorCls(hdcTemp, Pic_Temp.Width, Pic_Temp.Height, lBackColor)
 
         ' BLOCK IMAGE CURSOR
         oDimC.NoCursorOn = True
 
 
-        If PrintTohDC(hdc_Renamed, lWidth, lHeight, fSelected, xOffset, yOffset, _
+        If PrintTohDC(hdcTemp, lWidth, lHeight, fSelected, xOffset, yOffset, _
            xMin, yMin, xMax, yMax, sScale) Then
 
             LibFileIO.DeleteFile(sPNGFile)
@@ -612,16 +612,16 @@ PrintToPNG_Error:
 
         ' Create the device context
         Dim newGraphics As System.Drawing.Graphics = GetGraphicsFromPictureBox(Me.Pic_Temp, BackColor)
-        Dim hdc_Renamed As Integer = newGraphics.GetHdc.ToInt32
+        Dim hdcTemp As Integer = newGraphics.GetHdc.ToInt32
 
         Dim lBackColor As Integer
         lBackColor = prgSxd4.GethDCNearestColor(hdc, System.Drawing.ColorTranslator.ToOle(BackColor))
-        PrgRest.ColorCls(hdc_Renamed, Pic_Temp.Width, Pic_Temp.Height, lBackColor)
+        PrgRest.ColorCls(hdcTemp, Pic_Temp.Width, Pic_Temp.Height, lBackColor)
 
         ' BLOCK IMAGE CURSOR
         oDimC.NoCursorOn = True
 
-        If PrintTohDC(hdc_Renamed, lWidth, lHeight, fSelected, xOffset, yOffset, _
+        If PrintTohDC(hdcTemp, lWidth, lHeight, fSelected, xOffset, yOffset, _
            xMin, yMin, xMax, yMax, sScale) Then
 
             LibFileIO.DeleteFile(sJPGFile)
