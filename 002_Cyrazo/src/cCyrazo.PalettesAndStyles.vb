@@ -481,8 +481,8 @@ HandleErr:
             If scale <= 0 Then
                 scale = 10!
             End If
-            Dim bw As Boolean = True
-            Dim qs As Single = 1.0!
+            Dim fSelected As Boolean = True
+            Dim sScale As Single = 1.0!
             Dim aCorr As Single = 1.0321
             Dim xLeft, yTop, zMin, xRight, yBot, zMax As Single
             oCyrazoC.BoundsSelectedItems_Get(xLeft, yTop, zMin, xRight, yBot, zMax)
@@ -493,7 +493,7 @@ HandleErr:
             ' OverflowException past Integer.MaxValue.
             Dim dx As Integer = CInt(2.54 * aCorr * Microsoft.VisualBasic.Compatibility.VB6.TwipsPerPixelX() * (xRight - xLeft) * scale)
             Dim dy As Integer = CInt(2.54 * aCorr * Microsoft.VisualBasic.Compatibility.VB6.TwipsPerPixelY() * (yBot - yTop) * scale)
-            Copy_Win = CopyToClipboard(dx, dy, bw, xLeft, yTop, xRight, yBot, qs)
+            Copy_Win = CopyToClipboard(dx, dy, fSelected, xLeft, yTop, xRight, yBot, sScale)
         End If
     End Function
 
