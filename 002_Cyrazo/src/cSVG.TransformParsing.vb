@@ -134,25 +134,25 @@ EH:
                     ' returns 0. It never falls to Case Else. Em values are not multiplied by
                     ' Scale.
                     If m_FontSize <> 0 Then
-                        SVGValX = CSng(m_FontSize) * CDbl(Val(sStr))
+                        SVGValX = m_FontSize * Val(sStr)
                         Exit Function
                     End If
-                Case "px" : SVGValX = CDbl(Val(sStr)) * 0.028 * Scale : Exit Function
+                Case "px" : SVGValX = Val(sStr) * 0.028 * Scale : Exit Function
                 ' 0.0352777... is 2.54 / 72, centimetres per point. The pc factor is 12 points,
                 ' 2.54 / 6.
-                Case "pt" : SVGValX = CDbl(Val(sStr)) * 0.035277777777777776 * Scale : Exit Function
-                Case "pc" : SVGValX = CDbl(Val(sStr)) * 0.42333333333333334 * Scale : Exit Function
-                Case "cm" : SVGValX = CDbl(Val(sStr)) * Scale : Exit Function
-                Case "mm" : SVGValX = CDbl(Val(sStr)) / 10 * Scale : Exit Function
-                Case "in" : SVGValX = CDbl(Val(sStr)) * 2.54 * Scale : Exit Function
+                Case "pt" : SVGValX = Val(sStr) * 0.035277777777777776 * Scale : Exit Function
+                Case "pc" : SVGValX = Val(sStr) * 0.42333333333333334 * Scale : Exit Function
+                Case "cm" : SVGValX = Val(sStr) * Scale : Exit Function
+                Case "mm" : SVGValX = Val(sStr) / 10 * Scale : Exit Function
+                Case "in" : SVGValX = Val(sStr) * 2.54 * Scale : Exit Function
 
                 ' Unrecognised units such as "ex" return the bare number, unscaled. A percentage
                 ' is taken of m_Dx, not of Scale, so "50%" with m_Dx 2100 gives 1050.
                 Case Else
                     If VB.Right(sStr, 1) = "%" Then
-                        SVGValX = CDbl(Val(sStr)) * m_Dx / 100
+                        SVGValX = Val(sStr) * m_Dx / 100
                     Else
-                        SVGValX = CDbl(Val(sStr))
+                        SVGValX = Val(sStr)
                     End If
 
             End Select
@@ -187,21 +187,21 @@ EH:
             Select Case VB.LCase(sUnit)
                 Case "em"
                     If m_FontSize <> 0 Then
-                        SVGValY = CSng(m_FontSize) * CDbl(Val(sStr))
+                        SVGValY = m_FontSize * Val(sStr)
                         Exit Function
                     End If
-                Case "px" : SVGValY = CDbl(Val(sStr)) * 0.028 * Scale : Exit Function
-                Case "pt" : SVGValY = CDbl(Val(sStr)) * 0.035277777777777776 * Scale : Exit Function
-                Case "pc" : SVGValY = CDbl(Val(sStr)) * 0.42333333333333334 * Scale : Exit Function
-                Case "cm" : SVGValY = CDbl(Val(sStr)) * Scale : Exit Function
-                Case "mm" : SVGValY = CDbl(Val(sStr)) / 10 * Scale : Exit Function
-                Case "in" : SVGValY = CDbl(Val(sStr)) * 2.54 * Scale : Exit Function
+                Case "px" : SVGValY = Val(sStr) * 0.028 * Scale : Exit Function
+                Case "pt" : SVGValY = Val(sStr) * 0.035277777777777776 * Scale : Exit Function
+                Case "pc" : SVGValY = Val(sStr) * 0.42333333333333334 * Scale : Exit Function
+                Case "cm" : SVGValY = Val(sStr) * Scale : Exit Function
+                Case "mm" : SVGValY = Val(sStr) / 10 * Scale : Exit Function
+                Case "in" : SVGValY = Val(sStr) * 2.54 * Scale : Exit Function
 
                 Case Else
                     If VB.Right(sStr, 1) = "%" Then
-                        SVGValY = CDbl(Val(sStr)) * m_Dy / 100
+                        SVGValY = Val(sStr) * m_Dy / 100
                     Else
-                        SVGValY = CDbl(Val(sStr))
+                        SVGValY = Val(sStr)
                     End If
 
             End Select
@@ -485,10 +485,10 @@ nextTransform:
                             ' the translation e, f in row 3 is converted through AVXx and AVXy.
                             If cRetVal = 6 Then
                                 oMath(avIndex).MATidn(mat2dTemp4x4)
-                                mat2dTemp4x4(1, 1) = CDbl(Val(cc(1)))
-                                mat2dTemp4x4(2, 1) = CDbl(Val(cc(2)))
-                                mat2dTemp4x4(1, 2) = CDbl(Val(cc(3)))
-                                mat2dTemp4x4(2, 2) = CDbl(Val(cc(4)))
+                                mat2dTemp4x4(1, 1) = Val(cc(1))
+                                mat2dTemp4x4(2, 1) = Val(cc(2))
+                                mat2dTemp4x4(1, 2) = Val(cc(3))
+                                mat2dTemp4x4(2, 2) = Val(cc(4))
                                 mat2dTemp4x4(3, 1) = AVXx(CSng(Val(cc(5))))
                                 mat2dTemp4x4(3, 2) = AVXy(CSng(Val(cc(6))))
                                 oMath(avIndex).MATmul(mat2dTemp4x4, mat2d, 3)
