@@ -195,7 +195,7 @@ Partial Friend Class cCyrazoNav
     ''' once.
     ''' </summary>
     Function PrintToFile(ByRef sPrintFile As String, ByRef sFileType As String, ByRef xMin1 As Single, ByRef yMin1 As Single, ByRef xMax1 As Single, ByRef yMax1 As Single) As Boolean
-        Dim fAutoRedYic As Boolean
+        Dim fOldAutoRedraw As Boolean
         Dim hList() As Integer 'memory list of shapes to redraw
         If VB.Len(sPrintFile) = 0 Then Exit Function
         DeleteFile(sPrintFile)
@@ -226,7 +226,7 @@ Partial Friend Class cCyrazoNav
 
         ' AutoRedraw is off during the export and restored at 278. OldVectors is forced True for
         ' both types and restored at 275.
-        fAutoRedYic = oProp(avIndex).AutoRedraw
+        fOldAutoRedraw = oProp(avIndex).AutoRedraw
         oProp(avIndex).AutoRedraw = False
 
         Cancel()
@@ -292,7 +292,7 @@ Partial Friend Class cCyrazoNav
         oDim(avIndex).OldVectors = bKeepOldVectors
         'redraw items mem
         RedrawItems(hList, -1, CyrazoItemType.Text_i)
-        oProp(avIndex).AutoRedraw = fAutoRedYic
+        oProp(avIndex).AutoRedraw = fOldAutoRedraw
 
         If IsFile(sPrintFile) Then PrintToFile = True
 
@@ -304,13 +304,13 @@ Partial Friend Class cCyrazoNav
     ''' </summary>
     Function PrintToDXF(ByRef sDxfFile As String, ByRef fSelected As Boolean, ByRef xBase As Single, ByRef yBase As Single, ByRef zBase As Single, ByRef iType As Short) As Boolean
         Dim xMin1, xMax1, yMin1, yMax1, zMin1, zMax1 As Single
-        Dim fAutoRedYic As Boolean
+        Dim fOldAutoRedraw As Boolean
         If isSelected() = False And fSelected = True Then Exit Function
         DeleteFile(sDxfFile)
         'hopefully AutoRedraw is = True
         'if so we don't need to Redraw at every stage
         'and since it takes lot of time we turn it off for this operation
-        fAutoRedYic = oProp(avIndex).AutoRedraw
+        fOldAutoRedraw = oProp(avIndex).AutoRedraw
         ' Restored at 310 after the export command and Cancel.
         oProp(avIndex).AutoRedraw = False
 
@@ -332,7 +332,7 @@ Partial Friend Class cCyrazoNav
         oDirect(avIndex).Erase_DxfOutData()
         Cancel()
 
-        oProp(avIndex).AutoRedraw = fAutoRedYic
+        oProp(avIndex).AutoRedraw = fOldAutoRedraw
 
         If IsFile(sDxfFile) Then PrintToDXF = True
     End Function
