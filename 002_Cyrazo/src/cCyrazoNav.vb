@@ -603,25 +603,25 @@ err_:
             UndoRecorderOn = m_UndoRecorderOn
         End Get
         Set(ByVal Value As Boolean)
-            Dim lodl As Boolean
+            Dim fWasOn As Boolean
             Dim sDat As String
             Dim iCommand As Short
             Dim sSpec As String
             Dim iVers As Short
 
             ' Setting the same value again neither clears nor stores anything.
-            lodl = UndoRecorderOn
+            fWasOn = UndoRecorderOn
 
             m_UndoRecorderOn = Value
             ' Turning recording on discards anything left from an earlier recording.
-            If Value = True And lodl = False Then
+            If Value = True And fWasOn = False Then
                 oDim(avIndex).UndoRec_Delete()
                 Exit Property
             End If
             ' Turning recording off stores it as one undo step, laid out as mki(version), then the
             ' GetAllSp spec string, then the data. The version is -3 when ContinueUndo is set and
             ' 3 otherwise. An empty recording stores nothing, but it is still deleted.
-            If Value = False And lodl = True Then
+            If Value = False And fWasOn = True Then
                 sDat = oDim(avIndex).UndoRec_Get()
                 If Len(sDat) Then
                     iCommand = 1
