@@ -6,10 +6,10 @@ Imports VB6 = Microsoft.VisualBasic.Compatibility.VB6
 
 Partial Friend Class cModCyrazo
 
-    Private bi As Short
-    Private bj As Short
-    Private bk As String
-    Private bl As String
+    Private iChangeFile As Short
+    Private iChangeRecNo As Short
+    Private sChangeRec As String
+    Private sChangeFileName As String
 
 #Region " Method : SxdFileHeader "
 
@@ -512,14 +512,14 @@ Partial Friend Class cModCyrazo
     Sub NearChange(ByRef ChangeOn As Short, ByRef ChangeW As Single, ByRef firstdr As Short, ByRef noselected As Short, ByRef aaChange As Short, ByRef ssegkm As Short, ByRef soff0 As Short, ByRef kindpos As Short, ByRef SelectStr As String, ByRef redoon As Short, ByRef drawtrans As Short, ByRef tmp1() As Short)
         '
         If (firstdr = -1) Then
-            FileClose(bi)
+            FileClose(iChangeFile)
             If (noselected = 1 And redoon = 0) Then
-                Kill(bl)
+                Kill(sChangeFileName)
                 aaChange = aaChange - 1
             End If
-            bl = Nothing
-            bk = Nothing
-            bj = 0
+            sChangeFileName = Nothing
+            sChangeRec = Nothing
+            iChangeRecNo = 0
             Exit Sub
         End If
         '
@@ -550,23 +550,23 @@ Partial Friend Class cModCyrazo
                 Call oModSxd1(avIndex).UndoBuffer(arx1, str2)
                 str2 = Nothing
             End If
-            bl = oDim(avIndex).sWorkDir & "~CH" & Fnsti(aaChange) & ".tmp"
-            bj = 0
-            Call FileFree(bi)
-            bk = Space(dimstr)
-            FileOpen(bi, bl, OpenMode.Binary, OpenAccess.Default, OpenShare.Default)
+            sChangeFileName = oDim(avIndex).sWorkDir & "~CH" & Fnsti(aaChange) & ".tmp"
+            iChangeRecNo = 0
+            Call FileFree(iChangeFile)
+            sChangeRec = Space(dimstr)
+            FileOpen(iChangeFile, sChangeFileName, OpenMode.Binary, OpenAccess.Default, OpenShare.Default)
         End If
         '
-        bj = bj + 1
+        iChangeRecNo = iChangeRecNo + 1
         ' Records are 12 bytes long, so record 3 starts at byte 25.
-        FileGet(bi, bk, (bj - 1) * dimstr + 1)
-        ' A read past the end can leave bk empty, and it must be reset to 12 spaces before it is
-        ' used.
-        If (Len(bk) = 0) Then
-            bk = Space(dimstr)
+        FileGet(iChangeFile, sChangeRec, (iChangeRecNo - 1) * dimstr + 1)
+        ' A read past the end can leave sChangeRec empty, and it must be reset to 12 spaces before
+        ' it is used.
+        If (Len(sChangeRec) = 0) Then
+            sChangeRec = Space(dimstr)
         End If
         '
-        recstr = bk
+        recstr = sChangeRec
         LibMemory.SegOffStr(recstr, ssegkm2, soff01)
         LibMemory.SegofDynar(VarPtr(tmp1, 0), ssegkm, soffarr)
         i4 = kindpos
@@ -575,8 +575,8 @@ Partial Friend Class cModCyrazo
         ' copied back from the file.
         If (noselected = 0 Or redoon = 1) Then
             LibMemory.MoveBytesToString(dimstr, soff1, soff3, recstr)
-            bk = LSet(recstr, Len(bk))
-            FilePut(bi, bk, (bj - 1) * dimstr + 1)
+            sChangeRec = LSet(recstr, Len(sChangeRec))
+            FilePut(iChangeFile, sChangeRec, (iChangeRecNo - 1) * dimstr + 1)
         Else
             LibMemory.MoveBytesFromString(dimstr, recstr, soff1, soff3)
         End If
