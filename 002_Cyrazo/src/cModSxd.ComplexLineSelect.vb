@@ -15,9 +15,9 @@ Partial Friend Class cModSxd
         Dim nBulgeFactor() As Single
         Dim nIsComplexLine() As Single
         Dim nTotalPts As Integer
-        Dim msx1m As Single, msy2m As Single
-        Dim mselm As Single
-        Dim mselx As Single, msely As Single
+        Dim yBoxCentre As Single, xBoxCentre As Single
+        Dim dToLine As Single
+        Dim yFoot As Single, xFoot As Single
         Dim nSegmentCnt As Integer
         Dim ndx As Integer
         Dim msav As Short
@@ -27,12 +27,12 @@ Partial Friend Class cModSxd
             ' mselect is saved here and restored below, because the per-segment tests use it as a
             ' hit flag.
             msav = mselect
-            prgGlobals.oMath(avIndex).LineCenter(selx1m, sely1m, selx2m, sely2m, msy2m, msx1m)
-            prgGlobals.oMath(avIndex).VertFromPointToLine(msy2m, msx1m, xx1, yy1, xx2, yy2, msely, mselx)
-            prgGlobals.oMath(avIndex).Distance(msy2m, msx1m, msely, mselx, mselm)
+            prgGlobals.oMath(avIndex).LineCenter(selx1m, sely1m, selx2m, sely2m, xBoxCentre, yBoxCentre)
+            prgGlobals.oMath(avIndex).VertFromPointToLine(xBoxCentre, yBoxCentre, xx1, yy1, xx2, yy2, xFoot, yFoot)
+            prgGlobals.oMath(avIndex).Distance(xBoxCentre, yBoxCentre, xFoot, yFoot, dToLine)
             ' If the selection box's centre lies farther from the line than one pattern scale, the
             ' line is not picked.
-            If mselm > prgGlobals.oProp(avIndex).LineStyleScale Then
+            If dToLine > prgGlobals.oProp(avIndex).LineStyleScale Then
                 'show nothing
             Else
                 LineStyle = prgGlobals.oProp(avIndex).GetLineStyle(mDrawStyle)
