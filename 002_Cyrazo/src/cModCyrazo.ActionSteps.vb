@@ -155,12 +155,12 @@ Partial Friend Class cModCyrazo
         Dim cdx1, cdy1 As Single
         ' Each point record is 16 characters and okap counts from 1, e.g. okap 3 starts at
         ' character 33.
-        Dim nhimp1 As String = Mid(oldxyz, (okap - 1) * 16 + 1, 16) 'string xrisimo gia X Y Z
-        Dim zarf1 As Short = 1 'zarfiki metavliti
-        SixRcvs(nhimp1, zarf1, xyz1(1), xyz1(2), xyz1(4), xyz1(5), cdx1, cdy1)
+        Dim sPointRec As String = Mid(oldxyz, (okap - 1) * 16 + 1, 16) 'string xrisimo gia X Y Z
+        Dim iStart As Short = 1 'zarfiki metavliti
+        SixRcvs(sPointRec, iStart, xyz1(1), xyz1(2), xyz1(4), xyz1(5), cdx1, cdy1)
 
         oModSxd(avIndex).SxdLine(xyz1(1), xyz1(2), xyz1(4), xyz1(5), DrawClr)
-        nhimp1 = Nothing : okex = 1
+        sPointRec = Nothing : okex = 1
     End Sub
 
     Public Sub NearSvSxd(ByRef I As Single, ByRef aasxdar As Single, ByRef vCount As Short, ByRef objpoi As Single, ByRef one As Short, ByRef MaxBytes As Single, ByRef sxdarr() As Short)
