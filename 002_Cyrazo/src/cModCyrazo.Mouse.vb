@@ -170,12 +170,12 @@ Partial Class cModCyrazo
         ' is needed during execution
         '
         Const kM24 As Short = -1
-        Dim previewdMouseX As Single ' keeps track of the last x mouse position
-        Dim previewdMouseY As Single ' keeps track of the last y mouse position
-        Dim previewdMouseShift As Short ' keeps track of the last shift key status
+        Dim lastMouseX As Single ' keeps track of the last x mouse position
+        Dim lastMouseY As Single ' keeps track of the last y mouse position
+        Dim lastMouseShift As Short ' keeps track of the last shift key status
         ' Starting at -1, which no button value (1 to 3) can equal, makes the first pass of each
         ' drag loop always raise MouseMove. These trackers are reset on every call.
-        Dim previewdMouseButton As Short = kM24 ' keeps track of the last mouse button
+        Dim lastMouseButton As Short = kM24 ' keeps track of the last mouse button
 
         Dim ControlStatus As CyrazoControlStatus
         Dim ControlType As CyrazoControlType
@@ -230,15 +230,15 @@ Partial Class cModCyrazo
                                 ' position changed. The handler ends the loop by clearing
                                 ' MouseIsBlocked during that event, because the flag is set again
                                 ' on every pass.
-                                If ((previewdMouseButton <> button) Or (previewdMouseShift <> flags) Or (previewdMouseX <> X1) Or (previewdMouseY <> y1)) Then
+                                If ((lastMouseButton <> button) Or (lastMouseShift <> flags) Or (lastMouseX <> X1) Or (lastMouseY <> y1)) Then
 
                                     oModEvents(avIndex).RaiseEventMouseMove(button, flags, X1, y1)
                                     If Not oProp(avIndex).MouseIsBlocked Then Exit Do  ' unblocked here
                                 End If
-                                previewdMouseButton = button
-                                previewdMouseShift = flags
-                                previewdMouseX = X1
-                                previewdMouseY = y1
+                                lastMouseButton = button
+                                lastMouseShift = flags
+                                lastMouseX = X1
+                                lastMouseY = y1
                             Loop
                             oProp(avIndex).MouseIsBlocked = False
                         End If
@@ -271,15 +271,15 @@ Partial Class cModCyrazo
                                 X1 = oMouse(avIndex).ClientX
                                 y1 = oMouse(avIndex).ClientY
 
-                                If ((previewdMouseButton <> button) Or (previewdMouseShift <> flags) Or (previewdMouseX <> X1) Or (previewdMouseY <> y1)) Then
+                                If ((lastMouseButton <> button) Or (lastMouseShift <> flags) Or (lastMouseX <> X1) Or (lastMouseY <> y1)) Then
 
                                     oModEvents(avIndex).RaiseEventMouseMove(button, flags, X1, y1)
                                     If Not oProp(avIndex).MouseIsBlocked Then Exit Do  ' unblocked here
                                 End If
-                                previewdMouseButton = button
-                                previewdMouseShift = flags
-                                previewdMouseX = X1
-                                previewdMouseY = y1
+                                lastMouseButton = button
+                                lastMouseShift = flags
+                                lastMouseX = X1
+                                lastMouseY = y1
                             Loop
                             oProp(avIndex).MouseIsBlocked = False
                         End If
@@ -329,14 +329,14 @@ Partial Class cModCyrazo
                                 X1 = oMouse(avIndex).ClientX
                                 y1 = oMouse(avIndex).ClientY
 
-                                If ((previewdMouseButton <> button) Or (previewdMouseShift <> flags) Or (previewdMouseX <> X1) Or (previewdMouseY <> y1)) Then
+                                If ((lastMouseButton <> button) Or (lastMouseShift <> flags) Or (lastMouseX <> X1) Or (lastMouseY <> y1)) Then
                                     oModEvents(avIndex).RaiseEventMouseMove(button, flags, X1, y1)
                                     If Not oProp(avIndex).MouseIsBlocked Then Exit Do  ' unblocked here
                                 End If
-                                previewdMouseButton = button
-                                previewdMouseShift = flags
-                                previewdMouseX = X1
-                                previewdMouseY = y1
+                                lastMouseButton = button
+                                lastMouseShift = flags
+                                lastMouseX = X1
+                                lastMouseY = y1
 
                                 If (oModSxd(avIndex).FreehandLineOn <> 0) Then
                                     ' only delay the up click while drawing a polyline freehand
