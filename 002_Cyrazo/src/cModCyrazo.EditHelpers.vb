@@ -27,11 +27,11 @@ Partial Friend Class cModCyrazo
     Sub ChangeObjectSet(ByRef ssegkm As Short, ByRef soff0 As Short, ByRef kindpos As Short, ByRef DrawLay As Short, ByRef DrawClr As Short, ByRef DrawPax As Short, ByRef DrawStyle As Short, ByRef ChangeOn As Short, ByRef ChangeW As Single, ByRef drawtrans As Short, ByRef ChPstyle As Short, ByRef kindline As Short, ByRef TextDrawStyle As Short)
         Dim asegkm As Short
         Dim aoff0 As Short
-        Dim num As Short
+        Dim iValuePos As Short
         Dim WorkWith As Short
         Dim WorkSt As String
         Dim amod As Short
-        Dim awr As Short
+        Dim iFieldPos As Short
         If ChangeOn >= 1 And ChangeOn <= 4 Then
             ' For settings 1 to 4 the value is truncated. Anything outside 0..255 is dropped and
             ' nothing is written.
@@ -56,8 +56,8 @@ Partial Friend Class cModCyrazo
                 End If
                 ' The field offset is kindpos plus the setting number, e.g. kindpos 10 and colour
                 ' (2) give 12.
-                awr = kindpos + ChangeOn
-                prgNew1.WriteInSxd(drawtrans, ssegkm, soff0, awr, WorkWith)
+                iFieldPos = kindpos + ChangeOn
+                prgNew1.WriteInSxd(drawtrans, ssegkm, soff0, iFieldPos, WorkWith)
                 If ChangeOn = 1 Then
                     DrawLay = WorkWith
                 End If
@@ -76,8 +76,8 @@ Partial Friend Class cModCyrazo
         drawtrans = 1
         ' Settings past 4 are 4-byte values, each 4 bytes further on. For example, kindpos 10 and
         ' ChangeOn 5 give offset 14.
-        num = Fni(Fnr(kindpos) + (Fnr(ChangeOn) - 4) * 4)
-        AddToOffset(ssegkm, soff0, num, asegkm, aoff0)
+        iValuePos = Fni(Fnr(kindpos) + (Fnr(ChangeOn) - 4) * 4)
+        AddToOffset(ssegkm, soff0, iValuePos, asegkm, aoff0)
         WorkSt = Mks(ChangeW)
         amod = 4
         MoveBytesFromString(amod, WorkSt, asegkm, aoff0)
