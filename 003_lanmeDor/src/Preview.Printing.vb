@@ -374,8 +374,6 @@ err_:
         Dim i As Integer
         Dim cr As Cursor
         Dim lWidth As Single, lHeight As Single
-        Dim lPageWidth As Integer
-        Dim lPageHeight As Integer
         Dim sTitle As String, sAuthor As String, sCreator As String, sSubject As String, sKeywords As String
         Dim sCustomFont As String
         Dim lRes As Integer
@@ -420,8 +418,6 @@ err_:
         ' result stays False.
         lPaperWidth = Me.m_pageSettings.PaperSize.Width
         lPaperHeight = Me.m_pageSettings.PaperSize.Height
-        lPageWidth = CInt(lPaperWidth)
-        lPageHeight = CInt(lPaperHeight)
 
         'Count Pages
 
@@ -461,7 +457,7 @@ err_:
                 Me.picPrint.Image = Nothing
             End If
             If m_Cyrazo.PrintToPrinter(sCmd, avPaperSize, UnitMM, xMin, yMin, xMax, yMax, fSelected, fLandscape, TestUnitMM, False, sImages) Then
-                For i = 1 To CType(lCount, Integer)
+                For i = 1 To lCount
                     sImageFile = sTmpImageFile & "-" & VB6.Format(i) & ".jpg"
                     ' Missing image files are skipped. A failed conversion ends the export at the
                     ' cleanup with a False result.
@@ -498,7 +494,7 @@ err_:
                         sCustomFont, _
                         lRes, 0, _
                         lWidth, lHeight, _
-                        lPageWidth, lPageHeight) = False Then
+                        lPaperWidth, lPaperHeight) = False Then
         Else
 
             oPDF.WritePreview()
