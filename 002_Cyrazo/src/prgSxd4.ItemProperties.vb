@@ -780,7 +780,7 @@ Partial Module prgSxd4
         dy = 1
         ' This runs only for a matrix with both shear terms zero whose X or Y scale is not 1.
         ' Otherwise dx and dy stay 1.
-        If (CBool(mat2d(1, 1) = 1) = False Or CBool(mat2d(2, 2) = 1) = False) And LibMath.Fnzero(mat2d(2, 1)) = 1 And LibMath.Fnzero(mat2d(1, 2)) = 1 Then
+        If ((mat2d(1, 1) = 1) = False Or (mat2d(2, 2) = 1) = False) And LibMath.Fnzero(mat2d(2, 1)) = 1 And LibMath.Fnzero(mat2d(1, 2)) = 1 Then
 
             Call LibMath.MATidn(iMyMat1)
             Call oMath(mIndex).Scale2dMat(1 / mat2d(1, 1), 1 / mat2d(2, 2), mat2d(3, 1), mat2d(3, 2), KO, iMyMat1)
@@ -800,7 +800,7 @@ Partial Module prgSxd4
         If LibMath.Fnzero(matNew2d(2, 1)) = 1 And LibMath.Fnzero(matNew2d(1, 2)) = 1 Then
             ' With X scale 1, Y scale not 1 and a nonzero Y translation, the matrix is reset to
             ' identity and the page width is left as it was.
-            If (matNew2d(1, 1) = 1) And CBool(matNew2d(2, 2) = 1) = False Then
+            If (matNew2d(1, 1) = 1) And (matNew2d(2, 2) = 1) = False Then
                 If matNew2d(3, 2) Then
                     Call LibMath.MATidn(matNew2d)
                     Exit Sub
@@ -815,7 +815,7 @@ Partial Module prgSxd4
         If LibMath.Fnzero(matNew2d(2, 1)) = 1 And LibMath.Fnzero(matNew2d(1, 2)) = 1 Then
             ' dy is 1 unless the first block ran. The Y scale becomes its reciprocal, so a dy of
             ' 0.5 gives 2.
-            If ((CBool(matNew2d(2, 2) = 1) = False) And dy <> 0) Then
+            If (((matNew2d(2, 2) = 1) = False) And dy <> 0) Then
                 matNew2d(2, 2) = 1 / dy
             End If
         End If
@@ -824,9 +824,9 @@ Partial Module prgSxd4
         ' if orthogonal and no rotation flip yes or no
         DocumentBoxPageWidth = GetNewDocumentBoxPageWidth(DocumentBoxPageWidth, matNew2d, fDocumentBorderChanged, mIndex)
         If LibMath.Fnzero(matNew2d(2, 1)) = 1 And LibMath.Fnzero(matNew2d(1, 2)) = 1 Then
-            If (CBool(matNew2d(1, 1) = 1) = False) Then
+            If ((matNew2d(1, 1) = 1) = False) Then
                 ' since there is a new origin, +-*/ is not good
-                If ((matNew2d(3, 1) < 0) And CBool(matNew2d(1, 1) > 1)) Or ((matNew2d(3, 1) > 0) And CBool(matNew2d(1, 1) < 1)) Then
+                If ((matNew2d(3, 1) < 0) And (matNew2d(1, 1) > 1)) Or ((matNew2d(3, 1) > 0) And (matNew2d(1, 1) < 1)) Then
                 Else
                     matNew2d(3, 1) = 0
                 End If
