@@ -16,23 +16,13 @@ Partial Public Class Preview
 #Region "Private Functions"
 
     Private Sub picPage_MouseUp(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.MouseEventArgs) Handles picPage.MouseUp
-        ' Maps .NET button and modifier flags to VB6 values: Left gives 1 and Right gives 2. Shift
-        ' gives 1, Control gives 2 and Alt gives 4.
+        ' Maps the .NET button flag to its VB6 value: Left gives 1 and Right gives 2.
         Dim Button As Short = eventArgs.Button \ &H100000
-        Dim Shift As Short = System.Windows.Forms.Control.ModifierKeys \ &H10000
-        Dim X As Single = eventArgs.X
-        Dim Y As Single = eventArgs.Y
 
         On Error GoTo 0
 
         If Button = 1 Then
             m_enum_CurrentZoomScale = ZoomScaleConstants.zs100
-
-            ''position to point of mouse click x y
-            Dim lngXPositionThumb As Single
-            Dim lngYPositionThumb As Single
-            lngXPositionThumb = X / picPage.Width
-            lngYPositionThumb = Y / picPage.Height
             picWorkspace_Resize(picWorkspace, New System.EventArgs())
             Exit Sub
 
