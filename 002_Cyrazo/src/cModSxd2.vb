@@ -8,8 +8,8 @@ Partial Friend Class cModSxd2
         Get
             fNewZoom = m_fNewZoom
         End Get
-        Set(ByVal NewzFOOM As Boolean)
-            m_fNewZoom = NewzFOOM
+        Set(ByVal Value As Boolean)
+            m_fNewZoom = Value
         End Set
 
     End Property
