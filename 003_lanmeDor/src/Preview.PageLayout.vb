@@ -34,14 +34,14 @@ Partial Public Class Preview
 
     End Sub
 
-    Dim busy1 As Byte
+    Dim PaintBusy As Byte
     Private Sub picPage_Paint(ByVal eventSender As Object, ByVal eventArgs As System.Windows.Forms.PaintEventArgs) Handles picPage.Paint
         ' Guards against re-entering the paint while the page image is reloaded. The Finally block
         ' clears the flag, so a failed load never leaves painting blocked.
-        If busy1 = 1 Then
+        If PaintBusy = 1 Then
             Exit Sub
         End If
-        busy1 = 1
+        PaintBusy = 1
 
         Try
 
@@ -70,7 +70,7 @@ Partial Public Class Preview
         Catch ex As Exception
 
         Finally
-            busy1 = 0
+            PaintBusy = 0
         End Try
     End Sub
 
