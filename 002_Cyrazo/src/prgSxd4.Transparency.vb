@@ -405,19 +405,19 @@ Partial Module prgSxd4
         Dim y1() As Single
         Dim x2() As Single
         Dim y2() As Single
-        Dim c1 As Single
-        Dim c2 As Single
-        Dim c3 As Single
-        Dim c4 As Single
+        Dim xMin As Single
+        Dim yMin As Single
+        Dim xMax As Single
+        Dim yMax As Single
 
         Call GetTextVectors(sText, sFontName, TextScale, fBold, fItalic, fUnderline, fStrikeOut, x1, y1, x2, y2, avIndex)
 
         ' Example: x from 2 to 10 gives a width of 8 and a centre of 6.
-        If GetTextBorder(x1, y1, x2, y2, c1, c2, c3, c4) Then
-            TextWidth = c3 - c1
-            TextHeight = c4 - c2
-            TextXc = c1 + TextWidth / 2!
-            TextYc = c2 + TextHeight / 2!
+        If GetTextBorder(x1, y1, x2, y2, xMin, yMin, xMax, yMax) Then
+            TextWidth = xMax - xMin
+            TextHeight = yMax - yMin
+            TextXc = xMin + TextWidth / 2!
+            TextYc = yMin + TextHeight / 2!
             GetTextCenter = True
         Else
             Exit Function
