@@ -164,11 +164,11 @@ Partial Friend Class cModSxd2
             Dim xNew1 As Single, yNew1 As Single, xNew2 As Single, yNew2 As Single, xNew3 As Single, yNew3 As Single, xNew4 As Single, yNew4 As Single
             Dim oldXax1 As Single, oldYax1 As Single, oldXax2 As Single, oldYax2 As Single
             Dim lSwap As Int32, lI1 As Int32, lI2 As Int32, mnFontWidth As Single, ChrWidth1 As Single
-            Dim lWW As Short, iPaxos As Short, lClrTitos As Short, ClrTitos As Short, bMarkShape As Boolean, iHeader As Short
+            Dim nHeaderBytes As Short, HeaderSeg As Short, lClrTitos As Short, HeaderOff As Short, bMarkShape As Boolean, iHeader As Short
             Dim LineID As Short, SwVar As Short, wc As String, sLineInput As String, sTextFile As String, sMsg As String
             Dim sTextLineID As Int32, ltextLen As Int32, sTextLineID1 As Short, DefSxdTEditor As Short
             Dim sKeimeno1 As String, slctTextNChar As Int32, slctTextPoint As Int32, TextAngle As Short, vDot As Single, TextOn As Short
-            Dim TextStyle1 As Short, ChrGet As String, sFontStyleNo As String, sFontFile As String, sFontName3 As String, nCharStyle As Short, nCharStyle1 As Short, TStyleL As Short
+            Dim TextStyle1 As Short, sFontHeader As String, sFontStyleNo As String, sFontFile As String, sFontName3 As String, nCharStyle As Short, nCharStyle1 As Short, TStyleL As Short
             Dim bArabicCalculated As Boolean, dFontWidth As Single, LineXsum As Single, FontWidth2 As Single, PointBefore As Single, PointAfter As Single
             Dim OldTextxt As Single, OldTextD1 As Single, cMultP1 As Single, FontOpenOld As Single, FontOpenMode As Single, ptrGreekSpacesDescent As Int32
             Dim ptrGreekSpaces As Int32, ptrLeftOrRightSpaces As Int32, ptrGreekSpacesAscent As Int32, ptrArabicSpaces As Int32
@@ -235,23 +235,23 @@ On Error GoTo Err_
         If SxdFontStyle <> TStyleL Or SxdFontIsOpen = 0 Then
             If Len(sKeimeno1) = 0 Then Exit Sub
             If SxdFontIsOpen = 1 Then Call SxdText_CloseSxdFont(SxdFontInMemory, SxdFontHandle, FontFileError, SxdFontIsOpen)
-            Call SxdText_OpenSxdFont(SxdFontIsOpen, sFontStyleNo, TStyleL, sFontFile, ChrGet, FontFileSize, FontOpenKind, FontOpenMode, FontOpenOld, FontStreamPos, SxdFontHandle, FontFileError, SxdFontInMemory, FontMemLimit, FontFileBytes)
+            Call SxdText_OpenSxdFont(SxdFontIsOpen, sFontStyleNo, TStyleL, sFontFile, sFontHeader, FontFileSize, FontOpenKind, FontOpenMode, FontOpenOld, FontStreamPos, SxdFontHandle, FontFileError, SxdFontInMemory, FontMemLimit, FontFileBytes)
             If SxdFontIsOpen = 1 Then
                 SxdFontStyle = TStyleL
                 ' The header is read as 4-byte Singles. 40 bytes give a count of 10, and because
                 ' ReDim is inclusive the array holds elements 0 to 10.
-                lWW = Len(ChrGet) : sHeaderCnt = Len(ChrGet) / 4
+                nHeaderBytes = Len(sFontHeader) : sHeaderCnt = Len(sFontHeader) / 4
                 ReDim HeaderSpos(sHeaderCnt)
                 lptru = VarPtr(HeaderSpos, 0)
-                ptr86(iPaxos, ClrTitos, lptru)
-                MoveBytesFromString(lWW, ChrGet, iPaxos, ClrTitos)
+                ptr86(HeaderSeg, HeaderOff, lptru)
+                MoveBytesFromString(nHeaderBytes, sFontHeader, HeaderSeg, HeaderOff)
                 ' Header values are stored in MBF. MBF_Format is forced on for the conversion and
                 ' restored to its old value afterwards.
                 bOldMbf = MBF_Format : MBF_Format = True
                 For iHeader = 0 To sHeaderCnt : HeaderSpos(iHeader) = IEEEs(HeaderSpos(iHeader)) : Next iHeader
                 MBF_Format = bOldMbf
                 ' Frees the header string once it has been copied.
-                ChrGet = Nothing
+                sFontHeader = Nothing
             End If
         End If
         If Len(sKeimeno1) = 0 Then Exit Sub
