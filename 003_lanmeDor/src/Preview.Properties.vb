@@ -108,17 +108,17 @@ Partial Public Class Preview
             ' read so far.
             On Error Resume Next
             
-            Dim m_str_Name As String
+            Dim sName As String
             
             
-            m_str_Name = Me.m_PrinterName
+            sName = Me.m_PrinterName
             ' On the first read with no stored name, the printer from m_pageSettings is cached and
             ' returned from then on.
-            If m_str_Name = vbNullString Then
+            If sName = vbNullString Then
                 Me.m_PrinterName = m_pageSettings.PrinterSettings.PrinterName
-                m_str_Name = Me.m_PrinterName
+                sName = Me.m_PrinterName
             End If
-            PrinterName = m_str_Name
+            PrinterName = sName
         End Get
         Set(ByVal Value As String)
             On Error Resume Next
