@@ -379,15 +379,15 @@ End Sub
     End Sub
 
     Private Function pConvertTwipsToInches(ByVal in_Twips As Integer) As Single
-        pConvertTwipsToInches = in_Twips / 1440
+        pConvertTwipsToInches = in_Twips / m_cint_TwipsPerInch
     End Function
 
     Private Function pConvertInchesToTwips(ByVal in_Inches As Single) As Integer
-        pConvertInchesToTwips = in_Inches * 1440
+        pConvertInchesToTwips = in_Inches * m_cint_TwipsPerInch
     End Function
 
     Private Function pConvertTwipsToPrinterUnits(ByVal in_Twips As Integer) As Integer
-        pConvertTwipsToPrinterUnits = (in_Twips / 1440) * 100
+        pConvertTwipsToPrinterUnits = (in_Twips / m_cint_TwipsPerInch) * 100
     End Function
 
     Private Function pConvertInchesToPrinterUnits(ByVal in_Inches As Single) As Integer
@@ -411,7 +411,7 @@ End Sub
     Private Function pConvertPrinterUnitsToTwips(ByVal in_Units As Integer) As Integer
         ' Printer units are taken here as hundredths of an inch: 100 units make 1440 twips, so
         ' 50 gives 720.
-        pConvertPrinterUnitsToTwips = (in_Units / 100) * 1440
+        pConvertPrinterUnitsToTwips = (in_Units / 100) * m_cint_TwipsPerInch
     End Function
 
     Public Overloads Function VB6_(ByRef oCyrazo As Cyrazo.cCyrazo) As Boolean

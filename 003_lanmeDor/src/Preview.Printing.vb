@@ -147,7 +147,7 @@ Partial Public Class Preview
 
         ' MarginLeft is treated as twips, at 1440 per inch, and converted to mm. For example, 1440
         ' gives 25.4 and 567 gives about 10.
-        Call m_Cyrazo.SetCyrazoProperty(AVP_PAGE_MARGIN, MarginLeft / (1440) * 25.4F)
+        Call m_Cyrazo.SetCyrazoProperty(AVP_PAGE_MARGIN, MarginLeft / m_cint_TwipsPerInch * m_cint_MMPerInch)
         Call m_Cyrazo.PrintToPrinter(sCmd, avPaperSize, UnitMM, xMin, yMin, xMax, yMax, fSelected, fLandscape, TestUnitMM, False)
         ' The page count is read back from sCmd, which PrintToPrinter fills in. If the text does
         ' not start with digits, Val gives 0 and the method returns True without building any
@@ -342,7 +342,7 @@ err_:
             Call m_Cyrazo.SetCyrazoProperty(AVP_PAGE_HEIGHT, CustomPageHeightMM)
         End If
 
-        Call m_Cyrazo.SetCyrazoProperty(AVP_PAGE_MARGIN, MarginLeft / (1440) * 25.4F)
+        Call m_Cyrazo.SetCyrazoProperty(AVP_PAGE_MARGIN, MarginLeft / m_cint_TwipsPerInch * m_cint_MMPerInch)
 
 
         PrintCYRAZO = m_Cyrazo.PrintToPrinter(sCmd, avPaperSize, UnitMM, xMin, yMin, xMax, yMax, fSelected, fLandscape, bTest, False)

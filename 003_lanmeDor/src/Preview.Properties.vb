@@ -869,7 +869,7 @@ Partial Public Class Preview
                     m_enum_PaperSize = m_pageSettings.PaperSize.RawKind
                     ' Margins are in hundredths of an inch, and only the left margin feeds
                     ' PaperMarginMM. For example, 100 becomes 100 / 100 * 25.4 = 25.4 mm.
-                    PaperMarginMM = m_pageSettings.Margins.Left / 100 * 25.4F
+                    PaperMarginMM = m_pageSettings.Margins.Left / 100 * m_cint_MMPerInch
                     Orientation = If(m_pageSettings.Landscape, OrientationConstants.vbLandscape, OrientationConstants.vbPortrait)
                     pUpdatePageMargins()
                     picWorkspace_Resize(picWorkspace, New System.EventArgs())
