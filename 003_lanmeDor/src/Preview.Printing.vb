@@ -209,7 +209,6 @@ err_:
     ''' </summary>
     Public Function CountPages(ByRef TestUnitMM As Single) As Integer
         Dim sCmd As String
-        Dim lCount As Integer
 
         Dim bTest As Boolean
 
@@ -248,9 +247,7 @@ err_:
         ' Orientation comes from PageLandscape here even when a custom page size is set. The
         ' margin is not pushed either.
         Call m_Cyrazo.PrintToPrinter(sCmd, avPaperSize, TestUnitMM, xMin, yMin, xMax, yMax, fSelected, PageLandscape, bTest, False)
-        lCount = Val(sCmd)
-
-        CountPages = lCount
+        CountPages = Val(sCmd)
 
         Cursor.Current = cr
 
