@@ -58,7 +58,7 @@ Partial Public Class cCyrazo
         oPropC.HatchAngle = CSng(ValFromXML(xmlNode.SelectSingleNode("HatchAngle_p").InnerText))
         oPropC.HatchInside = CBool(xmlNode.SelectSingleNode("HatchInside_p").InnerText)
         oPropC.HatchBorder = CBool(xmlNode.SelectSingleNode("HatchBorder_p").InnerText)
-        oPropC.HatchMask = CStr(xmlNode.SelectSingleNode("HatchMask_p").InnerText)
+        oPropC.HatchMask = xmlNode.SelectSingleNode("HatchMask_p").InnerText
         oPropC.MirrorStay = CBool(xmlNode.SelectSingleNode("MirrorStay_p").InnerText)
         oPropC.SelectStay = CBool(xmlNode.SelectSingleNode("SelectStay_p").InnerText)
         oPropC.ScaleStay = CBool(xmlNode.SelectSingleNode("ScaleStay_p").InnerText)
@@ -93,10 +93,10 @@ Partial Public Class cCyrazo
         oPropC.DimTextFont = CShort(xmlNode.SelectSingleNode("DimTextFont_p").InnerText)
         oPropC.DimTextScale = CSng(ValFromXML(xmlNode.SelectSingleNode("DimTextScale_p").InnerText))
         oPropC.DimDecimal = CShort(xmlNode.SelectSingleNode("DimDecimal_p").InnerText)
-        oPropC.DimDefText = CStr(xmlNode.SelectSingleNode("DimDefText_p").InnerText)
+        oPropC.DimDefText = xmlNode.SelectSingleNode("DimDefText_p").InnerText
         oPropC.DimFactor = CSng(ValFromXML(xmlNode.SelectSingleNode("DimFactor_p").InnerText))
         oPropC.DimArrowType = CShort(xmlNode.SelectSingleNode("DimArrowType_p").InnerText)
-        oPropC.AngleDefText = CStr(xmlNode.SelectSingleNode("AngleDefText_p").InnerText)
+        oPropC.AngleDefText = xmlNode.SelectSingleNode("AngleDefText_p").InnerText
         oPropC.AngleFactor = CSng(ValFromXML(xmlNode.SelectSingleNode("AngleFactor_p").InnerText))
         oPropC.PrintUnit_MM = CSng(ValFromXML(xmlNode.SelectSingleNode("PrintUnit_MM_p").InnerText))
         oPropC.PrintLandScapeOn = CBool(xmlNode.SelectSingleNode("PrintLandScapeOn_p").InnerText)
@@ -111,7 +111,7 @@ Partial Public Class cCyrazo
         oPropC.DialogEnabled = CBool(xmlNode.SelectSingleNode("DialogEnabled_p").InnerText)
         oPropC.LayerPen = CShort(xmlNode.SelectSingleNode("LayerPen_p").InnerText)
         oPropC.Language = CInt(xmlNode.SelectSingleNode("Language_p").InnerText)
-        oPropC.FontName = CStr(xmlNode.SelectSingleNode("FontName_p").InnerText)
+        oPropC.FontName = xmlNode.SelectSingleNode("FontName_p").InnerText
         oPropC.FontBold = CBool(xmlNode.SelectSingleNode("FontBold_p").InnerText)
         oPropC.FontItalic = CBool(xmlNode.SelectSingleNode("FontItalic_p").InnerText)
         oPropC.FontStrikethrough = CBool(xmlNode.SelectSingleNode("FontStrikethrough_p").InnerText)
@@ -127,7 +127,7 @@ Partial Public Class cCyrazo
         Dim ForeColorFill As Short = CShort(xmlElemNode.Attributes.GetNamedItem("ForeColor").Value)
         Dim BackColorFill As Short = CShort(xmlElemNode.Attributes.GetNamedItem("BackColor").Value)
         Dim HatchIndexOfFill As Integer = CInt(xmlElemNode.Attributes.GetNamedItem("HatchIndex").Value)
-        Dim PatternOfFill As String = CStr(xmlElemNode.Attributes.GetNamedItem("Pattern").Value)
+        Dim PatternOfFill As String = xmlElemNode.Attributes.GetNamedItem("Pattern").Value
         Dim zOrderOfFill As Integer = CInt(xmlElemNode.Attributes.GetNamedItem("zOrder").Value)
         Dim FlagsOfFill As Integer = CInt(xmlElemNode.Attributes.GetNamedItem("Flags").Value)
         ' The seven fill values are collected first because SetFillType takes them together in
@@ -142,7 +142,7 @@ Partial Public Class cCyrazo
         oPropC.RegionBoundingBoxOn = CBool(xmlNode.SelectSingleNode("RegionBoundingBoxOn_p").InnerText)
         oPropC.AnimationOn = CBool(xmlNode.SelectSingleNode("AnimationOn_p").InnerText)
         oPropC.AnimationInterVal = CInt(xmlNode.SelectSingleNode("AnimationInterVal_p").InnerText)
-        oPropC.TilePictureFile = CStr(xmlNode.SelectSingleNode("TilePictureFile_p").InnerText)
+        oPropC.TilePictureFile = xmlNode.SelectSingleNode("TilePictureFile_p").InnerText
         oPropC.PatternsOn = CBool(xmlNode.SelectSingleNode("PatternsOn_p").InnerText)
         oPropC.CheckBackColorOn = CBool(xmlNode.SelectSingleNode("CheckBackColorOn_p").InnerText)
         oPropC.FixedSizeText = CInt(xmlNode.SelectSingleNode("FixedSizeText_p").InnerText)
@@ -152,7 +152,7 @@ Partial Public Class cCyrazo
         ' The element name has no Num suffix although the property does. The name must match what
         ' the saving side writes.
         oPropC.SelectCursorMousePointerNum = CInt(xmlNode.SelectSingleNode("SelectCursorMousePointer_p").InnerText)
-        oPropC.SelectCursorFile = CStr(xmlNode.SelectSingleNode("SelectCursorFile_p").InnerText)
+        oPropC.SelectCursorFile = xmlNode.SelectSingleNode("SelectCursorFile_p").InnerText
         oPropC.UndoRedoOn = CBool(xmlNode.SelectSingleNode("UndoRedoOn_p").InnerText)
         oPropC.RegionDragDisable = CBool(xmlNode.SelectSingleNode("RegionDragDisable_p").InnerText)
         oPropC.FixedSizePoint = CInt(xmlNode.SelectSingleNode("FixedSizePoint_p").InnerText)
@@ -171,8 +171,8 @@ Partial Public Class cCyrazo
         oPropC.TextWidthToHeightFactor = CSng(ValFromXML(xmlNode.SelectSingleNode("TextWidthToHeightFactor_p").InnerText))
         oPropC.TextInitWidth = CSng(ValFromXML(xmlNode.SelectSingleNode("TextInitWidth_p").InnerText))
         oPropC.TextInitHeight = CSng(ValFromXML(xmlNode.SelectSingleNode("TextInitHeight_p").InnerText))
-        oPropC.MouseDrawing = CStr(xmlNode.SelectSingleNode("MouseDrawing_p").InnerText)
-        oPropC.XMLencoding = CStr(xmlNode.SelectSingleNode("XMLencoding_p").InnerText)
+        oPropC.MouseDrawing = xmlNode.SelectSingleNode("MouseDrawing_p").InnerText
+        oPropC.XMLencoding = xmlNode.SelectSingleNode("XMLencoding_p").InnerText
         oPropC.CrossHairOff = CBool(xmlNode.SelectSingleNode("CrossHairOff_p").InnerText)
         oPropC.ZoomFactor = CSng(ValFromXML(xmlNode.SelectSingleNode("ZoomFactor_p").InnerText))
         oPropC.PltTextQuality = CShort(xmlNode.SelectSingleNode("PltTextQuality_p").InnerText)
@@ -202,7 +202,7 @@ Partial Public Class cCyrazo
         'V10300
         oPropC.DXFAttribAsTextOn = CBool(xmlNode.SelectSingleNode("DXFAttribAsTextOn_p").InnerText)
         oPropC.DXFAttdefAsTextOn = CBool(xmlNode.SelectSingleNode("DXFAttdefAsTextOn_p").InnerText)
-        oPropC.BackgroundPictureFile = CStr(xmlNode.SelectSingleNode("BackgroundPictureFile_p").InnerText)
+        oPropC.BackgroundPictureFile = xmlNode.SelectSingleNode("BackgroundPictureFile_p").InnerText
         oPropC.BackgroundPictureAlignment = CInt(xmlNode.SelectSingleNode("BackgroundPictureAlignment_p").InnerText)
         'V10600
         oPropC.ComplexLineTypesSupport = CBool(xmlNode.SelectSingleNode("ComplexLineTypesSupport_p").InnerText)

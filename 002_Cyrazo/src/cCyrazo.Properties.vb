@@ -531,7 +531,7 @@ Partial Public Class cCyrazo
         ' "DimDefText",
         oPropElement = oXML.CreateElement("DimDefText_p")
         ' InnerText is the INPUT text.
-        oPropElement.InnerText = CStr(oPropC.DimDefText)
+        oPropElement.InnerText = oPropC.DimDefText
         ' DimDefText is free text; InnerText escaping keeps any markup characters in it from
         ' breaking the document.
         oMainElement.InsertBefore(oPropElement, Nothing)
@@ -554,7 +554,7 @@ Partial Public Class cCyrazo
         ' "AngleDefText",
         oPropElement = oXML.CreateElement("AngleDefText_p")
         ' InnerText is the INPUT text.
-        oPropElement.InnerText = CStr(oPropC.AngleDefText)
+        oPropElement.InnerText = oPropC.AngleDefText
         oMainElement.InsertBefore(oPropElement, Nothing)
 
         ' Angle text factor
@@ -842,7 +842,7 @@ Partial Public Class cCyrazo
         ' "TilePictureFile",
         oPropElement = oXML.CreateElement("TilePictureFile_p")
         ' InnerText is the INPUT text.
-        oPropElement.InnerText = CStr(oPropC.TilePictureFile)
+        oPropElement.InnerText = oPropC.TilePictureFile
         ' TilePictureFile is stored as the path text only. No file content is embedded, so the
         ' saved settings refer to a file that has to exist when they are used.
         oMainElement.InsertBefore(oPropElement, Nothing)
@@ -898,7 +898,7 @@ Partial Public Class cCyrazo
         ' "SelectCursorFile",
         oPropElement = oXML.CreateElement("SelectCursorFile_p")
         ' InnerText is the INPUT text.
-        oPropElement.InnerText = CStr(oPropC.SelectCursorFile)
+        oPropElement.InnerText = oPropC.SelectCursorFile
         ' Like TilePictureFile, this is stored as a path, not as the cursor data itself.
         oMainElement.InsertBefore(oPropElement, Nothing)
 
@@ -1021,7 +1021,7 @@ Partial Public Class cCyrazo
         ' "XMLencoding",
         oPropElement = oXML.CreateElement("XMLencoding_p")
         ' InnerText is the INPUT text.
-        oPropElement.InnerText = CStr(oPropC.XMLencoding)
+        oPropElement.InnerText = oPropC.XMLencoding
         ' This is the same XMLencoding that decided the declaration at the top. It is also written
         ' as an ordinary element, so it is available from the properties as well as from the
         ' declaration.
@@ -1187,7 +1187,7 @@ Partial Public Class cCyrazo
         ' "BackgroundPictureFile",
         oPropElement = oXML.CreateElement("BackgroundPictureFile_p")
         ' InnerText is the INPUT text.
-        oPropElement.InnerText = CStr(oPropC.BackgroundPictureFile)
+        oPropElement.InnerText = oPropC.BackgroundPictureFile
         ' BackgroundPictureFile is a path only, in the same way as the tile and cursor files.
         oMainElement.InsertBefore(oPropElement, Nothing)
         ' "BackgroundPictureAlignment",
