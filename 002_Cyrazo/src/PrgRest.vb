@@ -634,7 +634,7 @@ Module PrgRest
                 ColorCls(mydc, lw, lH, oProp(mIndex).BackColor)
 
                 rCurr.X = 0 : rCurr.Y = 0
-                rCurr.Width = CType(lw, Integer) : rCurr.Height = CType(lH, Integer)
+                rCurr.Width = lw : rCurr.Height = lH
                 strG.DrawImage(im, rCurr)
 
 
@@ -1997,7 +1997,7 @@ ex:
                 lPal(i) = RGB(r, g, b)
             Next i
         Else
-            ReDim lPal(CInt(lCount) - 1)
+            ReDim lPal(lCount - 1)
             For i = 0 To lCount - 1
                 Input(iFile, r)
                 Input(iFile, g)

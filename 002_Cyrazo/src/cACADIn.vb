@@ -2043,7 +2043,7 @@ zzzContinue:
         iWidth = 1
         iStyle = 0
 
-        lResult = CType(oCyrazo(avIndex).Add_Point(x1, y1, z1, iClr, iWidth, iStyle, m_iLayer, sProp), Integer)
+        lResult = oCyrazo(avIndex).Add_Point(x1, y1, z1, iClr, iWidth, iStyle, m_iLayer, sProp)
         AddPoint = lResult
         Call oModSxd(avIndex).MainExplodeStr()
     End Function
@@ -2053,7 +2053,7 @@ zzzContinue:
         Dim iWidth As Short
         If avIndex = 0 Or fInitError Then Exit Function
         iWidth = 1
-        lResult = CType(oCyrazo(avIndex).Add_Line(x1, y1, z1, x2, y2, z2, iClr, iWidth, iStyle, m_iLayer, sProp), Integer)
+        lResult = oCyrazo(avIndex).Add_Line(x1, y1, z1, x2, y2, z2, iClr, iWidth, iStyle, m_iLayer, sProp)
         AddLine = lResult
         Call oModSxd(avIndex).MainExplodeStr()
     End Function
@@ -2074,7 +2074,7 @@ zzzContinue:
         Call Swap(zp(3), zp(4))
 
         oDim(avIndex).ExtractOff = True
-        lResult = CType(oCyrazo(avIndex).Add_Shape(xp, yp, zp, myFill, sProp, iClr, iWidth, iStyle, m_iLayer, CyrazoShapeType.Any_s), Integer)
+        lResult = oCyrazo(avIndex).Add_Shape(xp, yp, zp, myFill, sProp, iClr, iWidth, iStyle, m_iLayer, CyrazoShapeType.Any_s)
         oDim(avIndex).ExtractOff = False
         AddSolid = lResult
 
@@ -2088,7 +2088,7 @@ zzzContinue:
 
         If avIndex = 0 Or fInitError Then Exit Function
         iW = 1
-        lResult = CType(oCyrazo(avIndex).Add_PolyLine(xp, yp, zp, iClr, iW, iType, m_iLayer, sProp), System.Int32)
+        lResult = oCyrazo(avIndex).Add_PolyLine(xp, yp, zp, iClr, iW, iType, m_iLayer, sProp)
         AddPolyLine = lResult
         Call oModSxd(avIndex).MainExplodeStr()
 
@@ -2196,7 +2196,7 @@ zzzContinue:
                 End If
             End If
         End If
-        lResult = CType(oCyrazo(avIndex).Add_Text(sText, X, Y, z, db1, db2, dir1, mat1, iFontNumber, iClr, iW, iStyle, p, sProp), System.Int32)
+        lResult = oCyrazo(avIndex).Add_Text(sText, X, Y, z, db1, db2, dir1, mat1, iFontNumber, iClr, iW, iStyle, p, sProp)
         AddText = lResult
         Call oModSxd(avIndex).MainExplodeStr()
 
@@ -2230,7 +2230,7 @@ zzzContinue:
         If avIndex = 0 Or fInitError Then Exit Function
         iWidth = 1
         iStyle = 0
-        lResult = CType(oCyrazo(avIndex).Add_Circle(x1, y1, z1, r1, iClr, iWidth, iStyle, m_iLayer, sProp), Integer)
+        lResult = oCyrazo(avIndex).Add_Circle(x1, y1, z1, r1, iClr, iWidth, iStyle, m_iLayer, sProp)
         AddCircle = lResult
         Call oModSxd(avIndex).MainExplodeStr()
 
@@ -2257,7 +2257,7 @@ zzzContinue:
         Call oMath(avIndex).PolarPoint(xc, yc, r, thetaE, x2, y2)
 
         iPts = 2
-        lResult = CType(oCyrazo(avIndex).Add_Arc(x1, y1, z1, x2, y2, z2, xc, yc, zc, iClr, iWidth, iStyle, m_iLayer, sProp, iPts, iTrns, mat3x3), Integer)
+        lResult = oCyrazo(avIndex).Add_Arc(x1, y1, z1, x2, y2, z2, xc, yc, zc, iClr, iWidth, iStyle, m_iLayer, sProp, iPts, iTrns, mat3x3)
 
         AddCurveArc = lResult
         Call oModSxd(avIndex).MainExplodeStr()
@@ -2359,7 +2359,7 @@ zzzContinue:
                     ye(i1) = nTransY
                 Next i1
             End If
-            lResult = CType(oCyrazo(avIndex).Add_BlockLines(xs, ys, zs, xe, ye, ze, iClr, iWidth, iStyle, m_iLayer, sProp), System.Int32)
+            lResult = oCyrazo(avIndex).Add_BlockLines(xs, ys, zs, xe, ye, ze, iClr, iWidth, iStyle, m_iLayer, sProp)
             AddArc = lResult
             Call oModSxd(avIndex).MainExplodeStr()
 

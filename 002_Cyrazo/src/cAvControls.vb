@@ -1021,7 +1021,7 @@ exit_sub:
 			lIndex = CyrazoControlsData(lRegCnt).Index
 			sName = CyrazoControlsData(lRegCnt).sName
 			sTag = CyrazoControlsData(lRegCnt).sTag
-			lStatus = CInt(CyrazoControlsData(lRegCnt).Status)
+			lStatus = CyrazoControlsData(lRegCnt).Status
 			GetControl = True
 		End If
 	End Function
@@ -1149,7 +1149,7 @@ exit_sub:
 		'
 		ParentHandleControlClick = CyrazoControlsData(Cnt).ParentHandle
 		lIndex = CyrazoControlsData(Cnt).Index
-		eType = CType(CyrazoControlsData(Cnt).eType, CyrazoControlType)
+		eType = CyrazoControlsData(Cnt).eType
 		sName = CyrazoControlsData(Cnt).sName
 		sTag = CyrazoControlsData(Cnt).sTag
 		Call CloseOtherlListControls(Cnt)

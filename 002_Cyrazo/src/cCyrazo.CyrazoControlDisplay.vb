@@ -334,9 +334,9 @@ Bye:
 				FontHeight = CInt(0.65 * Yheight)
 				If FontHeight < 0 Then FontHeight = 1
 				CyrazoComboBox.Font = GetFont(sFaceName, CharWidth * FontHeight, bBold, bItalic, bUnderline, bStrikeOut, CByte(iCharSet))
-				CyrazoComboBox.Left = CType(X, System.Int32)
-				CyrazoComboBox.Top = CType(Y, System.Int32)
-				CyrazoComboBox.Width = CType(Xwidth, System.Int32)
+				CyrazoComboBox.Left = X
+				CyrazoComboBox.Top = Y
+				CyrazoComboBox.Width = Xwidth
 				CyrazoComboBox.Visible = Touchable
 				oAvControlsC.CurrentCyrazoControlType = CyrazoControlType.ComboBox
 				oAvControlsC.CurrentCyrazoControlParentHandle = ParentHandle

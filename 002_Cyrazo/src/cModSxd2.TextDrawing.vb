@@ -542,7 +542,7 @@ drwtext_no_error:
             If TxtHeight1 = 0 Then TxtHeight1 = 1&
 
             If prgGlobals.oCyrazo(avIndex).TextExtentPoint(sText, sFontName, TxtHeight1, TxtWidth1, lTxtEscapement, lTxtWeight, fItalic, fUnderline, fStrikeOut, lCharSet, textDx, textDy) Then
-                txe = prgGlobals.oModSxd(avIndex).DrawUnitsY(CInt(textDx))
+                txe = prgGlobals.oModSxd(avIndex).DrawUnitsY(textDx)
 
             Else
                 txe = 0.0#
