@@ -3373,7 +3373,7 @@ cERR:
             CyrazoLineType = -1
             Exit Function
         Else
-            CyrazoLineType = CShort(oProp(avIndex).LineStyleIndexByName(sName))
+            CyrazoLineType = oProp(avIndex).LineStyleIndexByName(sName)
         End If
     End Function
 

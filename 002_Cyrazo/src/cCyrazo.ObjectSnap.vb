@@ -557,7 +557,7 @@ ContinueFor11:
                         ' The nearest point on an ellipse is taken where the segment from the
                         ' cursor to the start point crosses it, with fRadial False here.
                         NumOfEllipseIntersections = oGeo.LineToEllipseIntersection(OSnapX, OSnapY, OSnapX1, OSnapY1, _
-                         CSng(OsnapObjects(i1).x1), CSng(OsnapObjects(i1).y1), CSng(OsnapObjects(i1).aR), CSng(OsnapObjects(i1).bR), _
+                         OsnapObjects(i1).x1, OsnapObjects(i1).y1, OsnapObjects(i1).aR, OsnapObjects(i1).bR, _
                          OsnapObjects(i1).Angle, False, xEllipseIntPoints, yEllipseIntPoints)
 
                         For i4 = 1 To NumOfEllipseIntersections

@@ -490,7 +490,7 @@ drwtext_no_error:
 
             drw = vbNullString
             ling = 0
-            stposit = CSng(HeaderSpos(asci))
+            stposit = HeaderSpos(asci)
             ' A zero offset means the character has no stored strokes and is built by
             ' SpecialSxdChars.
             If stposit <> 0 Then

@@ -198,7 +198,7 @@ Friend Class clsImage
                     'get depth
                     Select Case LEWord(w2 + 2)
                         Case TIFF_BYTE
-                            m_Depth = CByte(bBuf(w2 + 8))
+                            m_Depth = bBuf(w2 + 8)
                         Case TIFF_WORD
                             If LEDWord(w2 + 4) > 2 Then
                                 m_Depth = CByte(LEWord(LEDWord(w2 + 8)) * LEDWord(w2 + 4))
@@ -263,7 +263,7 @@ Friend Class clsImage
                     'get depth
                     Select Case BEWord(w2 + 2)
                         Case TIFF_BYTE
-                            m_Depth = CByte(bBuf(w2 + 8))
+                            m_Depth = bBuf(w2 + 8)
                         Case TIFF_WORD
                             If BEDWord(w2 + 4) > 2 Then
                                 m_Depth = CByte(BEWord(BEDWord(w2 + 8)) * BEDWord(w2 + 4))

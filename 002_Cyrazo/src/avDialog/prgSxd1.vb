@@ -115,7 +115,7 @@ Module prgSxd1
         ReDim hasRange(lastLine)
 
         ' The button row is drawn only where lineType is -1.
-        If hasButtons = 1 Then lineType(lastLine) = CShort(-ans)
+        If hasButtons = 1 Then lineType(lastLine) = -ans
 
 
         'Position box

@@ -303,9 +303,9 @@ Friend Module prgConvert
         ' Even XOR all the other fields in the file and assign
         ' this to the checksum
         mh.checksum = &H5711
-        mh.checksum = CShort(mh.checksum Xor mh.bbox.Right)
-        mh.checksum = CShort(mh.checksum Xor mh.bbox.Bottom)
-        mh.checksum = CShort(mh.checksum Xor mh.inch)
+        mh.checksum = mh.checksum Xor mh.bbox.Right
+        mh.checksum = mh.checksum Xor mh.bbox.Bottom
+        mh.checksum = mh.checksum Xor mh.inch
 
         FilePut(nFile, mh) 'write place abel record
 

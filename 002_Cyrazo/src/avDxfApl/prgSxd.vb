@@ -108,14 +108,14 @@ Friend Module prgSxd
     Public Sub psacodes(ByRef mnx As Single, ByRef mny As Single, ByRef mxx As Single, ByRef mxy As Single, ByRef c As Short, ByRef X As Single, ByRef Y As Single)
         c = 0
         If X < mnx Then
-            c = CShort(c Or &H1S)
+            c = c Or &H1S
         ElseIf X > mxx Then
-            c = CShort(c Or &H4S)
+            c = c Or &H4S
         End If
         If Y < mny Then
-            c = CShort(c Or &H2S)
+            c = c Or &H2S
         ElseIf Y > mxy Then
-            c = CShort(c Or &H8S)
+            c = c Or &H8S
         End If
     End Sub
     ' ******************************             ***********************************

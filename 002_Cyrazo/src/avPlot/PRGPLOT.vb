@@ -1480,7 +1480,7 @@ greshka10:
                 ' The device window is 0..resX-1 by 0..resY-1. minscry is the bottom row, so
                 ' PointXY maps miny there.
                 prgGlobals.xminv = 0 : prgGlobals.xmaxv = resX - 1 : prgGlobals.yminv = 0 : prgGlobals.ymaxv = resY - 1
-                prgGlobals.scrwx = CShort(prgGlobals.xmaxv - prgGlobals.xminv) / prgGlobals.horind
+                prgGlobals.scrwx = (prgGlobals.xmaxv - prgGlobals.xminv) / prgGlobals.horind
                 prgGlobals.scrwy = prgGlobals.ymaxv - prgGlobals.yminv : prgGlobals.minscrx = prgGlobals.xminv
                 prgGlobals.minscry = prgGlobals.scrwy + prgGlobals.yminv
                 Dim zx1, zy1, zx2, zy2 As Single
