@@ -822,7 +822,7 @@ Finish_i:
 
                 ' With a bottom-left origin the Y delta is reversed. For example, RelDragY 50 and
                 ' y 60 give dY -10.
-                If CBool(oPropC.OriginTopLeft) Then
+                If oPropC.OriginTopLeft Then
                     dY = DragEndY - RelDragY
                 Else
                     dY = RelDragY - DragEndY

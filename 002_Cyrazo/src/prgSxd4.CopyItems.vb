@@ -549,7 +549,7 @@ Partial Module prgSxd4
         ' The snap works on copies, so X and Y change only when DoStrogXY reports a move.
         x1 = X
         y1 = Y
-        If CBool(oProp(myIndex).SnapOn) Then
+        If oProp(myIndex).SnapOn Then
             Dim xSnap As Single = oProp(myIndex).SnapStepX
             Dim ySnap As Single = oProp(myIndex).SnapStepY
             ' A zero step in either axis switches snapping off and clears both steps. The point is
@@ -609,7 +609,7 @@ Partial Module prgSxd4
 
     Public Function StepSnapStrogXY(ByRef xStep As Single, ByRef yStep As Single, ByRef myIndex As Integer) As Boolean
 
-        If CBool(oProp(myIndex).SnapOn) Then
+        If oProp(myIndex).SnapOn Then
             Dim xSnap As Single = oProp(myIndex).SnapStepX
             Dim ySnap As Single = oProp(myIndex).SnapStepY
             ' A zero step in either axis switches snapping off and clears both steps. The step is
