@@ -953,7 +953,7 @@ Imports Microsoft.VisualBasic.Compatibility
         ' AutoStep set the zoom for the trial range, so the zoom is recomputed for the restored
         ' range. For Orientation_None the result is 0.
         oZoom.SetZoomFactor(lWidth, lHeight, m_xMin, m_yMin, m_xMax, m_yMax)
-        GetAutoStep = CSng(xyStep)
+        GetAutoStep = xyStep
     End Function
 	
     Private Sub AutoStep()
@@ -997,8 +997,8 @@ Imports Microsoft.VisualBasic.Compatibility
         Dim lw1 As Single, lw2 As Single
         ' The first increment comes from the span along the ruler's axis. For example, 0 to 1000
         ' gives Int(5) + 1 = 6, and the first pass tries a step of 6.
-        lw1 = CSng((m_xMax - m_xMin) / 200)
-        lw2 = CSng((m_yMax - m_yMin) / 200)
+        lw1 = (m_xMax - m_xMin) / 200
+        lw2 = (m_yMax - m_yMin) / 200
         If Orientation = MibeMexOrientation.Orientation_X_Up Or Orientation = MibeMexOrientation.Orientation_X_Down Then
             lXStep = Int(lw1) + 1
         Else
@@ -1474,7 +1474,7 @@ Imports Microsoft.VisualBasic.Compatibility
             End Select
         Next i
         hFont = LibApi.CreateFontIndirect(lgfont)
-        If CBool(hFont = 0) Then
+        If hFont = 0 Then
             Exit Function
         End If
         lRulerColor = System.Drawing.ColorTranslator.FromOle(LibApi.GetNearestColor(hdc, System.Drawing.ColorTranslator.ToOle(lRulerColor)))
@@ -1624,7 +1624,7 @@ EH:
             End Select
         Next i
         hFont = LibApi.CreateFontIndirect(lgfont)
-        If CBool(hFont = 0) Then
+        If hFont = 0 Then
             Exit Function
         End If
 
