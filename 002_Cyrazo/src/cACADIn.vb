@@ -1009,7 +1009,7 @@ zzzEnd:
 
             ' Create the enhanced metafile
             IncludePictureFile = SavePictureToWMF2(sBmpFile, sTmpBmpFile, fPic.Picture1.Image, 0, 0, fPic.Picture1.Image.Width, fPic.Picture1.Image.Height, 0, 0, fPic.Picture1.Image.Width, fPic.Picture1.Image.Height, _
-                                                   avIndex, nMapMode, 13369376)
+                                                   avIndex, nMapMode, SRCCOPY)
             gg.ReleaseHdc()
             gg.Dispose()
 

@@ -898,8 +898,8 @@ Partial Public Class cCyrazo
 
 
         ' Source and destination both span Pic_Temp's client area from 0,0, so the picture is
-        ' copied at the control's size. &HCC0020 is the GDI SRCCOPY raster operation.
-        IncludePictureFile = SavePictureToWMF2(sBmpFile, sTmpBmpFile, Pic_Temp.Image, 0, 0, Pic_Temp.ClientRectangle.Width, Pic_Temp.ClientRectangle.Height, 0, 0, Pic_Temp.ClientRectangle.Width, Pic_Temp.ClientRectangle.Height, avIndex, nMapMode, &HCC0020)
+        ' copied at the control's size.
+        IncludePictureFile = SavePictureToWMF2(sBmpFile, sTmpBmpFile, Pic_Temp.Image, 0, 0, Pic_Temp.ClientRectangle.Width, Pic_Temp.ClientRectangle.Height, 0, 0, Pic_Temp.ClientRectangle.Width, Pic_Temp.ClientRectangle.Height, avIndex, nMapMode, SRCCOPY)
 
 
         'Διαγραφή

@@ -727,7 +727,7 @@ PCXError:
             Next x
 
             StretchDIBits(hDC, 0, 0, pImage.ImageWidth, pImage.ImageHeight, 0, 0, pImage.ImageWidth, _
-            pImage.ImageHeight, pImage.ImageData(1), bmi, DIB_RGB_COLORS, &HCC0020)
+            pImage.ImageHeight, pImage.ImageData(1), bmi, DIB_RGB_COLORS, SRCCOPY)
         Catch ex As Exception
 
             MsgBox(ex.Message, MsgBoxStyle.Critical, "DrawImage")

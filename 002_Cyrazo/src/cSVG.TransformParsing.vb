@@ -57,7 +57,7 @@ Partial Friend Class cSVG
             bmpMain.GetHdc()
 
 
-            IncludePictureFile = SavePictureToWMF2(sBmpFile, sTmpBmpFile, BmpCopy.Picture1.Image, 0, 0, BmpCopy.Picture1.Image.Width, BmpCopy.Picture1.Image.Height, 0, 0, BmpCopy.Picture1.Image.Width, BmpCopy.Picture1.Image.Height, avIndex, nMapMode, (&HCC0020))
+            IncludePictureFile = SavePictureToWMF2(sBmpFile, sTmpBmpFile, BmpCopy.Picture1.Image, 0, 0, BmpCopy.Picture1.Image.Width, BmpCopy.Picture1.Image.Height, 0, 0, BmpCopy.Picture1.Image.Width, BmpCopy.Picture1.Image.Height, avIndex, nMapMode, SRCCOPY)
 
             bmpMain.ReleaseHdc()
             bmpMain.Dispose()

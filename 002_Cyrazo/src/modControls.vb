@@ -464,13 +464,13 @@ Module modControls
                     ' order of both halves, and Highlighted uses one flat colour.
                     If Not modbutton.DrawCyrazoButton(hDC, oCyrazo(mIndex).hwnd, eBtnType, eBtnState, sCaption, lXOrg, lYOrg, Math.Abs(lXMax - lXOrg), Math.Abs(lYMax - lYOrg), lTextPathColor, lTextFillColor, lStartBackColor, lHighlightColor, bIsBtnType, bEnable) Then
                         If lStatus = CyrazoControlStatus.Normal Or lStatus = CyrazoControlStatus.Disabled Then
-                            FillGradientObject(hDC, lStartBackColor, lEndBackColor, lXOrg, lYOrg, lXMax, CInt(lYOrg + (lYMax - lYOrg) / 2), 0, bEnable, &HCC0020, mIndex)
-                            FillGradientObject(hDC, lEndBackColor, lStartBackColor, lXOrg, CInt(lYOrg + (lYMax - lYOrg) / 2), lXMax, lYMax, 0, bEnable, &HCC0020, mIndex)
+                            FillGradientObject(hDC, lStartBackColor, lEndBackColor, lXOrg, lYOrg, lXMax, CInt(lYOrg + (lYMax - lYOrg) / 2), 0, bEnable, SRCCOPY, mIndex)
+                            FillGradientObject(hDC, lEndBackColor, lStartBackColor, lXOrg, CInt(lYOrg + (lYMax - lYOrg) / 2), lXMax, lYMax, 0, bEnable, SRCCOPY, mIndex)
                         ElseIf lStatus = CyrazoControlStatus.Pressed Then
-                            FillGradientObject(hDC, lEndBackColor, lStartBackColor, lXOrg, lYOrg, lXMax, CInt(lYOrg + (lYMax - lYOrg) / 2), 0, bEnable, &HCC0020, mIndex)
-                            FillGradientObject(hDC, lStartBackColor, lEndBackColor, lXOrg, CInt(lYOrg + (lYMax - lYOrg) / 2), lXMax, lYMax, 0, bEnable, &HCC0020, mIndex)
+                            FillGradientObject(hDC, lEndBackColor, lStartBackColor, lXOrg, lYOrg, lXMax, CInt(lYOrg + (lYMax - lYOrg) / 2), 0, bEnable, SRCCOPY, mIndex)
+                            FillGradientObject(hDC, lStartBackColor, lEndBackColor, lXOrg, CInt(lYOrg + (lYMax - lYOrg) / 2), lXMax, lYMax, 0, bEnable, SRCCOPY, mIndex)
                         ElseIf lStatus = CyrazoControlStatus.Highlighted Then
-                            FillGradientObject(hDC, lStartBackColor, lStartBackColor, lXOrg, lYOrg, lXMax, lYMax, 0, bEnable, &HCC0020, mIndex)
+                            FillGradientObject(hDC, lStartBackColor, lStartBackColor, lXOrg, lYOrg, lXMax, lYMax, 0, bEnable, SRCCOPY, mIndex)
                         End If
                     End If
 
@@ -738,9 +738,9 @@ Module modControls
                     ' Pressed with the list closed shows the button flat in the start colour;
                     ' otherwise it is flat in the end colour, mid grey by default.
                     If lStatus = CyrazoControlStatus.Pressed And Not bListIsOpen Then
-                        FillGradientObject(hDC, lStartBackColor, lStartBackColor, lDx, lDy, lXMax, lYMax, 0, bEnable, &HCC0020, mIndex)
+                        FillGradientObject(hDC, lStartBackColor, lStartBackColor, lDx, lDy, lXMax, lYMax, 0, bEnable, SRCCOPY, mIndex)
                     ElseIf Not (lStatus = CyrazoControlStatus.Highlighted And bListIsOpen) Then
-                        FillGradientObject(hDC, lEndBackColor, lEndBackColor, lDx, lDy, lXMax, lYMax, 0, bEnable, &HCC0020, mIndex)
+                        FillGradientObject(hDC, lEndBackColor, lEndBackColor, lDx, lDy, lXMax, lYMax, 0, bEnable, SRCCOPY, mIndex)
                     End If
 
                     If lStatus = CyrazoControlStatus.Pressed And Not bListIsOpen Then
@@ -750,7 +750,7 @@ Module modControls
                             lArrowType = 1
                         End If
                         ' Arrow type 0 points down and type 1 points up.
-                        ApiArrow(hDC, lArrowType, lEndBackColor, lDx, lDy, lXMax, lYMax, 0, bEnable, lCharHeight, lCharDX, &HCC0020, mIndex)
+                        ApiArrow(hDC, lArrowType, lEndBackColor, lDx, lDy, lXMax, lYMax, 0, bEnable, lCharHeight, lCharDX, SRCCOPY, mIndex)
                         ' Pauses after drawing the pressed arrow, before the list is handled
                         ' below.
                         DELAYTIME(0.15)
@@ -760,7 +760,7 @@ Module modControls
                         Else
                             lArrowType = 1
                         End If
-                        ApiArrow(hDC, lArrowType, lStartBackColor, lDx, lDy, lXMax, lYMax, 0, bEnable, lCharHeight, lCharDX, &HCC0020, mIndex)
+                        ApiArrow(hDC, lArrowType, lStartBackColor, lDx, lDy, lXMax, lYMax, 0, bEnable, lCharHeight, lCharDX, SRCCOPY, mIndex)
                     End If
 
                     LibApi.SetTextAlign(hDC, lOldTextAlign)
@@ -836,7 +836,7 @@ Module modControls
 
                         ' The bitmap starts as a copy of what is on screen under the list, so
                         ' pixels the list leaves untouched keep their look when copied back.
-                        If hDCMem <> hDC Then LibApi.BitBlt(hDCMem, 0, 0, lListWidth, lListHeight, hDC, lXOrg, lYMax, &HCC0020)
+                        If hDCMem <> hDC Then LibApi.BitBlt(hDCMem, 0, 0, lListWidth, lListHeight, hDC, lXOrg, lYMax, SRCCOPY)
 
                         ApiClearRect(hDCMem, BackColor, lDx + lXOrg, lDy + lYMax, lDx + lXOrg + lListWidth, lDy + lYMax + lListHeight)
                         APIRectagle(hDCMem, lDx + lXOrg, lDy + lYMax, lDx + lXMax - 1, lDy + lYMax + lMaxLength * (lYMax - lYOrg) - 1, lTextPathColor, 1, 0)
@@ -867,7 +867,7 @@ Module modControls
                             End If
 
                             If lHitLine <> 0 Then
-                                FillGradientObject(hDCMem, lEndBackColor, lEndBackColor, lDx + lXOrg + 2, lDy + lYMax + (lI - 1) * (lYMax - lYOrg) + 2, lDx + lXMax - 2, lDy + lYMax + lI * (lYMax - lYOrg), 0, bEnable, &HCC0020, mIndex)
+                                FillGradientObject(hDCMem, lEndBackColor, lEndBackColor, lDx + lXOrg + 2, lDy + lYMax + (lI - 1) * (lYMax - lYOrg) + 2, lDx + lXMax - 2, lDy + lYMax + lI * (lYMax - lYOrg), 0, bEnable, SRCCOPY, mIndex)
                                 ApiText(hDCMem, sList(lI + ListFirstLine - 1), sFontName, lDx + lTextX, lDy + lYMax + (lI - 1) * (lYMax - lYOrg) + 2, lFontHeight, lFontRotation, lFontWeight, bFontItalic, bFontUnderline, bFontStrikeOut, lFontCharset, lTextFillColor, lTextPathColor, bIsSelected, lBoxX1, lBoxY1, lBoxX2, lBoxY2, lTextFillColor, False, lFlags, mIndex)
                                 APIRectagle(hDCMem, lDx + lXOrg + 2, lDy + lYMax + (lI - 1) * (lYMax - lYOrg) + 2, lDx + lXMax - 2, lDy + lYMax + lI * (lYMax - lYOrg), lTextPathColor, 1, 0)
                                 ListCurrentLine = lHitLine
@@ -881,10 +881,10 @@ Module modControls
                             If lListCount > lMaxLength Then
                                 If lI = 1 Then
                                     lArrowType = 1
-                                    ApiArrow(hDCMem, lArrowType, lEndBackColor, lDx + lXOrg + lArrowOffset, lDy + lYMax + (lI - 1) * (lYMax - lYOrg) + 2, lDx + lXMax - 2, lDy + lYMax + lI * (lYMax - lYOrg), 0, bEnable, lCharHeight, lCharDX, &HCC0020, mIndex)
+                                    ApiArrow(hDCMem, lArrowType, lEndBackColor, lDx + lXOrg + lArrowOffset, lDy + lYMax + (lI - 1) * (lYMax - lYOrg) + 2, lDx + lXMax - 2, lDy + lYMax + lI * (lYMax - lYOrg), 0, bEnable, lCharHeight, lCharDX, SRCCOPY, mIndex)
                                 ElseIf lI = lMaxLength Then
                                     lArrowType = 0
-                                    ApiArrow(hDCMem, lArrowType, lEndBackColor, lDx + lXOrg + lArrowOffset, lDy + lYMax + (lI - 1) * (lYMax - lYOrg) + 2, lDx + lXMax - 2, lDy + lYMax + lI * (lYMax - lYOrg), 0, bEnable, lCharHeight, lCharDX, &HCC0020, mIndex)
+                                    ApiArrow(hDCMem, lArrowType, lEndBackColor, lDx + lXOrg + lArrowOffset, lDy + lYMax + (lI - 1) * (lYMax - lYOrg) + 2, lDx + lXMax - 2, lDy + lYMax + lI * (lYMax - lYOrg), 0, bEnable, lCharHeight, lCharDX, SRCCOPY, mIndex)
                                 End If
                             End If
                         Next lI
@@ -900,7 +900,7 @@ Module modControls
                                 Call LibApi.RestoreDC(hDCMem, lMemSavedDC)
                                 lMemSavedDC = 0
                             End If
-                            LibApi.BitBlt(hDC, lXOrg, lYMax, lListWidth, lListHeight, hDCMem, 0, 0, &HCC0020)
+                            LibApi.BitBlt(hDC, lXOrg, lYMax, lListWidth, lListHeight, hDCMem, 0, 0, SRCCOPY)
                             Call SelectObject(hDCMem, hBMPOld)
                             Call DeleteObject(hBMP)
                             Call LibApi.DeleteDC(hDCMem)
@@ -1132,7 +1132,7 @@ Module modControls
                     End If
                 Else
                     ' Without a usable picture, the area is filled with the start colour.
-                    FillGradientObject(hDC, lStartBackColor, lStartBackColor, lXOrg, lYOrg, lXMax, lYMax, 0, bEnable, &HCC0020, mIndex)
+                    FillGradientObject(hDC, lStartBackColor, lStartBackColor, lXOrg, lYOrg, lXMax, lYMax, 0, bEnable, SRCCOPY, mIndex)
                     ControlLayout = 1
                 End If
 
@@ -1282,15 +1282,15 @@ GetPictureSizeErr:
 
                         ' The area under the form is saved first, because hDC is written only at
                         ' the end.
-                        LibApi.BitBlt(hDCBack, 0, 0, lWidth, lHeight, hDC, X, Y, &HCC0020)
+                        LibApi.BitBlt(hDCBack, 0, 0, lWidth, lHeight, hDC, X, Y, SRCCOPY)
 
                         ' Different colours give two mirrored halves meeting at mid-height; equal
                         ' colours give a flat fill.
                         If lStartBackColor <> lEndBackColor Then
-                            FillGradientObject(hDCMem, lStartBackColor, lEndBackColor, 0, 0, lWidth, CInt(lHeight / 2), 0, bEnable, &HCC0020, mIndex)
-                            FillGradientObject(hDCMem, lEndBackColor, lStartBackColor, 0, CInt(lHeight / 2), lWidth, lHeight, 0, bEnable, &HCC0020, mIndex)
+                            FillGradientObject(hDCMem, lStartBackColor, lEndBackColor, 0, 0, lWidth, CInt(lHeight / 2), 0, bEnable, SRCCOPY, mIndex)
+                            FillGradientObject(hDCMem, lEndBackColor, lStartBackColor, 0, CInt(lHeight / 2), lWidth, lHeight, 0, bEnable, SRCCOPY, mIndex)
                         Else
-                            FillGradientObject(hDCMem, lStartBackColor, lStartBackColor, 0, 0, lWidth, lHeight, 0, bEnable, &HCC0020, mIndex)
+                            FillGradientObject(hDCMem, lStartBackColor, lStartBackColor, 0, 0, lWidth, lHeight, 0, bEnable, SRCCOPY, mIndex)
                         End If
 
                         ' Opacity is clamped to 100, and 0 is taken as 10.
@@ -1304,10 +1304,10 @@ GetPictureSizeErr:
                             ' 128, that is &H800000.
                             LibApi.AlphaBlend(hDCMem, 0, 0, lWidth, lHeight, hDCBack, 0, 0, lWidth, lHeight, CInt(OpacityPercent / 100 * 255) * &H10000)
                         Else
-                            LibApi.BitBlt(hDCMem, 0, 0, lWidth, lHeight, hDCBack, 0, 0, &HCC0020)
+                            LibApi.BitBlt(hDCMem, 0, 0, lWidth, lHeight, hDCBack, 0, 0, SRCCOPY)
                         End If
 
-                        ApiForm = LibApi.BitBlt(hDC, X, Y, lWidth, lHeight, hDCMem, 0, 0, &HCC0020)
+                        ApiForm = LibApi.BitBlt(hDC, X, Y, lWidth, lHeight, hDCMem, 0, 0, SRCCOPY)
 
                         Call SelectObject(hDCMem, hBMPOld)
                         Call DeleteObject(hBMP)
@@ -1412,7 +1412,7 @@ GetPictureSizeErr:
             mgraph.GetHdc()
 
             With frm.Picture1
-                IncludePictureFile = LibMetafile.SavePictureToWMF2(sBmpFile, sTmpBmpFile, .Image, 0, 0, frm.Picture1.Image.Width, frm.Picture1.Image.Height, 0, 0, frm.Picture1.Image.Width, frm.Picture1.Image.Height, mIndex, nMapMode, &HCC0020)
+                IncludePictureFile = LibMetafile.SavePictureToWMF2(sBmpFile, sTmpBmpFile, .Image, 0, 0, frm.Picture1.Image.Width, frm.Picture1.Image.Height, 0, 0, frm.Picture1.Image.Width, frm.Picture1.Image.Height, mIndex, nMapMode, SRCCOPY)
             End With
             mgraph.ReleaseHdc()
             mgraph.Dispose()

@@ -316,9 +316,8 @@ ErrHandler:
         ' and stretch blt it, setting width, height to 1" in 8-TIPs units.
         If Not fIsMetafile Then
             rc = LibApi.SetStretchBltMode(hMetaFileScaled, 3)   'COLORONCOLOR
-            ' 13369376 is SRCCOPY. The bitmap is stretched from its pixel size to the
-            ' twip-based size.
-            rc = LibApi.StretchBlt(hMetaFileScaled, 0, 0, nWidthToInch, nHeightToInch, hPicDC, 0, 0, nWidth, nHeight, 13369376)
+            ' The bitmap is stretched from its pixel size to the twip-based size.
+            rc = LibApi.StretchBlt(hMetaFileScaled, 0, 0, nWidthToInch, nHeightToInch, hPicDC, 0, 0, nWidth, nHeight, SRCCOPY)
         Else
             rc = LibApi.PlayMetaFile(hMetaFileScaled, hPicDC)
         End If
