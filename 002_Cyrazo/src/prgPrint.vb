@@ -306,7 +306,7 @@ ErrHandler:
         '
         ' Create the scaled metafile
         hMetaFileScaled = LibApi.CreateMetaFile(Nothing)
-        rc = LibApi.SetMapMode(hMetaFileScaled, 8)
+        rc = LibApi.SetMapMode(hMetaFileScaled, MM_ANISOTROPIC)
         '
         ' Convert width and height from inches to 8-TIPs
         nWidthToInch = CInt(PointWidth)
@@ -315,7 +315,7 @@ ErrHandler:
         ' if the metafile came from the clipboard we're done. Set MM_ANISO mode
         ' and stretch blt it, setting width, height to 1" in 8-TIPs units.
         If Not fIsMetafile Then
-            rc = LibApi.SetStretchBltMode(hMetaFileScaled, 3)   'COLORONCOLOR
+            rc = LibApi.SetStretchBltMode(hMetaFileScaled, COLORONCOLOR)
             ' The bitmap is stretched from its pixel size to the twip-based size.
             rc = LibApi.StretchBlt(hMetaFileScaled, 0, 0, nWidthToInch, nHeightToInch, hPicDC, 0, 0, nWidth, nHeight, SRCCOPY)
         Else
