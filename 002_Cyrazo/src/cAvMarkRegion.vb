@@ -223,7 +223,7 @@ Friend Class cAvMarkRegion
         ' Set mode so regions XOR between themselves and
         ' themselves and the background.  This allows handling
         ' of overlapping regions.
-        Call SetROP2(mHdc, 10)
+        Call SetROP2(mHdc, R2_NOTXORPEN)
         lRgnColor = mRgnColor
         'Changed To allow for palette users
         'use nearest color

@@ -711,10 +711,10 @@ err_:
 
         If oProp(avIndex).PixelWidth_MM <> 0 Then
             ' Converts the width in millimetres to device pixels using the DC's horizontal dots
-            ' per inch (index 88). For example, 0.5 mm at 96 dpi is 0.5 * 96 / 25.4, about 1.89
+            ' per inch (LOGPIXELSX). For example, 0.5 mm at 96 dpi is 0.5 * 96 / 25.4, about 1.89
             ' pixels. If v yields 0, the screen DC's resolution is used instead.
-            lWmm = oProp(avIndex).PixelWidth_MM * GetDeviceCaps(v, 88) / 25.4!
-            If lWmm = 0 Then lWmm = oProp(avIndex).PixelWidth_MM * GetDeviceCaps(m_hDC, 88) / 25.4!
+            lWmm = oProp(avIndex).PixelWidth_MM * GetDeviceCaps(v, LOGPIXELSX) / 25.4!
+            If lWmm = 0 Then lWmm = oProp(avIndex).PixelWidth_MM * GetDeviceCaps(m_hDC, LOGPIXELSX) / 25.4!
             fH = IshDCMetafile(v)
             If oDim(avIndex).DrawingBMPOn Then
                 If myHdc() = m_hDC Or fH Then
@@ -766,9 +766,9 @@ err_:
             If m_OldPen = 0 Then m_OldPen = GetCurrentObject(m_hDC, 1)
             If m_OldBrush = 0 Then m_OldBrush = GetCurrentObject(m_hDC, 2)
             ' In a single-line If, the statements after the colon belong to the Then part. So the
-            ' background mode is made transparent (1) only at the moment the old mode is first
+            ' background mode is made transparent only at the moment the old mode is first
             ' captured.
-            If m_OldBkMode = 0 Then m_OldBkMode = GetBkMode(m_hDC) : SetBkMode(m_hDC, 1)
+            If m_OldBkMode = 0 Then m_OldBkMode = GetBkMode(m_hDC) : SetBkMode(m_hDC, TRANSPARENT)
         End If
     End Sub
 

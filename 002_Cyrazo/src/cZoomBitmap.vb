@@ -27,7 +27,7 @@ Public Class cZoomBitmap
 		Set(ByVal Value As Integer)
 			m_MemDC = Value
 			oBMPGraphics.hDC = Value
-			LibApi.SetROP2(Value, 13)
+			LibApi.SetROP2(Value, R2_COPYPEN)
 		End Set
 	End Property
 

@@ -1911,8 +1911,8 @@ IncludePictureErr:
         hFontOld = SelectObject(hDC, hFont)
 
         lOldBackMode = GetBkMode(hDC)
-        ' 1 is TRANSPARENT, so the gaps between glyphs keep the background.
-        If lOldBackMode <> 1 Then Call SetBkMode(hDC, 1)
+        ' In TRANSPARENT mode the gaps between glyphs keep the background.
+        If lOldBackMode <> TRANSPARENT Then Call SetBkMode(hDC, TRANSPARENT)
 
         If bShowPath Then
             Call BeginPath(hDC)

@@ -195,9 +195,8 @@ Friend Module prgConvert
                 ' corner maps to 0,0 and Y values grow downward.
                 yOffset = ywnd2 * iPointsToTwipsScaleFactor
                 mfhnd = CreateMetaFile(CStr(Nothing))
-                ' Map mode 8 is MM_ANISOTROPIC, so the window extent set next governs scaling on
-                ' both axes.
-                SetMapMode(mfhnd, 8)
+                ' Under MM_ANISOTROPIC the window extent set next governs scaling on both axes.
+                SetMapMode(mfhnd, MM_ANISOTROPIC)
 
                 '   SET THE WINDOW EXTENT OF THE METAFILE
                 xExtent = CInt(xvwprt)
