@@ -15,7 +15,7 @@ Partial Friend Class cModSxd
         Dim nBulgeFactor() As Single
         Dim nIsComplexLine() As Single
         Dim nTotalPts As Integer
-        Dim yBoxCentre As Single, xBoxCentre As Single
+        Dim yBoxCenter As Single, xBoxCenter As Single
         Dim dToLine As Single
         Dim yFoot As Single, xFoot As Single
         Dim nSegmentCnt As Integer
@@ -27,9 +27,9 @@ Partial Friend Class cModSxd
             ' mselect is saved here and restored below, because the per-segment tests use it as a
             ' hit flag.
             msav = mselect
-            prgGlobals.oMath(avIndex).LineCenter(selx1m, sely1m, selx2m, sely2m, xBoxCentre, yBoxCentre)
-            prgGlobals.oMath(avIndex).VertFromPointToLine(xBoxCentre, yBoxCentre, xx1, yy1, xx2, yy2, xFoot, yFoot)
-            prgGlobals.oMath(avIndex).Distance(xBoxCentre, yBoxCentre, xFoot, yFoot, dToLine)
+            prgGlobals.oMath(avIndex).LineCenter(selx1m, sely1m, selx2m, sely2m, xBoxCenter, yBoxCenter)
+            prgGlobals.oMath(avIndex).VertFromPointToLine(xBoxCenter, yBoxCenter, xx1, yy1, xx2, yy2, xFoot, yFoot)
+            prgGlobals.oMath(avIndex).Distance(xBoxCenter, yBoxCenter, xFoot, yFoot, dToLine)
             ' If the selection box's centre lies farther from the line than one pattern scale, the
             ' line is not picked.
             If dToLine > prgGlobals.oProp(avIndex).LineStyleScale Then
