@@ -851,8 +851,8 @@ Partial Public Class cIni
     End Function
 
     Public Function PutQuickString(ByRef sCurIniFileName As String, ByRef sCurSectionName As String, ByRef sEntryName As String, ByVal sValue As String) As Boolean
-        Return (CBool(WritePrivateProfileString(sCurSectionName, sEntryName, _
-                                              sValue, sCurIniFileName)))
+        Return (WritePrivateProfileString(sCurSectionName, sEntryName, _
+                                              sValue, sCurIniFileName))
 
     End Function
 
