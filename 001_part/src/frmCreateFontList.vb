@@ -180,7 +180,7 @@ Friend Class FrmCreateFontList
             List1.Items.Clear()
             TXT_Selected.Text = "0"
             For Each [oF] In System.Drawing.FontFamily.Families
-                List1.Items.Add(CStr([oF].Name))
+                List1.Items.Add([oF].Name)
             Next
         Else
 
@@ -192,7 +192,7 @@ Friend Class FrmCreateFontList
                 ' Names starting with "@" are left out only here. With no list loaded, every
                 ' family is shown.
                 If Mid([oF].Name, 1, 1) <> "@" Then
-                    List1.Items.Add(CStr([oF].Name))
+                    List1.Items.Add([oF].Name)
                 End If
             Next
 
