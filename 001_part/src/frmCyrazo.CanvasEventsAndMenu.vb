@@ -473,7 +473,7 @@ Partial Friend Class frmCyrazo
             delta = x
         End If
 
-        bdxa += CType((0.03! * delta), Single)
+        bdxa += (0.03! * delta)
         bdya += (0.03! * delta)
         delta = (0.12! * delta)
         capw = delta / CType(8.0, Single)
