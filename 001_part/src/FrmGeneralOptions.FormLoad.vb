@@ -552,11 +552,11 @@ Partial Friend Class FrmGeneralOptions
 		' The list indices must stay in the order the items were added above. An unknown language
 		' code falls back to English at index 0.
 		Select Case g_Language
-			Case CStr("ENG")
+			Case "ENG"
 				Combo_Language.SelectedIndex = 0
-			Case CStr("GRE")
+			Case "GRE"
 				Combo_Language.SelectedIndex = 1
-			Case CStr("GER")
+			Case "GER"
 				Combo_Language.SelectedIndex = 2
 			Case Else
 				Combo_Language.SelectedIndex = 0
