@@ -99,12 +99,12 @@ Partial Friend Class FrmGeneralOptions
 		m_BMPBackColor = Val(g_BMPBackColor)
 		' FromOle reads the integer with red in the low byte, e.g. &HFF shows red and &HFF0000
 		' shows blue.
-		Picture_BackColor.BackColor = System.Drawing.ColorTranslator.FromOle(CInt(cCyrazo1_BackColor))
-		Picture_RulerBackColor.BackColor = System.Drawing.ColorTranslator.FromOle(CInt(m_RulerBackColor))
-		Picture_RulerForeColor.BackColor = System.Drawing.ColorTranslator.FromOle(CInt(m_RulerForeColor))
-		Picture_PromptBackColor.BackColor = System.Drawing.ColorTranslator.FromOle(CInt(m_PromptBackColor))
-		Picture_PromptForeColor.BackColor = System.Drawing.ColorTranslator.FromOle(CInt(m_PromptForeColor))
-		Picture_BMPBackColor.BackColor = System.Drawing.ColorTranslator.FromOle(CInt(m_BMPBackColor))
+		Picture_BackColor.BackColor = System.Drawing.ColorTranslator.FromOle(cCyrazo1_BackColor)
+		Picture_RulerBackColor.BackColor = System.Drawing.ColorTranslator.FromOle(m_RulerBackColor)
+		Picture_RulerForeColor.BackColor = System.Drawing.ColorTranslator.FromOle(m_RulerForeColor)
+		Picture_PromptBackColor.BackColor = System.Drawing.ColorTranslator.FromOle(m_PromptBackColor)
+		Picture_PromptForeColor.BackColor = System.Drawing.ColorTranslator.FromOle(m_PromptForeColor)
+		Picture_BMPBackColor.BackColor = System.Drawing.ColorTranslator.FromOle(m_BMPBackColor)
 		
 		If (g_AutomaticSave = "1") Then
 			Check_AutomaticSave.CheckState = System.Windows.Forms.CheckState.Checked
@@ -222,7 +222,7 @@ Partial Friend Class FrmGeneralOptions
 		txtPrintPaperMarginXY_MM.Text = g_PrintPaperMarginXY_MM
 		' This setting is also passed to FromOle, so it uses the same low-byte-red order as the
 		' colours above.
-		Picture_PrintPaperRGBColor.BackColor = System.Drawing.ColorTranslator.FromOle(CInt(g_PrintPaperRGBColor))
+		Picture_PrintPaperRGBColor.BackColor = System.Drawing.ColorTranslator.FromOle(g_PrintPaperRGBColor)
 		txtPrintUnit_MM.Text = Trim(Str(g_PrintUnit_MM))
 		
 		'Hatch
