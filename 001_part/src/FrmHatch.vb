@@ -342,8 +342,8 @@ Friend Class FrmHatch
 		Combo_Angle.Text = Str(m_Angle)
 		' m_Inside and m_Border are expected as 0 or 1, matching Unchecked and Checked. A value of
 		' 2 would show an indeterminate box.
-		Check_Inside.CheckState = CShort(m_Inside)
-		Check_Border.CheckState = CShort(m_Border)
+		Check_Inside.CheckState = m_Inside
+		Check_Border.CheckState = m_Border
 		TXT_Mask.Text = m_Mask
 		
 	End Sub
