@@ -96,8 +96,8 @@ Friend Class frmPalette
 		picContainer.Width = 389
 
         ' The window fits Sq swatches of 24 pixels plus the border, so Sq = 5 gives 126 by 127.
-        Me.Width = CShort(Sq * C_RectSide) + 6
-        Me.Height = CShort(Sq * C_RectSide) + 7
+        Me.Width = Sq * C_RectSide + 6
+        Me.Height = Sq * C_RectSide + 7
 		
 		picContainer.Visible = True
 	End Sub

@@ -52,7 +52,7 @@ Friend Class frmPalette2
             ' Squares are created only when needed, and existing ones are reused.
             If i > picColor.Count - 1 Then picColor.Load(i)
             picColor(i).BackColor = System.Drawing.ColorTranslator.FromOle(pGetCyrazoColor(i))
-            l = CShort(i Mod v)
+            l = i Mod v
             If l = 0 Then
                 itemP = itemP + 1
                 j = 0
