@@ -205,7 +205,7 @@ Friend Class frmShapeFill
           ' comma is at 5, so Mid(s, 2, 3) gives "ABC".
           sPatterns(iUBoundPatterns) = Mid(s, 2, iLen - 2)
         Else
-          sPatterns(iUBoundPatterns) = CStr(VB.Right(s, Len(s) - 1))
+          sPatterns(iUBoundPatterns) = VB.Right(s, Len(s) - 1)
         End If
 
         iUBoundPatterns = iUBoundPatterns + 1
@@ -254,7 +254,7 @@ Friend Class frmShapeFill
         If iLen > 0 Then
           sPatterns(iUBoundPatterns) = Mid(s, 2, iLen - 2)
         Else
-          sPatterns(iUBoundPatterns) = CStr(VB.Right(s, Len(s) - 1))
+          sPatterns(iUBoundPatterns) = VB.Right(s, Len(s) - 1)
         End If
 
         iUBoundPatterns = iUBoundPatterns + 1
