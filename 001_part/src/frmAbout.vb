@@ -57,7 +57,7 @@ Friend Class frmAbout
    Private Sub frmAbout_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles MyBase.KeyPress
       Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
 
-      If KeyAscii = 27 Then
+      If KeyAscii = System.Windows.Forms.Keys.Escape Then
          KeyAscii = 0
          Me.Close()
       End If

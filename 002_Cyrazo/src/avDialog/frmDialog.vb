@@ -64,7 +64,7 @@ Friend Class frmDialog
 		Dim Index As Short = TXT_dialog.GetIndex(eventSender)
 		
 		Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
-		If KeyAscii = 13 Then
+		If KeyAscii = System.Windows.Forms.Keys.Return Then
 			KeyAscii = 0
 			'pare pou einai to place, an vale enter kai einai mono ena tote kleise
 			If TXT_dialog.UBound = 1 Then
@@ -78,7 +78,7 @@ Friend Class frmDialog
 				System.Windows.Forms.SendKeys.Send("{TAB}")
 			End If
 			
-		ElseIf KeyAscii = 27 Then 
+		ElseIf KeyAscii = System.Windows.Forms.Keys.Escape Then 
 			KeyAscii = 0
 			fOk = False
 			Me.Close()
@@ -126,7 +126,7 @@ Friend Class frmDialog
 	Private Sub CMD_dialog_KeyPress(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyPressEventArgs) Handles CMD_dialog.KeyPress
 		Dim Index As Short = CMD_dialog.GetIndex(eventSender)
 		Dim KeyAscii As Short = Asc(eventArgs.KeyChar)
-		If KeyAscii = 27 Then
+		If KeyAscii = System.Windows.Forms.Keys.Escape Then
 			KeyAscii = 0
 			fOk = False
 			Me.Close()
