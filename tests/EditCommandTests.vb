@@ -67,6 +67,9 @@ Public Class EditCommandTests
                        TypeLine(main, sLine)
                    Next
                    dimmed = Items(child.cCyrazo1)
+                   ' Erase with nothing selected takes nothing, nor the dimension back.
+                   TypeLine(main, "ERASE")
+                   Assert.Equal(dimmed.Select(Function(x) x.Item3), Items(child.cCyrazo1).Select(Function(x) x.Item3))
                    SelectOnly(child, before(0).Item3)
                    TypeLine(main, "ERASE")
                    erased = Items(child.cCyrazo1)

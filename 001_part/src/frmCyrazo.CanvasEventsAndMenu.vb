@@ -18,9 +18,9 @@ Partial Friend Class frmCyrazo
         OSnapType = cCyrazo1.GetOSnapStatus()
         OSnapSelected = cCyrazo1.isSelected()
 
-        ' For command value 32 and for Erase, an Undo is sent to the control before the command
-        ' itself is sent below, so the control always receives these two commands in that order.
-        If Cmnd = 32 Or Cmnd = Cyrazo.CyrazoCommand.CyrazoCmndErase Then
+        ' For command value 32, an Undo is sent to the control before the command itself is sent
+        ' below, so the control always receives these two commands in that order.
+        If Cmnd = 32 Then
             cCyrazo1.Command = Cyrazo.CyrazoCommand.CyrazoCmndUndo
         ElseIf Cmnd = Cyrazo.CyrazoCommand.CyrazoCmndCancel Then
             ' Events are raised only while the program is not terminating. On Cancel, SelectAddOn
