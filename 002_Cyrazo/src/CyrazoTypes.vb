@@ -21,7 +21,7 @@ Public Enum CyrazoCommand
 	Redraw_c = 31
 	REDRAW = Redraw_c
 	ftfREDRAW = Redraw_c
-	' Not 32: the application sends an Undo before command 32, as before Erase (frmCyrazo.CyrazoCommand).
+	' Not 32: the application sends an Undo before command 32 (frmCyrazo.CyrazoCommand).
 	CyrazoZoomExtents = 30
 	dZoomExtents = CyrazoZoomExtents
 	ZOOM_EXTENT = CyrazoZoomExtents

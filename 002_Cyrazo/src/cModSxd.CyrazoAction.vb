@@ -270,8 +270,7 @@ Partial Friend Class cModSxd
                 End If
             Case CyrazoCommand.Undo_c
                 ' A record stored with a negative kind continues the one before it, so both go.
-                ' While items are selected nothing is taken back: the application sends an undo
-                ' before each Erase (frmCyrazo.CyrazoCommand), and the erase is of the selection.
+                ' While items are selected nothing is taken back.
                 If HasSelectStr() Then Exit Select
                 m_Redo = New Collection
                 Do
