@@ -247,7 +247,7 @@ Public Class ToolsDialogTests
     <Fact>
     Public Sub SelectLibraryListsTheFolderAndHandsOnThePickedFileForItsPoint()
         Dim listed As New List(Of String)
-        Dim picked As String = Nothing, pickedExists As Boolean
+        Dim picked As String = Nothing, pickedExists As Boolean, dwgKept As Boolean
         Dim asked As New List(Of String)
         Dim before, after As Integer
         Dim x1, y1, z1, x2, y2, z2 As Single
@@ -256,6 +256,8 @@ Public Class ToolsDialogTests
                    ' A library folder of the user's with one drawing in the program's XML.
                    Dim sLib As String = g_sOptDir.Replace("\", "/") & "Libraries/Parts"
                    IO.Directory.CreateDirectory(sLib)
+                   ' And a drawing the preview cannot import.
+                   IO.File.WriteAllText(sLib & "/other.dwg", "AC1015")
                    TypeLine(main, "LINE")
                    TypeLine(main, "0,0")
                    TypeLine(main, "10,5")
@@ -281,12 +283,16 @@ Public Class ToolsDialogTests
                        listed.Add(n.Text)
                    Next
                    o.tvwDirs.SelectedNode = folder.Nodes(0)
+                   dwgKept = IO.File.Exists(g_sOptDir.Replace("\", "/") & "Libraries/Parts/other.dwg")
+                   o.tvwDirs.SelectedNode = folder.Nodes(1)
                    o.cmdOK.PerformClick()
                    picked = o.File
                    pickedExists = IO.File.Exists(picked)
                    Return True
                End Function)
-        Assert.Equal({"part.xml"}, listed.ToArray())
+        Assert.Equal({"other.dwg", "part.xml"}, listed.ToArray())
+        ' Looking at a file the preview cannot import leaves it on the disk.
+        Assert.True(dwgKept)
         ' The preview keeps the library's XML as the drawing it made of it, the file handed on.
         Assert.EndsWith("part.AVX", picked)
         Assert.True(pickedExists)

@@ -280,9 +280,9 @@ Friend Class frmLibraries
                 ImportAVI(sFilename)
         End Select
         ' Source files are converted once: when no .AVX with the same base name exists, the viewer
-        ' content is saved as one (only if MaxItems > 0) and the source file is then deleted
-        ' either way. If an .AVX sibling already exists, the source is kept and this step is
-        ' skipped.
+        ' content is saved as one (only if MaxItems > 0) and the source file is then deleted; with
+        ' nothing imported it is kept. If an .AVX sibling already exists, the source is kept and
+        ' this step is skipped.
         If sExt <> ".AVX" Then
             ' The base name is cut by four characters, so this assumes a dot plus three-letter
             ' extension. Example: "C:\Lib\door.dxf" becomes "C:\Lib\door.AVX".
@@ -292,8 +292,8 @@ Friend Class frmLibraries
                     cCyrazo1.SaveAs(Mid(sFilename, 1, Len(sFilename) - 4) & ".AVX")
                     ' The drawing made takes the source's place as the file picked.
                     m_sFile = sAVX_File
+                    DeleteFile(sFilename)
                 End If
-                DeleteFile(sFilename)
             End If
         End If
 L21:
