@@ -270,8 +270,6 @@ Partial Friend Class cModSxd
                 End If
             Case CyrazoCommand.Undo_c
                 ' A record stored with a negative kind continues the one before it, so both go.
-                ' While items are selected nothing is taken back.
-                If HasSelectStr() Then Exit Select
                 m_Redo = New Collection
                 Do
                     undostr = vbNullString
