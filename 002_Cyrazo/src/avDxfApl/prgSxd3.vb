@@ -1162,10 +1162,10 @@ AddTojo:
             avDxfIn.prgSxd1.LineCenter(sx0, sy0, sx1, sy1, midX, midY)
             avDxfIn.prgSxd1.Distance(sx0, sy0, midX, midY, halfLen)
             sagitta = prevBulge * halfLen
-            If LibMath.Fnzero(midX - sx0) = 1 Then
-                lineAng = 0
+            If LibMath.Fnzero(midY - sy0) = 1 Then
+                lineAng = 90
             Else
-                lineAng = LibMath.FnArcTan((midY - sy0) / (midX - sx0))
+                lineAng = LibMath.FnArcTan((midX - sx0) / (midY - sy0))
             End If
             pPlusX = midX + sagitta * LibMath.FnSin(lineAng + 90)
             pPlusY = midY + sagitta * LibMath.FnCos(lineAng + 90)
