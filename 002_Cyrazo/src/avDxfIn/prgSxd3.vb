@@ -1640,10 +1640,10 @@ AddTojo:
 		prgSxd1.LineCenter(sx0, sy0, sx1, sy1, midX, midY)
 		prgSxd1.Distance(sx0, sy0, midX, midY, HalfLen)
 		Sagitta = PrevBulge * HalfLen
-		If Fnzero(midX - sx0) = 1 Then
-			SegAng = 0
+		If Fnzero(midY - sy0) = 1 Then
+			SegAng = 90
 		Else
-			SegAng = FnArcTan((midY - sy0) / (midX - sx0))
+			SegAng = FnArcTan((midX - sx0) / (midY - sy0))
 		End If
 		LeftX = midX + Sagitta * FnSin(SegAng + 90)
 		LeftY = midY + Sagitta * FnCos(SegAng + 90)
