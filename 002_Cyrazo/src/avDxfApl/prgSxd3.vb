@@ -429,6 +429,9 @@ SkipFace:
                     sy0 = sy1
                     sz0 = sz1
                 Next
+                sx1 = x0 + radius * LibMath.FnCos(angle2)
+                sy1 = y0 + radius * LibMath.FnSin(angle2)
+                AddpolyStr(polyStr, ukind, sx0, sy0, sz0, sx1, sy1, sz1, bMinZ, bMinY, bMinX, bMaxX, bMaxY, bMaxZ, okadd1)
                 PutPolyline(polyStr, ukind)
                 arcOn = 0
                 SetDefPallete_Ret = 16

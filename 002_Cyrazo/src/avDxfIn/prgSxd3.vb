@@ -568,6 +568,9 @@ ReadNext:
 						sy0 = sy1
 						sz0 = sz1
 					Next ArcAng
+					sx1 = gx0 + Radius * FnCos(Angle51)
+					sy1 = gy0 + Radius * FnSin(Angle51)
+					AddpolyStr(bminx, bmaxx, bminy, bmaxy, bminz, bmaxz, sx0, sy0, sz0, sx1, sy1, sz1, polyStr, ukind, GoodLayer, ObjPos, MaxBytes, dwb, dwbSize, FBytes, Ap1, BlkHandle, TfPosit, okadd)
 					PutPolyline(polyStr, ukind, GoodLayer, ObjPos, MaxBytes, dwb, dwbSize, FBytes, Ap1, BlkHandle, TfPosit)
 					ACadArc = 0
 					PalleteRet = 24
