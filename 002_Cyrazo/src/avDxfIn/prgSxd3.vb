@@ -1140,11 +1140,11 @@ FindBlock_Ret60:
 		End If
 		sNul = LibMath.Chr(0)
 		sSpace = LibMath.Chr(32)
-		AllagiCha(HeaderName, sNul, sSpace)
+		AllagiCha(InsName, sNul, sSpace)
 		sNul = vbNullString
 		sSpace = vbNullString
 		BlockCount = BlockCount + 1
-		NewRecord = "[" & HeaderName & "]" & Mkl(BlockCount)
+		NewRecord = InsName & Mkl(BlockCount)
 		AddBlockRet = 61
 		GoTo AddNewBlock
 AddNewBlock_Ret61:
