@@ -174,6 +174,24 @@ Public Class GeometryTests
     End Sub
 End Class
 
+Public Class Hide3DTests
+    ' The 3D view's text cells are 8 by 8 pixels whatever screen mode its command file names.
+    <Fact>
+    Public Sub TextCellIsAPixelBoxInEveryScreenMode()
+        Dim saved As Short = av3D.prgGlobals.screenmode
+        Try
+            For Each mode As Short In {0S, 12S}
+                av3D.prgGlobals.screenmode = mode
+                Dim gx1, gy1, gx2, gy2 As Short
+                av3D.prg3D.textgraphics(3, 2, gx1, gy1, gx2, gy2)
+                Assert.Equal({16S, 8S, 23S, 15S}, {gx1, gy1, gx2, gy2})
+            Next
+        Finally
+            av3D.prgGlobals.screenmode = saved
+        End Try
+    End Sub
+End Class
+
 Public Class SplineTests
     <Fact>
     Public Sub NurbsRunsFromFirstToLastControlPointAndClosesOnRequest()

@@ -471,13 +471,13 @@ InpLine:
         mmy = 8
         gradr = -20480
         bits = 8
-        Dim hs As Short
+        Dim hs As Short = 8
         If scr <> 0 Then
             bits = hs
         End If
     End Sub
     ''' <summary>
-    ''' Turns a 1-based text cell into a pixel box. When screenmode is 0 the cell is 8 by 8, so X=3
+    ''' Turns a 1-based text cell into a pixel box. In every screenmode the cell is 8 by 8, so X=3
     ''' and Y=2 give 16,8 to 23,15.
     ''' </summary>
     Sub textgraphics(ByRef X As Short, ByRef Y As Short, ByRef gx1 As Short, ByRef gy1 As Short, ByRef gx2 As Short, ByRef gy2 As Short)
