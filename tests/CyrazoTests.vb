@@ -444,6 +444,30 @@ Public Class CyrazoTextTests
         Assert.Equal({"Text_i Centre angle 0 centre 30.0,60.0", "Text_i Turned angle 90 centre 30.0,60.0"}, texts.Take(2).ToArray())
         Assert.Equal(texts.Take(2), texts.Skip(2))
     End Sub
+
+    ' Text style -1 writes the text in the pen's font and at the pen's text scale.
+    <Fact>
+    Public Sub TextOfStyleMinusOneTakesThePenFontAndScale()
+        Using f As New Form()
+            Dim c As New cCyrazo With {.Size = New System.Drawing.Size(400, 300)}
+            f.Controls.Add(c)
+            f.Show()
+            Assert.True(c.StartCyrazo())
+            c.PenFontNumber = 1
+            c.PenFontScale = 2
+            Dim hOne As Integer = c.Add_Text("Pen", 10, 20, 0)
+            Dim m As cModSxd = GetType(cCyrazo).GetField("oModSxdC", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).GetValue(c)
+            Dim mat(3, 3) As Single
+            mat(1, 1) = 1 : mat(2, 2) = 1 : mat(3, 3) = 1
+            Dim hPen As Integer = m.Direct_SxdText("Pen" & Chr(13), 10, 50, 0, 1, 1, 0, mat, -1, 1, 1, 0, 0, Nothing)
+            Dim x, y, w1, h1, w2, h2, a As Single, n As Integer
+            Assert.True(c.GetTextGeometry(hOne, x, y, w1, h1, a, n))
+            Assert.True(c.GetTextGeometry(hPen, x, y, w2, h2, a, n))
+            Assert.True(h1 > 0)
+            Assert.Equal(2 * h1, h2, 2)
+            Assert.Equal(2 * w1, w2, 2)
+        End Using
+    End Sub
 End Class
 
 Public Class CyrazoControlTests

@@ -434,16 +434,13 @@ L0:
                                    ByRef tk2(,) As Single, ByRef TStyle As Short, ByRef iClr As Short, ByRef iWidth As Short, _
                                    ByRef iStyle As Short, ByRef iLayer As Short, ByRef sProperties() As String) As Integer
 
-        Dim XScript As Short
-        Dim ik2 As Single
-
         ' Empty text writes nothing and returns 0.
         If VB.Len(h) = 0 Then Exit Function
 
         ' sMySets holds the four attribute characters only while WriteSxdText builds the record.
         oDim(avIndex).sMySets = LibMath.Chr(iLayer) & LibMath.Chr(iClr) & LibMath.Chr(iWidth) & LibMath.Chr(iStyle)
 
-        If TStyle = -1 Then TStyle = XScript : scalX = ik2 : scalY = ik2
+        If TStyle = -1 Then TStyle = GrTxtSt : scalX = GrtxtScl : scalY = GrtxtScl
 
         oDim(avIndex).TextStyle = iStyle
 
