@@ -78,7 +78,8 @@ Partial Friend Class cGeometry
         MyGeo.Arcs(InDex).Layer = MyGeo.Lines(SelA.Index).Layer
 
         ' A tangent line gives two equal or nearly equal roots, so iPoints(0) serves as the touch
-        ' point. With no crossing iPoints is Nothing, and indexing it raises and goes to err_.
+        ' point. With no crossing iPoints is Nothing, and indexing it raises and goes to err_, which
+        ' keeps InDex on the fillet, so the calls after it skip or trim only the fillet.
         LineArcIntersect(MyGeo.Lines(SelA.Index), MyGeo.Arcs(InDex), iPoints)
         RelimitLine(MyGeo, SelA.Index, EndA, iPoints(0))
         RelimitArc(MyGeo, InDex, 1, iPoints(0))
@@ -88,7 +89,7 @@ Partial Friend Class cGeometry
 
         RelimitArc(MyGeo, InDex, 0, iPoints(0))
 err_:
-        InDex = 0
+        If MyGeo.Arcs Is Nothing Then InDex = 0
         Resume Next
 
     End Sub
