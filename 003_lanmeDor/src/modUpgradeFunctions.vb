@@ -436,15 +436,14 @@ Module modUpgradeFunctions
             End Select
         End If
 
-        ' Here both Conversion values decode and re-encode with code page 1252, so the output
-        ' stays one byte per character.
+        ' Here code page 1252 stands for the ANSI code page, in the same two directions.
         Select Case Conversion
             Case Vb6StrConv.vbUnicode
                 s = System.Text.Encoding.GetEncoding(1252).GetString(bytes)
-                Return System.Text.Encoding.GetEncoding(1252).GetBytes(s)
+                Return System.Text.Encoding.Unicode.GetBytes(s)
 
             Case Vb6StrConv.vbFromUnicode
-                s = System.Text.Encoding.GetEncoding(1252).GetString(bytes)
+                s = System.Text.Encoding.Unicode.GetString(bytes)
                 Return System.Text.Encoding.GetEncoding(1252).GetBytes(s)
         End Select
 
