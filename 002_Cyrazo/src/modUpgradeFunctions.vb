@@ -526,9 +526,8 @@ Public Module modUpgradeFunctions
 
     ''' <summary>
     ''' The same-LCID branch converts between ANSI bytes and UTF-16 bytes. For example, vbUnicode
-    ''' turns [65,66] into [65,0,66,0]. The other branch ignores the direction and only round-trips
-    ''' through code page 1252, so the output keeps the input length. Any other Conversion value
-    ''' returns Nothing.
+    ''' turns [65,66] into [65,0,66,0]. The other branch does the same through code page 1252. Any
+    ''' other Conversion value returns Nothing.
     ''' </summary>
     Public Function StrConv2(ByRef bytes() As Byte, ByRef Conversion As Vb6StrConv) As Byte()
         If g_CurrentLCID = GetSystemDefaultLCID() Then
@@ -547,10 +546,10 @@ Public Module modUpgradeFunctions
                 Case Vb6StrConv.vbUnicode
                     Dim str As String
                     str = Text.Encoding.GetEncoding(1252).GetString(bytes)
-                    Return Text.Encoding.GetEncoding(1252).GetBytes(str)
+                    Return Text.Encoding.Unicode.GetBytes(str)
                 Case Vb6StrConv.vbFromUnicode
                     Dim str As String
-                    str = Text.Encoding.GetEncoding(1252).GetString(bytes)
+                    str = Text.Encoding.Unicode.GetString(bytes)
                     Return Text.Encoding.GetEncoding(1252).GetBytes(str)
             End Select
         End If
