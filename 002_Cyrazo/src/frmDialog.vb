@@ -96,13 +96,14 @@ Friend Class frmDialog
 		Dim Shift As Short = eventArgs.KeyData \ &H10000
         Dim Index As Short = TXT_dialog.GetIndex(eventSender)
 
+		' Focus moves in KeyDown; here the arrow is only kept from the control.
 		If Shift = 0 Then
 			If KeyCode = System.Windows.Forms.Keys.Up Then 'Up
 				KeyCode = 0
-				System.Windows.Forms.SendKeys.Send("+{TAB}")
+				eventArgs.Handled = True
             ElseIf KeyCode = System.Windows.Forms.Keys.Down Then 'Down
 				KeyCode = 0
-				System.Windows.Forms.SendKeys.Send("{TAB}")
+				eventArgs.Handled = True
 			End If
 		End If
 	End Sub
@@ -112,14 +113,13 @@ Friend Class frmDialog
 		Dim Shift As Short = eventArgs.KeyData \ &H10000
 		Dim Index As Short = TXT_dialog.GetIndex(eventSender)
 
-		' Focus moves in KeyUp; here the arrow is only kept from the text box.
 		If Shift = 0 Then
 			If KeyCode = System.Windows.Forms.Keys.Up Then 'Up
 				KeyCode = 0
-				eventArgs.Handled = True
+				System.Windows.Forms.SendKeys.Send("+{TAB}")
 			ElseIf KeyCode = System.Windows.Forms.Keys.Down Then 'Down
 				KeyCode = 0
-				eventArgs.Handled = True
+				System.Windows.Forms.SendKeys.Send("{TAB}")
 			End If
 		End If
 	End Sub
@@ -144,13 +144,14 @@ Friend Class frmDialog
 		Dim Shift As Short = eventArgs.KeyData \ &H10000
         Dim Index As Short = CMD_dialog.GetIndex(eventSender)
 
+		' Focus moves in KeyDown; here the arrow is only kept from the control.
 		If Shift = 0 Then
 			If KeyCode = System.Windows.Forms.Keys.Up Then 'Up
 				KeyCode = 0
-				System.Windows.Forms.SendKeys.Send("+{TAB}")
+				eventArgs.Handled = True
             ElseIf KeyCode = System.Windows.Forms.Keys.Down Then 'Down
 				KeyCode = 0
-				System.Windows.Forms.SendKeys.Send("{TAB}")
+				eventArgs.Handled = True
 			End If
 		End If
 	End Sub
