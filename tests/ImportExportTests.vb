@@ -327,14 +327,15 @@ Public Class ControlImportTests
     End Function
 
     ' Add_PLT of a plot that ends right after its last command returns True and the handles of
-    ' its two strokes; Add_SVG scales x and y alike; a saved drawing comes back by Add_AVX as one
-    ' block, but not under a name longer than a block name's 8 characters: that call adds
-    ' nothing and returns 0.
+    ' its two strokes, and of a PD of ten thousand pairs, one stroke each; Add_SVG scales x and y
+    ' alike; a saved drawing comes back by Add_AVX as one block, but not under a name longer than
+    ' a block name's 8 characters: that call adds nothing and returns 0.
     <Fact>
     Public Sub AddPLTSVGAndAVXReturnWhatTheyAdded()
         If IO.Directory.Exists(Dir) Then IO.Directory.Delete(Dir, True)
         IO.Directory.CreateDirectory(Dir)
         IO.File.WriteAllText(Dir & "a.PLT", "PU0,0;PD4000,0,4000,2000;PU;")
+        IO.File.WriteAllText(Dir & "long.PLT", "PU0,0;PD" & String.Concat(Enumerable.Range(1, 9999).Select(Function(k) k Mod 2 * 10 & "," & k Mod 3 * 10 & ",")) & "0,0;")
         IO.File.WriteAllText(Dir & "a.SVG", "<svg width=""100"" height=""100""><line x1=""0"" y1=""0"" x2=""50"" y2=""20""/></svg>")
         Dim vHandles As Object = Nothing, svgHandles() As Integer = Nothing
         Using f As New Form()
@@ -351,6 +352,11 @@ Public Class ControlImportTests
             Assert.NotEqual(0, c.Add_AVX(Dir & "PART.AVX", 0, 0, 0))
             Assert.Equal(0, c.Add_AVX(Dir & "PARTLONGNAME.AVX", 0, 0, 0))
             Assert.Equal({Cyrazo.CyrazoItemType.Block_i}, Items(c).Select(Function(x) x.Item1).ToArray())
+        End Using
+        Using f As New Form()
+            Dim c As Cyrazo.cCyrazo = NewCyrazo(f)
+            Assert.True(c.Add_PLT(Dir & "long.PLT", 0, 0, 0, 1, 0, Nothing, -1, vHandles))
+            Assert.Equal(10000, Items(c).Count)
         End Using
     End Sub
 

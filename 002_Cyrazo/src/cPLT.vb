@@ -452,11 +452,11 @@ LABEL002:
         iLabel = 3
         GoTo LABEL008
 ' If the next character is not a command letter, another coordinate pair follows, so one PD can
-' draw a polyline. After the recursive call returns, fLab_End is set, so the caller stops reading.
+' draw a polyline. That pair is read from the start again in this same call.
 LABEL004:
         If (c < "A") Or (c > "Z") Then
-            Call getxy(B, c, iFr, X, Y, cmd, PltUnit, xPos, yPos, oldx, oldy, penonoff, smallx, smally, bigx, bigy, lPageCnt, x1, y1, x2, y2, z0, fHasTrans, Mat2D1, Mat2D2, lastcmd, pencolor, RELATIVE, fLab_Begin, fLab_End)
-            fLab_End = True
+            B = vbNullString : iLabel = 1
+            GoTo LABEL008
         Else
             B = c : c = vbNullString
             If Not EOF(iFr) Then
