@@ -328,8 +328,9 @@ Public Class ControlImportTests
 
     ' Add_PLT of a plot that ends right after its last command returns True and the handles of
     ' its two strokes, and of a PD of ten thousand pairs, one stroke each; Add_SVG scales x and y
-    ' alike; a saved drawing comes back by Add_AVX as one block, but not under a name longer than
-    ' a block name's 8 characters: that call adds nothing and returns 0.
+    ' alike, also in a file whose DOCTYPE declares entities; a saved drawing comes back by Add_AVX
+    ' as one block, but not under a name longer than a block name's 8 characters: that call adds
+    ' nothing and returns 0.
     <Fact>
     Public Sub AddPLTSVGAndAVXReturnWhatTheyAdded()
         If IO.Directory.Exists(Dir) Then IO.Directory.Delete(Dir, True)
@@ -337,6 +338,9 @@ Public Class ControlImportTests
         IO.File.WriteAllText(Dir & "a.PLT", "PU0,0;PD4000,0,4000,2000;PU;")
         IO.File.WriteAllText(Dir & "long.PLT", "PU0,0;PD" & String.Concat(Enumerable.Range(1, 9999).Select(Function(k) k Mod 2 * 10 & "," & k Mod 3 * 10 & ",")) & "0,0;")
         IO.File.WriteAllText(Dir & "a.SVG", "<svg width=""100"" height=""100""><line x1=""0"" y1=""0"" x2=""50"" y2=""20""/></svg>")
+        IO.File.WriteAllText(Dir & "d.SVG", "<?xml version=""1.0""?>" & vbLf & "<!DOCTYPE svg PUBLIC ""-//W3C//DTD SVG 1.1//EN"" ""http://www.w3.org/Graphics/SVG/1.1/DTD/svg11.dtd"" [" & vbLf &
+                             "<!ENTITY ns_svg ""http://www.w3.org/2000/svg"">" & vbLf & "]>" & vbLf &
+                             "<svg xmlns=""&ns_svg;"" width=""100"" height=""100""><line x1=""0"" y1=""0"" x2=""50"" y2=""20""/></svg>")
         Dim vHandles As Object = Nothing, svgHandles() As Integer = Nothing
         Using f As New Form()
             Dim c As Cyrazo.cCyrazo = NewCyrazo(f)
@@ -344,6 +348,9 @@ Public Class ControlImportTests
             Assert.Equal(Items(c).Select(Function(x) x.Item3).ToArray(), CType(vHandles, Integer()).Skip(1).ToArray())
             Assert.True(c.Add_SVG(Dir & "a.SVG", 100, 200, 0, Nothing, svgHandles))
             Dim p() As Single = Items(c).Last().Item2
+            Assert.Equal({100.0F, 200.0F, 101.4F, 199.44F}, {p(1), p(2), p(4), p(5)})
+            Assert.True(c.Add_SVG(Dir & "d.SVG", 100, 200, 0, Nothing, svgHandles))
+            p = Items(c).Last().Item2
             Assert.Equal({100.0F, 200.0F, 101.4F, 199.44F}, {p(1), p(2), p(4), p(5)})
             Assert.True(c.SaveAs(Dir & "PART.AVX") AndAlso c.SaveAs(Dir & "PARTLONGNAME.AVX"))
         End Using

@@ -138,8 +138,8 @@ ScanSVGforDefs_Error:
     End Function
 
     ''' <summary>
-    ''' When a DOCTYPE is found, writes a copy without it to a new temporary file and points sFile
-    ''' there; otherwise sFile is unchanged.
+    ''' When a DOCTYPE is found, writes a copy without it, or with only its internal subset, to a
+    ''' new temporary file and points sFile there; otherwise sFile is unchanged.
     ''' </summary>
     Sub pRemoveDoctype(ByRef sFile As String)
 
@@ -158,8 +158,15 @@ ScanSVGforDefs_Error:
             Dim nIdx As Integer = sText.IndexOf("<!DOCTYPE")
             If nIdx = -1 Then Exit Sub
             Dim n2 As Integer = sText.IndexOf(">", nIdx)
+            Dim n1 As Integer = sText.IndexOf("[", nIdx)
             sNewText = sText.Substring(0, nIdx)
-            sNewText = sNewText & sText.Substring(n2 + 1)
+            If n1 <> -1 And n1 < n2 Then
+                ' An internal subset in [ ] is kept, so that the entities it declares stay
+                ' defined; only the external DTD is cut.
+                sNewText = sNewText & "<!DOCTYPE svg " & sText.Substring(n1)
+            Else
+                sNewText = sNewText & sText.Substring(n2 + 1)
+            End If
 
             sTempPath = Path.GetTempFileName
 
