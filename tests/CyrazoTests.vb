@@ -267,7 +267,7 @@ Public Class SvgTests
         prgGlobals.oMath(prgGlobals.o_MaxIndex) = New cCyrazoMath()
         Dim r As New cSVG() With {.avIndex = prgGlobals.o_MaxIndex}
         For Each c In {("translate(10,20) scale(2)", 1.0F, -1.0F, 12.0F, -22.0F), ("translate(10 , 20)", 0, 0, 10, -20),
-                       ("rotate(90)", 1, 0, 0, -1), ("skewX(45)", 0, -1, 1, -1), ("matrix(0,1,-1,0,5,6)", 1, 0, 5, -7)}
+                       ("rotate(90)", 1, 0, 0, -1), ("rotate(90 10 10)", 1, 0, 20, -1), ("skewX(45)", 0, -1, 1, -1), ("matrix(0,1,-1,0,5,6)", 1, 0, 5, -7)}
             Dim mat(3, 3) As Single, x = c.Item2, y = c.Item3
             LibMath.MATidn(mat)
             Assert.True(r.AnalyzeTransform(c.Item1, mat), c.Item1)

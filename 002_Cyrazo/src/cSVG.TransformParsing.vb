@@ -311,13 +311,18 @@ nextTransform:
                         Pos2 = InStr(Pos1 + 1, sTransform, ")")
                         If Pos2 <> 0 Then
                             sPar = Trim(VB.Mid(sTransform, Pos1 + 1, Pos2 - Pos1 - 1))
-                            ' Val reads only the first number, so the centre values of "rotate(a
-                            ' cx cy)" are ignored. The pivot is the origin put through the current
-                            ' mat2d.
-                            Degree = CSng(Val(sPar))
+                            Replacement(sPar, ", ", ",")
+                            Replacement(sPar, " ,", ",")
+                            Replacement(sPar, "  ", " ")
+                            Replacement(sPar, ",", DefaultSeparator)
+                            cRetVal = GetToken(sPar, cc, DefaultSeparator)
+                            ' The pivot is the centre of "rotate(a cx cy)", or else the origin, put
+                            ' through the current mat2d.
+                            Degree = CSng(Val(cc(1)))
                             Dim zx, zy As Single
                             zx = 0
                             zy = 0
+                            If cRetVal = 3 Then zx = AVXx(SVGValX(cc(2))) : zy = AVXy(SVGValY(cc(3)))
                             oMath(avIndex).Transform2xy(zx, zy, mat2d)
                             oMath(avIndex).MATidn(mat2dTemp4x4)
                             oMath(avIndex).Rot2dMat(-Degree, zx, zy, 3, mat2dTemp4x4)
