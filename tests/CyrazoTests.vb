@@ -266,7 +266,7 @@ Public Class SvgTests
         prgGlobals.IncMaxIndex()
         prgGlobals.oMath(prgGlobals.o_MaxIndex) = New cCyrazoMath()
         Dim r As New cSVG() With {.avIndex = prgGlobals.o_MaxIndex}
-        For Each c In {("translate(10,20) scale(2)", 1.0F, -1.0F, 12.0F, -22.0F), ("translate(10 , 20)", 0, 0, 10, -20),
+        For Each c In {("translate(10,20) scale(2)", 1.0F, -1.0F, 12.0F, -22.0F), ("translate(10 , 20)", 0, 0, 10, -20), ("translate(5)", 1, 1, 6, 1),
                        ("rotate(90)", 1, 0, 0, -1), ("rotate(90 10 10)", 1, 0, 20, -1), ("skewX(45)", 0, -1, 1, -1), ("matrix(0,1,-1,0,5,6)", 1, 0, 5, -7)}
             Dim mat(3, 3) As Single, x = c.Item2, y = c.Item3
             LibMath.MATidn(mat)
@@ -276,7 +276,7 @@ Public Class SvgTests
         Next
         Dim m0(3, 3) As Single
         LibMath.MATidn(m0)
-        Assert.False(r.AnalyzeTransform("translate(5) scale(1) foo(2)", m0))
+        Assert.False(r.AnalyzeTransform("scale(1) foo(2)", m0))
     End Sub
 
     <Fact>

@@ -268,12 +268,11 @@ nextTransform:
                             Replacement(sPar, "  ", " ")
                             Replacement(sPar, ",", DefaultSeparator)
                             cRetVal = GetToken(sPar, cc, DefaultSeparator)
-                            ' translate() with one value is dropped, not read as ty = 0, but it is
-                            ' still cut from the string.
-                            If cRetVal = 2 Then
+                            ' translate() with one value is read as ty = 0.
+                            If cRetVal = 1 Or cRetVal = 2 Then
                                 dx = SVGValX(cc(1))
                                 ax = AVXx(dx)
-                                dy = SVGValY(cc(2))
+                                dy = 0 : If cRetVal = 2 Then dy = SVGValY(cc(2))
                                 ay = AVXy(dy)
                                 oMath(avIndex).MATidn(mat2dTemp4x4)
                                 'Translate identity matrix
