@@ -319,7 +319,10 @@ Public Class SvgTests
     <Fact>
     Public Sub XmlEscapesRoundTripAndAmpersandGoesLast()
         Dim raw = "a<b & 'c' ""d"" €>"
-        Assert.Equal("a&lt;b &amp; &apos;c&apos; &quot;d&quot; &euro;&gt;", modSVG.XmlString(raw))
+        Assert.Equal("a&lt;b &amp; &apos;c&apos; &quot;d&quot; &#8364;&gt;", modSVG.XmlString(raw))
+        Dim doc As New Xml.XmlDocument()
+        doc.LoadXml("<t>" & modSVG.XmlString(raw) & "</t>")
+        Assert.Equal(raw, doc.DocumentElement.InnerText)
         Assert.Equal(raw, modSVG.StringFromXML(modSVG.XmlString(raw)))
         Assert.Equal("&lt;", modSVG.StringFromXML("&amp;lt;"))
     End Sub

@@ -198,8 +198,9 @@ ScanSVGforDefs_Error:
         LibGen.Replacement(sString, "&lt;", "<")
         '&apos;
         LibGen.Replacement(sString, "&apos;", "'")
-        ' &euro;, which renders as €
+        ' &euro;, which renders as €, and its numeric reference &#8364;
         LibGen.Replacement(sString, "&euro;", "€")
+        LibGen.Replacement(sString, "&#8364;", "€")
         '&quot;	"	double quote
         LibGen.Replacement(sString, "&quot;", LibMath.Chr(34))
         '&amp;
@@ -221,8 +222,8 @@ ScanSVGforDefs_Error:
         LibGen.Replacement(sString, "<", "&lt;")
         ''	&apos;
         LibGen.Replacement(sString, "'", "&apos;")
-        ' €	&euro;	, which renders as euro
-        LibGen.Replacement(sString, "€", "&euro;")
+        ' €	&#8364;	, which renders as euro (XML predefines no &euro;)
+        LibGen.Replacement(sString, "€", "&#8364;")
         '"	&quot;	double quote
         LibGen.Replacement(sString, LibMath.Chr(34), "&quot;")
         XmlString = sString
