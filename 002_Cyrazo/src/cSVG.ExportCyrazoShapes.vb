@@ -95,8 +95,8 @@ Partial Friend Class cSVG
 
                tLen = CSng(Sqrt(Pow(LowerRightX - UpperLeftX, 2) + Pow(LowerRightY - UpperLeftY, 2)))
 
-               'Adjust for easy z-ordering (one-by-one) move UpperLeftY up by 1-LineFeed*tLen
-               If prgGlobals.oProp(avIndex).ShapeZorderOn Then UpperLeftY = UpperLeftY - (1 - LineFeed) * tLen
+               'Adjust for easy z-ordering (one-by-one): the text's y, LowerRightY, becomes UpperLeftY less (1-LineFeed)*tLen
+               If prgGlobals.oProp(avIndex).ShapeZorderOn Then LowerRightY = UpperLeftY - (1 - LineFeed) * tLen
                ' Only weight 800 counts as bold. Other heavy weights such as 700 or 900 stay
                ' normal.
                If lWeight = 800 Then bBold = True
