@@ -297,22 +297,22 @@ err_:
         MP = EllipsePt(MyEllipse, 45)
         ' Only points inside the ellipse's own angle range (Blue) are tested; a Red point never
         ' makes the result False.
-        If MP.Layer.Color = ColorTranslator.ToOle(Color.Blue) And (MP.X > SelLine.P2.X Or MP.Y < SelLine.P1.Y) Then
+        If MP.Layer.Color = ColorTranslator.ToOle(Color.Blue) And (MP.X > SelLine.P2.X Or MP.Y > SelLine.P2.Y) Then
             EllipseInBox = False
             Exit Function
         End If
         MP = EllipsePt(MyEllipse, 135)
-        If MP.Layer.Color = ColorTranslator.ToOle(Color.Blue) And (MP.X < SelLine.P1.X Or MP.Y < SelLine.P1.Y) Then
-            EllipseInBox = False
-            Exit Function
-        End If
-        MP = EllipsePt(MyEllipse, 225)
         If MP.Layer.Color = ColorTranslator.ToOle(Color.Blue) And (MP.X < SelLine.P1.X Or MP.Y > SelLine.P2.Y) Then
             EllipseInBox = False
             Exit Function
         End If
+        MP = EllipsePt(MyEllipse, 225)
+        If MP.Layer.Color = ColorTranslator.ToOle(Color.Blue) And (MP.X < SelLine.P1.X Or MP.Y < SelLine.P1.Y) Then
+            EllipseInBox = False
+            Exit Function
+        End If
         MP = EllipsePt(MyEllipse, 315)
-        If MP.Layer.Color = ColorTranslator.ToOle(Color.Blue) And (MP.X > SelLine.P2.X Or MP.Y > SelLine.P2.Y) Then
+        If MP.Layer.Color = ColorTranslator.ToOle(Color.Blue) And (MP.X > SelLine.P2.X Or MP.Y < SelLine.P1.Y) Then
             EllipseInBox = False
             Exit Function
         End If
