@@ -501,8 +501,9 @@ err_:
 
         For I2 = 0 To UBound(iPoints)
             ' Every point of a line that misses the circle is farther than R from the centre, so a
-            ' miss is caught here. The result is then Nothing with return -1.
-            If PtLen(iPoints(I2), MyArc.Center) > R Then
+            ' miss is caught here. The result is then Nothing with return -1. The 0.0005 allows
+            ' for Single rounding, which puts a crossing or touching point marginally beyond R.
+            If PtLen(iPoints(I2), MyArc.Center) > R + 0.0005 Then
                 iPoints = Nothing
                 LineArcIntersect = -1
                 Exit Function
