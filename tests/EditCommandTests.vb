@@ -215,4 +215,20 @@ Public Class EditCommandTests
         AssertLine({2, 10, 22, 20}, l(1))
         Assert.Equal(2, nWin)
     End Sub
+
+    <Fact>
+    Public Sub PasteOfATruncatedClipboardKeepsTheSelectedLine()
+        Dim n As Integer
+        RunApp(Sub(main, child)
+                   DrawLine(main, "1,0", "3,0")
+                   SelectOnly(child, Items(child.cCyrazo1).Last().Item3)
+                   ' The clipboard file holds its tag but not the header after it: nothing pastes.
+                   Dim sFile As String = GetTempDir().Replace("\"c, "/"c) & "~CyrazoClipboard.tmp"
+                   IO.File.WriteAllText(sFile, "CYRAZO Clipboard Data Version 1.1")
+                   ClickMenu(main, "PASTE_CYRAZO")
+                   IO.File.Delete(sFile)
+                   n = Lines(child).Count
+               End Sub)
+        Assert.Equal(1, n)
+    End Sub
 End Class

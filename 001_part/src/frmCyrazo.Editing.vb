@@ -199,10 +199,10 @@ Partial Friend Class frmCyrazo
 			FileGet(iFile, bytaFile)
 
 			' The paste is done before the old selection is deleted, so the pasted items replace
-			' whatever was selected.
+			' whatever was selected; a paste that fails leaves the selection.
 			pPasteCYRAZO = cCyrazo1.Paste_Cyrazo(0, 0, bytaFile, hNew)
 
-			If (nH <> 0) Then
+			If (nH <> 0) And pPasteCYRAZO Then
 				Call cCyrazo1.DeleteItems(hH)
 			End If
 
