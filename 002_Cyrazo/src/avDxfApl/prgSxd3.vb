@@ -918,7 +918,7 @@ ReadCodes:
                 getvalue(blockOn, entitiesOn, insBaseOn, vb2, BaY, y13)
             ElseIf (dimensionOn = 1 Or solidOn = 1) And grCode = 33 Then
                 getvalue(blockOn, entitiesOn, insBaseOn, vb2, BaZ, z13)
-            ElseIf grCode = 10 And (olwpoly = 1 Or omline = 1) Then
+            ElseIf grCode = 10 And olwpoly = 1 Or grCode = 11 And omline = 1 Then
                 getvalue(blockOn, entitiesOn, insBaseOn, vb2, BaX, x0)
                 y0 = vb4
                 z0 = vb4
@@ -931,10 +931,10 @@ ReadCodes:
                 pointsx(filcounter) = x0
                 pointsy(filcounter) = y0
                 pointsz(filcounter) = z0
-            ElseIf grCode = 20 And (olwpoly = 1 Or omline = 1) Then
+            ElseIf grCode = 20 And olwpoly = 1 Or grCode = 21 And omline = 1 Then
                 getvalue(blockOn, entitiesOn, insBaseOn, vb2, BaY, y0)
                 pointsy(filcounter) = y0
-            ElseIf grCode = 30 And (olwpoly = 1 Or omline = 1) Then
+            ElseIf grCode = 30 And olwpoly = 1 Or grCode = 31 And omline = 1 Then
                 getvalue(blockOn, entitiesOn, insBaseOn, vb2, BaZ, z0)
                 pointsz(filcounter) = z0
             ElseIf grCode = 10 Then
@@ -976,7 +976,7 @@ ReadCodes:
                 ReDim pointsx(kfplok)
                 ReDim pointsy(kfplok)
                 ReDim pointsz(kfplok)
-            ElseIf grCode = 73 And omline = 1 Then
+            ElseIf grCode = 72 And omline = 1 Then
                 kfplok = VertexPrealloc(vb2)
                 ReDim pointsx(kfplok)
                 ReDim pointsy(kfplok)

@@ -1276,7 +1276,7 @@ CheckCodes:
 			getvalue(InBlock, InEntities, InsBaseOn, GrValue, BaseY, p14y)
 		ElseIf GrCode = 34 Then
 			getvalue(InBlock, InEntities, InsBaseOn, GrValue, BaseZ, p14z)
-		ElseIf GrCode = 10 And (ACadLWPline = 1 Or ACadMline = 1) Then
+		ElseIf GrCode = 10 And ACadLWPline = 1 Or GrCode = 11 And ACadMline = 1 Then
 			PointGiven = 1
 			getvalue(InBlock, InEntities, InsBaseOn, GrValue, BaseX, gx0)
 			gy0 = DefZ
@@ -1288,10 +1288,10 @@ CheckCodes:
 			VertX(VertCount) = gx0
 			VertY(VertCount) = gy0
 			VertZ(VertCount) = gz0
-		ElseIf GrCode = 20 And (ACadLWPline = 1 Or ACadMline = 1) Then
+		ElseIf GrCode = 20 And ACadLWPline = 1 Or GrCode = 21 And ACadMline = 1 Then
 			getvalue(InBlock, InEntities, InsBaseOn, GrValue, BaseY, gy0)
 			VertY(VertCount) = gy0
-		ElseIf GrCode = 30 And (ACadLWPline = 1 Or ACadMline = 1) Then
+		ElseIf GrCode = 30 And ACadLWPline = 1 Or GrCode = 31 And ACadMline = 1 Then
 			getvalue(InBlock, InEntities, InsBaseOn, GrValue, BaseZ, gz0)
 			VertZ(VertCount) = gz0
 		ElseIf GrCode = 10 Then
@@ -1332,7 +1332,7 @@ CheckCodes:
 			VertMax = CInt(Int(GrValue))
 			If VertMax <= 0 Or VertMax > LOF(DxfFile) Then VertMax = 4
 			ReDim VertX(VertMax), VertY(VertMax), VertZ(VertMax)
-		ElseIf GrCode = 73 And ACadMline = 1 Then
+		ElseIf GrCode = 72 And ACadMline = 1 Then
 			VertMax = CInt(Int(GrValue))
 			If VertMax <= 0 Or VertMax > LOF(DxfFile) Then VertMax = 4
 			ReDim VertX(VertMax), VertY(VertMax), VertZ(VertMax)
