@@ -581,3 +581,33 @@ Public Class CyrazoOptionsTests
         Assert.Equal({"True", "0.5", "2"}, got.ToArray())
     End Sub
 End Class
+
+<Collection("Engine globals")>
+Public Class HelpListTests
+    ' A list run (eid 2) of the help editor: the item given in its box on OK is written to
+    ' command.tmp in the current folder, for the engine to run.
+    <Fact>
+    Public Sub ListModeWritesTheItemGivenOnOkToCommandTmp()
+        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath(), "HelpList-" & Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(dir)
+        Dim sParam As String = IO.Path.Combine(dir, "n_help.tmp"), here As String = Environment.CurrentDirectory
+        IO.File.WriteAllText(IO.Path.Combine(dir, "c_list" & LibMath.Fnsti(1) & ".opt"), "2,20" & vbCrLf & "LINE" & vbCrLf & "CIRCLE" & vbCrLf)
+        IO.File.WriteAllText(sParam, """f"",""" & dir & "/"",""C:"",0,25,0,0,0,0,0,0,0,0,2,"""",""""" & vbCrLf)
+        Dim answer As New Timer With {.Interval = 300}
+        AddHandler answer.Tick, Sub()
+                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                                        If TypeOf f Is avEdit.frmAvEdit Then CType(f, avEdit.frmAvEdit).TXT_edit.Text = "LINE" : CType(f, avEdit.frmAvEdit).CMD_OK.PerformClick()
+                                    Next
+                                End Sub
+        Try
+            Environment.CurrentDirectory = dir
+            answer.Start()
+            Assert.True(New avEdit.cEdit().Edit(sParam))
+            Assert.Equal("LINE", IO.File.ReadAllLines(IO.Path.Combine(dir, "command.tmp"))(0))
+        Finally
+            answer.Stop()
+            Environment.CurrentDirectory = here
+            IO.Directory.Delete(dir, True)
+        End Try
+    End Sub
+End Class

@@ -428,7 +428,10 @@ ap0:
         rdre.TXT_edit.Text = ritemp
         rdre.ShowDialog()
         ' Cancel or Escape keeps ritemp as loaded, so eid 0 still rewrites the file and reports 2.
+        ' In help and list mode the text given on OK is the chosen topic or item; Cancel leaves p9
+        ' empty.
         If rdre.fOk Then ritemp = rdre.sText
+        If rdre.fOk And eid <> 0 Then p9 = rdre.sText
         rdre = Nothing
         Select Case eid
             Case 0
