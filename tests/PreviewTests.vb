@@ -87,4 +87,24 @@ Public Class PreviewTests
             End Try
         End Using
     End Sub
+
+    ' A file that cPDF writes, filled by the case, read back.
+    Private Shared Function PdfOf(ByVal fill As Action(Of Object)) As String
+        Dim o As Object = Activator.CreateInstance(GetType(lanmeDor.Preview).Assembly.GetType("lanmeDor.cPDF"), True)
+        Dim sPDF As String = System.IO.Path.Combine(System.IO.Path.GetTempPath(), "cpdf-" & Guid.NewGuid().ToString("N") & ".pdf")
+        Try
+            Assert.True(o.OpenPDF(sPDF, CShort(2)))
+            fill(o)
+            Assert.True(o.ClosePDF())
+            Return System.Text.Encoding.GetEncoding(28591).GetString(System.IO.File.ReadAllBytes(sPDF))
+        Finally
+            System.IO.File.Delete(sPDF)
+        End Try
+    End Function
+
+    ' A string literal's backslash and parentheses are escaped, as PDF requires.
+    <Fact>
+    Public Sub PdfTextEscapesItsString()
+        Assert.Contains("(a\\b \(c) Tj" & vbCrLf, PdfOf(Sub(o) o.TextPDF("a\b (c", 10, 10)))
+    End Sub
 End Class

@@ -136,7 +136,8 @@ ErrorOut:
             WritePDF(Trim(Str(fMat(1, 1))) & " " & Trim(Str(fMat(1, 2))) & " " & Trim(Str(fMat(2, 1))) & " " & Trim(Str(fMat(2, 2))) & " " & Trim(Str(x)) & " " & Trim(Str(y)) & " Tm")
         End If
 
-        WritePDF("(" & sText & ") Tj")
+        ' Backslashes and parentheses are escaped, as a PDF string literal requires.
+        WritePDF("(" & Replace(Replace(Replace(sText, "\", "\\"), "(", "\("), ")", "\)") & ") Tj")
         WritePDF("ET")
         TextPDF = True
     End Function
