@@ -102,6 +102,20 @@ Public Class PreviewTests
         End Try
     End Function
 
+    ' Each page's content starts from black and width 1, so a red, 3 wide line and red text on
+    ' both pages set colour and width on each.
+    <Fact>
+    Public Sub PdfSetsColourAndWidthOnEachPage()
+        Dim s As String = PdfOf(Sub(o)
+                                    o.LinePDF(0, 0, 100, 100, 3, &HFF) : o.TextPDF("a", 10, 10, 0, 0, &HFF)
+                                    o.NextPagePDF()
+                                    o.LinePDF(0, 0, 100, 100, 3, &HFF) : o.TextPDF("a", 10, 10, 0, 0, &HFF)
+                                End Sub)
+        For Each sOp As String In {"3 w", "1 0 0 RG", "1 0 0 rg"}
+            Assert.Equal(2, System.Text.RegularExpressions.Regex.Matches(s, sOp & vbCrLf).Count)
+        Next
+    End Sub
+
     ' A string literal's backslash and parentheses are escaped, as PDF requires.
     <Fact>
     Public Sub PdfTextEscapesItsString()

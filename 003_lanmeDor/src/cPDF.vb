@@ -63,8 +63,8 @@ ErrorOut:
 
     Private Function SetStrokeColor(ByRef lRGBColor As Integer) As Boolean
         If Not bOpen Then Exit Function
-        ' The colour last written is cached, so the operator is skipped when the colour has not
-        ' changed.
+        ' The colour last written on the page is cached, so the operator is skipped when the colour
+        ' has not changed.
         If lCurrentStrokeColor = lRGBColor Then Exit Function
         Dim R As Byte
         Dim G As Byte
@@ -379,6 +379,11 @@ ErrorOut:
         WritePDF("/Length " & obj + 1 & " 0 R")
         WritePDF(">>")
         WritePDF("stream")
+        ' Each content stream starts from PDF's initial state, black with width 1, so the cached
+        ' values are reset to it.
+        lCurrentWidth = 1
+        lCurrentStrokeColor = 0
+        lCurrentFillColor = 0
         ' The returned offset is the first byte of stream data, just after the "stream" line.
         lReturn = Position
         StartPage = lReturn
