@@ -116,6 +116,12 @@ Public Class PreviewTests
         Next
     End Sub
 
+    ' At 90 degrees the text matrix is cos 0, sin 1.
+    <Fact>
+    Public Sub PdfTextTurnsByItsAngle()
+        Assert.Contains("0 1 -1 0 100 200 Tm" & vbCrLf, PdfOf(Sub(o) o.TextPDF("a", 100, 200, 0, 90)))
+    End Sub
+
     ' A string literal's backslash and parentheses are escaped, as PDF requires.
     <Fact>
     Public Sub PdfTextEscapesItsString()

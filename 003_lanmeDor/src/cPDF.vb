@@ -130,10 +130,12 @@ ErrorOut:
             Dim oMat As New Cyrazo.avMath.cCyrazoMath
             Dim fMat(3, 3) As Single
             oMat.MATidn(fMat)
-            oMat.Rot2dMat(45, 0, 0, nAxis, fMat)
+            oMat.Rot2dMat(Angle, 0, 0, nAxis, fMat)
             oMat = Nothing
 
-            WritePDF(Trim(Str(fMat(1, 1))) & " " & Trim(Str(fMat(1, 2))) & " " & Trim(Str(fMat(2, 1))) & " " & Trim(Str(fMat(2, 2))) & " " & Trim(Str(x)) & " " & Trim(Str(y)) & " Tm")
+            ' Rounded to 4 places, so that 90 degrees gives 0, not 1.615377E-15, a form that PDF
+            ' numbers lack.
+            WritePDF(Trim(Str(Math.Round(fMat(1, 1), 4))) & " " & Trim(Str(Math.Round(fMat(1, 2), 4))) & " " & Trim(Str(Math.Round(fMat(2, 1), 4))) & " " & Trim(Str(Math.Round(fMat(2, 2), 4))) & " " & Trim(Str(x)) & " " & Trim(Str(y)) & " Tm")
         End If
 
         ' Backslashes and parentheses are escaped, as a PDF string literal requires.
