@@ -611,3 +611,25 @@ Public Class HelpListTests
         End Try
     End Sub
 End Class
+
+' PrgRest's helpers. Its drawing runs on the stand-in gdi32 (stubs/native), which paints nothing
+' but keeps its handles.
+Public Class PrgRestTests
+    ' A picture's extent wider than 8000 pixels is drawn through a bitmap capped at 8000 wide.
+    <Fact>
+    Public Sub APictureWiderThan8000IsDrawnAt8000()
+        Dim png As New IO.MemoryStream()
+        Using b As New System.Drawing.Bitmap(4, 4) : b.Save(png, System.Drawing.Imaging.ImageFormat.Png) : End Using
+        Using f As New Form()
+            Dim c As New cCyrazo With {.Size = New System.Drawing.Size(400, 300)}
+            f.Controls.Add(c)
+            f.Show()
+            Assert.True(c.StartCyrazo())
+            Dim dc As Integer = LibApi.CreateCompatibleDC(0), pts(4) As modUpgradeFunctions.POINTAPI
+            prgGlobals.oDim(prgGlobals.o_index).BitmapHandle = 1
+            PrgRest.PlayByteMetafile(dc, 0, 0, 8001, 10, 0, 0, png.ToArray(), 1, 5, pts, False, False, prgGlobals.o_index)
+            LibApi.DeleteDC(dc)
+            Assert.Equal(8000, prgGlobals.oDim(prgGlobals.o_index).BitmapWidth)
+        End Using
+    End Sub
+End Class

@@ -616,8 +616,6 @@ Module PrgRest
 
                 Dim msIN As System.IO.MemoryStream = New IO.MemoryStream(myByte)
                 Dim im As System.Drawing.Image = Drawing.Image.FromStream(msIN)
-                lw = xMax - xMin
-                lH = yMax - yMin
                 Dim bm As Bitmap = New Bitmap(lw, lH)
                 strG = Graphics.FromImage(bm)
                 mydc = strG.GetHdc.ToInt32
