@@ -632,4 +632,17 @@ Public Class PrgRestTests
             Assert.Equal(8000, prgGlobals.oDim(prgGlobals.o_index).BitmapWidth)
         End Using
     End Sub
+
+    ' Each rotated draw gives back the device contexts and the bitmap it makes, so many of them
+    ' leave room for more (the stand-in holds 4096 handles).
+    <Fact>
+    Public Sub RotatedDrawsGiveBackTheirHandles()
+        Dim dc As Integer = LibApi.CreateCompatibleDC(0), bmp As Integer = LibApi.CreateCompatibleBitmap(dc, 2, 2)
+        For i As Integer = 1 To 1400
+            PrgRest.TranspRotate(dc, 30, 10, 10, 2, 2, bmp)
+        Next
+        Dim probe As Integer = LibApi.CreateCompatibleDC(0)
+        LibApi.DeleteDC(probe) : LibApi.DeleteDC(dc) : LibApi.DeleteObject(bmp)
+        Assert.NotEqual(0, probe)
+    End Sub
 End Class

@@ -296,6 +296,9 @@ Module PrgRest
         ' replaced.
         Call StretchDIBits(Destdc, X - hyp / 2, Y - hyp / 2, hyp, hyp, 0, 0, hyp, hyp, VarPtr(Final1(0)), myBitmapinfoDest, DIB_RGB_COLORS, SRCCOPY)
 
+        Call DeleteDC(memDCdestination)
+        Call DeleteObject(memDIBdestination)
+        Call DeleteDC(memDCsource)
 
         Erase Destination
         Erase Final
