@@ -645,4 +645,13 @@ Public Class PrgRestTests
         LibApi.DeleteDC(probe) : LibApi.DeleteDC(dc) : LibApi.DeleteObject(bmp)
         Assert.NotEqual(0, probe)
     End Sub
+
+    ' A delay waits its time without keeping the processor busy.
+    <Fact>
+    Public Sub ADelayWaitsWithoutSpinning()
+        Dim cpu As TimeSpan = Process.GetCurrentProcess().TotalProcessorTime, t As Stopwatch = Stopwatch.StartNew()
+        PrgRest.DELAYTIME(0.5)
+        Assert.InRange(t.ElapsedMilliseconds, 480, 2000)
+        Assert.InRange((Process.GetCurrentProcess().TotalProcessorTime - cpu).TotalMilliseconds, 0, 200)
+    End Sub
 End Class

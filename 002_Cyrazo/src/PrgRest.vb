@@ -1288,14 +1288,14 @@ ex:
     End Sub
 
     ''' <summary>
-    ''' Busy-waits on the calling thread for X seconds at 0.01-second steps. No messages are
-    ''' processed meanwhile.
+    ''' Waits on the calling thread for X seconds, sleeping in 0.01-second steps; a wait across
+    ''' midnight, where Timer starts again at 0, ends on time. No messages are processed meanwhile.
     ''' </summary>
     Public Sub DELAYTIME(ByRef X As Double)
 
         Dim tst As Double
         tst = Math.Round(DateAndTime.Timer, 2)
-        Do : Loop While Math.Round(DateAndTime.Timer, 2) - tst < X
+        Do : System.Threading.Thread.Sleep(10) : Loop While (Math.Round(DateAndTime.Timer, 2) - tst + 86400) Mod 86400 < X
 
     End Sub
 
