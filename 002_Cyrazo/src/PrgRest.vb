@@ -3239,6 +3239,8 @@ ex:
         iEnd = InStr(iStart + 1, aWidth.Value, " ")
         lWidth = Val(Mid$(aWidth.Value, iStart, iEnd - iStart))
         lHeight = Val(Mid$(aWidth.Value, iEnd + 1))
+        number = mciSendString("Close video1", 0, 0, 0)
+        Formal.Dispose()
 
         AVISize = True
         Exit Function
