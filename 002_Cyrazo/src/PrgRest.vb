@@ -1261,7 +1261,7 @@ ex:
     Public Sub SetMyDriveDir(ByRef drve As String, ByRef dirct As String)
 
 
-        If Len(drve) <> 0 Then Shell(drve, AppWinStyle.MinimizedFocus)
+        If Len(drve) <> 0 Then ChDrive(drve)
         If Len(dirct) <> 0 Then ChDir(dirct)
     End Sub
 
