@@ -1877,11 +1877,11 @@ PutRec:
                         Xrm(kLxrv) = 1
                     End If
                     For J = 1 To prgGlobals.PlrPens
-                        ' A record is drawn in this pass only when its attribute equals a loaded
-                        ' slot's colour index. The pen is the slot's colour Mod PlrPens, with 0
-                        ' meaning the last pen: with 4 pens, colour 6 uses pen 2 and colour 4 uses
-                        ' pen 4. SP is sent only when the pen changes.
-                        If PlrA(J) <> 0 AndAlso Lxrv = PlrC(J) Then
+                        ' A record is drawn in this pass only when its attribute Mod 8 equals a
+                        ' loaded slot's colour index. The pen is the slot's colour Mod PlrPens,
+                        ' with 0 meaning the last pen: with 4 pens, colour 6 uses pen 2 and colour
+                        ' 4 uses pen 4. SP is sent only when the pen changes.
+                        If PlrA(J) <> 0 AndAlso Lxrv Mod prgGlobals.maxPens = PlrC(J) Then
                             Lxrv = PlrA(J) Mod prgGlobals.PlrPens
                             If Lxrv = 0 Then Lxrv = prgGlobals.PlrPens
                             If prgGlobals.NowPen <> Lxrv Then
