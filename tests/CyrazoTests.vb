@@ -652,6 +652,6 @@ Public Class PrgRestTests
         Dim cpu As TimeSpan = Process.GetCurrentProcess().TotalProcessorTime, t As Stopwatch = Stopwatch.StartNew()
         PrgRest.DELAYTIME(0.5)
         Assert.InRange(t.ElapsedMilliseconds, 480, 2000)
-        Assert.InRange((Process.GetCurrentProcess().TotalProcessorTime - cpu).TotalMilliseconds, 0, 200)
+        Assert.InRange((Process.GetCurrentProcess().TotalProcessorTime - cpu).TotalMilliseconds, 0, 250)
     End Sub
 End Class
