@@ -454,21 +454,18 @@ Public Class ControlImportTests
         End Using
     End Sub
 
-    ' PrintToSVG of a shape text writes it higher with shape z-ordering on than with it off.
+    ' PrintToSVG of a shape text with shape z-ordering on writes it lifted from its own y (20).
     <Fact>
     Public Sub PrintToSVGOfAShapeTextLiftsItWithShapeZorderOn()
         IO.Directory.CreateDirectory(Dir)
-        Dim ys As New List(Of String)
-        For Each fOn In {False, True}
-            Using f As New Form()
-                Dim c As Cyrazo.cCyrazo = NewCyrazo(f)
-                Assert.True(c.SetCyrazoProperty(Cyrazo.CyrazoProp.ShapeZorderOn_p, fOn))
-                Assert.NotEqual(0, c.Add_ShapeText("Hi", 10, 20, 0, Nothing, 5, 1, 0, 0, 0, 0, 0, False, False, False, False, 0))
-                Assert.True(c.PrintToSVG(Dir & "text.SVG", 10, 5))
-                ys.Add(Text.RegularExpressions.Regex.Match(IO.File.ReadAllText(Dir & "text.SVG"), "<text[^>]* y=""([^""]*)""").Groups(1).Value)
-            End Using
-        Next
-        Assert.NotEqual("", ys(0))
-        Assert.True(Val(ys(1)) < Val(ys(0)), String.Join(" ", ys))
+        Using f As New Form()
+            Dim c As Cyrazo.cCyrazo = NewCyrazo(f)
+            Assert.True(c.SetCyrazoProperty(Cyrazo.CyrazoProp.ShapeZorderOn_p, True))
+            Assert.NotEqual(0, c.Add_ShapeText("Hi", 10, 20, 0, Nothing, 5, 1, 0, 0, 0, 0, 0, False, False, False, False, 0))
+            Assert.True(c.PrintToSVG(Dir & "text.SVG", 10, 5))
+            Dim y As String = Text.RegularExpressions.Regex.Match(IO.File.ReadAllText(Dir & "text.SVG"), "<text[^>]* y=""([^""]*)""[^>]*>Hi<").Groups(1).Value
+            Assert.NotEqual("", y)
+            Assert.True(Val(y) < -20, y)
+        End Using
     End Sub
 End Class

@@ -95,13 +95,13 @@ Partial Friend Class cSVG
 
                tLen = CSng(Sqrt(Pow(LowerRightX - UpperLeftX, 2) + Pow(LowerRightY - UpperLeftY, 2)))
 
-               'Adjust for easy z-ordering (one-by-one): the text's y, LowerRightY, becomes UpperLeftY less (1-LineFeed)*tLen
-               If prgGlobals.oProp(avIndex).ShapeZorderOn Then LowerRightY = UpperLeftY - (1 - LineFeed) * tLen
+               'Adjust for easy z-ordering (one-by-one) move UpperLeftY up by 1-LineFeed*tLen
+               If prgGlobals.oProp(avIndex).ShapeZorderOn Then UpperLeftY = UpperLeftY - (1 - LineFeed) * tLen
                ' Only weight 800 counts as bold. Other heavy weights such as 700 or 900 stay
                ' normal.
                If lWeight = 800 Then bBold = True
 
-               AddCyrazoShape = AddText(sId, sFont, sChars, UpperLeftX, LowerRightY, rHeightByWidth, bBold, bItalic, bUnderline, bStrikeThru, EndAngleY, myFrColor, 0)
+               AddCyrazoShape = AddText(sId, sFont, sChars, UpperLeftX, UpperLeftY, rHeightByWidth, bBold, bItalic, bUnderline, bStrikeThru, EndAngleY, myFrColor, 0)
 
                ' This re-reads only fHollow from the flags. The other outputs are passed in as
                ' constants.
